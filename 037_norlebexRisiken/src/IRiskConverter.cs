@@ -1,0 +1,12 @@
+using System;
+
+namespace norlebex.Risiken
+{
+    public interface IRiskConverter
+    {
+        /// <summary>
+        /// One input risk can yield several simulation risks, hence the array.
+        /// </summary>
+        Risiko[] Convert(teldarel.data.Risiko risiko);
+    }
+}

@@ -1,0 +1,42 @@
+using System;
+using System.Drawing;
+using System.Drawing.Printing;
+
+namespace Evdavik.Graph
+{
+    public class GraphGrid
+    {
+        public Margins margin;
+        public SizeF Distance;
+
+        protected Pen gridpen;
+
+		public GraphGrid()
+		{
+			gridpen=new Pen(Color.LightGray,.5f);
+			this.Distance=new SizeF(20,20);
+		}
+
+		public void Draw(Graphics g,RectangleF r)
+		{
+			// The IEEE remainder can be negative, which would put the first line left of r.Left.
+			// Adding one step moves the line onto or past the visible edge.
+			float start = (float)Math.IEEERemainder(r.Left, Distance.Width);
+			if (start != 0) start += Distance.Width;
+			// Dividing by the horizontal scale keeps grid lines about half a pixel thick at any
+			// zoom.
+			gridpen.Width = .5f/g.Transform.Elements[0];
+			for (float i = r.Left - start; i < r.Right; i += Distance.Width)
+			{
+				g.DrawLine(gridpen, i, r.Top, i, r.Bottom);
+			}
+
+			start = (float)Math.IEEERemainder(r.Top, Distance.Height);
+			if (start != 0) start += Distance.Height;
+			for (float i = r.Top + Distance.Height - start; i < r.Bottom; i += Distance.Height)
+			{
+				g.DrawLine(gridpen, r.Left,i, r.Right, i);
+			}
+		}
+    }
+}

@@ -1,0 +1,11 @@
+using Evdavik.Aggr;
+
+namespace norlebex.Holding
+{
+    /// <summary>
+    /// Holds no members.
+    /// </summary>
+    internal class ssBuendelManager
+    {
+    }
+}

@@ -1,0 +1,21 @@
+namespace InsuranceImport
+{
+    /// <summary>
+    /// Carries the user's choices from the dialog to the import.
+    /// </summary>
+    public class ExcelImportSettings
+    {
+        public string FileName { get; set; }
+        public WorkSheet WorkSheet { get; set; }
+        public ImportMode ImportMode { get; set; }
+    }
+
+    /// <summary>
+    /// Overwrite clears existing policies before adding.
+    /// </summary>
+    public enum ImportMode
+    {
+        Append,
+        Overwrite
+    }
+}

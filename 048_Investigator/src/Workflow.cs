@@ -1,0 +1,95 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+namespace Investigator
+{
+    public class Workflow
+    {
+        readonly Dictionary<string, Requirement> inputs;
+        readonly Dictionary<string, Requirement> outputs;
+        internal readonly List<IMill> mills;
+        public readonly ParameterScheme scheme;
+
+        public Workflow()
+        {
+            inputs = new Dictionary<string, Requirement>(StringComparer.InvariantCultureIgnoreCase);
+            // Keys compare case-insensitively, so adding "Rate" after "rate" throws on the
+            // duplicate key.
+            outputs = new Dictionary<string, Requirement>(StringComparer.InvariantCultureIgnoreCase);
+            mills = new List<IMill>();
+            scheme = new ParameterScheme();
+        }
+
+        public IEnumerable<Requirement> Outputs { get { return outputs.Values; } }
+        public IEnumerable<Requirement> Inputs { get { return inputs.Values; } }
+        
+        public void AddInput(string parameter)
+        {
+            inputs.Add(parameter, scheme[parameter] as Requirement);
+        }
+        public void AddOutput(string parameter)
+        {
+            outputs.Add(parameter, scheme[parameter] as Requirement);
+        }
+
+        /// <summary>
+        /// An existing scheme entry with the same name wins over r, so two concepts under one name
+        /// share a single instance; a non-Requirement entry makes the cast throw.
+        /// </summary>
+        public void AddInput(Requirement r)
+        {
+            ParameterConcept c;
+            if (scheme.TryGetValue(r.name, out c))
+            {
+                inputs.Add(r.name, (Requirement)c);
+            }
+            else
+            {
+                scheme[r.name] = r;
+                inputs.Add(r.name, r);
+            }
+            // A requirement that is also a mill is queued as a sub-step, so its own inputs join
+            // the combined scheme.
+            if (r is IMill)
+                AddMill(r as IMill);
+        }
+        public void AddMill(IMill m)
+        {
+            // The same mill added twice is kept once, so it is not walked twice.
+            if (!mills.Contains(m))
+            {
+                mills.Add(m);
+            }
+        }
+
+        public void AddOutput(Requirement r)
+        {
+            ParameterConcept c;
+            if (scheme.TryGetValue(r.name, out c))
+            {
+                outputs.Add(r.name, (Requirement)c);
+            }
+            else
+            {
+                scheme[r.name] = r;
+                outputs.Add(r.name, r);
+            }
+        }
+        public void Clear()
+        {
+            inputs.Clear(); 
+            outputs.Clear();
+            mills.Clear();
+        }
+
+        /// <summary>
+        /// Keeps the sub-steps, unlike Clear.
+        /// </summary>
+        public void ClearInputOutput()
+        {
+            inputs.Clear();
+            outputs.Clear();
+        }
+    }
+}

@@ -1,0 +1,14 @@
+using norlebex.uprofil;
+
+namespace norlebex.KreditSpiegel
+{
+    /// <summary>
+    /// Allocation method for overdraft amounts.
+    /// </summary>
+    public enum DispoMethod
+	{
+		Zins,
+		Proportional,
+		Absolute
+	}
+}

@@ -1,0 +1,36 @@
+using teldarel.data;
+using Evdavik;
+using Evdavik.Documents;
+using Evdavik.Basics;
+using Evdavik.Destiny;
+using Evdavik.FoundationCtrl;
+using Evdavik.Properties;
+
+using KS;
+
+namespace norlebex.KreditSpiegel {
+	public class KreditMaxLimitComputation : IComputedMember<double> {
+		FastWrap<KreditrahmenParameter> dp;
+		/*##################################################################################################*/ 
+		public void SetDocument(IDocument doc) {
+			dp = KreditrahmenParameter.Wrap(doc);
+		}
+		/*##################################################################################################*/
+		double IComputedMember<double>.Compute() {
+			return dp.Content.MaxLimi;
+		}
+	}
+	/*#####################################################################################################*
+	 #####################################################################################################*/
+	public class DispoMaxLimitComputation : IComputedMember<double> {
+		FastWrap<DispoParameter> dp;
+		/*##################################################################################################*/ 
+		public void SetDocument(IDocument doc) {
+			dp = DispoParameter.Wrap(doc);
+		}
+		/*##################################################################################################*/
+		double IComputedMember<double>.Compute() {
+			return dp.Content.MaxLimi;
+		}
+	}
+}

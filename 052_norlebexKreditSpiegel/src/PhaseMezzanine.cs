@@ -1,0 +1,78 @@
+namespace norlebex.KreditSpiegel
+{
+	using System;
+	using System.Windows.Forms;
+
+	using Evdavik.Documents;
+	using Evdavik.SimFoundation;
+	using Evdavik.Sim;
+	using Evdavik.Summary;
+	using Evdavik.Aggr;
+
+	using teldarel.data;
+	using norlebex.Divers;
+
+	/// <summary>
+	/// Derived phase for Mezzanine credit.
+	/// </summary>
+	public class PhaseMezzanine : PhaseTilgungsfrei
+	{
+		protected ZinsDefinition m_cashcoupon = null;
+		protected double m_fremdkapitalanteil = 0;
+
+		public override bool HasZinsReference(string zins)
+		{
+			// Compares the cash coupon with the base rate definition, not with the passed name;
+			// the base result is combined with a non-short-circuit or.
+			return base.HasZinsReference(zins) | CashCoupon.Equals(Zinssatz.Varzins);
+		}
+
+		/// <summary>
+		/// Create new instance.
+		/// </summary>
+		public PhaseMezzanine()
+			: base()
+		{
+		}
+
+		/// <summary>
+		/// Process instruction.
+		/// </summary>
+		public override IPhaseControl PhaseControl(BaseKredit k, IDocument doc)
+		{
+			return new FormMezzanine();
+		}
+
+		/// <summary>
+		/// Fetch or set cash coupon.
+		/// </summary>
+		public ZinsDefinition CashCoupon
+		{
+			get
+			{
+				// Created lazily with a 1% rate; unlike the other phases, no change handler is
+				// attached to it here.
+				if (m_cashcoupon == null)
+					m_cashcoupon = new ZinsDefinition(0.01);
+				return m_cashcoupon;
+			}
+			set
+			{
+				m_cashcoupon = value;
+				// Only assigning a new definition raises the change notification; edits inside the
+				// definition itself do not.
+				OnModified();
+			}
+		}
+
+		/// <summary>
+		/// Fetch or set Fremdkapitalanteil.
+		/// </summary>
+		public double fremdkapitalanteil
+		{
+			get { return m_fremdkapitalanteil; }
+			set { m_fremdkapitalanteil = value; OnModified(); }
+		}
+
+	} // PhaseMezzanine
+} // namespace norlebex.KreditSpiegel

@@ -1,0 +1,44 @@
+using System.Windows.Forms;
+
+using norlebex.Risikofaktor;
+using norlebex.Risiken;
+using Evdavik.TimeSeries;
+
+using Evdavik.Nodes;
+using Evdavik.Infrastructure.Attributes;
+
+namespace norlebex.Risikofaktor 
+{
+    /// <summary>
+    /// Node for the user-defined risk factor screen; its form is built lazily on first access.
+    /// </summary>
+    [Node("RFUserDefined", "Anwenderdefinierte Risikofaktoren")]
+    public class RFUserDefinedNode : FormNode
+    {
+        protected RFUserDefined m_form = null;
+
+        public RFUserDefinedNode(): base() { }
+
+        public override Control control() { return Form; }
+
+        protected override void OnSetDocument()
+        {
+            base.OnSetDocument();
+        }
+
+        protected RFUserDefined Form
+        {
+            // Creates the form once and reuses it, so control() and ToForm() always work on the
+            // same instance.
+            get { return m_form ?? (m_form = new RFUserDefined()); }
+        }
+
+        public override void ToForm()
+        {
+            base.ToForm();
+            // The form receives the inventory before the user-defined factors.
+            Form.Inventar = Evdavik.Services._RFExtensionMember.RisikofaktorenInventar(m_document);
+            Form.udfaktoren = Evdavik.Services._RFExtensionMember.RFUserdefined(m_document).udfaktoren;
+        }
+    }
+}

@@ -1,0 +1,1 @@
+using System;namespace Evdavik.Compiler {	public class CompilationOptions	{		public string AssemblyName {get;set;}		public CompilerFlags Flags {get;set;}		public string[] ReferencedAssemblies { get; set;}	}}

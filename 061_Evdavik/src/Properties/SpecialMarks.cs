@@ -1,0 +1,26 @@
+using System;
+
+namespace Evdavik.Properties {
+    [Flags]
+    public enum op {
+        None = 0,
+        Read = 1,
+        Write = 2,
+        /// <summary>
+        /// Assign, Add and Mul each include the Write bit, so a test for Write also matches them;
+        /// Assign is 6, Add 10, Mul 18.
+        /// </summary>
+        Assign = 4+Write,
+        Add = 8 + Write,
+        Mul = Write + 16,
+        /// <summary>
+        /// NotRequired lies far from the other bits, so it can be combined with any access mode.
+        /// </summary>
+        NotRequired = 1024
+    }
+
+    public enum MarkStyle {
+        // The name spelling of the mark, eg key name or provider name etc.
+        Intrinsic, ProviderIndex, ProviderString, Accessor
+    }
+}

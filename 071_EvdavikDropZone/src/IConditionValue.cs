@@ -1,0 +1,10 @@
+namespace Evdavik.DropZone
+{
+    /// <summary>
+    /// Tells whether a condition was met.
+    /// </summary>
+    public interface IConditionValue
+    {
+        bool Complied { get; }
+    }
+}

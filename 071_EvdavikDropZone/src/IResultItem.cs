@@ -1,0 +1,12 @@
+namespace Evdavik.DropZone
+{
+    /// <summary>
+    /// Named item that can produce its result from ResultParam.
+    /// </summary>
+    public interface IResultItem
+    {
+        IResultName ResultName { get;}
+
+        void ProduceResult(ResultParam param);
+    }
+}

@@ -1,0 +1,13 @@
+namespace Evdavik.DropZone.Results
+{
+    /// <summary>
+    /// Shape of a histogram's column layout.
+    /// </summary>
+    public enum HistogramStyle
+    {
+        unknown,
+        equidistant,
+        constant,
+        wild
+    }
+}

@@ -1,0 +1,10 @@
+namespace Evdavik.Documents
+{
+    /// <summary>
+    /// Supplies the members a document is built from.
+    /// </summary>
+    public interface IDocumentMemberProvider
+    {
+        IDocumentMember[] GetMember();
+    }
+}

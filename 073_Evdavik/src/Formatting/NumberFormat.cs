@@ -1,0 +1,50 @@
+using System;
+
+namespace Evdavik.Formatting {
+
+  /// <summary>
+  /// Flags combine, for example Number | Unit = 3 shows the number with its unit.
+  /// </summary>
+  [Flags]
+  public enum NumberFormatFlag {
+    None = 0,
+    Number = 1,
+    Unit = 2,
+    Exponent = 4,
+    OnlyNonZeroDigits = 8,
+  }
+
+  /// <summary>
+  /// Converts between the value shown to the user and the value stored, such as a percent shown as
+  /// 5 and stored as 0.05.
+  /// </summary>
+  public interface IScale<T> where T : struct {
+    T ViewToStorage(T value);
+    T StorageToView(T value);
+  }
+
+  // ReSharper disable once InconsistentNaming
+  public enum numberstyle {
+    currency, 
+    percent, 
+    unitless
+  }
+
+  /// <summary>
+  /// The optionaldigits overload may drop digits not needed; the flag overload picks which parts
+  /// are shown.
+  /// </summary>
+  public interface INumberFormat<T> : IFormattableType<T> where T : struct {
+    string Format(T value, bool optionaldigits = false);
+    string Format(T value, NumberFormatFlag nff);
+    string FormatString();
+    IScale<T> Scale { get; }
+  }
+
+  public interface INumberConvertible<T> : INumberFormat<T>, IConvertibleType<T> where T : struct {
+    /// <summary>
+    /// When allowUnitAndExponent is false, text with a unit or exponent is not accepted as input.
+    /// </summary>
+    T Parse(string text, bool allowUnitAndExponent);
+  }
+}

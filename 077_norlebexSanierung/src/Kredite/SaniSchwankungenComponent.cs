@@ -1,0 +1,50 @@
+using Evdavik.Aggr;
+using Evdavik.Fluctuation;
+using Evdavik.Sim;
+using Evdavik.Sim.Effect;
+using System;
+
+namespace norlebex.Sanierung.Kredite
+{
+	public class SaniSchwankungenComponent : SimComponent
+	{
+		//------------------------------------------------------------
+
+		protected FluctuationSet m_set;
+
+		protected SchwankungsRealisierungMitVarAnteilen m_var;
+		//------------------------------------------------------------
+
+		public override void CreateComponent(SimSetup setup)
+		{
+			setup.Context.Get<IRDoc>(Ctx.RDoc);
+			// The fluctuation set SaniSchwankung must exist in the context, otherwise setup fails.
+			m_set = setup.Context["SaniSchwankung"] as FluctuationSet
+				?? throw new InvalidOperationException("Schwankungsset SaniSchwankung undefined");
+		}
+
+		//------------------------------------------------------------
+
+		SaniSchwankungen pr;
+
+		public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
+		{
+			IRDoc rdoc = setup.Context.Get<IRDoc>(Ctx.RDoc);
+
+			// The realisation and effect are built once and the same instances are added for every
+			// alternative and period.
+			if (m_var == null)
+			{
+				FluctuationImpactEffect cimp = ini.FindEffect<FluctuationImpactEffect>(x => x.SetName == "SaniSchwankung")
+					?? throw new InvalidProgramException();
+				m_var = new SchwankungsRealisierungMitVarAnteilen(m_set, cimp,
+					new UserVarAnteile(rdoc.planparameter));
+			}
+
+			if (pr == null)
+				pr = new SaniSchwankungen(m_set, new SaniSchwankungenDoc(rdoc.doc), ini.FindEffect<FluctuationImpactEffect>());
+			ini.AddEffect(pr);
+			ini.AddEffect(m_var);
+		} // CreateEffects
+	} // SaniSchwankungenComponent
+} // norlebex.Sanierung.Kredite

@@ -1,0 +1,162 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+using System.Xml.Serialization;
+
+namespace Evdavik.Sim
+{
+	public class AlternativeStyleDefinition
+	{
+		public string ID{ get; set; }
+		public string OnLabel{ get; set; }
+		public string OffLabel{ get; set; }
+
+		public float Rank{ get; set; }
+
+		public virtual string GetLabel(bool styleIsPresent, AlternativeDefinitions defs, AlternativeDefinition current)
+		{
+			if (!styleIsPresent)
+			{
+				return OffLabel;
+			}
+			return OnLabel;
+		}
+	}
+
+	public class AggregationStyleDefinition : AlternativeStyleDefinition
+	{
+		public AggregationStyleDefinition()
+		{
+			ID         = "PeriodAggregation";
+		}
+
+		public override string GetLabel(bool styleIsPresent, AlternativeDefinitions defs, AlternativeDefinition current)
+		{
+			// Despite the names, "shortest" ends as the largest periodicity and "longest" as the
+			// smallest, because of the comparisons below.
+			MonthlyTimeSpan shortest = new MonthlyTimeSpan(0);
+			MonthlyTimeSpan longest = new MonthlyTimeSpan(Int32.MaxValue);
+			foreach (var d in defs.Definitions)
+			{
+				if (d.Periodicity > shortest)
+				{
+					shortest = d.Periodicity;
+				}
+				if (d.Periodicity < longest)
+				{
+					longest = d.Periodicity;
+				}
+
+			}
+
+			// When every alternative has the same periodicity the aggregation says nothing
+			// distinguishing, so no label is produced.
+			if (longest.Equals(shortest))
+			{
+				return string.Empty;
+			}
+			MonthlyTimeSpan thistimespan;
+			if (styleIsPresent)
+			{
+				thistimespan = current.Periodicity;
+			}
+			else
+			{
+				// Without the style, the smallest periodicity found is used as the label.
+				thistimespan = longest;
+			}
+			var months = thistimespan.Months;
+			switch (months)
+			{
+				// Zero months cannot be named and gets a placeholder; other values without a name
+				// fall to "N-monthly", for example 4 gives "4-monthly".
+				case 0:
+					return "<unknown-monthly>";
+				case 1:
+					return "monthly";
+				case 2:
+					return "bimonthly";
+				case 3:
+					return "quarterly";
+				case 6:
+					return "halfyearly";
+				case 12:
+					return "yearly";
+				default:
+					return string.Format("{0}-monthly", thistimespan.Months);
+			}
+		}
+	}
+
+	public class AlternativeDefinition
+	{
+		/// <summary>
+		/// Numeric identifier
+		/// </summary>
+		[XmlAttribute]
+		public int Nr
+		{
+			get;
+			set;
+		}
+
+		[XmlAttribute]
+		public string Label
+		{
+			get;
+			set;
+		}
+
+		public string[] Styles
+		{
+			get;
+			set;
+		}
+
+		[XmlElement]
+		public MonthlyTimeSpan Periodicity
+		{
+			get;
+			set;
+		}
+	}
+
+	public class AlternativeDefinitions
+	{
+		[XmlElement("Alternative")]
+		public AlternativeDefinition[] Definitions
+		{
+			get;
+			set;
+		}
+
+		[XmlIgnore]
+		public AlternativeStyleDefinition[] StyleDefinitions
+		{
+			get;
+			set;
+		}
+
+		/// <summary>
+		/// Joins the labels of all style definitions in Rank order, dropping empty ones; an unknown
+		/// nr still gets labels with no styles present.
+		/// </summary>
+		public string GetLabel(int nr)
+		{
+			var current    = Definitions.FirstOrDefault(x => x.Nr == nr);
+			var currentstyles = new HashSet<string>((current?.Styles ?? Array.Empty<string>()), StringComparer.OrdinalIgnoreCase);
+			var labels = from def in StyleDefinitions
+				orderby def.Rank
+				select def.GetLabel(currentstyles.Contains(def.ID), this, current);
+			// If every style yields an empty label, the error text below is returned rather than
+			// an empty string.
+			var res = string.Join(", ", labels.Where(x=>!string.IsNullOrEmpty(x)));
+			if (string.IsNullOrEmpty(res))
+			{
+				return "<unknown, error>";
+			}
+			return res;
+		}
+	}
+}

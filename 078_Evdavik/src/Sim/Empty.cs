@@ -1,0 +1,6 @@
+using Evdavik.Compiler;
+using Evdavik.Properties;
+
+namespace Evdavik.Sim
+{
+}

@@ -1,0 +1,26 @@
+using System;
+
+namespace Evdavik.TimeSeries
+{
+    /// <summary>
+    /// Flags: all is negative | positive (0x3); custom is a separate bit.
+    /// </summary>
+    [Flags]
+    public enum editable { none = 0x0, negative = 0x1, positive = 0x2, all = 0x3, custom = 0x4 }
+    public enum ParamType { Double, Bool, Cabinet, String }
+    public enum ParamPeriodicity { Permanent, Yearly, Custom }
+
+    /// <summary>
+    /// Limits and the optional MaxValue and MinValue bound a factor's values; null means no bound.
+    /// </summary>
+    public interface ITSDef
+    {
+        string group { get; }
+        string ID { get; }
+        string label { get; }
+
+        RFLimits Limits { get; }
+        double? MaxValue { get; }
+        double? MinValue { get; }
+    }
+}

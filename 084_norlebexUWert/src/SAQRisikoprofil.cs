@@ -1,0 +1,32 @@
+using norlebex.uprofil.data;
+using Evdavik.Documents;
+using Evdavik.Sim;
+
+namespace norlebex.UWert
+{
+    /// <summary>
+    /// Auswirkungen von (dynamischen) Massnahmen
+    /// </summary>
+    public class SAQRisikoprofil : SAQ
+    {
+        public SAQRisikoprofil(UnternehmenswertParameter u, IDocument doc)
+            : base(u, doc)
+        {
+        }
+
+        // Ersparnis Akzeptanzabschlag
+        public double SEAbschlag(
+            Result zahlung,
+            int year)
+        {
+            IRisikomass risikomass = Risikomass.CreateRisikomass(u.Risikomass);
+            // Diversification keeps (1 - factor) of the risk amount; for example, 200 with factor
+            // 0.25 leaves 150.
+            double verlust =
+                risikomass.Risikomenge(zahlung, u.Niveau)
+                * (1 - u.Diversifikationsfaktor);
+            // The reduced loss is priced with the market risk price of that year.
+            return verlust * marktRisiko.Risikopreis(year);
+        }
+    }
+}

@@ -1,0 +1,11 @@
+using System;
+
+namespace Microsoft.CodeAnalysis
+{
+	/// <summary>
+	/// technical roslyn Attribute only
+	/// </summary>
+	internal sealed class EmbeddedAttribute : Attribute
+	{
+	}
+}
