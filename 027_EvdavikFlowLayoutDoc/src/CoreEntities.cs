@@ -14,6 +14,7 @@ namespace Evdavik.FlowLayoutDoc {
 		Center,
 		Base,
 		Bottom,
+		Auto,	// no own alignment (NaN)
 	}
 
 	public enum MajusculeMode {
@@ -26,7 +27,8 @@ namespace Evdavik.FlowLayoutDoc {
 
 	public enum PrefixMode {
 		suffix,
-		prefix
+		prefix,
+		Leading = suffix, Default = suffix, SuperscriptInLine = suffix,	// scripts after the base
 	}
 
 } // Evdavik.FlowLayoutDoc

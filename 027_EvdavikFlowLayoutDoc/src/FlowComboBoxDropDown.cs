@@ -47,6 +47,23 @@ namespace Evdavik.FlowLayoutDoc
         #endregion
 
 
+        /// <summary>Fills the drop-down with one FlowLabel per item (Tag = index), stacked top to bottom.</summary>
+        internal void SetData(System.Collections.Generic.List<FlowComboBox2.ComboBoxItem> items, FlowComboBox2 owner)
+        {
+            m_owner = owner;
+            Controls.Clear();
+            int y = 0;
+            for (int i = 0; i < items.Count; i++)
+            {
+                FlowLabel l = new FlowLabel() { Document = items[i].doc, Tag = i, Location = new Point(0, y) };
+                l.Size = l.PreferredSize;
+                l.Click += new EventHandler(OnItemClick);
+                Controls.Add(l);
+                y = l.Bottom;
+            }
+            ClientSize = GetPreferredSize(new Size(owner.Width, 0));
+        }
+
         protected void OnItemClick(object sender, EventArgs e)
         {
             // Each item control's Tag must hold its int index. Any other Tag type throws here.

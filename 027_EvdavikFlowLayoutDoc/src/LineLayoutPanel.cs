@@ -9,7 +9,7 @@ namespace Evdavik.FlowLayoutDoc {
 
 		public LineLayoutPanel() : base() {
 			InitializeComponent();
-			this.Margin = new Padding(3);
+			this.Margin = new System.Windows.Forms.Padding(3);
 		}
 
 		/// <summary>
