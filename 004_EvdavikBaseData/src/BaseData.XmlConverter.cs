@@ -5,7 +5,7 @@ using System.IO;
 using System.ComponentModel;
 using System.Globalization;
 
-namespace Evdavik.BaseData
+namespace Evdavik.Documents
 {
     /// <summary>
     /// statische Helfer für die XML-Konversion
@@ -18,7 +18,7 @@ namespace Evdavik.BaseData
         /// <param name="newobject"></param>
         /// <param name="element"></param>
         /// <param name="AddTypeSpec"></param>
-        public static void ObjectToXML(object newobject, XmlElement element, bool AddTypeSpec)
+        public static void ObjectToXML(object newobject, XmlElement element, bool AddTypeSpec = true)
         {
             // The root element that XmlSerializer writes is dropped. Its children are copied under
             // the given element, and of its attributes only those without a namespace are copied,
@@ -26,7 +26,7 @@ namespace Evdavik.BaseData
             XmlSerializer s = new XmlSerializer(newobject.GetType());
             StringWriter sw = new StringWriter();
             XmlTextWriter xw = new XmlTextWriter(sw);
-            xw.Formatting = Formatting.Indented;
+            xw.Formatting = System.Xml.Formatting.Indented;
             s.Serialize(xw, newobject);
             XmlDocument srcdoc = new XmlDocument();
             srcdoc.LoadXml(sw.ToString());

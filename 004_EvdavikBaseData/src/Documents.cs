@@ -1,3 +1,5 @@
+using Evdavik.Documents;
+
 namespace Evdavik.BaseData
 {
     /// <summary>
@@ -15,7 +17,7 @@ namespace Evdavik.BaseData
         /// </summary>
         public static DocumentCollection LoadedDocuments
         {
-            get { return m_LoadedDocuments??(m_LoadedDocuments=new DocumentCollection()); }
+            get { return m_LoadedDocuments??(m_LoadedDocuments=Gouvernour.LoadedDocuments); }
         }
 
         static DocTemplate m_Template;
@@ -23,6 +25,6 @@ namespace Evdavik.BaseData
         /// The template is created once and shared by every caller, including
         /// BaseDocumentInfo.members.
         /// </summary>
-        public static DocTemplate Template { get { return m_Template ?? (m_Template = new DocTemplate()); } }
+        public static DocTemplate Template { get { return m_Template ?? (m_Template = Gouvernour.Template); } }
     }
 }

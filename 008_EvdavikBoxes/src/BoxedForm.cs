@@ -6,8 +6,6 @@ using System.Windows.Forms;
 
 using Evdavik.Properties;
 using Evdavik.Basics;
-using Evdavik.Properties.Aggregation;
-using Evdavik.Unit;
 
 namespace Evdavik.Boxes {
   public partial class BoxedForm : UserControl, ICultureChanged{

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Evdavik.Properties;
 using System.Globalization;
 using teldarel.common;
-using Evdavik.Controls;
 using RTFEditor;
 using Evdavik.Aggr;
 using Evdavik.Algebra.Attributes;
@@ -41,7 +40,7 @@ namespace Evdavik.Boxes
             {
                 if (pt.Writeable)
                 {
-                    DataColumn dc = new DataColumn(pt.name, pt.DataType);
+                    DataColumn dc = new DataColumn(pt.Name, pt.DataType);
                     m_data.Columns.Add(dc);
                 }
             }
@@ -138,7 +137,7 @@ namespace Evdavik.Boxes
                                     break;
                             }
                         }
-                        m_row[pt.name] = val;
+                        m_row[pt.Name] = val;
                     }
                 }
 
@@ -196,7 +195,7 @@ namespace Evdavik.Boxes
                 PropertyValueTemplate ptemp = m_template.GetTemplate(e.Column.ColumnName);
                 if (ptemp != null)
                 {
-                    ptemp.set_Value(m_object, m_row[ptemp.name]);
+                    ptemp.set_Value(m_object, m_row[ptemp.Name]);
                 }
             }
         }

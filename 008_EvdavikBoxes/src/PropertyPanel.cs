@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using Evdavik.Properties;
 using Evdavik.Basics;
-using Evdavik.Basics.Util;
 
 namespace Evdavik.Boxes {
   public partial class PropertyPanel : TableLayoutPanel, ICultureChanged {

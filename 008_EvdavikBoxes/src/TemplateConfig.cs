@@ -1,7 +1,6 @@
 using Evdavik.Aggr;
 using Evdavik.Aggr.Tools;
 using Evdavik.Algebra.Attributes;
-using Evdavik.Algebra.Data;
 using Evdavik.Properties;
 using System;
 using System.Collections.Generic;

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 using Evdavik.Basics;
 
 namespace Evdavik.Destiny

@@ -31,6 +31,10 @@ namespace Evdavik.Sim
     /// allows for modeling the state at a certain point of time under differnent assumptions
     /// </summary>
     int alternative { get; }
+    // the same three under the names most callers read
+    int Thread { get; }
+    int Period { get; }
+    int Alternative { get; }
   }
 }
 
@@ -46,6 +50,7 @@ namespace Evdavik.Destiny
   /// Draw(niveau) maps a given level onto the distribution. Setting Generator replaces the source
   /// of randomness.
   /// </summary>
+#if IDISTRIBUTION_REPEAT // built from IDistribution.cs (same members)
   public interface IDistribution
   {
     double Draw();
@@ -53,6 +58,7 @@ namespace Evdavik.Destiny
     double DrawLocked();
     Generator Generator { get; set; }
   }
+#endif
 
   public interface ISampleBufferProvider
   {

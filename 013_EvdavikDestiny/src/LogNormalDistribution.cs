@@ -1,4 +1,4 @@
-using Evdavik.Central;
+using static Evdavik.Central;
 using System;
 
 
@@ -21,7 +21,7 @@ namespace Evdavik.Destiny
         /// </summary>
         public LogNormalDistribution()
         {
-            m_Generator = Central.Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
+            m_Generator = Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
             m_sigma = 1;
             m_offset = 0;
         }
@@ -42,7 +42,7 @@ namespace Evdavik.Destiny
 
         public LogNormalDistribution(double mu, double sigma)
         {
-            m_Generator = Central.Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
+            m_Generator = Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
             // mu and sigma are the mean and standard deviation of the log-normal value itself;
             // these two lines convert them to the underlying normal. Example: mu = 1, sigma = 1
             // gives m_sigma = sqrt(ln 2) ≈ 0.833 and m_mu ≈ −0.347.

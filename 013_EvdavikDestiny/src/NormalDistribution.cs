@@ -1,6 +1,7 @@
 using Evdavik.Algebra;
+using Evdavik.Numerics;
 using Evdavik.Basics;
-using Evdavik.Central;
+using static Evdavik.Central;
 using System;
 using System.Windows.Forms;
 
@@ -23,7 +24,7 @@ namespace Evdavik.Destiny
         public NormalDistribution()
         {
             // m_mu keeps its default 0.
-            m_Generator = Central.Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
+            m_Generator = Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
             m_sigma = 1;
         }
 

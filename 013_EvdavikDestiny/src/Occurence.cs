@@ -29,7 +29,7 @@ namespace Evdavik.Destiny
 			if (probability <= 0) throw new ArgumentOutOfRangeException("Occurence probability <= 0.0");
 			// int.MaxValue = 2147483647
 			i_probability = (int)(probability * int.MaxValue);
-			m_Generator = Evdavik.Central.Instance.Get(Destiny.Randomizer.Key).GetDefaultGenerator();
+			m_Generator = Evdavik.Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
 		}
         public double Wahrscheinlichkeit => i_probability / (int.MaxValue * 1.0);
         /// <summary>
@@ -80,7 +80,7 @@ namespace Evdavik.Destiny
 			if (probability <= 0) throw new ArgumentOutOfRangeException("Occurence probability <= 0.0");
 			// int.MaxValue = 2147483647
 			i_probability = (int)(probability * int.MaxValue);
-			m_Generator = Evdavik.Central.Instance.Get(Destiny.Randomizer.Key).GetDefaultGenerator();
+			m_Generator = Evdavik.Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
 			this.trueValue = trueValue;
 			this.falseValue = falseValue;
 		}

@@ -166,7 +166,7 @@ namespace Evdavik.Destiny
 			i_probability = (int)Math.Floor(probability * int.MaxValue);
 			if (distribution == null) throw new ArgumentNullException("SignReverseDistribution distribution==null");
 			m_internal = distribution;
-			m_Generator = Central.Instance.Get(Destiny.Randomizer.Key).GetDefaultGenerator();
+			m_Generator = Central.Instance.Get(Randomizer.Key).GetDefaultGenerator();
 		}
 
 		public double Draw()

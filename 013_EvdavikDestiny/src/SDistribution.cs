@@ -1,4 +1,5 @@
 using Evdavik.Algebra;
+using Evdavik.Numerics;
 
 
 namespace Evdavik.Destiny

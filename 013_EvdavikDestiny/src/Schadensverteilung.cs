@@ -1,5 +1,5 @@
 using System;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Algebra;
 
 namespace Evdavik.Destiny {
@@ -29,7 +29,7 @@ namespace Evdavik.Destiny {
             set { if (IsValidNu(value)) { nu = value; UpdateHelpers(); } }
         }
 
-        public StudentsTDistribution() : this(Central.Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator()) { }
+        public StudentsTDistribution() : this(Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator()) { }
         public StudentsTDistribution(Generator generator) {
             m_Generator = generator;
             nu = 1;
@@ -179,7 +179,7 @@ namespace Evdavik.Destiny {
                 throw new ArgumentException("Min, Plan, Max, not in ascending order");
             }
 
-            m_Generator = Central.Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator();
+            m_Generator = Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator();
 
             // With rest > 0, min and max are treated as quantiles. The fit looks for bounds a <=
             // min and c >= max so that rest/2 of the mass lies below min and rest/2 lies above

@@ -1,5 +1,6 @@
 using System;
 using Evdavik.Algebra;
+using Evdavik.Numerics;
 
 namespace Evdavik.Destiny
 {

@@ -30,7 +30,14 @@ namespace Evdavik.Destiny
     InputUniform = 0x100, InputNormal = 0x200, Input = InputNormal | InputUniform,
     OutputUniform = 0x400, OutputNormal = 0x800, Output = OutputNormal | OutputUniform,
     DrawLocked = 0x1000,
-    DirectSampling = 0x2000
+    DirectSampling = 0x2000,
+    // names the time series processes (083) ask under
+    Provider = Drawing, Initial = Drawing, NormalDistribution = Drawing, PreSample = Modifying,
+    NormalInput = InputNormal, ModifyInputNormalDistribution = Modifying | InputNormal,
+    ModifyInputUniformDistribution = Modifying | InputUniform, ProviderModifyNormal = Modifying | InputNormal,
+    UniformDistribution = OutputUniform, Sequential = 0x4000,
+    // sampling kinds the dispensers do not tell apart
+    Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0
   }
 
   /// <summary>

@@ -1,4 +1,4 @@
-using Evdavik.Central;
+using static Evdavik.Central;
 
 namespace Evdavik.Destiny {
     /// <summary>
@@ -15,7 +15,7 @@ namespace Evdavik.Destiny {
         /// Create uniform distribution on [0, 1)
         /// </summary>
         public StandardUniformDistribution() {
-            Generator = Central.Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator();
+            Generator = Central.Instance.Get<Randomizer>(Randomizer.Key).GetDefaultGenerator();
         }
 
         /// <summary>

@@ -17,20 +17,20 @@ namespace Evdavik.Destiny {
 
         public virtual AllocationType AllocationType {
             get {
-                return Destiny.AllocationType.Drawing |
-                    Destiny.AllocationType.Modifying | Destiny.AllocationType.InputUniform |
-                    Destiny.AllocationType.OutputUniform;
+                return AllocationType.Drawing |
+                    AllocationType.Modifying | AllocationType.InputUniform |
+                    AllocationType.OutputUniform;
             }
         }
 
         public virtual AllocationFunction GetAllocationFunction(AllocationType type) {
             // Drawing is checked first and wins over the modifying flags. HasFlag with a combined
             // value needs both bits. Modifying combinations return null, and anything else throws.
-            if (type.HasFlag(Destiny.AllocationType.Drawing)) {
+            if (type.HasFlag(AllocationType.Drawing)) {
                 return DrawSample;
-            } else if (type.HasFlag(Destiny.AllocationType.Modifying | Destiny.AllocationType.InputUniform)) {
+            } else if (type.HasFlag(AllocationType.Modifying | AllocationType.InputUniform)) {
                 return null;
-            } else if (type.HasFlag(Destiny.AllocationType.Modifying | Destiny.AllocationType.OutputUniform)) {
+            } else if (type.HasFlag(AllocationType.Modifying | AllocationType.OutputUniform)) {
                 return null;
             }
             throw new System.NotSupportedException();

@@ -1,4 +1,4 @@
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Algebra;
 
 namespace Evdavik.Destiny {

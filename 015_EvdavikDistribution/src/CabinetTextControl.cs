@@ -67,7 +67,7 @@ namespace Evdavik.Distribution
 
 
 
-        public teldarel.common.NumberFormatCluster NumberFormatCluster
+        public teldarel.common.INumberFormatCluster NumberFormatCluster
         {
             get
             {
@@ -86,9 +86,9 @@ namespace Evdavik.Distribution
 			// again with the currency format, so the two parses may read the text differently.
 			if (double.TryParse(_TextBox.Text, out d))
 			{
-                teldarel.common.NumberFormatCluster nfc = null;
+                teldarel.common.INumberFormatCluster nfc = null;
                 if (_EditorService != null)
-                    nfc = (teldarel.common.NumberFormatCluster)((IServiceProvider)_EditorService).GetService(typeof (teldarel.common.NumberFormatCluster));
+                    nfc = (teldarel.common.INumberFormatCluster)((IServiceProvider)_EditorService).GetService(typeof (teldarel.common.INumberFormatCluster));
 			    if (m_Cabinet != null)
 			    {
                     CabinetConverter cc = new CabinetConverter();
@@ -149,9 +149,9 @@ namespace Evdavik.Distribution
 
 		private void UpdateText()
 		{
-            teldarel.common.NumberFormatCluster nfc = null;
+            teldarel.common.INumberFormatCluster nfc = null;
             if (_EditorService != null)
-                nfc = (teldarel.common.NumberFormatCluster)((IServiceProvider)_EditorService).GetService(typeof (teldarel.common.NumberFormatCluster));
+                nfc = (teldarel.common.INumberFormatCluster)((IServiceProvider)_EditorService).GetService(typeof (teldarel.common.INumberFormatCluster));
 
 			if (m_Cabinet != null)
 			{

@@ -43,7 +43,7 @@ namespace Evdavik.Distribution
 	    }
 
 
-	    public teldarel.common.NumberFormatCluster NFC
+	    public teldarel.common.INumberFormatCluster NFC
 	    {
 	        get { return _EditorService.NumberFormatCluster; }
 	        set { _EditorService.NumberFormatCluster = value; }

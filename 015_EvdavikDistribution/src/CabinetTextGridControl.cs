@@ -196,11 +196,11 @@ namespace Evdavik.Distribution
 				}
 				else
 				{
-					teldarel.common.currency x = NFC.Default;
+					Evdavik.Formatting.INumberConvertible<double> x = NFC.Default;
 					double y;
 					// A value that does not parse is left unchanged, but the cell is still marked
 					// dirty.
-					if (x != null && x.TryParse(Text, out y))
+					if (x != null && Evdavik.Formatting.NumberFormatExtension.TryParse(x, Text, out y))
 					{
 						if (EditedValue.CabinetValue == null)
 						{

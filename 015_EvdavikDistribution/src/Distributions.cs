@@ -7,12 +7,12 @@ using Evdavik.DynXML;
 namespace Evdavik.Distribution
 {
 
-	public static class Distributions
+	public class Distributions : IDistributions
 	{
-		private static readonly List<IDynXMLSpecification> m_specs;
-		private static readonly Dictionary<string, DistributionFactory> m_Registered;
+		private readonly List<IDynXMLSpecification> m_specs;
+		private readonly Dictionary<string, DistributionFactory> m_Registered;
 
-		static Distributions()
+		public Distributions()
 		{
 			// Names match without regard to case, so "Dreieck" and "dreieck" are the same key and
 			// a second Register of either throws.
@@ -20,7 +20,22 @@ namespace Evdavik.Distribution
 			m_specs = new List<IDynXMLSpecification>();
 		}
 
-		public static void Register(DistributionFactory d)
+		/// <summary>
+		/// Registers one factory of each [Distribution] class found by the module loader.
+		/// </summary>
+		public Distributions(ICentralServiceProvider provider) : this()
+		{
+			var modules = provider.Get(Evdavik.AppComposition.Markup.AppSetup.LoadedModules);
+			if (modules != null)
+				foreach (var e in modules.GetEnumValues("Distributions"))
+					if (e.CreateInstance() is DistributionFactory f)
+					{
+						f.CentralServices = provider;
+						Register(f);
+					}
+		}
+
+		public void Register(DistributionFactory d)
 		{
 			m_Registered.Add(d.Name, d);
 			// Runs only after the name was accepted, so a duplicate name adds no spec; it also
@@ -28,17 +43,17 @@ namespace Evdavik.Distribution
 			m_specs.Add(new UniversalSpec(d.CreateIllustration().GetType()));
 		}
 
-		public static ICollection<DistributionFactory> Registered
+		public ICollection<DistributionFactory> Registered
 		{
 			get { return m_Registered.Values; }
 		}
 
-		public static IEnumerable<IDynXMLSpecification> XMLSpecifications
+		public IEnumerable<IDynXMLSpecification> XMLSpecifications
 		{
 			get { return m_specs; }
 		}
 
-		public static DistributionFactory Get(string name)
+		public DistributionFactory Get(string name)
 		{
 			try
 			{
@@ -56,7 +71,7 @@ namespace Evdavik.Distribution
 		/// </summary>
 		/// <param name="name"></param>
 		/// <returns></returns>
-		public static DistributionFactory GetSafe(string name)
+		public DistributionFactory GetSafe(string name)
 		{
 			if (name == null) return null;
 			DistributionFactory ret;
@@ -67,7 +82,7 @@ namespace Evdavik.Distribution
 		}
 
 
-		public static void ClearDistributions()
+		public void ClearDistributions()
 		{
 			// Only the name table is emptied; the XML specs list keeps every entry ever added.
 			m_Registered.Clear();

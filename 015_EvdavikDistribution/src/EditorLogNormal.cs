@@ -261,7 +261,7 @@ namespace Evdavik.Distribution
 			LStreuung.Text = l["Szenario.Normal.StdAbw"];
 		}
 
-		public override void SetParameter(Illustration value, teldarel.common.NumberFormatCluster nfc)
+		public override void SetParameter(Illustration value, teldarel.common.INumberFormatCluster nfc)
 		{
 			base.SetParameter (value, nfc);
 

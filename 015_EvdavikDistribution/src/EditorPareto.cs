@@ -4,7 +4,7 @@ namespace Evdavik.Distribution
     using System.Drawing;
     using System.Windows.Forms;
     using Evdavik.BaseData;
-    using Evdavik.BaseGUI;
+    // using Evdavik.BaseGUI;  (namespace declared nowhere)
 
     /// <summary>
     /// Edits the Pareto parameters: a threshold entered as a percentage from 0 to 100 inclusive,
@@ -27,7 +27,7 @@ namespace Evdavik.Distribution
         public EditorPareto()
         {
             InitializeComponent();
-            m_binder = new teldarel.common.FormattedBinder(typeof (IllustrateNormalPareto));
+            m_binder = new teldarel.common.FormattedBinder(typeof (IllustratePareto));
             // Property names are passed as strings, so renaming them on the bound type is not
             // caught by the compiler.
             m_binder.AddBinding(QuantilBox, "grenze", Cur1, "currency");
@@ -45,7 +45,7 @@ namespace Evdavik.Distribution
             LExponent.Text = trans["Szenario.Pareto.Exponent"];
         }
 
-        public override void SetParameter(Illustration value, teldarel.common.NumberFormatCluster nfc)
+        public override void SetParameter(Illustration value, teldarel.common.INumberFormatCluster nfc)
         {
             base.SetParameter(value, nfc);
             // The base call runs first. The cast leaves m_param null when value is not an

@@ -17,8 +17,8 @@ namespace Evdavik.Distribution
 
 
 
-		private teldarel.common.NumberFormatCluster m_nfc;
-		public teldarel.common.NumberFormatCluster NumberFormatCluster
+		private teldarel.common.INumberFormatCluster m_nfc;
+		public teldarel.common.INumberFormatCluster NumberFormatCluster
 		{
 			get { return m_nfc; }
 			set { m_nfc = value; }
@@ -83,10 +83,10 @@ namespace Evdavik.Distribution
 			{
 				return this;
 			}
-			if (serviceType.Equals(typeof (teldarel.common.NumberFormatCluster)))
+			if (serviceType.Equals(typeof (teldarel.common.INumberFormatCluster)))
 			{
 				if (m_nfc == null)
-					return new teldarel.common.NumberFormatCluster(new teldarel.common.currency());
+					return new teldarel.common.GenericFormatCluster(new teldarel.common.currency());
 				else
 					return m_nfc;
 			}

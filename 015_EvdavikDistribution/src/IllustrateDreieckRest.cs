@@ -20,7 +20,7 @@ namespace Evdavik.Distribution
     /// <summary>
     /// Description for the scenario history
     /// </summary>
-    public override string Description(teldarel.common.currency currency)
+    public override string Description(Evdavik.Formatting.INumberConvertible<double> currency)
     {
       // Rest is shown as a percentage, e.g. 0.05 appears as 5%.
       return String.Format("{0} {1}={2:0.#%}", base.Description(currency), Central.Instance.Get<ILocalizeString>(Sole.Translator)["Szenario.Dreieck.Rest"], Rest);

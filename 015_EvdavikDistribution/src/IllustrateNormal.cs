@@ -21,20 +21,20 @@ namespace Evdavik.Distribution
     {
     }
 
-    public override string Description(teldarel.common.currency currency)
+    public override string Description(Evdavik.Formatting.INumberConvertible<double> currency)
     {
       string norm = Central.Instance.Get<ILocalizeString>(Sole.Translator)["Szenario.Normal"];
       if (Absolute)
       {
         return String.Format(
           "{1}, Erwartungswert {3}, {2} {0}",
-          currency.format(DevAbsolute),
+          currency.Format(DevAbsolute),
           norm,
           Central.Instance.Get<ILocalizeString>(Sole.Translator)["Szenario.Streuung"],
-          currency.format(ew));
+          currency.Format(ew));
       }
       else
-        return String.Format("{1}, Erwartungswert {3}, {2} {0:0.#%}", DevRelative, norm, Central.Instance.Get<ILocalizeString>(Sole.Translator)["Szenario.Streuung"], currency.format(ew));
+        return String.Format("{1}, Erwartungswert {3}, {2} {0:0.#%}", DevRelative, norm, Central.Instance.Get<ILocalizeString>(Sole.Translator)["Szenario.Streuung"], currency.Format(ew));
     }
 
     public override string HtmlFormula()

@@ -1,6 +1,8 @@
 using Evdavik.Destiny;
 using System.Windows.Forms.DataVisualization.Charting;
 using Evdavik.Algebra;
+using Evdavik.Numerics;
+using Constant = Evdavik.Destiny.Constant;
 
 namespace Evdavik.Distribution
 {

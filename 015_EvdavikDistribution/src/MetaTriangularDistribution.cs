@@ -5,7 +5,7 @@ using teldarel.common;
 using Evdavik;
 using Evdavik.Algebra;
 using Evdavik.Basics;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 namespace Evdavik.Distribution
@@ -77,6 +77,14 @@ namespace Evdavik.Distribution
 
 
 			return Draw(niveau, spec);
+		}
+
+		/// <summary>
+		/// The bounds are random, so a level alone gives no value (as in MetaNormalDistribution).
+		/// </summary>
+		public double Draw(double niveau)
+		{
+			throw new NotSupportedException();
 		}
 
 		/// <summary>

@@ -2,6 +2,8 @@ using Evdavik.Destiny;
 using Evdavik.Basics;
 using System.Windows.Forms.DataVisualization.Charting;
 using Evdavik.Algebra;
+using Evdavik.Numerics;
+using Constant = Evdavik.Destiny.Constant;
 
 namespace Evdavik.Distribution
 {

@@ -14,7 +14,7 @@ namespace Evdavik.Distribution
         #endregion VerteilungMetaNormal
 
         #region Description
-        public override string Description(teldarel.common.currency currency)
+        public override string Description(Evdavik.Formatting.INumberConvertible<double> currency)
         {
             return string.Empty;
         }

@@ -204,6 +204,7 @@ namespace Evdavik.Elements.Chart {
 			/// Line chart
 			/// </summary>
 			lines,
+			LineChart = lines,
 			/// <summary>
 			/// Bar Chart
 			/// </summary>

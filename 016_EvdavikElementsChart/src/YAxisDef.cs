@@ -14,6 +14,16 @@ namespace Evdavik.Elements.Chart
 			Titel.Text = "Y";
 		}
 
+		/// <summary>Full constructor used by designer serialization (AxisDefConverter), as for XAxisDef.</summary>
+		public YAxisDef(float minvalue, float maxvalue, float majortick, float minortick, float gridtick,
+			bool witharrow, bool fixedscale, bool blockscale, bool showgrid, bool showmajortick, bool showminortick, bool includezero,
+			Evdavik.Formatting.INumberFormat<double> numberformat, TitelDef titel)
+			: base(minvalue, maxvalue, majortick, minortick, gridtick, witharrow, fixedscale, blockscale, showgrid, showmajortick, showminortick, includezero, numberformat, titel)
+		{
+			size = new SizeF(40, 120);
+			Overlap.Right = (int)Math.Round(Math.Max(Math.Ceiling(AxisDef.majortickwidth/2.0), AxisDef.ArrowHeight));
+		}
+
 		protected override void Draw(Graphics g)
 		{
 			// The title is drawn rotated a quarter turn and centred along the axis height; the

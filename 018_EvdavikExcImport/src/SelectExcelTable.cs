@@ -1,4 +1,5 @@
 using System;
+using Excel = Microsoft.Office.Interop.Excel;
 using System.ComponentModel;
 using System.Drawing;
 using System.Linq;
@@ -210,7 +211,7 @@ namespace Evdavik.ExcImport
             {
                 try
                 {
-                    ex = (Excel.Application)Microsoft.VisualBasic.Interaction.CreateObject("Excel.Application");
+                    ex = new Excel.Application(); // no COM here: the stand-in class with ProgId "Excel.Application" (was Interaction.CreateObject)
                 }
                 catch
                 {

@@ -1,4 +1,5 @@
 using System;
+using Excel = Microsoft.Office.Interop.Excel;
 using System.ComponentModel;
 using System.Drawing;
 using System.Linq;

@@ -1,7 +1,8 @@
 namespace SolroTo.Licensing.Client.Contracts
 {
     /// <summary>
-    /// Results an activation can report to the client.
+    /// Results an activation can report to the client. One set for the server's JSON (by name) and
+    /// the client: Successful also marks a valid selected licence; NotActivated is client-side only.
     /// </summary>
     public enum ActivationStatus
     {
@@ -10,6 +11,7 @@ namespace SolroTo.Licensing.Client.Contracts
         LockedLicense,
         ActivationCountZero,
         Error,
-        InvalidTimeRange
+        InvalidTimeRange,
+        NotActivated
     }
 }

@@ -27,8 +27,9 @@ namespace SolroTo.Licensing.Client.License
             var licenseService = new LicenseService(client);
             var licenseEncryption = new LicenseEncryption(publicApiKey);
             var licenseFileSystem = new LicenseFileSystemAdapter(isolatedStorage, Constants.LicenseStoragePath);
-            // The application version handed to the version-aware features below.
-            var version = Assembly.GetEntryAssembly().GetName().Version;
+            // The application version handed to the version-aware features below. A host without
+            // an entry assembly (a test runner's AppDomain) gives the assembly calling Integrate.
+            var version = (Assembly.GetEntryAssembly() ?? Assembly.GetCallingAssembly()).GetName().Version;
 
             Mapper.Initialize(TypeMappingsViewModel.AddMappings);
 

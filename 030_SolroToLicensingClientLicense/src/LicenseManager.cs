@@ -101,7 +101,7 @@ namespace SolroTo.Licensing.Client.License
 
                 // Reached when the selected id is empty, unknown or invalid.
                 var result2 = SelectLicenseInformation(selectedLicenseId, out newSelectedLicenseId, forcedCheckForUpgrade);
-                if (result2.ActivationStatus == ActivationStatus.Available)
+                if (result2.ActivationStatus == ActivationStatus.Successful)
                 {
                     FlowEntryPoints.SaveDatFileToDisk(result2.LicenseInformation.DatFile, result2.LicenseInformation.DatFileName);
                     return result2;
@@ -124,7 +124,7 @@ namespace SolroTo.Licensing.Client.License
             var response = ShowLicenseActivationDialog();
             result = new ActivationResult { ActivationStatus = response.Status };
 
-            if (response.Status == ActivationStatus.Available)
+            if (response.Status == ActivationStatus.Successful)
             {
                 var licenseInformationViewModel = FlowEntryPoints.ConvertToLicenseInformationViewModel(response.ActivatedLicense);
                 ShowDurationWarning(licenseInformationViewModel.EndsAt);
@@ -143,11 +143,11 @@ namespace SolroTo.Licensing.Client.License
 
         private static ActivationResult SelectLicenseInformation(string selectedLicenseId, out string newSelectedLicenseId, bool forceLicenseCheck)
         {
-            var result = ShowLicenseInformationSelection(selectedLicenseId, out var viewModel, forceLicenseCheck);
+            var result = ShowLicenseInformationSelection(selectedLicenseId, out LicenseInformationViewModel viewModel, forceLicenseCheck);
             // Empty when the dialog was cancelled.
             newSelectedLicenseId = viewModel?.Id ?? string.Empty;
 
-            if (result == ActivationStatus.Available && viewModel != null)
+            if (result == ActivationStatus.Successful && viewModel != null)
             {
                 FlowEntryPoints.SaveDatFileToDisk(viewModel.DatFile, viewModel.DatFileName);
                 ShowDurationWarning(viewModel.EndsAt);
@@ -173,7 +173,7 @@ namespace SolroTo.Licensing.Client.License
 
                     result = new ActivationResult
                     {
-                        ActivationStatus = ActivationStatus.Available,
+                        ActivationStatus = ActivationStatus.Successful,
                         LicenseInformation = licenseInformation
                     };
                     return true;
@@ -234,7 +234,7 @@ namespace SolroTo.Licensing.Client.License
                 if (dialog.ShowDialog() == DialogResult.OK)
                 {
                     selectedLicenseInformation = dialog.SelectedLicenseInformation;
-                    return ActivationStatus.Available;
+                    return ActivationStatus.Successful;
                 }
             }
 

@@ -12,13 +12,13 @@ namespace Evdavik.Graph
     public readonly ShapeTemplate m_shapetemplate;
     public readonly Graphics m_graphics;
     [Flags]
-      public enum LevelState {active=0x1,transparent=0x2,networkmode=0x4,animation=0x8,strikout=0x10};
+      public enum LevelState {basic=0x0,active=0x1,transparent=0x2,networkmode=0x4,animation=0x8,strikout=0x10};
     public LevelState m_LevelState;
     public int m_State;
     public RectangleF m_clipRect;
     public int m_alpha;
     [Flags]
-        public enum DrawParts { none = 0x0, outline = 0x1, fill = 0x2, shadow = 0x4 };
+        public enum DrawParts { none = 0x0, outline = 0x1, lines = outline, fill = 0x2, shadow = 0x4 };
     public DrawParts m_parts;
     public GraphObject m_object;
     public IPrivatePen m_overwritePen;

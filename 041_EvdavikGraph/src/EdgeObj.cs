@@ -6,12 +6,11 @@ using System.Xml.Serialization;
 using System.ComponentModel;
 using System.IO;
 
-using Evdavik.Geom;
 using Evdavik.Undo;
-using Evdavik.XmlPickling;
 
 namespace Evdavik.Graph
 {
+	using Matrix = System.Drawing.Drawing2D.Matrix;
     [XmlType("Edge")]
     public class EdgeObj : GraphObject
     {

@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
 using Evdavik.Basics;
-using Evdavik.Central;
-using Evdavik.Graph.Shapes;
 using Evdavik.StyleEditor;
 using Evdavik.Styles;
 

@@ -9,6 +9,7 @@ using Evdavik.Undo;
 
 namespace Evdavik.Graph
 {
+	using Matrix = System.Drawing.Drawing2D.Matrix;
 	public class GraphControl : ScrollableControl,IZoomable,IInvalidatable
 	{
 		#region Members

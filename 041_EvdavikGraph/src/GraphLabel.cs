@@ -1,5 +1,4 @@
 using Evdavik.Basics;
-using Evdavik.Central;
 using System.Xml.Serialization;
 
 namespace Evdavik.Graph

@@ -8,7 +8,6 @@ using System.Xml;
 using System.Xml.Serialization;
 using Evdavik.Properties;
 using Evdavik.StyleEditor;
-using Evdavik.Drawables;
 using Evdavik.Styles;
 
 namespace Evdavik.Graph
@@ -257,6 +256,7 @@ namespace Evdavik.Graph
     public enum State 
     {
       normal         = 0x00,
+      none           = normal,
       masterselected = 0x0001, // this is the master selected object (mouse, label, anchor, hittest)
       moving         = 0x0002,
       resize         = 0x0004,

@@ -7,6 +7,7 @@ using System.Windows.Forms;
 
 namespace Evdavik.Graph
 {
+	using Matrix = System.Drawing.Drawing2D.Matrix;
     public class HitTestInfo
     {
         public PointF DocumentLocation { get; }

@@ -6,6 +6,7 @@ using Evdavik.Boxes;
 
 namespace Evdavik.Graph
 {
+	using Matrix = System.Drawing.Drawing2D.Matrix;
 	public class AnchorPoint : IDrawable
 	{
 		public static float AnchorDiameter = 21;

@@ -9,6 +9,7 @@ using System.ComponentModel;
 
 namespace Evdavik.Graph
 {
+	using Matrix = System.Drawing.Drawing2D.Matrix;
 	/// <summary>
 	/// Serialized under the element name "Node"; renaming it breaks reading of saved diagrams.
 	/// </summary>
@@ -326,7 +327,7 @@ namespace Evdavik.Graph
         }
 		public override PointF AnchorSpot(int nr)
 		{
-            return SafeShape.AnchorSpots(this, nr);
+            return SafeShape.AnchorSpot(this, nr);
 		}
 		public PointF HandleSpot(int x, int y)
 		{

@@ -182,7 +182,7 @@ namespace Evdavik.Graph
                     // property types are left out.
                     if (pt.DataType.IsValueType || pt.DataType == typeof(string))
                     {
-                        ef.DataItemBox.Items.Add(pt.name);
+                        ef.DataItemBox.Items.Add(pt.Name);
                     }
                 }
             }

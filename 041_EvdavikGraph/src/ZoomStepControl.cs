@@ -6,7 +6,6 @@ using System.Drawing;
 using System.Windows.Forms;
 
 using Evdavik.Basics;
-using Evdavik.Central;
 using Evdavik.Styles;
 using Evdavik.StyleEditor;
 

@@ -3,7 +3,7 @@ using Evdavik.Aggr;
 using Evdavik.Sim;
 using Evdavik.Properties;
 using Evdavik.Compiler;
-using Evdavik.Central;
+using static Evdavik.Central;
 
 namespace Evdavik.Inventory
 {

@@ -6,8 +6,8 @@ using System.Linq;
 using Evdavik.Properties;
 using Evdavik.Sim;
 using Evdavik.Compiler;
-using Evdavik.BaseData;
-using Evdavik.Central;
+using Evdavik.Documents;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 namespace Evdavik.Inventory

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using Evdavik.Compiler;
 using Evdavik.Algebra;
+using Evdavik.Algebra.Formatter;
 using Evdavik.Properties;
 using Evdavik.Algebra.Parsing;
 using Evdavik.Algebra.Optimization.Terms;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using Evdavik.Algebra.Formatter;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Compiler;
 using Evdavik.Properties;
 using static Evdavik.Compiler.AccessorAttributes;

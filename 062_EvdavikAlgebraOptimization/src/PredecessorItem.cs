@@ -40,6 +40,26 @@ namespace Evdavik.Algebra.Optimization
             return bAlwaysConstant ? VolatileState.steadyconstant : VolatileState.mercurial;
         }
         /// <summary>
+        /// Finds the read of the previous-period value of the referenced item: "x[-1]" (constant
+        /// index and indexed read) or "Prev(x)" (variable and Prev call); both span 2 operators.
+        /// </summary>
+        public override int IdentifyCall(List<ExOperator> operations, int start, out int length)
+        {
+            length = 2;
+            string refname = templ?.Name ?? name.Substring("_pred_".Length);
+            for (int i = start; i < operations.Count - 1; i++)
+            {
+                if (operations[i] is ConstExOperator index && operations[i + 1] is IndexedVariableExOperator iv
+                    && System.Convert.ToInt32(index.Constant) != 0
+                    && string.Equals(iv.Variable.VariableName, refname, System.StringComparison.OrdinalIgnoreCase))
+                    return i;
+                if (operations[i] is VariableExOperator v && operations[i + 1] is PrevExOperator
+                    && string.Equals(v.Variable.VariableName, refname, System.StringComparison.OrdinalIgnoreCase))
+                    return i;
+            }
+            return -1;
+        }
+        /// <summary>
         /// Inlines FirstValue into every executable that reads this node and detaches it from the
         /// source; other dependents keep the link.
         /// </summary>

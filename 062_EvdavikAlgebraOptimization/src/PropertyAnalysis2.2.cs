@@ -11,6 +11,8 @@ namespace Evdavik.Algebra.Optimization
     /// </summary>
     public enum VolatileState {
         undetermined = 0,
+        undefined = undetermined,
+        unknown = undetermined,
         mercurial = 1,
         changeless = 2,
 

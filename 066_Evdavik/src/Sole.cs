@@ -5,7 +5,7 @@ namespace Evdavik
 	/// </summary>
 	public static class Sole
 	{
-		public static readonly CentralKey<Support.IErrorHandler> ErrorHandler = "ErrorHandler";
+		public static readonly CentralKey<IErrorHandler> ErrorHandler = "ErrorHandler";
 		public static readonly CentralKey<IConsole> Console = "Console";
 		public static readonly CentralKey<IConsole> LocaleConsole = "LocaleConsole";
 		public static readonly CentralKey<IReadOnlyCatalog> Catalog = "Catalog";

@@ -14,7 +14,7 @@ namespace Evdavik.Distribution
     /// </summary>
     [TypeConverter(typeof(CabinetConverter))]
     [System.Diagnostics.DebuggerDisplay("Cabinet {Picked} {PickedIllustration}")]
-    [System.ComponentModel.Editor("DistributionApplication.CabinetUITypeEditor", "UITypeEditor")]
+    [System.ComponentModel.Editor(typeof(CabinetUITypeEditor), typeof(System.Drawing.Design.UITypeEditor))]
     public class Cabinet : IDynXML, INotifyPropertyChanged
     {
         #region Members

@@ -42,7 +42,7 @@ namespace Evdavik.Distribution
 		{
 			get
 			{
-				return ServiceProvider.Get<IDistributions> (Evdavik.Sole.Distributions);
+				return ServiceProvider.Get<IDistributions> (Sole.Distributions);
 			}
 		}
 

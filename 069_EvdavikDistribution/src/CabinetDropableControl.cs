@@ -131,7 +131,7 @@ namespace Evdavik.Distribution
 		private void CloseDropDown ()
 		{
 			// close the dropdown
-			_EditorService.CloseDropDown ();
+			((System.Windows.Forms.Design.IWindowsFormsEditorService)_EditorService).CloseDropDown ();
 		}
 
 		#endregion Dropdown handling

@@ -28,7 +28,7 @@ namespace Evdavik.Distribution
 		{
 			// Without a provider or a drop-down service, the value comes back unchanged.
 			if (provider != null) {
-				IWindowsFormsEditorService edSvc = provider.GetService<IWindowsFormsEditorService> ();
+				IWindowsFormsEditorService edSvc = (IWindowsFormsEditorService)provider.GetService (typeof(IWindowsFormsEditorService));
 
 				if (edSvc == null) {
 					return value;
@@ -40,7 +40,7 @@ namespace Evdavik.Distribution
 
 				// The value must be a Cabinet or null. The control edits it in place and the same
 				// instance is returned.
-				ec.SetCabinet ((Cabinet)value, provider.GetService<teldarel.common.INumberFormatCluster>() );
+				ec.SetCabinet ((Cabinet)value, (teldarel.common.INumberFormatCluster)provider.GetService (typeof(teldarel.common.INumberFormatCluster)) );
 
 				edSvc.DropDownControl (ec);
 			}

@@ -50,7 +50,7 @@ namespace Evdavik.Distribution
 			if (m_param != null)
 			{
 				m_param.DevRelative =  newvalue;
-				if (m_param.EW != 0)
+				if (m_param.ew != 0)
 					StdAbwAbsolute.SetDoubleValue( m_param.GetDevAbsolute());
 			}
 		}
@@ -61,7 +61,7 @@ namespace Evdavik.Distribution
 			if (m_param != null)
 			{
 				m_param.DevAbsolute = newvalue;
-				if (m_param.EW != 0)
+				if (m_param.ew != 0)
 					StdAbwRelative.SetDoubleValue( m_param.GetDevRelative());
 			}
 		}

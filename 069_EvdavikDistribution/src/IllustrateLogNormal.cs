@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 using System.Xml;
 using System.Xml.Serialization;
-using Evdavik.Base;
+// using Evdavik.Base;  (namespace declared nowhere)
 
 namespace Evdavik.Distribution
 {
@@ -17,18 +17,18 @@ namespace Evdavik.Distribution
             if (Absolute)
             {
                 // The placeholders are reordered: label first, then expected value, then spread.
-                return string.Format("{1}, Erwartungswert {3}, {2} {0}", currency.Format(DevAbsolute, false), pattern, Evdavik.Services._CentralServices.Translator(Central.Instance)["Szenario.Streuung"], currency.Format(EW, false));
+                return string.Format("{1}, Erwartungswert {3}, {2} {0}", currency.Format(DevAbsolute, false), pattern, Evdavik.Services._CentralServices.Translator(Central.Instance)["Szenario.Streuung"], currency.Format(ew, false));
             }
             else
             {
-                return string.Format("{1}, Erwartungswert {3}, {2} {0:0.#%}", DevRelative, pattern, Evdavik.Services._CentralServices.Translator(Central.Instance)["Szenario.Streuung"], currency.Format(EW, false));
+                return string.Format("{1}, Erwartungswert {3}, {2} {0:0.#%}", DevRelative, pattern, Evdavik.Services._CentralServices.Translator(Central.Instance)["Szenario.Streuung"], currency.Format(ew, false));
             }
         }
 
         public override string HtmlFormula()
         {
             // Shows the absolute or the relative spread, depending on Absolute.
-            return string.Format("<html>LogN(<span style='font-family:symbol'>{0},{1}</span>)", EW, this.Absolute ? DevAbsolute : DevRelative);
+            return string.Format("<html>LogN(<span style='font-family:symbol'>{0},{1}</span>)", ew, this.Absolute ? DevAbsolute : DevRelative);
         }
     }
 }

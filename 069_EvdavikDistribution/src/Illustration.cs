@@ -3,10 +3,10 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.Xml;
 using System.Xml.Serialization;
-using teldarel.classes;
+// using teldarel.classes;  (namespace declared nowhere)
 using teldarel.common;
-using teldarel.dependency;
-using Evdavik.Controls;
+// using teldarel.dependency;  (namespace declared nowhere)
+// using Evdavik.Controls;  (namespace declared nowhere)
 
 namespace Evdavik.Distribution
 {

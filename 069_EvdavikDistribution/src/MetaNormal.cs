@@ -101,14 +101,13 @@ namespace Evdavik.Distribution
         {
             // Analyse is tested first, so any request containing it throws even if PerRun is also
             // set. PerRun is tested before PerPoll and wins when both are set.
-            if (type.HasFlag(AllocationType.Analyse))
-                throw new NotSupportedException();
-            if (type.HasFlag(AllocationType.PerRun))
-                return new AllocationSkill(AllocationType.PerRun, DrawSample);
-            if (type.HasFlag(AllocationType.PerPoll))
-                return new AllocationSkill(AllocationType.PerRun, ModifySample);
+            // (Destiny's current names: PerRun is Drawing, PerPoll is Modifying; Analyse is gone.)
+            if (type.HasFlag(AllocationType.Drawing))
+                return new AllocationSkill(AllocationType.Drawing, DrawSample);
+            if (type.HasFlag(AllocationType.Modifying))
+                return new AllocationSkill(AllocationType.Drawing, ModifySample);
             throw new InvalidOperationException();
         }
-        public AllocationType AllocationType => AllocationType.PerRun | AllocationType.PerPoll | AllocationType.ModifyPerPollDefault;
+        public AllocationType AllocationType => AllocationType.Drawing | AllocationType.Modifying;
     }
 }

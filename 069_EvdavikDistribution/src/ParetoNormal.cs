@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 using teldarel.common;
 using Evdavik.Basics;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 using Evdavik.Documents;
 using Evdavik.Formatting;

@@ -136,9 +136,6 @@ namespace Evdavik.Documents
         #endregion
     }
 
-    public interface IDocumentMemberSpecification<T> : IDocumentMemberSpecification
-    { }
-
     public class MemberSpecification<T> : MemberSpecification, IDocumentMemberSpecification<T>
     {
 
@@ -310,12 +307,6 @@ namespace Evdavik.Documents
 
         }
     }
-    public interface IComputedMember<T> : ILocalizeable
-    {
-        T Compute();
-        void SetDocument(IDocument document);
-    }
-
     public interface ILocalizeable
     {
         string Localize(string original);

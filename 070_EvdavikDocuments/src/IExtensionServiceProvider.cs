@@ -1,6 +1,6 @@
 namespace Evdavik.Documents
 {
-    using Interchange;
+    // using Interchange; (no such namespace in the program)
     using Evdavik;
 
     /// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 
 namespace Evdavik.DropZone
 {
@@ -140,7 +141,7 @@ namespace Evdavik.DropZone
         {
             m_other = nc;
         }
-        public NiveauCache(double[] quantile, bool Reverse) : this()
+        public NiveauCache(double[] quantile, bool Reverse = false) : this()
         {
             if (Reverse)
             {

@@ -27,5 +27,14 @@ namespace Evdavik.DropZone
         /// The high 16 bits carry a blob index.
         /// </summary>
         BlobIndexMask  =unchecked((int) 0xFFFF0000),
+        // names the result techniques set (one source code each, Common for aggregated results)
+        SourceReference = ExternalSource,
+        PropertyValues = DataSource,
+        SourceReferenceLocked = LockableSource,
+        PropertyMethod = OtherPropertySource,
+        SourceDestiny = DestinySource,
+        SourceInvalid = NoSource,
+        SourceSteadyConstant = ConstantResult,
+        AggregateCommon = Common,
     }
 }

@@ -34,6 +34,10 @@ namespace Evdavik.DropZone
         HalfPrec = 0x080000,
         CompleteSort = 0x100000,
         CustomTargetOnly = 0x200000,
-        QualityCheck = 0x400000
+        QualityCheck = 0x400000,
+        // names the simulation reads the same flags under
+        Verteilung = Full,
+        ValNZ = HistogramSkipZeros,
+        singleprecision = HalfPrec
     }
 }

@@ -146,7 +146,7 @@ namespace Evdavik.DropZone
 		}
 
 
-		public unsafe void InitializeAll(BufVector vector, NiveauCache nc, bool fullsort, bool MitSchiefe)
+		public unsafe void InitializeAll(BufVector vector, NiveauCache nc, bool fullsort, bool MitSchiefe = false)
 		{
 			// The vector must arrive in simulation order. Sorting below reorders vector.data in
 			// place.
@@ -268,7 +268,7 @@ namespace Evdavik.DropZone
 			int i = anz;
 			while (i > 0) 
 			{ 
-				if (data.IsNaNOrInfinity()) CountNaN++;
+				if ((*data).IsNaNOrInfinity()) CountNaN++;
 				else r += *data;
 				i--;
 				data++;

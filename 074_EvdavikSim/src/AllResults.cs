@@ -521,6 +521,22 @@ namespace Evdavik.Sim
         m_action(param);  // jeweils eine Loop!
       }
 
+      /// <summary>
+      /// Precomputes the pushers of all techniques whose target the drop vector holds.
+      /// </summary>
+      void IAction.Initialize(ActionParameter param)
+      {
+        var rsp = new List<RSP<double>>();
+        foreach (IResultSourceAndTarget<double> t in m_techniques)
+        {
+          t.Source.Initialize(param);
+          var pusher = param.DropVector[t.Target];
+          if (pusher != null) rsp.Add(new RSP<double>(t, pusher));
+        }
+        var all = rsp.ToArray();
+        m_action = p => { for (int j = 0; j < all.Length; j++) all[j].SetRegular(p); };
+      }
+
       IEnumerable<ResultComputation> Computations
       {
         get

@@ -3,6 +3,7 @@ using Evdavik.DropZone;
 using System;
 using System.Collections.Generic;
 using System.CodeDom.Compiler;
+using ICodeGenerator = Evdavik.Compiler.ICodeGenerator;
 using System.Linq;
 
 namespace Evdavik.Sim
@@ -44,7 +45,7 @@ namespace Evdavik.Sim
     public override void RegisterEnvironment(CodingParameter cp)
     {
       base.RegisterEnvironment(cp);
-      cp.env.referencedassemblies.Add(CodeEnvironment.LocalDll("Evdavik.SimBody.dll"));
+      cp.env.referencedassemblies.Add(CodeEnvironment.LocalDll("Evdavik.Framework.dll"));
     }
 
     public override void CreateNestedCode(string ParentSection, IEnumerable<ICodeGenerator> generator, CodingParameter cp)

@@ -281,12 +281,12 @@ namespace Evdavik.Sim
 				m_dropzone.Dispose();
 				Measurement.TriggerNow();
 
-				float total = Measurement.SpanTotalInMicroseconds;
+				float total = (float)Measurement.SpanTotalInMicroseconds;
 				// The measured section shares replace the default weights that ProgressPercent
 				// uses in later runs. Because the array is static, every instance sees them.
 				for (int i = 0; i < 3; ++i)
 				{
-					sectionrel[i] = Measurement.SpanInMicroseconds(i, i + 1) / total;
+					sectionrel[i] = (float)(Measurement.SpanInMicroseconds(i, i + 1) / total);
 				}
 
                 Ergebnisse.performance = new Performance

@@ -10,17 +10,17 @@ using System.Threading;
 using Evdavik.Properties;
 using Evdavik.DropZone;
 using Evdavik.Algebra.Collections;
-using Evdavik.Algebra.Exceptional;
+// using Evdavik.Algebra.Exceptional;  (namespace declared nowhere, nothing used from it)
 using Evdavik.Compiler;
 using Evdavik.Destiny;
-using Evdavik.FileTable;
+// using Evdavik.FileTable;  (namespace declared nowhere, nothing used from it)
 using Evdavik.Framework;
-using Evdavik.Numeric;
-using Evdavik.Object;
+// using Evdavik.Numeric;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Object;  (namespace declared nowhere, nothing used from it)
 using Evdavik.Sim.Debugging;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere, nothing used from it)
 using Evdavik.Threading;
-using Evdavik.Tools.StatisticTables;
+// using Evdavik.Tools.StatisticTables;  (namespace declared nowhere, nothing used from it)
 
 
 namespace Evdavik.Sim
@@ -321,7 +321,7 @@ namespace Evdavik.Sim
             // compile.
             foreach(string cname in ConditionSources(simini))             
                 simini.CodeGenerators.Add(new YearAlternativeThreadSpecificData<bool>("_Condition_" + cname));
-            simini.CodeGenerators.Add(new YearAlternativeThreadSpecificData<Competence>("_Competence_",new string[] { "Evdavik.Destiny.dll" }));
+            simini.CodeGenerators.Add(new YearAlternativeThreadSpecificData<Competence>("_Competence_",new string[] { "Evdavik.Framework.dll" }));
 
             destiny.SignalFinished();
             destiny.Lock();
@@ -548,7 +548,7 @@ namespace Evdavik.Sim
             base.OpenDebug();
             bool hideConstants = false;
             int nShowAlternatives = 0;
-            if (debugger.IsDebugging)
+            if (debugger?.IsDebugging == true)
             {
                 var dbg = Debugger.MyDebugger.Session;
                 hideConstants = (StringComparer.OrdinalIgnoreCase.Equals(dbg.GetParameter("HideConstants"),"true"));

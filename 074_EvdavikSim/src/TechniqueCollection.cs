@@ -1,4 +1,5 @@
 using Evdavik.DropZone;
+using Evdavik.Compiler;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -118,17 +119,17 @@ namespace Evdavik.Sim
 				{
                     // Alias members resolve to their final target, so the source and the constant
                     // come from the real member.
-                    MemberToCall = MemberRequested.AccessorStatic().Synonym(MemberRequested, template); // redirect alias to final target
+                    MemberToCall = MemberRequested.Synonym(template); // redirect alias to final target
 
                     Source = MemberToCall is Properties.PropertyMemberTemplate ptemp ? 
                         (IValueSource<double>)new PropertyMemberSource(ptemp) 
                         : new PropertyValueSource(MemberToCall.Name);
 					// The checks run in priority order: steady constant, then writeable container,
 					// then locked, then method. The first match sets exactly one source flag.
-					if (MemberToCall.AccessorStatic().SteadyConstant()) // / feste wert
+					if (MemberToCall.SteadyConstant()) // / feste wert
 					{
 						Computation |= ResultComputation.SourceSteadyConstant;
-						Constant = MemberToCall.AccessorStatic().ConstantValue(); // translates alias to final constant target
+						Constant = MemberToCall.ConstantValue(); // translates alias to final constant target
                     }
 					else if (MemberToCall.Writeable) // container
 					{

@@ -30,7 +30,10 @@ namespace Evdavik.Sim {
         /// Always -1.
         /// </summary>
         [XmlIgnore]
+        int ICompetence.thread => -1;
         int ICompetence.Thread => -1;
+        int ICompetence.period => Period;
+        int ICompetence.alternative => Alternative;
 
         /// <summary>
         /// Initialized to <see cref="MonthlyTimeSpan.Empty"/>.

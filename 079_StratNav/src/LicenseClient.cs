@@ -94,7 +94,7 @@ namespace StratNav
 
                 // On failure the update flag and its version stay unsaved, so the update is
                 // requested again on the next start.
-                if (activationResult.ActivationStatus != SolroTo.Licensing.Client.Contracts.ActivationStatus.Valid)
+                if (activationResult.ActivationStatus != SolroTo.Licensing.Client.Contracts.ActivationStatus.Successful)
                 { 
                     licenseValid = false; 
                     return;
@@ -196,7 +196,7 @@ namespace StratNav
         {
             var settings = _CentralServices.Settings(Central.Instance);
             var selectedLicenseID = settings.Get<string>(RIKOProgram.SelectedLicenseIdSettings);
-            if (LicenseManager.ShowLicenseInformationSelection(selectedLicenseID, out LicenseInformationViewModel selectedLicense, false) == SolroTo.Licensing.Client.Contracts.ActivationStatus.Valid
+            if (LicenseManager.ShowLicenseInformationSelection(selectedLicenseID, out LicenseInformationViewModel selectedLicense, false) == SolroTo.Licensing.Client.Contracts.ActivationStatus.Successful
                 && selectedLicenseID != selectedLicense.Id)
             {
                 var setup = new Setupoptions

@@ -24,6 +24,15 @@ namespace Evdavik.StyleEditor
             set
             { base.DerivedClasses = value; }
         }
+        /// <summary>
+        /// A style value by key name (e.g. styles["Gradient"]): set on this class or inherited; null when it is not
+        /// set anywhere (no default value, so an unset gradient or hatch reads as none).
+        /// </summary>
+        public dynamic this[string key]
+        {
+            get { return NonDefaultGetValue(new Style() { key = key })?.Value; }
+            set { this[new Style() { key = key }] = value; }
+        }
         public static Style LineWidthStyle = new Style() { key = "LineWidth" };
         [Evdavik.Styles.Style]
         [DefaultValue(1.0f)]

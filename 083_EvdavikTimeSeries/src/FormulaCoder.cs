@@ -125,7 +125,7 @@ namespace Evdavik.TimeSeries
                 var i = Process.Parameters[p];
                 if (i == null)
                     throw new InvalidProgramException($"parameter {p} in {Process} does not exist");
-                if (i.periodicity == ParamPeriodicity.Constant)
+                if (i.periodicity == ParamPeriodicity.Permanent)
                     switch (i.paramtype)
                     {
                         case ParamType.Double:

@@ -36,17 +36,17 @@ namespace Evdavik.TimeSeries
         {
             if (isconst)
                 return new VariableFunction(alternativeName, v,
-                    Function.FunctionStyle.Constant, 0);
+                    Function.FunctionStyle.isconst, 0);
             // Only rank 0 uses the alternative name; array and matrix functions take their name
             // from the variable itself.
             switch (v.VariableRank)
             {
                 case 0:
-                    return new VariableFunction(alternativeName, v, Function.FunctionStyle.Postfix, 1);
+                    return new VariableFunction(alternativeName, v, Function.FunctionStyle.noprecompute, 1);
                 case 1:
-                    return new ArrayVariableFunction(v, Function.FunctionStyle.Postfix);
+                    return new ArrayVariableFunction(v, Function.FunctionStyle.noprecompute);
                 case 2:
-                    return new MatrixVariableFunction(v, Function.FunctionStyle.Postfix);
+                    return new MatrixVariableFunction(v, Function.FunctionStyle.noprecompute);
                 // A rank above 2 yields a null entry, which is passed on to AddFunctions.
                 default:
                     return null;

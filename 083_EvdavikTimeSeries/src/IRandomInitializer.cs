@@ -1,5 +1,5 @@
 using Evdavik.Destiny;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 using System;
 
 namespace Evdavik.TimeSeries

@@ -1,7 +1,7 @@
 using System;
 
 using Evdavik.Destiny;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 
 namespace Evdavik.TimeSeries
 {
@@ -57,7 +57,7 @@ namespace Evdavik.TimeSeries
             // A process-local allocation, when the process supplies one, draws instead of the
             // shared DrawSampleX path.
             var privateAlloc = process.PrivateAllocation(args, disp);
-            return new Destiny.AllocationSkill((type & Destiny.AllocationType.Sampling)
+            return new Destiny.AllocationSkill((type & Destiny.AllocationType.Sampling) | Destiny.AllocationType.Drawing
                 , (privateAlloc == null) 
                     ? new Destiny.AllocationFunction(DrawSample)
                     : new Destiny.AllocationFunction(privateAlloc.DrawSample)

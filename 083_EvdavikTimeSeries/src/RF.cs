@@ -5,8 +5,8 @@ using System.Linq;
 using Evdavik.Compiler;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
-using Evdavik.Destiny.Destiny;
-using Evdavik.Equation;
+using static Evdavik.Destiny.Destiny;
+// using Evdavik.Equation;  (namespace declared nowhere)
 using Evdavik.TimeSeries.Data;
 using Evdavik.Basics;
 using Evdavik.Services;
@@ -15,6 +15,9 @@ namespace Evdavik.TimeSeries
 {
     public abstract class RFEpsilon : RFProcess
     {
+        /// <summary>Name of the noise variable every epsilon process draws.</summary>
+        protected const string epsilon = "epsilon";
+
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
             arg.RandomIndex[epsilon] = ri.Register(epsilon, null, Drawing.PerPeriod);

@@ -2,12 +2,12 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using System;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 using Evdavik.FlowLayoutDoc;
 
 namespace Evdavik.TimeSeries
 {
-    using Risikofaktor;
+    using static Risikofaktor;
 
     /// <summary>
     /// Holds parameter controls and routes grid events to the control owning the row.

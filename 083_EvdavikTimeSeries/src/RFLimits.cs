@@ -1,13 +1,13 @@
 using System;
 using System.Linq;
 
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Services;
 
 namespace Evdavik.TimeSeries
 {
 	using Destiny;
-    using Coder;
+    // using Coder;  (namespace declared nowhere)
 
     /// <summary>
     /// Base for the limit steps, which map Z to X.
@@ -58,7 +58,7 @@ namespace Evdavik.TimeSeries
 		{
 			// Unlike the Y and R steps, this does not call base.InitializeRandom before
 			// registering "X".
-			arg.RandomIndex["X"] = ri.Register("X", new ProcessSample(arg, this, AllocationType.PerPeriod), Destiny.Destiny.Drawing.PerPeriod);
+			arg.RandomIndex["X"] = ri.Register("X", new ProcessSample(arg, this, AllocationType.PerPeriod), Evdavik.Destiny.Destiny.Drawing.PerPeriod);
 		}
 
 

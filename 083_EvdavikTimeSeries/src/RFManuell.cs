@@ -2,7 +2,7 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 #endregion
@@ -36,7 +36,7 @@ namespace Evdavik.TimeSeries
 
         public override void DrawSampleX(RFProcessArg arg, IDispensation sample)
         {
-            arg[sample, "Y"] = arg.param["Y", sample.Period, ParamType.Double] + arg[sample, "epsilon"];
+            arg[sample, "Y"] = (double)arg.param["Y", sample.Period, ParamType.Double] + arg[sample, "epsilon"];
         }
 
         public override void CreateFormula(FormulaCoder fc)
@@ -57,7 +57,7 @@ namespace Evdavik.TimeSeries
                 y = new double[arg.MaxYears];
                 for (int i = 0; i < arg.MaxYears; i++)
                 {
-                    y[i] = arg.param["Y", i, ParamType.Double];
+                    y[i] = (double)arg.param["Y", i, ParamType.Double];
                 }
             }
 

@@ -2,7 +2,7 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 #endregion
@@ -72,7 +72,7 @@ namespace Evdavik.TimeSeries
         {
             arg[sample, "YBar"] =
                 arg[sample, "YBar", -1] * (1 + arg[sample, "wybar"]) +
-                arg.param["m", sample.Period, ParamType.Double] +
+                (double)arg.param["m", sample.Period, ParamType.Double] +
                 arg[sample, "ay"] * Math.Pow(arg[sample, "YBar", -1] - arg[sample, "YDoubleBar"],
                                              arg[sample, "T"] - sample.Period);
         }

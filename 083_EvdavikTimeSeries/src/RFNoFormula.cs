@@ -7,7 +7,7 @@ using Evdavik.Services;
 namespace Evdavik.TimeSeries
 {
 	using Destiny;
-    using Coder;
+    // using Coder;  (namespace declared nowhere)
 
     /// <summary>
     /// Direct step R to Z; it adds no formula of its own.
@@ -51,7 +51,7 @@ namespace Evdavik.TimeSeries
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
 		    // base.InitializeRandom is not called here; only "Z" is registered.
-		    arg.RandomIndex["Z"] = ri.Register("Z", new ProcessSample(arg, this, AllocationType.PerPeriod), Destiny.Destiny.Drawing.PerPeriod);
+		    arg.RandomIndex["Z"] = ri.Register("Z", new ProcessSample(arg, this, AllocationType.PerPeriod), Evdavik.Destiny.Destiny.Drawing.PerPeriod);
         }
 
 

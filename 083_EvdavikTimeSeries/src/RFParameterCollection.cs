@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Evdavik.Central;
+using static Evdavik.Central;
 
 namespace Evdavik.TimeSeries
 {

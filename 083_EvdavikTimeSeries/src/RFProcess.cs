@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 
 namespace Evdavik.TimeSeries
 {

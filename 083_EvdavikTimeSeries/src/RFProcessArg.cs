@@ -40,7 +40,7 @@ namespace Evdavik.TimeSeries
             RandomIndex = index;
             this.param = param;
             processes = chain;
-            Competence = new Evdavik.Sim.Competence() { Thread = thread };
+            Competence = new Evdavik.Sim.Competence() { thread = thread };
             this.MaxYears = MaxYears;
         }
 
@@ -152,7 +152,7 @@ namespace Evdavik.TimeSeries
                             var idx = ri.Register(
                                 name,
                                 null,
-                                Destiny.Destiny.Drawing.Manual,
+                                Evdavik.Destiny.Destiny.Drawing.Manual,
                                 YearlyBufferProvider.Instance);
 
                             RandomIndex[name] = idx;
@@ -220,7 +220,7 @@ namespace Evdavik.TimeSeries
         /// <summary>
         /// Called before execution, to prepare everything.
         /// </summary>
-        public void Prepare(IDispensation disp, IDispensationBuffer buffer, out Destiny.Destiny destiny, out RandomInitializer ini, int thread)
+        public void Prepare(IDispensation disp, IDispensationBuffer buffer, out Evdavik.Destiny.Destiny destiny, out RandomInitializer ini, int thread)
         {
             var composer = new DestinyComposer();
 
@@ -229,7 +229,7 @@ namespace Evdavik.TimeSeries
             ini = new RandomInitializer(this.rfid, composer);
             InitializeRandom(ini);
             destiny = new DestinyLife(composer);
-            destiny.CreateDispensation(buffer, new Destiny.Destiny.DestinyPollProvider(destiny.GetDispenser()), thread, FormRFProcess.T);
+            destiny.CreateDispensation(buffer, new Evdavik.Destiny.Destiny.DestinyPollProvider(destiny.GetDispenser()), thread, FormRFProcess.T);
 
             // The sample is initialized last because processes read dispensers created by
             // CreateDispensation.

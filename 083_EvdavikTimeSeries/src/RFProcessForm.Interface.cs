@@ -1,5 +1,5 @@
 using Evdavik.Documents;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 using System.Windows.Forms;
 
 namespace Evdavik.TimeSeries

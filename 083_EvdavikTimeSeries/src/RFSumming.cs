@@ -2,7 +2,7 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 #endregion
@@ -33,7 +33,7 @@ namespace Evdavik.TimeSeries
 
         public override void DrawSampleX(RFProcessArg arg, IDispensation sample)
         {
-            arg[sample, "R"] = arg[sample, "Y"] + arg.param["Summand", sample.Period, ParamType.Double];
+            arg[sample, "R"] = arg[sample, "Y"] + (double)arg.param["Summand", sample.Period, ParamType.Double];
         }
 
         public override void CreateFormula(FormulaCoder fc)

@@ -35,7 +35,7 @@ namespace Evdavik.TimeSeries
 		{
 			base.InitializeRandom (arg, ri);
 			// R is drawn per period and its index stored under "R" for later lookup.
-			arg.RandomIndex["R"] = ri.Register("R", new ProcessSample(arg, this, AllocationType.PerPeriod), Destiny.Destiny.Drawing.PerPeriod);
+			arg.RandomIndex["R"] = ri.Register("R", new ProcessSample(arg, this, AllocationType.PerPeriod), Evdavik.Destiny.Destiny.Drawing.PerPeriod);
 		}
 	}
 }

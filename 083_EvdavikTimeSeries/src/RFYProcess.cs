@@ -35,7 +35,7 @@ namespace Evdavik.TimeSeries
 			base.InitializeRandom (arg, ri);
 			// Y is drawn per period; the returned index must be stored under "Y" before
 			// YProcessLocalParam reads it.
-			arg.RandomIndex["Y"] = ri.Register("Y", new ProcessSample(arg, this, AllocationType.PerPeriod), Destiny.Destiny.Drawing.PerPeriod);
+			arg.RandomIndex["Y"] = ri.Register("Y", new ProcessSample(arg, this, AllocationType.PerPeriod), Evdavik.Destiny.Destiny.Drawing.PerPeriod);
 		}
 
 		/// <summary>

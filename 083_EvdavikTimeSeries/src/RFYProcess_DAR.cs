@@ -2,7 +2,7 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 #endregion
@@ -78,7 +78,7 @@ namespace Evdavik.TimeSeries
         public override void DrawSampleX(RFProcessArg arg, IDispensation sample)
         {
             arg[sample, "DeltaY"] =
-                (1 + arg.param["r"])*arg[sample, "DeltaY", -1] + arg.param["D", sample.Period, ParamType.Double] +
+                (1 + arg.param["r"])*arg[sample, "DeltaY", -1] + (double)arg.param["D", sample.Period, ParamType.Double] +
                 arg.param["W"] + arg[sample, "epsilon"];
             arg[sample, "Y"] = arg[sample, "Y", -1] + arg[sample, "DeltaY"];
         }
@@ -110,7 +110,7 @@ namespace Evdavik.TimeSeries
                 D = new double[arg.MaxYears];
                 for (int i = 0; i < arg.MaxYears; i++)
                 {
-                    D[i] = arg.param["D", i, ParamType.Double];
+                    D[i] = (double)arg.param["D", i, ParamType.Double];
                 }
                 DeltaY = arg.RandomIndex["DeltaY"];
             }
@@ -161,7 +161,7 @@ namespace Evdavik.TimeSeries
         public override void DrawSampleX(RFProcessArg arg, IDispensation sample)
         {
             arg[sample, "DeltaY"] =
-                (1 + arg[sample, "r"])*arg[sample, "DeltaY", -1] + arg.param["D", sample.Period, ParamType.Double] +
+                (1 + arg[sample, "r"])*arg[sample, "DeltaY", -1] + (double)arg.param["D", sample.Period, ParamType.Double] +
                 arg[sample, "W"] + arg[sample, "epsilon"];
             arg[sample, "Y"] = arg[sample, "Y", -1] + arg[sample, "DeltaY"];
         }
@@ -182,7 +182,7 @@ namespace Evdavik.TimeSeries
                 D = new double[arg.MaxYears];
                 for (int i = 0; i < arg.MaxYears; i++)
                 {
-                    D[i] = arg.param["D", i, ParamType.Double];
+                    D[i] = (double)arg.param["D", i, ParamType.Double];
                 }
                 DeltaY = arg.RandomIndex["DeltaY"];
             }

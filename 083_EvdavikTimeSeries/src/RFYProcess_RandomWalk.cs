@@ -2,7 +2,7 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 
 #endregion

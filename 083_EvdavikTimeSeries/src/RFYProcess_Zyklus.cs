@@ -2,8 +2,9 @@
 
 using System;
 using Evdavik.Algebra;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
+using Constant = Evdavik.Destiny.Constant;
 
 #endregion
 

@@ -216,7 +216,7 @@ namespace Evdavik.TimeSeries
                 foreach (RFParameter param in chain.Parameter)
                 {
                     XmlElement elem = doc.CreateElement(param.name);
-                    if (param.periodicity == ParamPeriodicity.Periodless)
+                    if (param.periodicity == ParamPeriodicity.Permanent)
                     {
                         switch (param.paramtype)
                         {

@@ -24,7 +24,7 @@ namespace Evdavik.TimeSeries
 		readonly RFProcessArg sample;
 		readonly double[] m_niveau;
 		RandomInitializer ini;
-		readonly Destiny.Destiny RNP;
+		readonly Evdavik.Destiny.Destiny RNP;
 		internal RandomParameter periods;
 		Result[] m_ergebnisse;
 
@@ -109,8 +109,8 @@ namespace Evdavik.TimeSeries
 		readonly BufVector[][] m_buf;
 		RFProcessArg mainsample;
 		readonly double[] m_niveau;
-		readonly Destiny.Destiny m_destiny;
-		internal readonly Destiny.RandomParameter periods;
+		readonly Evdavik.Destiny.Destiny m_destiny;
+		internal readonly Evdavik.Destiny.RandomParameter periods;
 		Result[] m_ergebnisse;
 		RFProcessArg[] m_args;
 		private readonly string m_rfid;
@@ -128,7 +128,7 @@ namespace Evdavik.TimeSeries
 					m_buf[i][j] = new BufVector(loops);
 				}
 			}
-			periods = new Destiny.RandomParameter();
+			periods = new Evdavik.Destiny.RandomParameter();
 			List<Risikofaktor> list = new List<Risikofaktor>();
 			Dictionary<string, RFFormulaRank> dep = new Dictionary<string, RFFormulaRank>();
 			for (int i = 0; i < rfs .Length; i++)
@@ -187,7 +187,7 @@ namespace Evdavik.TimeSeries
 			    public IEnumerable<Dependency> dep;
 		    }
 
-		private void InitializeRandom(Risikofaktor[] rfs, out Destiny.Destiny destiny)
+		private void InitializeRandom(Risikofaktor[] rfs, out Evdavik.Destiny.Destiny destiny)
 		{
 			m_args = new RFProcessArg[rfs.Length];
 			int n = 0;
@@ -220,12 +220,12 @@ namespace Evdavik.TimeSeries
 				}
 			}
 		}
-		public void Prepare(IDispensation disp, IDispensationBuffer sample, int thread, Risikofaktor[] rfs, out Destiny.Destiny destiny)
+		public void Prepare(IDispensation disp, IDispensationBuffer sample, int thread, Risikofaktor[] rfs, out Evdavik.Destiny.Destiny destiny)
 	    {
 		    // Random registration must come before creating the dispensation, and that before
 		    // initialising the samples.
 		    InitializeRandom(rfs, out destiny);
-			destiny.CreateDispensation(sample, new Destiny.Destiny.DestinyPollProvider(destiny.GetDispenser()), thread, FormRFProcess.T);
+			destiny.CreateDispensation(sample, new Evdavik.Destiny.Destiny.DestinyPollProvider(destiny.GetDispenser()), thread, FormRFProcess.T);
 			InitializeSample(disp, FormRFProcess.T, rfs);
 		}
 

@@ -2,9 +2,9 @@ using System;
 using System.Collections.Generic;
 using Evdavik.FlowLayoutDoc;
 using Evdavik.Destiny;
-using Evdavik.Equation;
-using Evdavik.Basics.Code;
-using Evdavik.Destiny.Destiny;
+// using Evdavik.Equation;  (namespace declared nowhere)
+// using Evdavik.Basics.Code;  (namespace declared nowhere)
+using static Evdavik.Destiny.Destiny;
 using Evdavik.Sim;
 using Evdavik.Compiler;
 using Evdavik.TimeSeries.Data;
@@ -77,7 +77,7 @@ namespace Evdavik.TimeSeries
             {
                 switch (drawing.type)
                 {
-                    case DrawingType.OnePull: sbp = YearlyBufferProvider.Instance; break;
+                    case DrawingType.PerPeriod: sbp = YearlyBufferProvider.Instance; break;
                     case DrawingType.PerLoop: sbp = new LoopwiseBufferProvider(); break;
                     default: throw new NotSupportedException("omitting SampleBufferProvider is only allowed for PerLoop or PerPeriod DrawingType");
                 }
@@ -140,20 +140,33 @@ namespace Evdavik.TimeSeries
 		public LoopwiseBufferProvider() { m_sampler = new Dictionary<int, ISampler>(); }
 		public ISampler CreateBuffer(ICompetence rp)
 		{ 
-            if(m_sampler.TryGetValue(rp.Thread,out ISampler sampler)) return sampler;
-            sampler = new SimpleSampler(new Competence() { Thread=rp.Thread});
-            m_sampler[rp.Thread] = sampler;
+            if(m_sampler.TryGetValue(rp.thread,out ISampler sampler)) return sampler;
+            sampler = new SimpleSampler(new Competence() { thread=rp.thread});
+            m_sampler[rp.thread] = sampler;
             return sampler;
 		}
 
-		public SamplerStyle StyleOfSampler => SamplerStyle.PerThread;
+		public SamplerStyle StyleOfSampler => SamplerStyle.Loopwise;
+	}
+
+	/// <summary>
+	/// Gives every request its own sampler for the requesting thread and period, so a value is drawn
+	/// anew each year; one shared instance serves all registrations.
+	/// </summary>
+	public class YearlyBufferProvider : ISampleBufferProvider
+	{
+		public static readonly YearlyBufferProvider Instance = new YearlyBufferProvider();
+
+		public ISampler CreateBuffer(ICompetence rp) => new SimpleSampler(new Competence() { thread = rp.thread, period = rp.period });
+
+		public SamplerStyle StyleOfSampler => SamplerStyle.SimpleDouble;
 	}
 
     public static class TSSetup
     {
         public delegate ITSDefinitions DefinitionsDelegate();
 
-        static IFlowParser m_Parser;
+        static IFlowParser m_Parser = new XmlDocFlowParser(); // the part's own HTML parser unless the program sets another
         public static IFlowParser Parser 
         { 
             // Reading Parser before it has been assigned throws instead of returning null.
@@ -167,5 +180,19 @@ namespace Evdavik.TimeSeries
         public static ITSDefinitions SysDefinitions { get; set; }
 
         public static string[] DefaultProcesses;
+
+        /// <summary>
+        /// Registers one instance of every process class the module loader listed by its
+        /// [YProcess], [EpsProcess] or [XProcess] attribute; IDs already registered are kept.
+        /// </summary>
+        public static void RegisterProcesses(Evdavik.AppComposition.Modules.ILoadedModules modules)
+        {
+            foreach (var e in modules.GetEnumValues("RFYProcess"))
+                if (RFProcess.GetProcess(e.Name) == null) RFProcess.Register((RFProcess)e.CreateInstance());
+            foreach (var e in modules.GetEnumValues("RFEpsProcess"))
+                if (RFProcess.GetEpsProcess(e.Name) == null) RFProcess.RegisterEps((RFProcess)e.CreateInstance());
+            foreach (var e in modules.GetEnumValues("RFXProcess"))
+                if (RFProcess.GetXProcess(e.Name) == null) RFProcess.RegisterX((RFProcess)e.CreateInstance());
+        }
     }
 }

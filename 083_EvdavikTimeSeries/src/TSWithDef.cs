@@ -1,9 +1,9 @@
 using Evdavik;
 using System;
 using Evdavik.Basics;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 
 namespace Evdavik.TimeSeries
 {

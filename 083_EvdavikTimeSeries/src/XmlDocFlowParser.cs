@@ -349,7 +349,7 @@ namespace Evdavik.TimeSeries
                 case "prod":
                 case "sum":
                     // Only "sum" gives the sum sign; "prod" gives the product sign.
-                    return new MajusculeElement(ParseEnum<MajusculeMode>(e.GetAttribute("mode"), MajusculeMode.Default), (e.Name.ToLower() == "sum" ? '∑' : '∏'))
+                    return new MajusculeElement(ParseEnum<MajusculeMode>(e.GetAttribute("mode"), MajusculeMode.simple), (short)(e.Name.ToLower() == "sum" ? '∑' : '∏'))
                     {
                         IndexFrom = CreateLine(e["indexfrom"], cf),
                         IndexTo = CreateLine(e["indexto"], cf),
@@ -361,17 +361,17 @@ namespace Evdavik.TimeSeries
                     // the border defaults to all sides when absent.
                     return new BoxElement(
                          CreateLine(e, cf),
-                        ParseEnum(e.GetAttribute("border"), BoxSide.All)
-                        | ParseEnum(e.GetAttribute("stripe"), BoxSide.None)
-                        | ParseEnum(e.GetAttribute("linestyle"), BoxSide.None)
+                        ParseEnum(e.GetAttribute("border"), BoxSide.all)
+                        | ParseEnum(e.GetAttribute("stripe"), BoxSide.none)
+                        | ParseEnum(e.GetAttribute("linestyle"), BoxSide.none)
                         );
 
                 case "root":
                     return new RootElement(CreateLine(e, cf));
 
                 case "bracket":
-                    var mode = ParseEnum(e.GetAttribute("mode"), BracketMode.Small);
-                    var side = ParseEnum(e.GetAttribute("side"), BracketSide.Both);
+                    var mode = ParseEnum(e.GetAttribute("mode"), BracketMode.round);
+                    var side = ParseEnum(e.GetAttribute("side"), BracketSide.both);
                     return new BracketElement(mode, side, CreateLine(e, cf));
 
                 case "matrix":
@@ -383,7 +383,7 @@ namespace Evdavik.TimeSeries
                     }
                     var mout = new MatrixElement()
                     {
-                        Sizemode = ParseEnum(e.GetAttribute("sizemode"), SizeMode.Auto),
+                        Sizemode = ParseEnum(e.GetAttribute("sizemode"), SizeMode.compact),
                         Alignment = ParseEnum(e.GetAttribute("alignment"), ContentAlignment.MiddleCenter),
                         Cells = mrows.ToArray(),
                     };

@@ -61,6 +61,13 @@ namespace HistNav
             favourites.SetButton(toolFavourites, treeview);
         }
 
+		/// <summary>As Initialize, and follows the history of the given navigation governor.</summary>
+		public void Initialize(ToolStripSplitButton toolBackward, ToolStripSplitButton toolForward, ToolStripDropDownButton toolFavourites, TreeView treeview, Evdavik.Commands.FavHistNav.NavigationGovernor governor)
+		{
+			Initialize(toolBackward, toolForward, toolFavourites, treeview);
+			Navigator = governor?.UndoStack;
+		}
+
 		private void OnUndostackModified(NavigatorStack nav, INavigateTarget newnode)
 		{
 			CommandAgent.Main["Backward"].Enabled=nav.CanBackward;

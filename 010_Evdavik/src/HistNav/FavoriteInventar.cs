@@ -54,7 +54,7 @@ namespace HistNav
             // Target is null before Validate and may be invalid afterwards; then nothing happens.
             if (m_target!=null && m_target.IsValid())
             {
-                m_target.NavigateTo();
+                Evdavik.Services._CentralServices.Navigator(Evdavik.Central.Instance).NavigateTo(this, m_target);
             }
         }
         [XmlAttribute]

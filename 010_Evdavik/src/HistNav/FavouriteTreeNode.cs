@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using DDT;
+using IDropTarget = DDT.IDropTarget;
 using System.Windows.Forms;
 using System.ComponentModel;
 

@@ -315,7 +315,7 @@ namespace HistNav
         // 
         // imageList1
         // 
-        this.imageList1.ImageStream = ((System.Windows.Forms.ImageListStreamer)(resources.GetObject("imageList1.ImageStream")));
+        this.imageList1.Images.AddRange(Evdavik.Commands.Properties.Resources.Placeholders(3)); // the stored imageList1.ImageStream is not available: plain placeholder images
         this.imageList1.TransparentColor = System.Drawing.Color.Transparent;
         this.imageList1.Images.SetKeyName(0, "Folder");
         this.imageList1.Images.SetKeyName(1, "FolderOpen");

@@ -15,7 +15,9 @@ namespace SolroTo.Licensing.Client.Data.Adapters
         public LicenseFileSystemAdapter(IsolatedStorageFile isolatedStorageFile,string licenseStoragePath)
         {
             _isolatedStorageFile = isolatedStorageFile;
-            _licenseStoragePath = licenseStoragePath;
+            // Mono on Linux reads '\' as part of a name and a leading '/' as rooted, so there the
+            // path becomes relative with '/' ("\License\" -> "License/").
+            _licenseStoragePath = Path.DirectorySeparatorChar == '\\' ? licenseStoragePath : licenseStoragePath.Replace('\\', '/').TrimStart('/');
         }
 
         public void WriteActivatedLicenseToDisk(ActivatedLicense activatedLicense)

@@ -6,11 +6,11 @@ namespace SolroTo.Licensing.Client.License.Extensions
 	public static class ActivationResultExtensions
 	{
 		/// <summary>
-		/// Every status except Success maps to None, so the dialog stays open.
+		/// Every status except Successful maps to None, so the dialog stays open.
 		/// </summary>
 		public static DialogResult ToDialogResult(this ActivationStatus status)
 		{
-			if(status == ActivationStatus.Success)
+			if(status == ActivationStatus.Successful)
 			{
 				return DialogResult.OK;
 			}

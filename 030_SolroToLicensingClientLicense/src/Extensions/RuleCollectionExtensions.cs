@@ -43,7 +43,7 @@ namespace SolroTo.Licensing.Client.License.Extensions
 
         public static void AddClientIdMustBeCorrectRule(this List<Rule> rules, string clientId)
         {
-            rules.Add(new Rule(() => WindowsIdentity.GetCurrent().User?.ToString() == clientId, NegativeResultReason.ClientIdIsInvalid));
+            rules.Add(new Rule(() => Features.GetClientId.Current() == clientId, NegativeResultReason.ClientIdIsInvalid));
         }
 
         public static void AddDatFileSignatureMustBeValidRule(this List<Rule> rules, string datFile, string datFileSignature, ILicenseEncryption licenseEncryption)

@@ -19,8 +19,25 @@ namespace SolroTo.Licensing.Client.License.Features
         /// </summary>
         private string ExecuteFeature()
         {
-            var clientId = WindowsIdentity.GetCurrent().User;
-            return clientId?.ToString();
+            return Current();
+        }
+
+        /// <summary>
+        /// The SID, also used by the client id rule. Mono has no SIDs (User throws
+        /// NotImplementedException there), so it falls back to the user name.
+        /// </summary>
+        public static string Current()
+        {
+            var identity = WindowsIdentity.GetCurrent();
+            try
+            {
+                var clientId = identity.User;
+                return clientId?.ToString();
+            }
+            catch (System.NotImplementedException)
+            {
+                return identity.Name;
+            }
         }
     }
 }

@@ -70,9 +70,9 @@ namespace SolroTo.Licensing.Client.License.Features
 
 			licenseInformationViewModel.HasServerLicenseVersionDifference = ruleSet.AreInvalidForReason(NegativeResultReason.OutdatedLicenseVersion);
 			licenseInformationViewModel.HasProgramVersionInconsistency = ruleSet.AreInvalidForReason(NegativeResultReason.OutdatedProgramVersion);
-			// IsValid is replaced by the version rules alone, so an earlier false from signature
-			// or date checks is overwritten.
-			licenseInformationViewModel.IsValid = ruleSet.AreValid();
+			// The version rules are added to the earlier result, so a false from the signature,
+			// date or client checks is kept while the server is reachable.
+			licenseInformationViewModel.IsValid = licenseInformationViewModel.IsValid && ruleSet.AreValid();
 		}
 	}
 }

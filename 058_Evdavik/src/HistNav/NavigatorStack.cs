@@ -15,6 +15,13 @@ namespace HistNav {
 
         protected const int MaxListLength = 25;
 
+        public delegate void ModifiedHandler(NavigatorStack sender, INavigateTarget newnode);
+        public event ModifiedHandler BeforeModified;
+        public event ModifiedHandler Modified;
+
+        /// <summary>The entry shown now, or null when the list is empty.</summary>
+        public INavigateTarget Current => m_current >= 0 && m_current < m_Items.Count ? m_Items[m_current] : null;
+
         public NavigatorStack(NavigationGovernor governor) {
             this.m_Items = new List<INavigateTarget>();
             this.m_current = -1;
@@ -28,8 +35,11 @@ namespace HistNav {
             // Navigations this stack started itself are not recorded again, so stepping back does
             // not cut off the forward part.
             if (args.RequestedBy != (object)this) {
-                if (args.NewTarget != null)
+                if (args.NewTarget != null) {
+                    BeforeModified?.Invoke(this, args.NewTarget);
                     AddTarget(args.NewTarget);
+                    Modified?.Invoke(this, Current);
+                }
             }
         }
 
@@ -83,6 +93,7 @@ namespace HistNav {
                 // new position.
                 m_current = newindex;
                 m_governor.DoNavigateTo(args);
+                Modified?.Invoke(this, Current);
                 return true;
             } finally {
                 m_navigating = false;
@@ -133,6 +144,7 @@ namespace HistNav {
         public void Clear() {
             m_Items.Clear();
             m_current = -1;
+            Modified?.Invoke(this, null);
         }
     }
 }

@@ -1,4 +1,5 @@
 using DDT;
+using IDropTarget = DDT.IDropTarget;
 using Evdavik.AppComposition.Markup;
 using Evdavik.Commands;
 using Evdavik.Commands.FavHistNav;

@@ -1,6 +1,5 @@
 using System.IO;
 using System.Linq;
-using Evdavik.Central;
 using Evdavik.Elements.Table;
 
 namespace Evdavik.Render

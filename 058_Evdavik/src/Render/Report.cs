@@ -177,7 +177,7 @@ namespace Evdavik.Render
 
             // Layout happens only on the first page callback, and only if OnBeginPrint left the
             // list empty.
-            if (m_pageinfo.Count == 0)
+            if (m_pageinfo.Count <= 1)
             {
                 if (landscape == Microsoft.VisualBasic.TriState.True)
                     foreach (var item in s) item.Landscape = false;
@@ -230,7 +230,7 @@ namespace Evdavik.Render
                 }
                 // Requires a slot at e.page + 1; RenderPrinting returns the list count, including
                 // the placeholder, as the page count.
-                e.HasMore = m_pageinfo[e.page + 1] != null;
+                e.HasMore = e.page + 1 < m_pageinfo.Count && m_pageinfo[e.page + 1] != null;
                 d.Restore(gs);
             }
         }
@@ -240,7 +240,7 @@ namespace Evdavik.Render
             SetData();
 
             // Layout is one-shot: a second run without OnBeginPrint clearing the list throws.
-            if (m_pageinfo.Count > 0) throw new InvalidOperationException(_CentralServices.Translator(Central.Instance)["AlreadyRendered"]);
+            if (m_pageinfo.Count > 1) throw new InvalidOperationException(_CentralServices.Translator(Central.Instance)["AlreadyRendered"]);
 
             var size = new SizeF();
             SizeF[] prevsizes = null;

@@ -8,7 +8,7 @@ using System.Reflection.Emit;
 
 #endregion
 
-namespace Evdavik.Algebra
+namespace Evdavik.Algebra.Parsing
 {
     /// <summary>
     /// Standard implementation of a <c>Expression</c>

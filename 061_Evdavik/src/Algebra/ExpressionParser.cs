@@ -1,6 +1,7 @@
 #region Using
 
 using System;
+using Evdavik.Algebra.Parsing;
 using System.Linq;
 
 #endregion

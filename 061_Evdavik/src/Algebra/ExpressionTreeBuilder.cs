@@ -1,4 +1,5 @@
 using System;
+using Evdavik.Algebra.Parsing;
 using System.Collections.Generic;
 using System.Linq;
 

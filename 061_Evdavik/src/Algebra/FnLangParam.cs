@@ -4,7 +4,7 @@ using Evdavik.Compiler;
 using Evdavik.Utils;
 using Evdavik.Algebra.Formatter;
 using NumberStyles = System.Globalization.NumberStyles;
-using Expression = Evdavik.Algebra.Expression;
+using Expression = Evdavik.Algebra.Parsing.Expression;
 
 namespace Evdavik.Algebra
 {

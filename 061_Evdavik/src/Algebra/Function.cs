@@ -20,7 +20,8 @@ namespace Evdavik.Algebra
             None = 0,
             infix = 1,
             noprecompute = 2,
-            isconst = 4
+            isconst = 4,
+            readonlysource = 8
         }
 
         private readonly string m_name;

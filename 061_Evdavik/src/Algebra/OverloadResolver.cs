@@ -15,6 +15,27 @@ namespace Evdavik.Algebra
 
         public static OverloadResolver Instance;
 
+        /// <summary>
+        /// Widening levels by TypeCode: a result of one type may be used where a type of equal or
+        /// higher level is requested (bool &lt; integers &lt; float &lt; double &lt; decimal &lt; object);
+        /// -1 means no implicit conversion.
+        /// </summary>
+        static OverloadResolver()
+        {
+            NarrowingIndex = new int[19];
+            for (int i = 0; i < NarrowingIndex.Length; i++) NarrowingIndex[i] = -1;
+            NarrowingIndex[(int)TypeCode.Object] = 100;
+            NarrowingIndex[(int)TypeCode.Boolean] = 0;
+            NarrowingIndex[(int)TypeCode.SByte] = NarrowingIndex[(int)TypeCode.Byte] = 1;
+            NarrowingIndex[(int)TypeCode.Int16] = NarrowingIndex[(int)TypeCode.UInt16] = 2;
+            NarrowingIndex[(int)TypeCode.Int32] = NarrowingIndex[(int)TypeCode.UInt32] = 3;
+            NarrowingIndex[(int)TypeCode.Int64] = NarrowingIndex[(int)TypeCode.UInt64] = 4;
+            NarrowingIndex[(int)TypeCode.Single] = 5;
+            NarrowingIndex[(int)TypeCode.Double] = 6;
+            NarrowingIndex[(int)TypeCode.Decimal] = 7;
+            Instance = new OverloadResolver();
+        }
+
         internal Function.tcresult ParameterCheck(Function efn, Type resulttype, Parameters param, Arity f, bool precompute, OpStack operations)
         {
             // The result type is checked first so arguments are not type-checked against an
@@ -86,6 +107,9 @@ namespace Evdavik.Algebra
             }
         }
 
+
+        /// <summary>Whether a value of <paramref name="returntype"/> may be used where <paramref name="resulttype"/> is requested.</summary>
+        internal bool CanConvert(Type resulttype, Type returntype) => BasicConversionChecking(resulttype, returntype);
 
         private bool BasicConversionChecking(Type resulttype, Type returntype)
         {

@@ -49,7 +49,7 @@ namespace Evdavik.Properties
         /// <param name="errors">Liste der Fehler, negativ Rückmeldung</param>
         /// <param name="template">Template für den Compiler</param>
         /// <param name="constparam">Konstante Parameter für den Compiler, Parameter müssen angegeben werden, sonst FehlerMeldung</param>
-        public CompileParam(IEnumerable<IVariable> variables, List<String> errors, IReadonlyTemplate template, Dictionary<String, Object> constparam)
+        public CompileParam(IEnumerable<IVariable> variables, List<String> errors, IReadonlyTemplate template, Dictionary<String, Object> constparam = null)
         {
             // Copied to an array, so later changes to the source sequence do not reach the
             // compiler. A null sequence throws here.

@@ -50,7 +50,7 @@ namespace Evdavik.Properties
             return LateBoundAccessor.GetLBA<T>(name);
         }
 
-        public static IPosition Create<T>(string name, bool bAuto)
+        public static IPosition Create<T>(string name, bool bAuto = true)
         {
             if (bAuto)
                 return AutoCreate<T>(name);

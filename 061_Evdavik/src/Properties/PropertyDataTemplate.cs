@@ -1,5 +1,6 @@
 using System;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 using System.ComponentModel;
 using Evdavik.Compiler;
 

@@ -311,6 +311,9 @@ namespace Evdavik.Properties
             return this.m_template.SafeAccessorOf<T>(key)[this];
         }
 
+        /// <summary>Same as get_ItemObject, the name callers use.</summary>
+        public T ItemObject<T>(String key) => get_ItemObject<T>(key);
+
 
         /// <summary> Eigenschaft Indexer String Zugriff accessiert GetProperty und
         /// SetProperty .
@@ -435,7 +438,7 @@ namespace Evdavik.Properties
             {
                 // A provider without a template, or with SaveReadOnly set, saves all members;
                 // otherwise read-only members are left out.
-                var x =  this.XmlElements(this.m_template == null || this.m_template.SaveReadOnly? Structures.ProviderTemplate.SavingOptions.all : Structures.ProviderTemplate.SavingOptions.nowriteables);
+                var x =  this.XmlElements(this.m_template == null || this.m_template.SaveReadOnly? ProviderTemplate.SavingOptions.all : ProviderTemplate.SavingOptions.nowriteables);
                 return x;
             }
             set

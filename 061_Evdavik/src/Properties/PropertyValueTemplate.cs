@@ -1,6 +1,7 @@
 using Evdavik.Algebra;
 using Evdavik.Algebra.Attributes;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 using Evdavik.Algebra.Formatter;
 using Evdavik.Compiler;
 using Evdavik.Conversion;
@@ -19,7 +20,7 @@ namespace Evdavik.Properties
     /// Base of every named property: attributes, default value, XML round trip and typed accessors.
     /// </summary>
     [DebuggerDisplay("{Name}; {DataType} Writeable:{Writeable}")]
-    public abstract class PropertyValueTemplate : IPropertyAccessor, ICodeGenerator, IAttributed<Prop>
+    public abstract class PropertyValueTemplate : IPropertyAccessor, ICodeGenerator, IAttributed<Prop>, IAttributed
     {
         #region fields
         protected AttributeExtendedCollection<Prop, string> m_attributes; // attributes of this property, eg unit, symbols, tags,...
@@ -46,7 +47,9 @@ namespace Evdavik.Properties
 
         public string CodeTypeName => CompileParam.CodeTypeName(DataType);
 
-        public enum ConstResult { NonConst, IsConst, Depends };
+        public enum ConstResult { NonConst, IsConst, Depends,
+            // other names used by callers
+            isVolatile = NonConst, isConstant = IsConst, isDependent = Depends, NotConst = NonConst, Mutable = NonConst, Variable = NonConst, IsNeverConst = NonConst, IsDynamic = NonConst, Independent = IsConst };
         #endregion
 
         #region Interface ICodeGenerator

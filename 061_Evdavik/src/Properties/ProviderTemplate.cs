@@ -607,6 +607,9 @@ namespace Evdavik.Properties
             /// Default combines SaveReadOnly (1) and SaveDefault (2).
             /// </summary>
             Default = 3,
+            // names used by PropertyProvider.XmlElements
+            all = SaveReadOnly | SaveDefault,
+            nowriteables = SaveDefault,
         }
     }
 }

@@ -1,6 +1,7 @@
 using System;
 
 using Evdavik.Algebra;
+using Evdavik.Compiler;
 
 namespace Evdavik.Properties
 {

@@ -16,7 +16,20 @@ namespace Evdavik.Properties {
         /// <summary>
         /// NotRequired lies far from the other bits, so it can be combined with any access mode.
         /// </summary>
-        NotRequired = 1024
+        NotRequired = 1024,
+        // Names used by the optimiser and by callers: read/write are the same bits as Read/Write;
+        // an outside definition is any write, a scrutation any read.
+        read = Read,
+        write = Write,
+        R = Read,
+        W = Write,
+        Load = Read,
+        set = Assign,
+        Definition = Write,
+        Scrutation = Read,
+        AddMul = Add | Mul,
+        Predecessor = 32,
+        IgnoreVorjahr = 64
     }
 
     public enum MarkStyle {

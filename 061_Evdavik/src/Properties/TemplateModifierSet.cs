@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 
 
 namespace Evdavik.Properties

@@ -36,6 +36,10 @@ namespace Evdavik.Properties
         /// </summary>
         /// <param name="parent">parent element of elements to be included in the collection</param>
         public XMLUniqueNodeList(XmlElement parent) : this(parent?.ChildNodes.OfType<XmlElement>()) { }
+        /// <summary>
+        /// create an empty instance
+        /// </summary>
+        public XMLUniqueNodeList() : this((IEnumerable<XmlElement>)null) { }
 
         /// <summary>
         /// gets the total count of elements

@@ -13,10 +13,11 @@ namespace Evdavik.Threading {
         /// <summary>
         /// Unknown is zero, so it cannot be tested as a set flag; compare for equality instead.
         /// </summary>
-        Unknown = 0, Userabort = 1, Errorabort = 2, 
+        Unknown = 0, None = Unknown, Userabort = 1, Errorabort = 2, CanceledByQuestion = Userabort, ThreadException = Errorabort, 
         /// <summary>
         /// Success sits in a high bit, apart from the abort bits, so it can be combined with them.
         /// </summary>
-        Success = 0x80
+        Success = 0x80,
+        Successfull = Success
     }
 }

@@ -5,7 +5,7 @@ using System.IO;
 using System.Xml.Serialization;
 using Evdavik.AppComposition.Facility;
 using Evdavik.AppComposition.Markup;
-using Evdavik.Central.Persistierung;
+
 
 namespace Evdavik.AppComposition.Arrangement
 {

@@ -2,7 +2,6 @@ using System;
 using System.Xml.Serialization;
 using Evdavik.AppComposition;
 using Evdavik.Documents;
-using Evdavik.NavBase;
 
 namespace Evdavik.BasicApp
 {

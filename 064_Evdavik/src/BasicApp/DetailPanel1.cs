@@ -1,5 +1,6 @@
 using Evdavik.BaseCtrl;
 using Evdavik.Nodes;
+using Evdavik.Infrastructure.Attributes;
 using System.Linq;
 using System.Windows.Forms;
 
@@ -40,6 +41,46 @@ namespace Evdavik.BasicApp
             get
             {
                 return m_currentnode;
+            }
+            // Setter as in the VB copy (005 DetailPanel1.vb): hosts the node's control, Deactivate/Activate around it.
+            set
+            {
+                m_currentnode?.Deactivate();
+                m_currentnode = value;
+                if (m_currentnode == null || !ReferenceEquals(m_currentnode.control(), m_currentcontrol))
+                {
+                    try
+                    {
+                        SuspendLayout();
+                        if (m_currentcontrol != null)
+                        {
+                            TableLayoutPanel1.Controls.Remove(m_currentcontrol);
+                            m_currentcontrol = null;
+                        }
+                        var ctrl = m_currentnode?.control();
+                        if (ctrl != null)
+                        {
+                            ctrl.SuspendLayout();
+                            ctrl.Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right | AnchorStyles.Bottom;
+                            ctrl.Margin = Padding.Empty;
+                            ctrl.TabIndex = 0;
+                            ctrl.Location = new System.Drawing.Point(0, 0);
+                            ctrl.Dock = DockStyle.None;
+                            m_currentcontrol = ctrl;
+                            ctrl.ResumeLayout(true);
+                            TableLayoutPanel1.Controls.Add(ctrl);
+                        }
+                    }
+                    catch (System.Exception ex)
+                    {
+                        Central.Instance.Get(Sole.ErrorHandler).ReportError(ex);
+                    }
+                    finally
+                    {
+                        ResumeLayout(false);
+                    }
+                }
+                m_currentnode?.Activate();
             }
         }
 

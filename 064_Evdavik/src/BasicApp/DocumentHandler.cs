@@ -5,7 +5,6 @@ using System.Linq;
 using System.Xml.Serialization;
 using Evdavik.Documents;
 using Evdavik.Nodes;
-using Evdavik.NavBase;
 using Microsoft.VisualBasic;
 using System.Windows.Forms;
 

@@ -1,6 +1,5 @@
 using System.Xml;
 using Evdavik.Documents;
-using Evdavik.NavBase;
 using System.IO;
 
 namespace Evdavik.BasicApp

@@ -1,4 +1,3 @@
-using Evdavik.SettingsExtractor;
 using Microsoft.VisualBasic;
 using Evdavik.Nodes;
 using System.Windows.Forms;

@@ -1,9 +1,6 @@
 using System;
 using System.IO;
-using Render;
-using Elements;
 using Evdavik;
-using Evdavik.Controls;
 using Evdavik.Documents;
 using Evdavik.AppComposition;
 using System.Security.Cryptography;
@@ -111,6 +108,8 @@ namespace Evdavik.BasicApp
 
 	public class MemoryFileType : PlainFileType
 	{
+		public MemoryFileType() : base(Central.Instance.Get<ILocalizeString>(Sole.Translator)["AllFiles"], ".*", false) { }
+
 		public override IBaseStream CreateStream(string filename, bool OpenReadOnly, FileMode mode)
 		{
 			throw new NotSupportedException();
@@ -214,6 +213,28 @@ namespace Evdavik.BasicApp
 			m_mode = mode;
 			m_currentfile = OpenFileStream();
 		}
+
+		// CanSave and Open as in the VB copy (005 FileTypes.vb).
+		public bool CanSave()
+		{
+			if (m_OpenedReadonly)
+			{
+				Central.Instance.Get<IConsole>(Sole.LocaleConsole).Prompt("FileReadonlySave", ConsoleCategory.Failed);
+				return false;
+			}
+			if (new FileInfo(m_currentfile.Name).LastWriteTime > m_TimeOnOpen &&
+				Central.Instance.Get<IConsole>(Sole.LocaleConsole).Question("FileOpenByOtherUser", ConsoleResult.Yes, ConsoleCategory.Warning) == ConsoleResult.No)
+				return false;
+			return true;
+		}
+
+		public Stream Open(bool ForWriting)
+		{
+			if (!m_currentfile.CanWrite && ForWriting)
+				throw new InvalidOperationException(Central.Instance.Get<ILocalizeString>(Sole.Translator)["FileSaveFailed"]);
+			m_currentfile?.Seek(0, SeekOrigin.Begin);
+			return m_currentfile;
+		}
 	}
 
 	public class MemoryFile : IBaseStream
@@ -260,6 +281,14 @@ namespace Evdavik.BasicApp
 		public MemoryFile(Stream stream)
 		{
 			m_currentfile = stream;
+		}
+
+		public Stream Open(bool ForWriting)
+		{
+			if (!m_currentfile.CanWrite && ForWriting)
+				throw new InvalidOperationException(Central.Instance.Get<ILocalizeString>(Sole.Translator)["FileSaveFailed"]);
+			m_currentfile?.Seek(0, SeekOrigin.Begin);
+			return m_currentfile;
 		}
 	}
 

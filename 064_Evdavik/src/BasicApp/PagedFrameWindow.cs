@@ -5,13 +5,7 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Basics;
 using Evdavik.Commands;
-using Evdavik.Commands.AppFramework;
 using Evdavik.Commands.FavHistNav;
-using Evdavik.Documents.FrameWorks;
-using Evdavik.DynWindows;
-using Evdavik.DynWindows.Main;
-using Evdavik.Basics.IOProtect;
-using Evdavik.Central.Commands;
 using HistNav;
 namespace Evdavik.BasicApp
 {
@@ -895,7 +889,7 @@ namespace Evdavik.BasicApp
 			// 
 			// ImageList1
 			// 
-			this.ImageList1.ImageStream = ((System.Windows.Forms.ImageListStreamer)(resources.GetObject("ImageList1.ImageStream")));
+			this.ImageList1.Images.AddRange(Evdavik.Commands.Properties.Resources.Placeholders(4)); // the stored ImageList1.ImageStream is not available: plain placeholder images
 			this.ImageList1.TransparentColor = System.Drawing.Color.Transparent;
 			this.ImageList1.Images.SetKeyName(0, "eins");
 			this.ImageList1.Images.SetKeyName(1, "zwei");

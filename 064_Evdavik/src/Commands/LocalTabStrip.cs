@@ -215,5 +215,10 @@ namespace Evdavik.Commands
 				m_filter.Filter = value;
 			}
 		}
+	
+		private void ButtonOptions_Click(object sender, System.EventArgs e)
+		{
+			OptionsClick?.Invoke(this, e);
+		}
 	}
 }

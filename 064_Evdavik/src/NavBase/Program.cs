@@ -24,6 +24,7 @@ using System.Windows.Forms;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.AppComposition;
 
+using PrintManager = Evdavik.BasicApp.PrintManager;
 namespace NavBase
 {
     public partial class Program : IMainWindow

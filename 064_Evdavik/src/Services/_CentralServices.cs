@@ -10,7 +10,7 @@ namespace Evdavik.Services
     /// Each accessor fetches an application-wide service from the provider by its key on
     /// NavBase.Program.
     /// </summary>
-    public static class _CentralServices
+    public static partial class _CentralServices
     {
         /// <summary>
         /// The global NavBase singleton

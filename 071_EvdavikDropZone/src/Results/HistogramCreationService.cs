@@ -51,5 +51,13 @@ namespace Evdavik.DropZone.Results
 
 	public class SortedHistogramCreationService : HistogramCreationService
 	{
+		/// <summary>
+		/// Histogram of a (possibly sorted) vector; the clusters do not depend on the order, so it
+		/// is built as for an unsorted one.
+		/// </summary>
+		public RawHistogram SortedVector(BufVector vector, bool skipzeros, bool keepEquidistant)
+		{
+			return new GeneralHistogramCreationService().UnsortedVector(vector.data, skipzeros, keepEquidistant);
+		}
 	}
 }

@@ -10,7 +10,12 @@ namespace Evdavik.Documents
         Unknown,
         Writable,
         ReadOnlyUnsaved,
-        ReadOnlySaved
+        ReadOnlySaved,
+        // kinds of storage the member specifications set: stored in the XML document, computed and
+        // written on save, computed and never stored
+        OnXmlDocument,
+        PhysicalSave,
+        Transient
     }
 
     /// <summary>

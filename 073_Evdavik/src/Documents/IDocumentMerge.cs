@@ -6,7 +6,10 @@ namespace Evdavik.Documents
     public enum MergeOptions
     {
         DefaultOverwrite = 0,
-        AddReplace = 1
+        AddReplace = 1,
+        // the names the merge items use
+        Replace = DefaultOverwrite,
+        AddInto = AddReplace
     }
 
     public interface IDocumentMerge : IMergeItem

@@ -10,7 +10,9 @@ namespace Evdavik.Documents
         OK,
         SingleValue,
         Complex,
-        Warning=1000
+        Warning=1000,
+        // shown, but the value is still accepted (ValidationBinding)
+        Critical
     }
 
 

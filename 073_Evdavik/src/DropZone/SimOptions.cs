@@ -22,6 +22,15 @@ namespace Evdavik.DropZone {
     /// <summary>
     /// Optimierung des Speicherbedarfs für Quantilsstatistiken
     /// </summary>
-    MemOptQuantil = 4
+    MemOptQuantil = 4,
+    /// <summary>
+    /// Alle Werte behalten (volle Datenerhebung)
+    /// </summary>
+    KeepAll = 8,
+    // names the DropZone reads the same settings under
+    None = none,
+    AllowFileBuffer = HardDisk,
+    SingleBuffer = HalfPrec,
+    MedianQuantilShortened = MemOptQuantil
   }
 }

@@ -12,6 +12,11 @@ namespace Evdavik.Formatting {
     Unit = 2,
     Exponent = 4,
     OnlyNonZeroDigits = 8,
+    // Names the formatters use for the same parts; Format shows all of them.
+    Value = Number,
+    Optionaldigits = OnlyNonZeroDigits,
+    ExponentAndUnit = Exponent,
+    Format = Number | Unit | Exponent,
   }
 
   /// <summary>
@@ -27,7 +32,9 @@ namespace Evdavik.Formatting {
   public enum numberstyle {
     currency, 
     percent, 
-    unitless
+    unitless,
+    // unit-less number without scaling, as format specifier "raw"
+    raw
   }
 
   /// <summary>

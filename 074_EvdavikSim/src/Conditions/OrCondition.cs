@@ -1,4 +1,5 @@
 using Evdavik.Properties;
+using Evdavik.DropZone;
 using System.CodeDom.Compiler;
 
 namespace Evdavik.Sim.Conditions

@@ -42,7 +42,7 @@ namespace Evdavik.Sim
     {
       get
       {
-        return m_position.name;
+        return m_position.Name;
       }
     }
     #endregion
@@ -60,13 +60,13 @@ namespace Evdavik.Sim
 
     public virtual HashSet<string> EffectedItems()
     {
-      return new HashSet<string>() { m_position.name };
+      return new HashSet<string>() { m_position.Name };
     }
     #endregion
 
     public override string ToString()
     {
-      return GetType().Name + " " + m_position.name;
+      return GetType().Name + " " + m_position.Name;
     }
   }
 
@@ -82,7 +82,7 @@ namespace Evdavik.Sim
     }
     public override void Dump(IndentedTextWriter writer)
     {
-      writer.WriteLine("Addiert auf Position " + m_position.name +
+      writer.WriteLine("Addiert auf Position " + m_position.Name +
                        ", Negative Ergebnisse sind erlaubt");
     }
   }
@@ -99,7 +99,7 @@ namespace Evdavik.Sim
     }
     public override void Dump(IndentedTextWriter writer)
     {
-      writer.WriteLine("Subtrahiert von Position " + m_position.name +
+      writer.WriteLine("Subtrahiert von Position " + m_position.Name +
                        ", Negative Ergebnisse sind erlaubt");
     }
   }
@@ -126,7 +126,7 @@ namespace Evdavik.Sim
     }
     public override void Dump(IndentedTextWriter writer)
     {
-      writer.WriteLine("Addiert auf Position " + m_position.name
+      writer.WriteLine("Addiert auf Position " + m_position.Name
                      + ", Wert bleibt >= 0");
     }
   }
@@ -151,7 +151,7 @@ namespace Evdavik.Sim
     }
     public override void Dump(IndentedTextWriter writer)
     {
-      writer.WriteLine("Subtrahiert Position " + m_position.name
+      writer.WriteLine("Subtrahiert Position " + m_position.Name
                      + ", Wert bleibt >= 0");
     }
   }
@@ -177,11 +177,11 @@ namespace Evdavik.Sim
     }
     public override HashSet<string> EffectedItems()
     {
-      return new HashSet<string>() { m_position.name, m_paired.name };
+      return new HashSet<string>() { m_position.Name, m_paired.Name };
     }
     public override string ToString()
     {
-      return GetType().Name + " " + m_position.name + "/" + m_paired.name;
+      return GetType().Name + " " + m_position.Name + "/" + m_paired.Name;
     }
   }
 
@@ -207,8 +207,8 @@ namespace Evdavik.Sim
     }
     public override void Dump(IndentedTextWriter writer)
     {
-      writer.WriteLine("Addiert Werte>0 auf Position " + m_position.name
-                    + " und subtrahiert Werte<0 von Position " + m_paired.name);
+      writer.WriteLine("Addiert Werte>0 auf Position " + m_position.Name
+                    + " und subtrahiert Werte<0 von Position " + m_paired.Name);
     }
   }
 
@@ -236,7 +236,7 @@ namespace Evdavik.Sim
     {
       // The placeholders are swapped against the argument order: {1} is the pair and {0} is the
       // position.
-      writer.WriteLine("Subtrahier Werte>0 von Position {1} und addiert Werte<0 aufPosition {0}", m_position.name, m_paired.name);
+      writer.WriteLine("Subtrahier Werte>0 von Position {1} und addiert Werte<0 aufPosition {0}", m_position.Name, m_paired.Name);
     }
   }
 }

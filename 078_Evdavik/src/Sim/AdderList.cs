@@ -3,6 +3,7 @@ using System.CodeDom.Compiler;
 using System.Linq;
 using Evdavik.Properties;
 using Evdavik.Compiler;
+using Evdavik.Algebra.Attributes;
 
 namespace Evdavik.Sim
 {

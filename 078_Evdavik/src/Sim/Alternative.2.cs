@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 using System.Xml.Serialization;
+using Evdavik.Framework.Snapshot;
 
 namespace Evdavik.Sim
 {

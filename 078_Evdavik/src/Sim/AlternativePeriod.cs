@@ -73,6 +73,7 @@ namespace Evdavik.Sim
 		/// A period belongs to no thread, so -1.
 		/// </summary>
 		int ICompetence.thread { get { return -1; } }
+		int ICompetence.Thread => -1;
 
     int ICompetence.alternative { get { return m_alternative; } }
 

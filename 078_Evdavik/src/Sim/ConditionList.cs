@@ -1,4 +1,5 @@
 using Evdavik.Properties;
+using Evdavik.DropZone;
 
 namespace Evdavik.Sim
 {

@@ -163,6 +163,16 @@ namespace Evdavik.Sim
             PerAlternativeInitial = 2,
             PerAlternativeBeforeCompile = 3,
             PerAlternative = 4,
+            // the phases SimBase1 runs: once (start, end), per alternative before the compile,
+            // per alternative with the drop zone; and the names effects test for in each phase
+            LinkStart = Unique, first = Unique, GetCapabilities = Unique, Register = Unique, Register1 = Unique,
+            random = Unique, collect = Unique, Permutation = Unique, SystemPlaces = Unique, MakeAdder = Unique,
+            LinkEnd = Unique2, second = Unique2, Destiny = Unique2, StaticPlaces = Unique2, DefaultParam = Unique2,
+            add = Unique2, unknown = Unique2,
+            LinkLate = PerAlternativeBeforeCompile, Claim = PerAlternativeBeforeCompile, CalculateName = PerAlternativeBeforeCompile,
+            SetVariableValue = PerAlternativeBeforeCompile, LastAlternative = PerAlternativeBeforeCompile,
+            PostInit = PerAlternative, Final = PerAlternative, Staged = PerAlternative, output = PerAlternative,
+            Conditions = PerAlternative, AllInitialized = PerAlternative, CleanUp = PerAlternative,
         };
     }
 }

@@ -205,7 +205,7 @@ namespace Evdavik.Sim
         /// <summary>
         /// Same get-or-create rule as CreateSummary, but for probabilities.
         /// </summary>
-        public likeliness CreateLikeliness(IResultName name)
+        public DropZone.Likeliness CreateLikeliness(IResultName name)
         {
             lock (m_likeliness)
             {
@@ -294,7 +294,7 @@ namespace Evdavik.Sim
     /// </summary>
     [Serializable ]
     [DebuggerDisplay("Likeliness {Name} {probability}")]
-    public class Likeliness:DropZone.likeliness
+    public class Likeliness:DropZone.Likeliness
     {
         public Likeliness()
         {
@@ -316,12 +316,12 @@ namespace Evdavik.Sim
             System.Xml.XmlAttribute p = xv.Attributes["p"];
             if (p != null)
             {
-                if (double.TryParse(p.Value, System.Globalization.NumberStyles.Float, System.Globalization.NumberFormatInfo.InvariantInfo, out r.probability))
+                if (double.TryParse(p.Value, System.Globalization.NumberStyles.Float, System.Globalization.NumberFormatInfo.InvariantInfo, out r.Probability))
                     return (r);
             }
             else
             {
-                if (double.TryParse(xv.InnerText, System.Globalization.NumberStyles.Float, System.Globalization.NumberFormatInfo.InvariantInfo, out r.probability))
+                if (double.TryParse(xv.InnerText, System.Globalization.NumberStyles.Float, System.Globalization.NumberFormatInfo.InvariantInfo, out r.Probability))
 					return (r);
             }
             return (null);
@@ -330,7 +330,7 @@ namespace Evdavik.Sim
         public void WriteXml(System.Xml.XmlElement elem)
         {
             System.Xml.XmlElement subr = XmlReadHelper.AddElement(elem, "probability");
-            subr.SetAttribute("p", probability.ToString(System.Globalization.NumberFormatInfo.InvariantInfo));
+            subr.SetAttribute("p", Probability.ToString(System.Globalization.NumberFormatInfo.InvariantInfo));
             Result.WriteName(subr, Name);
         }
 
@@ -341,7 +341,7 @@ namespace Evdavik.Sim
         }
         public override string ToString()
         {
-            return (string.Format("{0}={1:0.##%}", ((ResultName)m_name).ToString(), probability));
+            return (string.Format("{0}={1:0.##%}", ((ResultName)m_name).ToString(), Probability));
         }
     }
 

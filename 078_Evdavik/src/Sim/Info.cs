@@ -5,7 +5,7 @@ using System.Globalization;
 using System.Linq;
 using System.Text;
 using System.Xml;
-using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Sim;
 
@@ -322,10 +322,10 @@ namespace Evdavik.Sim
 			att.Value = name.Name;
 			elem.Attributes.Append(att);
 			att = elem.OwnerDocument.CreateAttribute("period");
-			att.Value = name.period.ToString();
+			att.Value = name.Period.ToString();
 			elem.Attributes.Append(att);
 			att = elem.OwnerDocument.CreateAttribute("alt");
-			att.Value = name.alternative.ToString();
+			att.Value = name.Alternative.ToString();
 			elem.Attributes.Append(att);
 		}
 	}

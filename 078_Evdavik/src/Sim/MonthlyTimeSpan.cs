@@ -4,7 +4,7 @@ using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
 
-namespace Evdavik.Sim
+namespace Evdavik.Framework.Snapshot
 {
 	/// <summary>
 	/// A whole-number count of months; the default value is zero months and counts as Empty.

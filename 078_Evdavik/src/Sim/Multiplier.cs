@@ -68,7 +68,7 @@ namespace Evdavik.Sim
 
             if (mp != null)
                 foreach (IPosition position in mp.roots)
-                    ep.Add(position.name, op.write, ushort.MaxValue);
+                    ep.Add(position.Name, op.write, ushort.MaxValue);
             else
                 foreach(var p in m_multiplier.EffectedItems())
                     ep.Add(p, op.write, ushort.MaxValue);

@@ -69,7 +69,7 @@ namespace Evdavik.Sim
         public static Multiplier CreateMultiplier(IPosition name, IReadonlyTemplate source, IReadonlyTemplate target)
         {
             if (name.ID.IsEmpty)
-                return CreateMultiplier(name.name, source, target);
+                return CreateMultiplier(name.Name, source, target);
 
             var pvt = source.GetSafeTemplate(name.ID);
 
@@ -107,7 +107,7 @@ namespace Evdavik.Sim
             get
             {
                 for (int a = 0; a < m_list.Length; a++)
-                    if (string.Equals(name, m_names[a].name, StringComparison.OrdinalIgnoreCase))
+                    if (string.Equals(name, m_names[a].Name, StringComparison.OrdinalIgnoreCase))
                         return m_list[a];
 
                 return null;
@@ -122,7 +122,7 @@ namespace Evdavik.Sim
             get
             {
                 if(position.ID.IsEmpty)
-                    return this[position.name];
+                    return this[position.Name];
 
                 var id = position.ID;
                 for (int a = 0; a < m_list.Length; a++)
@@ -139,7 +139,7 @@ namespace Evdavik.Sim
         public int SafeGetIndex(string item)
         {
             for (int a = 0; a < m_names.Length; a++)
-                if (string.Equals(m_names[a].name, item, StringComparison.OrdinalIgnoreCase))
+                if (string.Equals(m_names[a].Name, item, StringComparison.OrdinalIgnoreCase))
                     return a;
 
             throw new InvalidOperationException("Multiplierlist item " + item + " not found");

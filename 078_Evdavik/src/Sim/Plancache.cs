@@ -29,7 +29,7 @@ namespace Evdavik.Sim
         public void RestoreFromCache(PropertyProvider simperiod)
         {
             for (int a = 0; a < m_items.Length; a++)
-                m_values[a] = simperiod[m_items[a]];
+                simperiod[m_items[a]] = m_values[a];
         }
     }
 }

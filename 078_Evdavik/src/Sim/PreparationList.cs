@@ -30,7 +30,7 @@ namespace Evdavik.Sim
         {
             for (int idx = 0; idx < m_names.Count; idx++)
             {
-                if (string.Equals(m_names[idx].name, position.name, StringComparison.OrdinalIgnoreCase))
+                if (string.Equals(m_names[idx].Name, position.Name, StringComparison.OrdinalIgnoreCase))
                     return new Int<T>(idx);
             }
             int current = m_names.Count;

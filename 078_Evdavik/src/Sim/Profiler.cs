@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using System.Diagnostics;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 
 namespace Evdavik.Sim
 {

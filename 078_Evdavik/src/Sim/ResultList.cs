@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
+using Evdavik.DropZone;
 
 namespace Evdavik.Sim
 {

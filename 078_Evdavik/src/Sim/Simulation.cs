@@ -1,10 +1,10 @@
 using System.Collections.Generic;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Compiler;
 using Evdavik.Properties;
-using Evdavik.Value.Distributions;
+// using Evdavik.Value.Distributions;  (namespace declared nowhere, nothing used from it)
 using Evdavik.Destiny;
-using Evdavik.Algebra.EqSystem;
+// using Evdavik.Algebra.EqSystem;  (namespace declared nowhere, nothing used from it)
 
 namespace Evdavik.Sim
 {

@@ -78,6 +78,7 @@ namespace Evdavik.Sim
                     ac.AddRange(EffectedItems.Select(s => templ.SafeAccessorOf<double>(s)));
                     Plancache pc = new Plancache(thread, i, ac.ToArray());
                     pc.SaveToCache(simperiods[i]);
+                    res.Add(pc);
                 }
             }
             return (res.ToArray());

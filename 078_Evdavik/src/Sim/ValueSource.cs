@@ -69,7 +69,7 @@ namespace Evdavik.Sim
 	public class PropertyMemberSource : PropertyValueSource
 	{
 		PropertyMemberTemplate m_pvt;
-		public PropertyMemberSource(PropertyMemberTemplate pvt) : base(pvt.name)
+		public PropertyMemberSource(PropertyMemberTemplate pvt) : base(pvt.Name)
 		{
 			m_pvt = pvt;
 		}

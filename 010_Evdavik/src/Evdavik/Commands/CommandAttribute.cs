@@ -1,7 +1,6 @@
 using System;
 using Evdavik.Infrastructure.Attributes;
 using System.Windows.Forms;
-using Evdavik.Controls;
 
 namespace Evdavik.Commands
 {

@@ -1,7 +1,5 @@
 using System;
 using System.Windows.Forms;
-using Evdavik.Controls;
-using Evdavik.Central;
 
 namespace Evdavik.Commands
 {

@@ -143,6 +143,6 @@ namespace Evdavik.Commands
 			return null;
 		}
 
-		public static readonly Evdavik.Central.SettingsKey<UserTableSettings> DefaultSettingsName = (Evdavik.Central.SettingsKey<UserTableSettings>)"TableSettings";
+		public static readonly Evdavik.SettingsKey<UserTableSettings> DefaultSettingsName = (Evdavik.SettingsKey<UserTableSettings>)"TableSettings";
 	}
 }

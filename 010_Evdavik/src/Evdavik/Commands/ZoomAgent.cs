@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 
-using Evdavik.Central;
 using Evdavik.Basics;
 
 namespace Evdavik.Commands

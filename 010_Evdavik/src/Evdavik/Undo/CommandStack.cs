@@ -1,6 +1,5 @@
 using System;
 
-using Evdavik.Central;
 using Evdavik.Undo;
 using Evdavik.Basics;
 

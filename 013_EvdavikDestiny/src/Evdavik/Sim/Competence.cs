@@ -96,6 +96,9 @@ namespace Evdavik.Sim
 		public int thread { get; set; }
 		public int period { get; set; }
 		public int alternative { get; set; }
+		public int Thread => thread;
+		public int Period => period;
+		public int Alternative => alternative;
 
 		/// <summary>
 		/// Defaults to -1 in every dimension, matching all.

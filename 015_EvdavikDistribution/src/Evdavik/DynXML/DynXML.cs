@@ -63,7 +63,7 @@ namespace Evdavik.DynXML
 			if (attr != null)
 			{
 				if (attr.Value == type.FullName)
-					return BaseData.XmlConverter.XMLToObject(node, type);
+					return Evdavik.Documents.XmlConverter.XMLToObject(node, type);
 				else
 					return null;
 			}
@@ -71,7 +71,7 @@ namespace Evdavik.DynXML
 			{
 				if (node.Name == elementname)
 				{
-					return BaseData.XmlConverter.XMLToObject(node, type);
+					return Evdavik.Documents.XmlConverter.XMLToObject(node, type);
 				}
 			}
 			return null;
@@ -79,7 +79,7 @@ namespace Evdavik.DynXML
 
 		public object LoadText(string xmltext)
 		{
-			return BaseData.XmlConverter.XMLToObject(xmltext, type);
+			return Evdavik.Documents.XmlConverter.XMLToObject(xmltext, type);
 		}
 
 		/// <summary>
@@ -91,7 +91,7 @@ namespace Evdavik.DynXML
 			if (content.GetType() != type)
 				return null;
 			else
-				return BaseData.XmlConverter.ObjectToXMLElement(content, elementname, false);
+				return Evdavik.Documents.XmlConverter.ObjectToXMLElement(content, elementname, false);
 		}
 
 		/// <summary>
@@ -100,7 +100,7 @@ namespace Evdavik.DynXML
 		/// </summary>
 		public string SaveText(object content)
 		{
-			XmlElement element = BaseData.XmlConverter.ObjectToXMLElement(content, elementname, false);
+			XmlElement element = Evdavik.Documents.XmlConverter.ObjectToXMLElement(content, elementname, false);
 			if (element == null)
 				return null;
 			if (element.InnerXml.Contains("<"))

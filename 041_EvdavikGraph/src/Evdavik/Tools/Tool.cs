@@ -3,7 +3,6 @@ using System.Drawing;
 using System.IO;
 using System.Xml.Serialization;
 using Evdavik.Graph;
-using Evdavik.Graph.Shapes;
 
 namespace Evdavik.Tools
 {

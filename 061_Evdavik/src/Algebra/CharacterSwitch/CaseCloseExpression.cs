@@ -1,4 +1,5 @@
 using Evdavik.Algebra;
+using Evdavik.Algebra.Parsing;
 
 namespace Evdavik.Algebra.CharacterSwitch {
 	public class CaseCloseExpression : CaseBrace {

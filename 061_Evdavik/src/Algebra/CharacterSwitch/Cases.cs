@@ -1,4 +1,5 @@
 using System;
+using Evdavik.Algebra.Parsing;
 using System.Globalization;
 
 namespace Evdavik.Algebra.CharacterSwitch

@@ -132,7 +132,7 @@ namespace Evdavik.Algebra.Formatter {
 		public virtual string FormatIndexedVariable(IVariable var, Evdavik.Compiler.CodeGeneratorArguments cga) {
 			// Only a constant index can be written; the index operator is taken off the shared
 			// stack.
-			Algebra.VariableExOperators.ConstExOperator index=cga.stack.Pop() as Algebra.VariableExOperators.ConstExOperator;
+			ConstExOperator index=cga.stack.Pop() as ConstExOperator;
 			if(index==null)
 				throw new NotSupportedException("nonconstant index");
 			string best_variablename=this.FormatVariable(var,cga.CodeCalling);

@@ -10,7 +10,7 @@ namespace Evdavik.Algebra.Variables
     public class AssignFunction : Function
     {
 
-        public AssignFunction() : base("Assign", 0, MethodArray())
+        public AssignFunction() : base("Assign", 0, MethodArray(), FunctionStyle.noprecompute)
         {
         }
         protected static double dummy(double source, double dest)

@@ -8,6 +8,10 @@ namespace Evdavik.GlobalRes
     unknown = 0,
     user = 1,
     application = 2,
-    session = 3
+    session = 3,
+    // Names the callers use for the same scopes.
+    User = user,
+    Application = application,
+    Workspace = session
   }
 }

@@ -1,5 +1,6 @@
 using norlebex.Jitter;
 using Evdavik.Algebra.Collections;
+using Evdavik.Collections;
 using Evdavik.Compiler;
 using Evdavik.Properties;
 using Evdavik.Sim;
@@ -266,7 +267,13 @@ namespace Evdavik.Fluctuation
   /// </summary>
   private class OneAccessor : IReadOnlyAccessor<double>
   {
-   public double this[PropertyProvider provider] => 1;
+   public double this[PropertyProvider provider] { get => 1; set => throw new NotSupportedException(); }
+   public string Name => "1";
+   public IDType<Prop> ID { get; set; }
+   public bool Writeable => false;
+   public object get_Value(PropertyProvider provider) => 1d;
+   public void set_Value(PropertyProvider provider, object value) => throw new NotSupportedException();
+   public void CopyValue(PropertyProvider source, PropertyProvider target) { }
 
    public static readonly OneAccessor Instance=new OneAccessor();
    private OneAccessor()

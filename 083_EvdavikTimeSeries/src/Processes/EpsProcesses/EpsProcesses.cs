@@ -1,11 +1,12 @@
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Destiny;
 using Evdavik.Framework;
 using Evdavik.Services;
-using Evdavik.Summary;
+// using Evdavik.Summary;  (namespace declared nowhere)
 using Evdavik.TimeSeries;
 using System;
 using System.Linq;
+using System.Collections.Generic;
 
 namespace Evdavik.TimeSeries.Processes.EpsProcesses
 {
@@ -39,7 +40,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
             // The returned index is stored under "epsilon" so the process can look up its noise
             // draw later.
             arg.RandomIndex["epsilon"] =
-                ri.Register("epsilon", new GenericAllocator(PERTDistribution.Create(arg.param["EpsMin"], arg.param["EpsMod"], arg.param["EpsMax"], arg.param["Lambda"])), this.Drawing);
+                ri.Register("epsilon", new GenericAllocator(new PERTDistribution(arg.param["EpsMin"], arg.param["EpsMod"], arg.param["EpsMax"], arg.param["Lambda"])), this.Drawing);
         }
         /// <summary>
         /// Subclasses switch this in Initialize; the default draws a fresh value every period.
@@ -93,16 +94,16 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
         /// </summary>
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
-            var epsMin = arg.param.GetList("EpsMin", ParamType.Double);
-            var epsMod = arg.param.GetList("EpsMod", ParamType.Double);
-            var epsMax = arg.param.GetList("EpsMax", ParamType.Double);
-            var epsAlpha = arg.param.GetList("Lambda", ParamType.Double);
+            var epsMin = (IList<double>)arg.param.GetList("EpsMin", ParamType.Double);
+            var epsMod = (IList<double>)arg.param.GetList("EpsMod", ParamType.Double);
+            var epsMax = (IList<double>)arg.param.GetList("EpsMax", ParamType.Double);
+            var epsAlpha = (IList<double>)arg.param.GetList("Lambda", ParamType.Double);
 
             // Index i reads each list up to MaxYears - 1, so every list needs at least MaxYears
             // entries. With MaxYears 3, three distributions are registered, years 0 to 2.
             ri.RegisterPerPeriod("epsilon", Enumerable
                 .Range(0, arg.MaxYears)
-                .Select(i => new GenericAllocator(PERTDistribution.Create(epsMin[i], epsMod[i], epsMax[i], epsAlpha[i]))));
+                .Select(i => new GenericAllocator(new PERTDistribution(epsMin[i], epsMod[i], epsMax[i], epsAlpha[i]))));
         }
 
     }
@@ -170,9 +171,9 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
 
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
-            var epsMin = arg.param.GetList("EpsMin", ParamType.Double);
-            var epsMax = arg.param.GetList("EpsMax", ParamType.Double);
-            var epsPlan = arg.param.GetList("EpsPlan", ParamType.Double);
+            var epsMin = (IList<double>)arg.param.GetList("EpsMin", ParamType.Double);
+            var epsMax = (IList<double>)arg.param.GetList("EpsMax", ParamType.Double);
+            var epsPlan = (IList<double>)arg.param.GetList("EpsPlan", ParamType.Double);
 
             // Each yearly list must hold at least MaxYears values.
             ri.RegisterPerPeriod("epsilon", Enumerable
@@ -244,7 +245,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
         /// </summary>
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
-            var sigma = arg.param.GetList("lambda", ParamType.Double);
+            var sigma = (IList<double>)arg.param.GetList("lambda", ParamType.Double);
 
             // Years with non-positive lambda contribute zero noise, not an error.
             ri.RegisterPerPeriod("epsilon", Enumerable
@@ -316,7 +317,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
 
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
-            var sigma = arg.param.GetList("sigma", ParamType.Double);
+            var sigma = (IList<double>)arg.param.GetList("sigma", ParamType.Double);
 
             // With sigma 0 in a year, that year draws zero.
             ri.RegisterPerPeriod("epsilon", Enumerable
@@ -383,8 +384,8 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
 
         public override void InitializeRandom(RFProcessArg arg, IRandomInitializer ri)
         {
-            var epsGrenze = arg.param.GetList("Grenze", ParamType.Double);
-            var epsPotenz = arg.param.GetList("Potenz", ParamType.Double);
+            var epsGrenze = (IList<double>)arg.param.GetList("Grenze", ParamType.Double);
+            var epsPotenz = (IList<double>)arg.param.GetList("Potenz", ParamType.Double);
 
             // One Pareto distribution per year; both lists need MaxYears entries.
             ri.RegisterPerPeriod("epsilon", Enumerable

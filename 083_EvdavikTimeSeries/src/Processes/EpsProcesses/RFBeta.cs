@@ -49,7 +49,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
         /// <summary>
         /// Gets or sets the drawing type
         /// </summary>
-        protected Destiny.Destiny.Drawing Drawing { set; get; } = Destiny.Destiny.Drawing.PerPeriod;
+        protected Evdavik.Destiny.Destiny.Drawing Drawing { set; get; } = Evdavik.Destiny.Destiny.Drawing.PerPeriod;
 
     }
 }

@@ -2,7 +2,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
 {
     using Evdavik.Sim;
     using Evdavik.Destiny;
-    using Evdavik.Destiny.Transformation;
+    // using Evdavik.Destiny.Transformation;  (namespace declared nowhere)
     using Evdavik.Framework;
     using Evdavik.Services;
 
@@ -17,7 +17,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
             this.label = Central.Instance.Translator()["RF.BetaL"];
             this.ID = "BetaL";
             // Drawn once per loop, so a single epsilon value holds for the whole run.
-            Drawing = Destiny.Destiny.Drawing.PerLoop;
+            Drawing = Evdavik.Destiny.Destiny.Drawing.PerLoop;
         }
     }
 }

@@ -1,6 +1,5 @@
 using System.Drawing;
 using System.Windows.Forms;
-using Evdavik.Containers;
 using Evdavik.Basics;
 
 //

@@ -1,8 +1,6 @@
 using System;
 using System.Windows.Forms;
 
-using Evdavik.Framework.Func;
-using Evdavik.Basics.Types;
 using Evdavik.Elements.Table;
 
 

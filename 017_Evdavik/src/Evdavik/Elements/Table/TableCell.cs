@@ -247,8 +247,8 @@ namespace Evdavik.Elements.Table
 			this.parent = parent;
 		}
 
-        public bool IsLastColumn { get { return ((parent == null) ? false : parent.IsLastCell(this)); } }
-        public bool IsFirstColumn { get { return ((parent == null) ? false : parent.IsFirstCell(this)); } }
+        public bool IsLastColumn { get { return ((parent == null) ? false : ((TableRow)parent).IsLastCell(this)); } }
+        public bool IsFirstColumn { get { return ((parent == null) ? false : ((TableRow)parent).IsFirstCell(this)); } }
 
         public override Pen LeftFrame
         {

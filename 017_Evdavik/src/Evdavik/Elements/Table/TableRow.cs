@@ -58,8 +58,8 @@ namespace Evdavik.Elements.Table
             return AddCell(new TableCell(value, format));
         }
 
-        public bool IsLastRow { get { if (parent == null) return false; else return parent.IsLastRow(this); } }
-        public bool IsFirstRow { get { if (parent == null) return false; else return parent.IsFirstRow(this); } }
+        public bool IsLastRow { get { if (parent == null) return false; else return ((TableDef)parent).IsLastRow(this); } }
+        public bool IsFirstRow { get { if (parent == null) return false; else return ((TableDef)parent).IsFirstRow(this); } }
 
         public bool IsFirstCell(TableCell cell)
         {

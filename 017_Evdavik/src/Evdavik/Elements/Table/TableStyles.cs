@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
-using Evdavik.Colors;
 using Evdavik.Infrastructure.Attributes;
 
 namespace Evdavik.Elements.Table

@@ -63,7 +63,7 @@ namespace Evdavik.Elements.Table
 		private void InitializeComponent()
 		{
 			this.components = new System.ComponentModel.Container();
-			System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(TableTools));
+			System.Resources.ResourceManager resources = new TableToolsIcons(); // no image file in the sources: drawn (TableToolsIcons.cs)
 			this.toolImages = new System.Windows.Forms.ImageList(this.components);
 			this.AddLine = new System.Windows.Forms.ToolBarButton();
 			this.InsertBefore = new System.Windows.Forms.ToolBarButton();

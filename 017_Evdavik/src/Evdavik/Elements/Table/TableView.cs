@@ -583,7 +583,7 @@ namespace Evdavik.Elements.Table
 					#endregion
 
 					BaseTableMatrix.TableCell cell = matrix[tmp_dcs.row, tmp_dcs.col];
-					ICellEditor editor = matrix.GetCellEditor(tmp_dcs.row, tmp_dcs.col);
+					CellEditor editor = matrix.GetCellEditor(tmp_dcs.row, tmp_dcs.col);
 					editor.PaintAll(tmp_dcs.graphics, new CellArgs(this, cell, tmp_control), flags);
 				}
 			}

@@ -5,6 +5,7 @@ using System.Drawing.Text;
 using System.Drawing.Imaging;
 using Evdavik.Formatting;
 using Ext = teldarel.common;
+using Excel = Microsoft.Office.Interop.Excel;
 
 namespace Evdavik.Elements.Table
 {
@@ -34,7 +35,7 @@ namespace Evdavik.Elements.Table
 			{
 				// Excel is started by its COM class id; a failure to create it surfaces as
 				// COMException and is reported below.
-				Excel.Application excel = (Excel.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("00024500-0000-0000-C000-000000000046")));
+				Excel.Application excel = new Excel.Application(); // stand-in of ProgId "Excel.Application" (stubs/Excel), no COM here
 				if (excel == null) return null;
 				excel.Visible = true;
 				Excel.Sheets worksheets = excel.Workbooks.Add(Excel.XlWBATemplate.xlWBATWorksheet).Worksheets;

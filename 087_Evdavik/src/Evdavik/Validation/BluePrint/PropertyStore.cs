@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
+using Evdavik.Properties;
 
 namespace Evdavik.Validation.BluePrint
 {

@@ -1,0 +1,35 @@
+using Evdavik.Algebra.Attributes;
+using Evdavik.Properties;
+
+namespace Evdavik.Aggr
+{
+    /// <summary>Language labels of template members ("langde", "langen", "langfr" as in the template config).</summary>
+    public static class CultureAttributes
+    {
+        public static readonly AttrID<Prop, string> LangDeAttribute = new AttrID<Prop, string>("langde");
+        public static readonly AttrID<Prop, string> LangEnAttribute = new AttrID<Prop, string>("langen");
+        public static readonly AttrID<Prop, string> LangFrAttribute = new AttrID<Prop, string>("langfr");
+
+        /// <summary>German label, else the general label.</summary>
+        public static string LangDe(PropertyValueTemplate pvt) => pvt.GetAttribute(LangDeAttribute) ?? Tools.TemplateAttributes.Label(pvt);
+        /// <summary>English label, else the German one.</summary>
+        public static string LangEn(PropertyValueTemplate pvt) => pvt.GetAttribute(LangEnAttribute) ?? LangDe(pvt);
+        /// <summary>French label, else the German one.</summary>
+        public static string LangFr(PropertyValueTemplate pvt) => pvt.GetAttribute(LangFrAttribute) ?? LangDe(pvt);
+    }
+}
+
+namespace Evdavik.Aggr.Tools
+{
+    /// <summary>Input attributes of template members: label, value range, display format, enum type.</summary>
+    public static class TemplateAttributes
+    {
+        public static readonly AttrID<Prop, string> LabelAttribute = new AttrID<Prop, string>("label");
+        public static readonly AttrID<Prop, string> MinValueAttribute = new AttrID<Prop, string>("min");
+        public static readonly AttrID<Prop, string> MaxValueAttribute = new AttrID<Prop, string>("max");
+        public static readonly AttrID<Prop, string> FormatAttribute = new AttrID<Prop, string>("format");
+        public static readonly AttrID<Prop, string> EnumAttribute = new AttrID<Prop, string>("enum");
+
+        public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute);
+    }
+}

@@ -1,0 +1,47 @@
+using System;
+using System.Diagnostics;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace Evdavik.Attachments
+{
+    /// <summary>
+    /// List of attached files or links of a text value (one per line, bound through
+    /// Attachments); double-clicking an entry opens it.
+    /// </summary>
+    public class AttachmentControl : UserControl
+    {
+        private readonly ListBox m_list = new ListBox { Dock = DockStyle.Fill, IntegralHeight = false };
+
+        public event EventHandler AttachmentsChanged;
+
+        public AttachmentControl()
+        {
+            Controls.Add(m_list);
+            m_list.DoubleClick += (s, e) => { if (m_list.SelectedItem != null) Process.Start(m_list.SelectedItem.ToString()); };
+            var add = new Button { Text = "+", Dock = DockStyle.Right, Width = 24 };
+            add.Click += OnAdd;
+            Controls.Add(add);
+        }
+
+        public string Attachments
+        {
+            get => string.Join(Environment.NewLine, m_list.Items.Cast<object>());
+            set
+            {
+                m_list.Items.Clear();
+                m_list.Items.AddRange((value ?? string.Empty).Split(new[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries));
+            }
+        }
+
+        private void OnAdd(object sender, EventArgs e)
+        {
+            using (var d = new OpenFileDialog())
+                if (d.ShowDialog(this) == DialogResult.OK)
+                {
+                    m_list.Items.Add(d.FileName);
+                    AttachmentsChanged?.Invoke(this, EventArgs.Empty);
+                }
+        }
+    }
+}

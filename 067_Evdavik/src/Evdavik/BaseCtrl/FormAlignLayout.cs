@@ -1,0 +1,103 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Evdavik.BaseCtrl
+{
+	/// <summary>A line of a form that lines its parts up in the columns of a FormAlignLayout.</summary>
+	public interface IFormAlign
+	{
+		/// <summary>Tells the layout the minimal inner width of each column the line uses.</summary>
+		void GetFormAlign(FormAlignLayout pfl);
+		/// <summary>Places the line's parts at the computed columns.</summary>
+		void SetFormAlign(FormAlignLayout pfl);
+	}
+
+	/// <summary>
+	/// Aligns the lines (IFormAlign controls) of a form in common columns: each column is as wide as the widest
+	/// minimum any line asks for; columns follow each other with Padding pixels on both sides.
+	/// </summary>
+	public class FormAlignLayout
+	{
+		public class Column
+		{
+			internal int minimum;
+			public int InnerLeft { get; internal set; }
+			public int InnerWidth { get; internal set; }
+			public int InnerRight => InnerLeft + InnerWidth;
+			public int AbsoluteRight { get; internal set; }
+			public void InnerMinimum(int width) => minimum = Math.Max(minimum, width);
+		}
+
+		public readonly Graphics g;
+		public int Padding = 3;
+		readonly List<Column> m_columns = new List<Column>();
+
+		public FormAlignLayout(Graphics g) { this.g = g; }
+
+		/// <summary>Column i (columns up to i are created when first used).</summary>
+		public Column this[int i]
+		{
+			get
+			{
+				while (m_columns.Count <= i) m_columns.Add(new Column());
+				return m_columns[i];
+			}
+		}
+		public Column LastColumn => this[Math.Max(0, m_columns.Count - 1)];
+
+		/// <summary>Collects the minimums of all IFormAlign controls in root, computes the columns and places the controls.</summary>
+		public void FormAlign(Control root)
+		{
+			var lines = new List<IFormAlign>();
+			Collect(root, lines);
+			foreach (IFormAlign l in lines) l.GetFormAlign(this);
+			int left = 0;
+			foreach (Column c in m_columns)
+			{
+				c.InnerLeft = left + Padding;
+				c.InnerWidth = c.minimum;
+				c.AbsoluteRight = c.InnerRight + Padding;
+				left = c.AbsoluteRight;
+			}
+			foreach (IFormAlign l in lines) l.SetFormAlign(this);
+		}
+		static void Collect(Control c, List<IFormAlign> lines)
+		{
+			if (c is IFormAlign fa) lines.Add(fa);
+			foreach (Control child in c.Controls) Collect(child, lines);
+		}
+	}
+
+	/// <summary>A scrolling box of lines stacked from top to bottom (e.g. one line per year or instrument), with separator titles.</summary>
+	public class GenericJABox : Panel
+	{
+		int m_bottom;
+		public GenericJABox() { AutoScroll = true; }
+
+		/// <summary>Names of lines not to be shown (null: all).</summary>
+		public string[] HiddenLines { get; set; }
+
+		public void AddLine(Control line, int height)
+		{
+			if (HiddenLines != null && Array.IndexOf(HiddenLines, line.Name) >= 0) return;
+			line.Location = new Point(0, m_bottom + AutoScrollPosition.Y);
+			Controls.Add(line);
+			m_bottom += height;
+		}
+
+		public void AddSeparator(string text)
+		{
+			var l = new Label { Text = text, AutoSize = false, Width = Math.Max(100, ClientSize.Width), Font = new Font(Font, FontStyle.Bold) };
+			l.Height = l.PreferredHeight + 4;
+			AddLine(l, l.Height + 2);
+		}
+
+		public void Clear()
+		{
+			Controls.Clear();
+			m_bottom = 0;
+		}
+	}
+}

@@ -1,0 +1,61 @@
+using Evdavik.Compiler;
+using Evdavik.Properties;
+using Evdavik.Sim;
+
+namespace Evdavik.Aggr
+{
+    /// <summary>
+    /// The simulator the frames create (SimulationFrame.CreateSimulator): the debug-capable
+    /// simulator of Evdavik.Sim that compiles the simulation template with the code generators of
+    /// the effects into a class of namespace Evdavik.SimBody, and whose random polls come from the
+    /// dispensers of its destiny. Business modules derive from it to supply their own loops or
+    /// findings.
+    /// </summary>
+    public class SimBase2 : SimBaseDebug
+    {
+        public const string SimBodyNamespace = "Evdavik.SimBody";
+
+        private Evdavik.Destiny.IPollProvider m_pollProvider;
+
+        public SimBase2(SimSetup setup) : base(setup)
+        {
+        }
+
+        protected override Evdavik.Destiny.IPollProvider PollProvider
+            => m_pollProvider ?? (m_pollProvider = new Evdavik.Destiny.Destiny.DestinyPollProvider(m_destiny.GetDispenser()));
+
+        /// <summary>
+        /// Prepares the simulated period class: the simulation template plus everything the
+        /// effects registered as code generators.
+        /// </summary>
+        protected override void OnBeforeCompile(Effect.Initializer ini)
+        {
+            base.OnBeforeCompile(ini);
+            var env = new CodeEnvironment(SimBodyNamespace);
+            var gc = new GeneratedClass("SimPeriod", typeof(PropertyProvider)) { template = m_SimTemplate };
+            // the cache collects its items before the members are written
+            gc.AddSection(new CacheCodeSection());
+            gc.AddSection(new MemberCodeSection());
+            gc.AddSection(new AccessorCode());
+            gc.AddGenerator(ini.CodeGenerators);
+            env.classes.Add(gc);
+            env.imports.Add("Evdavik.Properties");
+            env.imports.Add("Evdavik.Sim");
+            m_preparecompile.Add(new PrepareCompiledTemplate(env, new CompilerOptions { sourcename = "SimBody" }));
+        }
+
+        /// <summary>
+        /// From now on the simulation works on the compiled template (periods, accessors).
+        /// </summary>
+        protected override void OnAfterCompile(Effect.Initializer ini)
+        {
+            var compiled = m_preparecompile[0].OptimizedTemplate;
+            if (compiled != null)
+            {
+                m_SimTemplate = compiled;
+                ini.ChangeTemplate(compiled);
+            }
+            base.OnAfterCompile(ini);
+        }
+    }
+}

@@ -1,0 +1,244 @@
+using System;
+using System.ComponentModel;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Evdavik.BaseCtrl;
+using Evdavik.Destiny;
+using Evdavik.Distribution;
+using Evdavik.Inventory;
+using Evdavik.Properties;
+using Evdavik.TimeSeries;
+using Evdavik.TimeSeries.Processes.EpsProcesses;
+using teldarel.common;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Distribution editors (015/069): typed values build the distribution, invalid input is refused.</summary>
+	public class SimBDistributionTests
+	{
+		static readonly INumberFormatCluster Formats = new GenericFormatCluster(new currency { text = "" });
+
+		public SimBDistributionTests() { Evdavik.Central.Instance.Set(Evdavik.Sole.Translator, (Evdavik.ILocalizeString)new Evdavik.GlobalRes.DesignTimeStrings()); }
+
+		/// <summary>Types text into an editor's box and leaves it, as the user does.</summary>
+		static DoubleBox Type(Control editor, string box, string text)
+		{
+			return Enter((DoubleBox)editor.GetType().GetField(box, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).GetValue(editor), text);
+		}
+
+		static DoubleBox Enter(DoubleBox b, string text)
+		{
+			b.Text = text;
+			typeof(Control).GetMethod("OnValidating", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(b, new object[] { new CancelEventArgs() });
+			return b;
+		}
+
+		static T Edit<T>(DistributionFactory f, out Control editor) where T : Illustration
+		{
+			var p = (T)f.CreateIllustration();
+			var e = f.CreateControl();
+			e.SetParameter(p, Formats);
+			editor = (Control)e;
+			return p;
+		}
+
+		[Fact]
+		public void NormalEditorBuildsNormalDistributionAndRefusesNegativeDeviation()
+		{
+			var f = new Normalverteilung();
+			var p = Edit<IllustrateNormal>(f, out var editor);
+			Type(editor, "hoehe", "200");
+			Assert.NotEqual("", Type(editor, "StdAbwAbsolute", "-5").ErrorText);
+			Assert.Equal(0, p.DevAbsolute);
+			Type(editor, "StdAbwAbsolute", "20");
+
+			var d = Assert.IsType<NormalDistribution>(f.CreateDistribution(p));
+			Assert.Equal(200, d.Mu);
+			Assert.Equal(20, d.Sigma);
+		}
+
+		[Fact]
+		public void LogNormalEditorRefusesNegativeDeviation()
+		{
+			var f = new LogNormalverteilung();
+			var p = Edit<IllustrateLogNormal>(f, out var editor);
+			Type(editor, "hoehe", "100");
+			Assert.NotEqual("", Type(editor, "StdAbwAbsolute", "-1").ErrorText);
+			Type(editor, "StdAbwAbsolute", "10");
+
+			Assert.IsType<LogNormalDistribution>(f.CreateDistribution(p));
+			Assert.Equal(10, p.GetDevAbsolute());
+		}
+
+		[Fact]
+		public void PertEditorBuildsPertAndReportsMaxBelowMode()
+		{
+			var f = new BetaPertverteilung();
+			var p = Edit<IllustratePert>(f, out var editor);
+			Type(editor, "DBPertMin", "10");
+			Type(editor, "DBPertNorm", "20");
+			Type(editor, "DBPertMax", "15");
+			Assert.Contains("Max < Plan", p.Validate());
+
+			Type(editor, "DBPertMax", "60");
+			Assert.Equal("", p.Validate());
+			Assert.IsType<PERTDistribution>(f.CreateDistribution(p));
+		}
+
+		[Fact]
+		public void ParetoEditorBuildsParetoAndRefusesNegativeExponent()
+		{
+			var f = new ParetoVerteilung();
+			var p = Edit<IllustratePareto>(f, out var editor);
+			Type(editor, "QuantilBox", "50");
+			Assert.NotEqual("", Type(editor, "PotenzBox", "-2").ErrorText);
+			Type(editor, "PotenzBox", "3");
+
+			var d = Assert.IsType<ParetoDistribution>(f.CreateDistribution(p));
+			Assert.Equal(3, d.Beta);
+			Assert.Equal(50, d.Alpha);
+		}
+
+		[Fact]
+		public void TriangleEditorBuildsTriangleAndReportsModeBelowMin()
+		{
+			var f = new Dreiecksverteilung();
+			var p = Edit<IllustrateDreieck>(f, out var editor);
+			var boxes = editor.Controls[0].Controls.OfType<DoubleBox>().ToArray();
+			Enter(boxes[0], "10");
+			Enter(boxes[1], "5");
+			Enter(boxes[2], "60");
+			Assert.Contains("Plan < Min", p.Validate());
+
+			Enter(boxes[1], "20");
+			Assert.Equal("", p.Validate());
+			Assert.Equal(30, p.Erwartungswert());
+			Assert.IsType<TriangularDistribution>(f.CreateDistribution(p));
+		}
+
+		[Fact]
+		public void CabinetPicksDistributionFromTheRegistry()
+		{
+			var reg = (Distributions)Evdavik.Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("normal") == null) reg.Register(new Normalverteilung());
+			var c = new Cabinet { Picked = "normal" };
+			var p = (IllustrateNormal)c.PickedIllustration;
+			p.ew = 5;
+			Assert.IsType<Constant>(c.CreateDistribution());
+			Assert.Throws<InvalidOperationException>(() => c.GetIllustration("nosuch", true));
+		}
+	}
+
+	/// <summary>Time series (083): a random walk is simulated over the years.</summary>
+	public class SimBTimeSeriesTests
+	{
+		class Def : ITSDef
+		{
+			public string group => "g";
+			public string ID => "rf";
+			public string label => "rf";
+			public RFLimits Limits => null;
+			public double? MaxValue => null;
+			public double? MinValue => null;
+		}
+
+		public SimBTimeSeriesTests()
+		{
+			Evdavik.Central.Instance.Set(Evdavik.Sole.Translator, (Evdavik.ILocalizeString)new Evdavik.GlobalRes.DesignTimeStrings());
+			TSSetup._Definitions = () => new Evdavik.TimeSeries.Data.RFSysDefinitions(new ITSDef[] { new Def() });
+		}
+
+		[Fact]
+		public void RandomWalkSpreadGrowsOverTheYears()
+		{
+			var chain = new RFProcessChain(new RFRandomWalk(), new RFNormal());
+			chain.Add(new RFProcessDirect());
+			chain.Add(new RFNoFormula());
+			chain.Add(new RFLimitUnlimited());
+			var param = new RFParameterSet();
+			chain.Validate(param);
+			param["sigma"] = 1.0;
+			param["Y", -1, ParamType.Double] = 100.0;
+
+			var sim = new RFSimulation("rf", chain, param, new[] { 0.05 }, new[] { "R" });
+			sim.Run();
+
+			var first = sim.ergebnisse.First(r => r.Name.Period == 0);
+			var last = sim.ergebnisse.Last();
+			Assert.InRange(first.mw, 99, 101);
+			Assert.True(last.mabw > 2 * first.mabw);
+		}
+	}
+
+	/// <summary>Inventory (047): article events change the article's snapshots over time.</summary>
+	public class SimBInventoryTests
+	{
+		static readonly PropertyTemplate Template = CreateTemplate();
+
+		static PropertyTemplate CreateTemplate()
+		{
+			var t = new PropertyTemplate<SnapShot>();
+			t.AddValue(new PropertyDataTemplate<double>("Marktwert"));
+			t.Initialize();
+			return t;
+		}
+
+		public class Plan { public DateTime startdate, enddate; }
+
+		class Buy : ArticleEvent
+		{
+			public double amount;
+			public override void Action(EventArguments args)
+			{
+				var ss = args.Spots.Next();
+				ss["Marktwert"] += amount;
+				ss.at = Time;
+				ss.EventLabel = Label;
+			}
+		}
+
+		class Position : Article
+		{
+			public Position() { Preview.Spots = CreateSpots(Template, null); }
+			public override void RebuildEvents(Trajectory p, EventContext ec)
+			{
+				p.Events.Clear();
+				p.Events.Add(new Buy { Label = "b2", amount = 5, Time = new DateTime(2021, 6, 1) });
+				p.Events.Add(new Buy { Label = "b1", amount = 10, Time = new DateTime(2020, 6, 1) });
+			}
+		}
+
+		[Fact]
+		public void InventoryRecordsArticleEventsOverTime()
+		{
+			var inv = new Inventar { Name = "A" };
+			var a = new Position();
+			inv.List.Add(a);
+			inv.UpdateAll();
+
+			var spots = a.Preview.Spots;
+			Assert.Equal(0, spots.At(new DateTime(2020, 1, 1))["Marktwert"]);
+			Assert.Equal(10, spots.At(new DateTime(2020, 12, 31))["Marktwert"]);
+			Assert.Equal("b2", spots.At(new DateTime(2022, 1, 1)).EventLabel);
+			Assert.Equal(15, spots.Current()["Marktwert"]);
+		}
+
+		[Fact]
+		public void PeriodCreatorCutsEventsIntoPlanYears()
+		{
+			var inv = new Inventar { Name = "A" };
+			inv.List.Add(new Position());
+			var ec = new EventContext { trajectory = inv };
+			ec.plan = new[] { new Plan { enddate = new DateTime(2020, 12, 31) }, new Plan { enddate = new DateTime(2021, 12, 31) } };
+			foreach (var tr in inv.TrajectoryInventar) tr.Article.RebuildEvents(tr, ec);
+
+			var years = new PeriodCreator(ec, true, Template).Years;
+
+			Assert.Equal(2, years.Length);
+			foreach (var period in years[0]) period.Action();
+			Assert.Equal(10, inv.TrajectoryInventar.Single().Spots.Current()["Marktwert"]);
+		}
+	}
+}
