@@ -110,18 +110,18 @@ Public Class DetailPanel1
                 If TypeOf found Is Evdavik.BaseCtrl.IHelpPage Then
                     helpurl = CType(found, Evdavik.BaseCtrl.IHelpPage)(String.Empty)
                 End If
-                attributes = current.GetType().GetCustomAttributes(GetType(Evdavik.BaseCtrl.HelpAttribute), False)
+                attributes = current.GetType().GetCustomAttributes(GetType(HelpAttribute), False)
                 current = current.Parent
             End While
             If helpurl = "" AndAlso attributes.Length <> 0 Then
                 Dim found2 As Object
                 Dim defaulthelpurl As String = vbNullString
                 For Each found2 In attributes
-                    If CType(found2, Evdavik.BaseCtrl.HelpAttribute).control = found.Name Then
-                        helpurl = CType(found2, Evdavik.BaseCtrl.HelpAttribute).url
+                    If CType(found2, HelpAttribute).control = found.Name Then
+                        helpurl = CType(found2, HelpAttribute).url
                         Exit For
-                    ElseIf CType(found2, Evdavik.BaseCtrl.HelpAttribute).control = "" Then
-                        defaulthelpurl = CType(found2, Evdavik.BaseCtrl.HelpAttribute).url
+                    ElseIf CType(found2, HelpAttribute).control = "" Then
+                        defaulthelpurl = CType(found2, HelpAttribute).url
                     End If
                 Next
                 If helpurl = "" Then helpurl = defaulthelpurl

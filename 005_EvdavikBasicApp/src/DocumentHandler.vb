@@ -181,9 +181,9 @@ Public Class DocumentHandler
             ' An existing read-only file is never overwritten. It goes to Save As, like a
             ' document that has no file yet.
             If (m_CurrentDocument.CurrentFileInfo Is Nothing) OrElse (m_CurrentDocument.CurrentFileInfo.Exists And m_CurrentDocument.CurrentFileInfo.IsReadOnly) Then
-                result = DoFileSaveAs(Nothing, m_CurrentDocument.CurrentFileType)
+                result = DoFileSaveAs(Nothing, CType(m_CurrentDocument.CurrentFileType, FileType))
             Else
-                result = DoFileSave(m_CurrentDocument.CurrentFileInfo.FullName, m_CurrentDocument.CurrentFileType)
+                result = DoFileSave(m_CurrentDocument.CurrentFileInfo.FullName, CType(m_CurrentDocument.CurrentFileType, FileType))
             End If
         Catch ex As Exception
             Central.Instance.Get(Of IErrorHandler)(Sole.ErrorHandler).ReportError(ex)
@@ -198,9 +198,9 @@ Public Class DocumentHandler
         saving = True
         Try
             If m_CurrentDocument.CurrentFileInfo Is Nothing Then
-                DoFileSaveAs(Nothing, m_CurrentDocument.CurrentFileType)
+                DoFileSaveAs(Nothing, CType(m_CurrentDocument.CurrentFileType, FileType))
             Else
-                DoFileSaveAs(m_CurrentDocument.CurrentFileInfo.FullName, m_CurrentDocument.CurrentFileType)
+                DoFileSaveAs(m_CurrentDocument.CurrentFileInfo.FullName, CType(m_CurrentDocument.CurrentFileType, FileType))
             End If
         Catch ex As Exception
             Central.Instance.Get(Of IErrorHandler)(Sole.ErrorHandler).ReportError(ex)
@@ -536,7 +536,7 @@ Public Class DocumentHandler
             Return m_recentfiles
         End Get
     End Property
-    Protected Sub OnDocumentInfoChanged(ByVal sender As BaseData.IDocumentInformation)
+    Protected Sub OnDocumentInfoChanged(ByVal sender As Evdavik.Documents.IDocumentInformation)
         If (sender.FileInfo IsNot Nothing) And (recentfiles IsNot Nothing) Then
             recentfiles.AddFile(sender.FileInfo.FullName)
         End If

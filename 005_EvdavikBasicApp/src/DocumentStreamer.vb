@@ -4,7 +4,7 @@ Option Strict On
 Public MustInherit Class DocumentStreamer
     Implements IDocumentStreamer
     Public Overridable Sub DoFileWrite(ByVal document As Object, ByVal str As System.IO.Stream, ByVal filename As String) Implements IDocumentStreamer.DoFileWrite
-        Dim _doc As BaseData.XMLBasedDocument = CType(document, BaseData.XMLBasedDocument)
+        Dim _doc As Evdavik.Documents.XMLBasedDocument = CType(document, Evdavik.Documents.XMLBasedDocument)
         ' A document without XML gets an empty one with a single root element before SaveData
         ' runs, so Save always has a root to write.
         If _doc.XmlDocument Is Nothing Then
@@ -19,8 +19,8 @@ Public MustInherit Class DocumentStreamer
         _doc.XmlDocument.Save(xm)
     End Sub
 
-    Protected Overridable Function CreateDocument() As BaseData.IDocument
-        Return New BaseData.XMLBasedDocument(BaseData.Documents.Template)
+    Protected Overridable Function CreateDocument() As Evdavik.Documents.IDocument
+        Return New Evdavik.Documents.XMLBasedDocument(BaseData.Documents.Template)
     End Function
 
     Public Overridable Function DoFileNew() As Object Implements IDocumentStreamer.DoFileNew
@@ -28,10 +28,10 @@ Public MustInherit Class DocumentStreamer
     End Function
 
     Public Overridable Function DoFileRead(ByVal str As System.IO.Stream, ByVal crn As IBaseStream) As Object Implements IDocumentStreamer.DoFileRead
-        Dim doc As BaseData.IDocument = CreateDocument()
+        Dim doc As Evdavik.Documents.IDocument = CreateDocument()
         ' Load replaces the template content. Overrides of CreateDocument must return an
         ' XMLBasedDocument whose XmlDocument is set, or this line throws.
-        CType(doc, BaseData.XMLBasedDocument).XmlDocument.Load(str)
+        CType(doc, Evdavik.Documents.XMLBasedDocument).XmlDocument.Load(str)
         Return doc
     End Function
 End Class

@@ -7,7 +7,7 @@ Public MustInherit Class FileType
 	Protected m_TypeName As String
 	Protected m_bReadonly As Boolean
 
-	Public MustOverride Function CreateStream(filename As String, OpenReadOnly As Boolean, mode As IO.FileMode) As IBaseStream Implements IFileType.CreateStream
+	Public MustOverride Function CreateStream(filename As String, OpenReadOnly As Boolean, mode As IO.FileMode) As IBaseStream
 
 	Public Sub New(ByVal sTypeName As String, ByVal sExtension As String, ByVal bReadonly As Boolean)
 		' Adds a missing leading dot, so "txt" becomes ".txt"; Nothing stays Nothing and ".txt" is
@@ -20,7 +20,7 @@ Public MustInherit Class FileType
 		m_bReadonly = bReadonly
 	End Sub
 
-	Public ReadOnly Property FilterString() As String Implements IFileType.FilterString
+	Public ReadOnly Property FilterString() As String
 		Get
 			' Filter pair for a file dialog, e.g. "Text" and ".txt" give "Text (*.txt)|*.txt".
 			Return String.Format("{0} (*{1})|*{1}", m_TypeName, m_Extension)

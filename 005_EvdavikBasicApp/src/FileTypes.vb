@@ -22,7 +22,7 @@ Public Class NetworkFile
 		m_currentfile = OpenFileStream()
 	End Sub
 
-	Public ReadOnly Property FileName() As String
+	Public ReadOnly Property FileName() As String Implements IBaseStream.FileName
 		Get
 			Return m_filename
 		End Get
@@ -197,7 +197,7 @@ Public Class CompressedNetworkFile
 		Return m_base.CanWrite()
 	End Function
 
-	ReadOnly Property FileName() As String
+	ReadOnly Property FileName() As String Implements IBaseStream.FileName
 		Get
 			Return CObj(m_base).FileName
 		End Get
@@ -290,7 +290,7 @@ Public Class EncryptedNetworkFile
 		m_base.CutLength()
 	End Sub
 
-	ReadOnly Property FileName() As String
+	ReadOnly Property FileName() As String Implements IBaseStream.FileName
 		Get
 			Return CObj(m_base).FileName
 		End Get
@@ -315,7 +315,7 @@ Public Class MemoryFile
 		m_currentfile = stream
 	End Sub
 
-	Public ReadOnly Property FileName() As String
+	Public ReadOnly Property FileName() As String Implements IBaseStream.FileName
 		Get
 			Return "in memory"
 		End Get

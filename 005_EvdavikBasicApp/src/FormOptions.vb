@@ -78,29 +78,29 @@ Partial Public Class FormOptions
         End Get
     End Property
 
-    Public ReadOnly Property ApplyButton As Button Implements IFormOptions.ApplyButton
+    Public ReadOnly Property ApplyButton As Button
         Get
             Return Apply
         End Get
     End Property
 
-    Public ReadOnly Property OKbutton As Button Implements IFormOptions.OKbutton
+    Public ReadOnly Property OKbutton As Button
         Get
             Return OK
         End Get
     End Property
 
-    Public ReadOnly Property m_helpbutton As Button Implements IFormOptions.m_helpbutton
+    Public ReadOnly Property m_helpbutton As Button
         Get
             Return Help
         End Get
     End Property
 
-    Public Sub AddPage(page As UserControl) Implements IFormOptions.AddPage
+    Public Sub AddPage(page As UserControl)
         TabControl1.TabPages.Add(New TabbedControl(page))
     End Sub
 
-    Public Sub AddPage(creator As IOptionsCreator) Implements IFormOptions.AddPage
+    Public Sub AddPage(creator As IOptionsCreator)
         TabControl1.TabPages.Add(New TabbedControl(creator))
     End Sub
 

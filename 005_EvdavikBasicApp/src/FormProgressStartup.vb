@@ -13,7 +13,7 @@ Public Class FormProgressStartup
         Cancel.Text = translate("Cancel")
         ProgressBar1.Style = ProgressBarStyle.Continuous
 
-        Dim cnt As Global.IMainLogoControl = CType(logo, Global.IMainLogoControl)
+        Dim cnt As IMainLogoControl = CType(logo, IMainLogoControl)
         If cnt IsNot Nothing Then
             cnt.SetTheme(splashBackground, splashTextColor, splashFontName, splashLogoCentered)
         End If

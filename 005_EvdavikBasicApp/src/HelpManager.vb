@@ -83,8 +83,8 @@ Public Class HelpManager
          End If
       End If
 
-      If TypeOf (sender) Is PagedFrameC.PagedFrameWindow Then
-         node = CType(sender, PagedFrameC.PagedFrameWindow).TreeView1.SelectedNode
+      If TypeOf (sender) Is PagedFrameWindow Then
+         node = CType(sender, PagedFrameWindow).TreeView1.SelectedNode
          If TypeOf (node) Is IHelpPage Then
             page = CType(node, IHelpPage)(String.Empty)
             If Not String.IsNullOrEmpty(page) Then

@@ -15,6 +15,7 @@ Public Interface IBaseStream
     Sub Close(ByVal bPhysical As Boolean)
     Sub CutLength()
     Sub ClearFileName()
+    ReadOnly Property FileName As String
 End Interface
 
 ''' <summary>

@@ -4,7 +4,7 @@ Imports teldarel.common
 ''' numberformat page
 ''' </summary>
 Partial Public Class NumberFormatPage
-	Public Sub New(ByVal form As BaseData.IFormOptions, ByVal nf As NumberFormats)
+	Public Sub New(ByVal form As Evdavik.Documents.IFormOptions, ByVal nf As NumberFormats)
 		InitializeComponent()
 		Me.Text = "Zahlenformate"
 		Me.nf = nf

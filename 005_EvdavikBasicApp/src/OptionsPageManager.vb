@@ -20,7 +20,7 @@ Public Class OptionsPageManager
     ''' Ruft die Options-Dialogbox auf, die durch die Pagearray der Optionspages festlegbar sind.
     ''' </summary>
     ''' <param name="doc">Fenster, für das die Optionen aufgezeigt werden sollen</param>
-    Public Sub CmdOptions(ByVal doc As BaseData.IDocument, Optional ByVal pages As IEnumerable(Of String) = Nothing)
+    Public Sub CmdOptions(ByVal doc As Evdavik.Documents.IDocument, Optional ByVal pages As IEnumerable(Of String) = Nothing)
         Dim form As New FormOptions(doc)
 
         If Not pages Is Nothing Then
@@ -64,7 +64,7 @@ Public Class OptionsPageManager
     ''' Ruft die Options-Dialogbox auf, die durch die Pagearray der Optionspages festlegbar sind..
     ''' </summary>
     ''' <param name="doc">Fenster, für das die Optionen aufgezeigt werden sollen</param>
-    Public Sub CmdOptionsSelectedPages(ByVal doc As BaseData.IDocument, ByVal pages As IEnumerable(Of String))
+    Public Sub CmdOptionsSelectedPages(ByVal doc As Evdavik.Documents.IDocument, ByVal pages As IEnumerable(Of String))
         Dim form As New FormOptions(doc)
 
         If Not pages Is Nothing Then
@@ -90,7 +90,7 @@ Public Class OptionsPageManager
         End If
     End Sub
 
-    Public Event AddOptions(ByVal tc As TabControl, ByVal form As BaseData.IFormOptions)
+    Public Event AddOptions(ByVal tc As TabControl, ByVal form As Evdavik.Documents.IFormOptions)
 
     Public Event OptionsOK()
 
@@ -101,7 +101,7 @@ Public Class OptionsPageManager
         RaiseEvent OptionsHelp(t)
     End Sub
 
-    Public Sub OnAddOptions(ByVal tc As TabControl, ByVal form As BaseData.IFormOptions)
+    Public Sub OnAddOptions(ByVal tc As TabControl, ByVal form As Evdavik.Documents.IFormOptions)
         RaiseEvent AddOptions(tc, form)
     End Sub
 End Class

@@ -5,7 +5,7 @@ Public Class TabbedControl
     Inherits TabPage
     Implements ICultureChanged
 
-    Private PageCreator As BaseData.IOptionsCreator
+    Private PageCreator As Evdavik.Documents.IOptionsCreator
 
 #Region " Wenn ein Control eingebettet werden soll "
 
@@ -25,7 +25,7 @@ Public Class TabbedControl
         ResourceCulture.Handle(Me)
     End Sub
 
-    Public Sub New(ByVal PageCreator As BaseData.IOptionsCreator)
+    Public Sub New(ByVal PageCreator As Evdavik.Documents.IOptionsCreator)
         MyBase.New()
         Me.PageCreator = PageCreator
         ResourceCulture.Handle(Me)
@@ -39,7 +39,7 @@ Public Class TabbedControl
         Text = Central.Instance.Get(Of ILocalizeString)(Sole.Translator)(PageCreator.Text)
     End Sub
 
-    Public Sub OnTabFirstSelected(ByVal form As BaseData.IFormOptions, ByVal doc As BaseData.IDocument)
+    Public Sub OnTabFirstSelected(ByVal form As Evdavik.Documents.IFormOptions, ByVal doc As Evdavik.Documents.IDocument)
         If Not PageCreator Is Nothing Then
             Try
                 ' The page is created on first selection; each call adds a new control. On failure

@@ -6,7 +6,7 @@ Public Class ToolPage
 
     Protected tboptions As ToolbarOptions
 
-    Public Sub New(ByVal form As BaseData.IFormOptions)
+    Public Sub New(ByVal form As Evdavik.Documents.IFormOptions)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
@@ -64,7 +64,7 @@ Public Class ToolPageDefinition
         MyBase.New("ToolPage", "TP.Caption")
     End Sub
 
-    Public Overrides Function CreatePage(ByVal form As BaseData.IFormOptions, ByVal doc As BaseData.IDocument) As System.Windows.Forms.UserControl
+    Public Overrides Function CreatePage(ByVal form As Evdavik.Documents.IFormOptions, ByVal doc As Evdavik.Documents.IDocument) As System.Windows.Forms.UserControl
         ' The page is returned without options, so TBO has to be set before it can load or apply
         ' values.
         Return New ToolPage(form)

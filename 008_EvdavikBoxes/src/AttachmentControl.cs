@@ -34,6 +34,17 @@ namespace Evdavik.Attachments
             }
         }
 
+        public delegate void DialogClosedEventHandler();
+        /// <summary>Raised after the user added an attachment.</summary>
+        public event DialogClosedEventHandler DialogClosed;
+
+        /// <summary>The attachments as a list, one entry per file or link.</summary>
+        public AttList AttList
+        {
+            get { var l = new AttList(); l.AddRange(m_list.Items.Cast<object>().Select(o => o.ToString())); return l; }
+            set { m_list.Items.Clear(); if (value != null) m_list.Items.AddRange(value.Cast<object>().ToArray()); }
+        }
+
         private void OnAdd(object sender, EventArgs e)
         {
             using (var d = new OpenFileDialog())
@@ -41,7 +52,15 @@ namespace Evdavik.Attachments
                 {
                     m_list.Items.Add(d.FileName);
                     AttachmentsChanged?.Invoke(this, EventArgs.Empty);
+                    DialogClosed?.Invoke();
                 }
         }
+    }
+
+    /// <summary>Attached files or links of a data object (ids or paths).</summary>
+    [Serializable]
+    public class AttList : System.Collections.Generic.List<string>
+    {
+        public string[] items => ToArray();
     }
 }

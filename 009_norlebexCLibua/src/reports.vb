@@ -33,7 +33,7 @@ Public Class ReportCURNode
     ''' </summary>
     Public Overrides Sub ToForm()
         If Not (m_document Is Nothing) Then
-            Me.form.data = New BaseData.SafeWrap(Of ChecklisteUnterlagenRating)(m_document, "NORLEBEX.CLIBUA").Content
+            Me.form.data = New Documents.SafeWrap(Of ChecklisteUnterlagenRating)(m_document, "NORLEBEX.CLIBUA").Content
         End If
     End Sub
 
@@ -184,7 +184,7 @@ Public Class RenderCUR
         Next
     End Sub
 
-    Public Sub SetDocument(ByVal doc As BaseData.IDocument) Implements IRenderDocument.SetDocument
+    Public Sub SetDocument(ByVal doc As Documents.IDocument) Implements IRenderDocument.SetDocument
         ' DirectCast throws if the stored entry is not a ChecklisteUnterlagenRating.
         SetData(DirectCast(doc("NORLEBEX.CLIBUA"), ChecklisteUnterlagenRating))
     End Sub

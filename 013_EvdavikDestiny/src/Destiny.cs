@@ -38,7 +38,9 @@ namespace Evdavik.Destiny
             Manual = 0,
             PerPeriod,
             PerLoop,
-            PerPeriodDistinct
+            PerPeriodDistinct,
+            // name the jitter effects (050) register under: drawn anew each period
+            Permutation = PerPeriod
         }
 
         [DebuggerDisplay("Drawing {type}")]

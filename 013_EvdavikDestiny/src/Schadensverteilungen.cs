@@ -36,6 +36,7 @@ namespace Evdavik.Destiny
     NormalInput = InputNormal, ModifyInputNormalDistribution = Modifying | InputNormal,
     ModifyInputUniformDistribution = Modifying | InputUniform, ProviderModifyNormal = Modifying | InputNormal,
     UniformDistribution = OutputUniform, Sequential = 0x4000,
+    Default = Drawing, // what RegisterA uses when no type is given (050 JitterEffect)
     // sampling kinds the dispensers do not tell apart
     Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0
   }

@@ -81,7 +81,17 @@ namespace Evdavik.Diagnostic
 			// The size must be set before the call so the API knows which structure version it
 			// received; the marshalled size replaces the constant above.
 			osvi.dwOSVersionInfoSize = (uint)Marshal.SizeOf(osvi);
-			GetVersionEx(ref osvi);
+			try { GetVersionEx(ref osvi); }
+			catch (Exception e) when (e is DllNotFoundException || e is EntryPointNotFoundException)
+			{
+				// kernel32 exists only on Windows; elsewhere (Mono) the runtime's OS version stands in.
+				var v = Environment.OSVersion;
+				osvi.dwMajorVersion = (uint)v.Version.Major;
+				osvi.dwMinorVersion = (uint)v.Version.Minor;
+				osvi.dwBuildNumber = (uint)v.Version.Build;
+				osvi.dwPlatformId = (uint)v.Platform;
+				osvi.szCSDVersion = v.ServicePack;
+			}
 			this.MajorVersion = (int)osvi.dwMajorVersion;
 			this.MinorVersion = (int)osvi.dwMinorVersion;
 			this.BuildNumber = (int)osvi.dwBuildNumber;

@@ -42,7 +42,7 @@ End Try
 If pr.productversion IsNot Nothing Then
   Dim x As New FormVersion(pr)
   If x.ShowDialog = DialogResult.OK Then
-    If m_discard Is Nothing OrElse candiscard() Then
+    If candiscard Is Nothing OrElse candiscard() Then
       If StartInstall(x.FileName) Then Application.Exit()
     End If
   End If
@@ -68,7 +68,7 @@ System.ComponentModel.DesignerCategoryAttribute("code")> _
 Public Class CheckForUpdateService
 Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
 
-Public Shared SURL As String = "http://www.updates.example/CheckForUpdate/Check.asmx"
+Public Shared SURL As String = If(System.Configuration.ConfigurationManager.AppSettings("CheckForUpdateUrl"), "http://www.updates.example/CheckForUpdate/Check.asmx")
 
 Public Sub New()
   MyBase.New()

@@ -112,7 +112,14 @@ namespace Evdavik.Distribution
         public string MyText
         {
             get { return m_text; }
-            set { m_text = value; }
+            set
+            {
+                m_text = value;
+                // Mono's XmlSerializer does not call the otherElements setter when no elements
+                // follow, so the compact fix form (text only) is also read here.
+                if (m_distributions.Count == 0 && m_unknown.Count == 0 && !string.IsNullOrWhiteSpace(m_text))
+                    otherElements = null;
+            }
         }
 
         public override string ToString()

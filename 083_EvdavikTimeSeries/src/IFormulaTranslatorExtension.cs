@@ -16,8 +16,8 @@ namespace Evdavik.TimeSeries
         /// Builds a vocabulary whose functions are named after the variables or, when given, after
         /// alternativeNames.
         /// </summary>
-        public static Vocabulary CreateVocabulary(IEnumerable<IVariable> variables, bool locale,
-            IEnumerable<string> alternativeNames)
+        public static Vocabulary CreateVocabulary(this IEnumerable<IVariable> variables, bool locale = false,
+            IEnumerable<string> alternativeNames = null)
         {
             var voc = new Vocabulary
             {

@@ -448,7 +448,7 @@ namespace Evdavik.TimeSeries
         {
             Findings Simulate(RFTempResults.SimArg arg, double[] niveau, String[] requests, Risikofaktor[] defs, out int NegPeriods);
         }
-        public enum TempState { uncomputed = 0, scheduled, computed, abort }
+        public enum TempState { uncomputed = 0, scheduled, computed, abort, Ready = computed }
         public delegate void StateChangedHandler(TempState state);
 
         public event StateChangedHandler StateChanged;

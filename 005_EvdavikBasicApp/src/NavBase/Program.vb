@@ -61,9 +61,9 @@ Namespace Global.NavBase
 			PrintManagerKey = "PrintManager"
 			NavigatorKey = "Navigator"
 			CurrentNodeKey = "CurrentNode"
-			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of BaseData.IDocumentInformation)(
+			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of Evdavik.Documents.IDocumentInformation)(
 			Evdavik.Documents.Only.CurrentDocumentInformation,
-			Function() As BaseData.IDocumentInformation
+			Function() As Evdavik.Documents.IDocumentInformation
 				Return New BasicApp.CurrentDocument
 			End Function))
 
@@ -77,16 +77,22 @@ Namespace Global.NavBase
 			Function() As BasicApp.PrintManager
 				Return New BasicApp.PrintManager
 			End Function))
-			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of HistNav.NavigatorStack)(
+			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of Commands.FavHistNav.NavigationGovernor)(
 				NavigatorKey,
-				Function() As HistNav.NavigatorStack
-					Return New HistNav.NavigatorStack
+				Function() As Commands.FavHistNav.NavigationGovernor
+					Return New Commands.FavHistNav.NavigationGovernor
 				End Function))
 			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of BasicApp.OptionsPageManager)(
 			OptionsPageManagerKey,
 			Function() As BasicApp.OptionsPageManager
 				Return New BasicApp.OptionsPageManager
 			End Function))
+			' Registrations the framework needs that no other start-up code makes (as in the C# copy of
+			' this class in 064_Evdavik): settings register, environment and a translator.
+			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of ISettingsRegister)(GlobalRes.My.SettingsRegister, Function() New GlobalRes.My()))
+			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of Framework.Environment.IAppEnvironment)(Framework.Environment.Only.AppEnvironmentKey,
+				Function() New Framework.Environment.AppEnvironment With {.ExecutablePath = Application.ExecutablePath, .ProductVersion = Application.ProductVersion, .CurrentCulture = Application.CurrentCulture}))
+			Central.Instance.SetInformation(New Intern.StandaloneServiceInformation(Of ILocalizeString)(Sole.Translator, Function() New GlobalRes.DesignTimeStrings()))
 		End Sub
 		Public Shared ProgramKey As CentralKey(Of Program)
 		Public Shared OptionsPageManagerKey As CentralKey(Of OptionsPageManager)
@@ -94,7 +100,7 @@ Namespace Global.NavBase
 		Public Shared DocumentStreamerKey As CentralKey(Of DocumentStreamer)
 		Public Shared CommandsKey As CentralKey(Of Commands.CommandAgent)
 		Public Shared PrintManagerKey As CentralKey(Of BasicApp.PrintManager)
-		Public Shared NavigatorKey As CentralKey(Of HistNav.NavigatorStack)
+		Public Shared NavigatorKey As CentralKey(Of Commands.FavHistNav.NavigationGovernor)
 		Public Shared CurrentNodeKey As CentralKey(Of FormNode)
 
 		''' <summary>
@@ -105,7 +111,7 @@ Namespace Global.NavBase
 			Central.Instance.Set(ProgramKey, Me)
 			AppName = Application.ProductName
 			AddHandler Application.ApplicationExit, AddressOf OnExit
-			Dim pm As PrintManager = Central.Instance.Get(PrintManagerKey)
+			Dim pm As BasicApp.PrintManager = Central.Instance.Get(PrintManagerKey)
 			Dim ca As Commands.CommandAgent = Central.Instance.Get(CommandsKey)
 			AddHandler ca.CommandException, AddressOf OnCommandException
 			ca.SetCommand("FilePrint", AddressOf pm.CmdPrint)
@@ -117,7 +123,7 @@ Namespace Global.NavBase
 			ca.SetCommand("ExcelExport", AddressOf m_excel.CmdExcelExport)
 			ca.SetCommand("WordExport", AddressOf m_excel.CmdWordExport)
 			ca.SetCommand("EditCopy", AddressOf CmdEditCopy)
-			Dim stack As HistNav.NavigatorStack = Central.Instance.Get(NavigatorKey)
+			Dim stack As HistNav.NavigatorStack = Central.Instance.Get(NavigatorKey).UndoStack
 			If stack IsNot Nothing Then
 				AddHandler stack.Modified, AddressOf OnStackModified
 				AddHandler stack.BeforeModified, AddressOf OnBeforeStackModified
@@ -127,9 +133,9 @@ Namespace Global.NavBase
 			m_help.AddCommands(ca)
 		End Sub
 
-		Public Shared ReadOnly Property CurrentDocument() As BaseData.IDocument
+		Public Shared ReadOnly Property CurrentDocument() As Evdavik.Documents.IDocument
 			Get
-				Return CType(Central.Instance.Get(Evdavik.Documents.Only.CurrentDocumentInformation), BaseData.IDocumentInformation).Document
+				Return CType(Central.Instance.Get(Evdavik.Documents.Only.CurrentDocumentInformation), Evdavik.Documents.IDocumentInformation).Document
 			End Get
 		End Property
 		Public Shared ReadOnly Property CurrentDocumentInformation() As BasicApp.CurrentDocument
@@ -164,7 +170,7 @@ Namespace Global.NavBase
 				' StartWindow creates the details panel, so it has to run before SetDetails
 				' receives it. The window must be a PagedFrameWindow, or the cast fails.
 				StartWindow()
-				CType(m_mainwindow, PagedFrameC.PagedFrameWindow).SetDetails(navigationright, CType(details, Control))
+				CType(m_mainwindow, PagedFrameWindow).SetDetails(navigationright, CType(details, Control))
 				AddHandler Me.MW.Closing, AddressOf OnClosing
 				AddHandler Me.MW.HelpRequested, AddressOf Help.OnTreeViewHelpRequested
 			End Set
@@ -191,7 +197,7 @@ Namespace Global.NavBase
 		''' </summary>
 		Public Overridable ReadOnly Property TreeView() As System.Windows.Forms.TreeView
 			Get
-				Return CType(MainWindow, PagedFrameC.PagedFrameWindow).TreeView1
+				Return CType(MainWindow, PagedFrameWindow).TreeView1
 			End Get
 		End Property
 		Protected errorcount As Integer
@@ -235,7 +241,7 @@ Namespace Global.NavBase
 					modlist.Add(New AssName(loadedass))
 				Next
 				CType(loader, ModuleLoader).Load(modlist.ToArray(), System.IO.Path.GetDirectoryName(Application.ExecutablePath))
-				loader.SetLoader()
+				Central.Instance.SetInformation(loader.GetLoaderService())
 			End If
 		End Sub
 
@@ -245,7 +251,7 @@ Namespace Global.NavBase
 		''' </summary>
 		Public Shared Sub LoadSwitches(ByVal switches As IEnumerable(Of AppSwitch))
 			If switches IsNot Nothing Then
-				Dim loadedmodules = TryCast(Central.Instance.Get(GlobalRes.AppSetup.LoadedModules), AppBuilder.Facility.YLoadedModules)
+				Dim loadedmodules = TryCast(Central.Instance.Get(AppSetup.LoadedModules), AppBuilder.Facility.YLoadedModules)
 				If loadedmodules IsNot Nothing Then
 					Dim info = loadedmodules.GetSwitches()
 					For Each switch As AppSwitch In switches
@@ -258,7 +264,7 @@ Namespace Global.NavBase
 			End If
 		End Sub
 
-		Public Shared Sub LoadAppSetup(ByVal setup As GlobalRes.AppSetup)
+		Public Shared Sub LoadAppSetup(ByVal setup As AppSetup)
 			' Modules are loaded before switches, because switches are looked up in the loaded
 			' modules.
 			LoadModules(setup.Modules)
@@ -355,7 +361,7 @@ Namespace Global.NavBase
 		End Sub
 		Public Overridable Sub InitKatalog()
 		End Sub
-		Public Overridable Sub InitDocument(ByVal doc As BaseData.DocTemplate)
+		Public Overridable Sub InitDocument(ByVal doc As Evdavik.Documents.DocTemplate)
 		End Sub
 
 		Public Overridable Sub HideSplash() Implements IMainWindow.HideSplash
@@ -403,7 +409,7 @@ Namespace Global.NavBase
 		''' Exists.
 		''' </summary>
 		Protected Overridable Function NativeFile(ByVal requestedfile As String) As IO.FileInfo
-			Dim culturefile As IO.FileInfo = OtherCultureFile(requestedfile, Threading.Thread.CurrentThread.CurrentUICulture)
+			Dim culturefile As IO.FileInfo = OtherCultureFile(requestedfile, System.Threading.Thread.CurrentThread.CurrentUICulture)
 			If culturefile.Exists Then
 				Return culturefile
 			Else
@@ -477,7 +483,7 @@ Namespace Global.NavBase
 					Return False
 				End If
 			End If
-			CType(MainWindow, PagedFrameC.PagedFrameWindow).SaveSettings()
+			CType(MainWindow, PagedFrameWindow).SaveSettings()
 			Application.Exit()
 			Return False
 		End Function
@@ -556,7 +562,7 @@ Namespace Global.NavBase
 		''' For example, "Report.txt" with default extension ".txt" gives "AppName - Report". A file
 		''' with any other extension keeps its full name.
 		''' </summary>
-		Protected Overridable Sub UpdateWindowCaption(ByVal sender As BaseData.IDocumentInformation)
+		Protected Overridable Sub UpdateWindowCaption(ByVal sender As Evdavik.Documents.IDocumentInformation)
 			Dim cdi As BasicApp.CurrentDocument = Central.Instance.Get(Evdavik.Documents.Only.CurrentDocumentInformation)
 			If cdi.CurrentFileInfo Is Nothing Then
 				Me.MainWindow.Text = Me.AppName
@@ -592,7 +598,7 @@ Namespace Global.NavBase
 		''' Adds a file-open page and a print header page. The print header page expects form to be
 		''' a BasicApp.FormOptions.
 		''' </summary>
-		Public Overridable Sub OnAddOptions(ByVal tc As System.Windows.Forms.TabControl, ByVal form As BaseData.IFormOptions)
+		Public Overridable Sub OnAddOptions(ByVal tc As System.Windows.Forms.TabControl, ByVal form As Evdavik.Documents.IFormOptions)
 			Dim dh As BasicApp.DocumentHandler = Central.Instance.Get(Program.DocumentHandlerKey)
 			Dim fop As New BasicApp.FileOpenPage(form, False)
 			fop.FHO = dh.FileHandling
@@ -622,7 +628,7 @@ Namespace Global.NavBase
 			Central.Instance.Get(Program.NavigatorKey).Clear()
 			Try
 				Treebuilder.BuildTree(TreeView, NodeResolver, Program.CurrentDocument)
-				CType(m_mainwindow, PagedFrameC.PagedFrameWindow).NodeResolverUpdate()
+				CType(m_mainwindow, PagedFrameWindow).NodeResolverUpdate()
 			Catch ex As Exception
 				Central.Instance.Get(Sole.ErrorHandler).ReportError(ex)
 			End Try
@@ -650,7 +656,7 @@ Namespace Global.NavBase
 			Dim n As FormNode = CType(newnode, FormNode)
 			Try
 				While cn IsNot Nothing AndAlso Not n.HasParent(cn)
-					cn.OnLeave()
+					cn.CanLeave()
 					cn = CType(cn.Parent, FormNode)
 				End While
 			Catch ex As Exception

@@ -31,5 +31,9 @@ namespace Evdavik.Aggr.Tools
         public static readonly AttrID<Prop, string> EnumAttribute = new AttrID<Prop, string>("enum");
 
         public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute);
+
+        /// <summary>"true" when lower values are better, so quantile levels of results are reversed (040 FinanzratingResultsComponent).</summary>
+        public static readonly AttrID<Prop, string> ReverseQuantilNiveauAttribute = new AttrID<Prop, string>("reverseniveau");
+        public static bool ReverseQuantilNiveau(PropertyValueTemplate pvt) => pvt != null && string.Equals(pvt.GetAttribute(ReverseQuantilNiveauAttribute), "true", System.StringComparison.OrdinalIgnoreCase);
     }
 }

@@ -10,7 +10,9 @@ namespace Evdavik.Render
         none = -1,
         green = 0,
         yellow = 1,
-        red = 2
+        red = 2,
+        // names the business parts read (040 MehrjahresFinanzrating, 007)
+        Unknown = none, Green = green, Yellow = yellow, Red = red
     }
 
     /// <summary>

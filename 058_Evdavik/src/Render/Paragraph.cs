@@ -45,8 +45,12 @@ namespace Evdavik.Render
             {
                 m_document = value;
                 foreach (var s in Statements().OfType<IRenderDocument>()) s.SetDocument(value);
+                OnDocumentChanged();
             }
         }
+
+        /// <summary>Called after a new document was set; subclasses rebuild what depends on it.</summary>
+        public virtual void OnDocumentChanged() { }
 
         public RenderInfo this[int index] => m_items.data[index];
         public int Count => m_items.data.Count;

@@ -36,5 +36,12 @@ namespace Evdavik.Aggr
         }
 
         public bool ContainsKey(IDType<ModificationContext> id) => m_values.ContainsKey(id);
+
+        /// <summary>A double value by key name (e.g. "ImpliziterZinssatz"; 040 SensitivitaetsAnalyse); 0 when none is set.</summary>
+        public double this[string name]
+        {
+            get => Get(new Key<ModificationContext, double>(name));
+            set => Set(new Key<ModificationContext, double>(name), value);
+        }
     }
 }

@@ -11,7 +11,7 @@ namespace Evdavik.BasicApp
     /// </summary>
     public class CurrentDocument : IDocumentInformation
     {
-        private FileType m_CurrentFileType;
+        private IFileType m_CurrentFileType;
         System.IO.FileInfo m_CurrentFileInfo;
 
         private bool m_readonly;
@@ -49,7 +49,7 @@ namespace Evdavik.BasicApp
             }
         }
 
-        public FileType CurrentFileType
+        public IFileType CurrentFileType
         {
             get { return m_CurrentFileType; }
             // Setting the file type raises no event, so listeners see a type change only together

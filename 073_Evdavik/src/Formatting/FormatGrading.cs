@@ -5,6 +5,9 @@ namespace Evdavik.Formatting {
   public enum FormatGrading {
     Standard = 0,
     Brief = 1,
-    Full = 2
+    Full = 2,
+    Short = Brief,
+    // values computed in the simulation (059 RFResultLabel)
+    Computed = 3
   }
 }

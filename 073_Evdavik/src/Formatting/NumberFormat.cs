@@ -34,7 +34,9 @@ namespace Evdavik.Formatting {
     percent, 
     unitless,
     // unit-less number without scaling, as format specifier "raw"
-    raw
+    raw,
+    // the labeller gives its own format (059 RFResultLabel)
+    Custom
   }
 
   /// <summary>

@@ -75,7 +75,7 @@ Namespace Global.NavBase.forms
         End Sub
 
 
-        Public Sub Updateheading(crn As FormNode, doc As Evdavik.BaseData.IDocument)
+        Public Sub Updateheading(crn As FormNode, doc As Evdavik.Documents.IDocument)
             Dim lpath As New List(Of KeyValuePair(Of String, NodeID))
 
             ' With no node, the heading and hint are cleared and the breadcrumb gets an empty

@@ -20,7 +20,9 @@ namespace Evdavik.Fluctuation{
     public enum RFElastStyle:int
     {
         Mul = 0,
-        Exp = 2
+        Exp = 2,
+        // names the risk factor effects (050, 059) use: Quot/Constant = multiplicative, Diff = additive, Cumulative = exponential
+        Quot = Mul, Constant = Mul, Diff = 1, Cumulative = Exp
     }  
     public interface IJitterSourceProvider
     {

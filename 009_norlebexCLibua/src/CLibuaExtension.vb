@@ -1,0 +1,79 @@
+Imports Evdavik.Infrastructure.Attributes
+
+''' <summary>
+''' Registers the document member NORLEBEX.CLIBUA (the answers) and the catalogue NORLEBEX.CLIBUA
+''' (plain XML with root element CUR, shipped as Config/NORLEBEX.CLIBUA.xml).
+''' </summary>
+<ConfigFile("NORLEBEX.CLIBUA", "Checkliste Informationsbedarf Unternehmensanalyse", GetType(CUR))>
+<Extension("CLibua", "Checkliste Informationsbedarf Unternehmensanalyse")>
+Public Class CLibuaExtension
+    Inherits Evdavik.Documents.Extension
+
+    Public Sub New()
+        AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIBUA", "Checkliste Unterlagen"))
+    End Sub
+End Class
+
+''' <summary>
+''' Checklist of one category: each document is answered keine Antwort / vorhanden /
+''' teilweise vorhanden / nicht vorhanden; a choice is written straight into data.
+''' </summary>
+Public Class FormCLibua
+    Inherits UserControl
+
+    Private ReadOnly m_category As DocumentCategory
+    Private ReadOnly m_boxes As New Dictionary(Of String, ComboBox)
+    Private m_data As ChecklisteUnterlagenRating
+
+    Public Sub New(ByVal c As DocumentCategory)
+        m_category = c
+        Dim t As New TableLayoutPanel() With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
+        For Each d As RatingDocument In c.documents
+            Dim cb As New ComboBox() With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 160, .Tag = d.id, .Enabled = False}
+            cb.Items.AddRange(New Object() {"keine Antwort", "vorhanden", "teilweise vorhanden", "nicht vorhanden"})
+            AddHandler cb.SelectedIndexChanged, AddressOf AnswerChanged
+            t.Controls.Add(New Label() With {.Text = d.name, .AutoSize = True})
+            t.Controls.Add(cb)
+            m_boxes(d.id) = cb
+        Next
+        Controls.Add(t)
+    End Sub
+
+    Public Property data() As ChecklisteUnterlagenRating
+        Get
+            Return m_data
+        End Get
+        Set(ByVal value As ChecklisteUnterlagenRating)
+            m_data = Nothing
+            For Each kv In m_boxes
+                kv.Value.SelectedIndex = If(value Is Nothing, -1, value(kv.Key).answer)
+                kv.Value.Enabled = value IsNot Nothing
+            Next
+            m_data = value
+        End Set
+    End Property
+
+    Private Sub AnswerChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim cb As ComboBox = DirectCast(sender, ComboBox)
+        If m_data IsNot Nothing AndAlso cb.SelectedIndex >= 0 Then m_data(CStr(cb.Tag)).answer = cb.SelectedIndex
+    End Sub
+End Class
+
+''' <summary>
+''' Tree node of the checklist (node type "CLibua"): one child ReportCURNode per catalogue
+''' category; its report joins the children's reports (ReportCURNode.GetReport).
+''' </summary>
+<Node("CLibua", "Checkliste Informationsbedarf Unternehmensanalyse")>
+Public Class CLibuaNode
+    Inherits ReportCURNode
+
+    Public Sub New()
+        MyBase.New(New DocumentCategory() With {.name = "Checkliste Informationsbedarf Unternehmensanalyse"})
+        Dim cur As CUR = katalog.CUR
+        If cur IsNot Nothing Then
+            For Each c As DocumentCategory In cur.categories
+                Nodes.Add(New ReportCURNode(c))
+            Next
+        End If
+    End Sub
+End Class

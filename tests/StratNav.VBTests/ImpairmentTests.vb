@@ -1,0 +1,62 @@
+Imports System.Windows.Forms
+Imports Impairment
+
+Public Class ImpairmentTests
+    Private Shared Function Box(ByVal f As FormImpairment, ByVal name As String) As Control
+        Return f.Controls.Find(name, True)(0)
+    End Function
+
+    ''' <summary>The form as a host fills it: model, currency, equity, enterprise value; then the inputs are typed.</summary>
+    Private Shared Function TypedForm() As FormImpairment
+        Dim f As New FormImpairment() With {.currency = New teldarel.common.currency(), .Jahr = "2024"}
+        f.Data = New Impairment.Impairment()
+        f.BilEigenkapital = 1000
+        f.UWertVSTR = 1200
+        Box(f, "bwa").Text = "2000"
+        Box(f, "immVM").Text = "300"
+        Box(f, "np").Text = "800"
+        Box(f, "vk").Text = "10"
+        Box(f, "ba").Text = "20"
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub ImpairmentTestFromTypedValues()
+        Dim f = TypedForm()
+        Dim c = f.currency
+        ' oek. EK 1100 = Fair Value (> 800); Nutzungswert 1200 * 0.8 = 960; erzielbarer Betrag 1100;
+        ' impairment 2000 - 1100 = 900, 700 on the goodwill (2000 - 300 - 1000), 200 not covered
+        Assert.Equal(c.Format(1100.0), Box(f, "eB").Text)
+        Assert.Equal(c.Format(900.0), Box(f, "Impairment").Text)
+        Assert.Equal(c.Format(700.0), Box(f, "ImpairmentGoodwill").Text)
+        Assert.Equal(c.Format(200.0), Box(f, "DGNGImpairment").Text)
+        Assert.Equal(c.Format(0.0), Box(f, "RestGW").Text)
+        Assert.Equal(c.Format(100.0), Box(f, "RestImmVM").Text)
+        Assert.Contains(c.Format(900.0), Box(f, "Result").Text)
+    End Sub
+
+    <Fact>
+    Public Sub NoImpairmentWhenTheRecoverableAmountCoversTheBookValue()
+        Dim f = TypedForm()
+        f.UWertNSTr = 3000
+        DirectCast(Box(f, "NachSteuer"), RadioButton).Checked = True
+        ' Nutzungswert 3000 * 0.8 = 2400 > 2000
+        Assert.Equal(f.currency.Format(0.0), Box(f, "Impairment").Text)
+        Assert.Equal(f.currency.Format(700.0), Box(f, "RestGW").Text)
+        Assert.True(f.Data.nachsteuer)
+    End Sub
+
+    <Fact>
+    Public Sub AWrongValueIsRejected()
+        Dim f = TypedForm()
+        Dim ba = DirectCast(Box(f, "ba"), Evdavik.BaseCtrl.PercentBox)
+        ba.Text = "150"
+        f.ValidateChildren()
+        ' the Abschlag box takes 0..100 %; the form's error provider marks the box
+        Assert.NotEqual("", ba.ErrorProvider.GetError(ba))
+        ba.Text = "30"
+        f.ValidateChildren()
+        Assert.Equal("", ba.ErrorProvider.GetError(ba))
+        Assert.Equal(0.3, f.Data.abschlag, 6)
+    End Sub
+End Class
