@@ -64,7 +64,7 @@ namespace norlebex.BeteiligungsControlling
                         }
                         else
                         {
-                            value = this.doc.beteiligungen[rowIndex][column, this.doc.extraslist];
+                            value = (double)this.doc.beteiligungen[rowIndex][column, this.doc.extraslist];
                             valueCell = row.AddCell(this.doc[column].Format(value, false), false);
                             valueCell.align = ContentAlignment.TopRight;
                         }
@@ -109,7 +109,7 @@ namespace norlebex.BeteiligungsControlling
                         int entry = 0;
                         while (entry <= lastEntry)
                         {
-                            sum += this.doc.beteiligungen[entry][sumColumn, this.doc.extraslist];
+                            sum += (double)this.doc.beteiligungen[entry][sumColumn, this.doc.extraslist];
                             entry++;
                         }
                     }

@@ -57,7 +57,7 @@ namespace norlebex.BeteiligungsControlling
         /// <summary>
         /// Converts a chart item index to a column index, mirroring Beteiligung.GraphicItem.
         /// </summary>
-        public Evdavik.Formatting.INumberFormat<double> graphicitemformat(int index) { return this[index - 1]; }
+        public Evdavik.Formatting.INumberFormat<double> graphicitemformat(int index) { return this[index + 1]; }
         public Evdavik.Formatting.INumberFormat<double> this[int index] // indexer declaration
         {
             get

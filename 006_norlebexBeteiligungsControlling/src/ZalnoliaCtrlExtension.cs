@@ -7,11 +7,12 @@ namespace norlebex.BeteiligungsControlling
     [Extension("ZalnoliaCtrl", "Beteiligungscontrolling")]
     public class ZalnoliaCtrlExtension : Evdavik.Documents.Extension
     {
+        public const string Data = "NORLEBEX.ZalnoliaCtrl";
         public ZalnoliaCtrlExtension() : base()
         {
             m_DisplayName = "BeteiligungControlling";
             // AutoCreate makes the data member exist in documents that were saved without it.
-            AddSpecification(new MemberSpecification("NORLEBEX.ZalnoliaCtrl", typeof(ZalnoliaCtrlData), "ZalnoliaCtrl") { AutoCreate = true });
+            AddSpecification(new MemberSpecification(Data, typeof(ZalnoliaCtrlData), "ZalnoliaCtrl") { AutoCreate = true });
 
         }
     }

@@ -64,3 +64,27 @@ namespace Evdavik.Attachments
         public string[] items => ToArray();
     }
 }
+
+namespace Evdavik.Attachments
+{
+    /// <summary>Table cell editor of an attachment (file path): the cell's button picks the file (037 FormRisikoInventar).</summary>
+    public class AttachmentEditor : Evdavik.Elements.Table.TextWithButtonEditor
+    {
+        public override void ShowDialog(Evdavik.Elements.Table.CellArgs a, int button)
+        {
+            using (var d = new OpenFileDialog())
+            {
+                if (a.cell.Value is string path && path.Length > 0) d.FileName = path;
+                if (d.ShowDialog() == DialogResult.OK) a.cell.Value = d.FileName;
+            }
+        }
+    }
+}
+
+namespace Evdavik.Elements.Table
+{
+    /// <summary>Grid column of attachments: the file path of each row as text (037 Schadenhistorie).</summary>
+    public class AttachmentColumn : DataGridViewTextBoxColumn
+    {
+    }
+}

@@ -40,7 +40,9 @@ namespace Evdavik.Destiny
             PerLoop,
             PerPeriodDistinct,
             // name the jitter effects (050) register under: drawn anew each period
-            Permutation = PerPeriod
+            Permutation = PerPeriod,
+            // names of the risk catalogue (037): one allocator for a single period; drawn once per loop
+            Unique = PerPeriodDistinct, Constant = PerLoop
         }
 
         [DebuggerDisplay("Drawing {type}")]

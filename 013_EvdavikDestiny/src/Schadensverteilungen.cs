@@ -38,7 +38,9 @@ namespace Evdavik.Destiny
     UniformDistribution = OutputUniform, Sequential = 0x4000,
     Default = Drawing, // what RegisterA uses when no type is given (050 JitterEffect)
     // sampling kinds the dispensers do not tell apart
-    Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0
+    Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0,
+    // short names of the risk catalogue (037): A drawing, P several losses per draw, Common locked draw
+    None = 0, A = Drawing, P = MultipleNumbers, Common = DrawLocked
   }
 
   /// <summary>

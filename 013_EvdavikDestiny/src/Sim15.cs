@@ -45,7 +45,8 @@ namespace Evdavik.Destiny
     /// <summary>
     /// Schadensverteilung reports SimpleDouble; the Poisson occurrence type reports Unknown.
     /// </summary>
-    Unknown = 0, SimpleDouble = 0x1, Constant = 0x2, Loopwise = 0x4
+    Unknown = 0, SimpleDouble = 0x1, Constant = 0x2, Loopwise = 0x4,
+    Adder = SimpleDouble // one double per draw (037 AbhaengigeSchaeden)
   }
 
   public interface IDoubleSampler : ISampler

@@ -501,6 +501,13 @@ namespace Evdavik.Elements.Chart
 		#endregion
 
 		public int Count => ticks.Count;
+
+		/// <summary>The label at a tick position; setting one adds or replaces it (025 relabels its ticks).</summary>
+		public string this[double x]
+		{
+			get => ticks.TryGetValue(x, out string l) ? l : null;
+			set { if (ticks.ContainsKey(x)) ticks[x] = value; else Add(x, value); }
+		}
 	}
 
 	class AxisDefConverter : ExpandableObjectConverter

@@ -88,6 +88,16 @@ namespace Evdavik.Elements.Chart
 			set { points[index].xvalue = value.X; points[index].yvalue = value.Y; }
 		}
 
+		/// <summary>The points' labels by index (Text(i) in VB: read and write DataPoint.label).</summary>
+		public PointLabels Text => new PointLabels(this);
+
+		public class PointLabels
+		{
+			readonly ChartRow m_row;
+			internal PointLabels(ChartRow row) { m_row = row; }
+			public string this[int index] { get => m_row.points[index].label; set => m_row.points[index].label = value; }
+		}
+
 		float Extreme(Func<DataPoint, double> v, bool max)
 		{
 			float r = float.NaN;
@@ -176,6 +186,8 @@ namespace Evdavik.Elements.Chart
 		public event AreaChangedEventHandler AreaChanged;
 
 		readonly List<ChartRow> rows = new List<ChartRow>();
+		/// <summary>The rows, for charts that draw them themselves (025).</summary>
+		protected IReadOnlyList<ChartRow> m_chartrows => rows;
 		XAxisDef m_xaxis;
 		YAxisDef m_yaxis;
 		TitelDef m_titel;
@@ -300,6 +312,14 @@ namespace Evdavik.Elements.Chart
 				if (v > axis.maxvalue + step / 2) break;
 				axis.ticklabels.Add(v, format.Format(v, false));
 			}
+		}
+		/// <summary>Writes a label in the axis' number format at every major tick of its current range.</summary>
+		protected static void AutoLabels(AxisDef axis)
+		{
+			if (axis.majortick <= 0) return;
+			axis.ticklabels.Clear();
+			for (double v = axis.minvalue; v <= axis.maxvalue + axis.majortick / 2; v += axis.majortick)
+				axis.ticklabels.Add(v, axis.numberformat != null ? axis.numberformat.Format(v, false) : v.ToString());
 		}
 		IEnumerable<float> Values(Func<ChartRow, float> f) => rows.Select(f).Where(v => v.IsValid());
 		public virtual void ScaleYAxis()

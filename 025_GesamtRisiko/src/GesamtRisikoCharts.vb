@@ -65,7 +65,7 @@ Public Class GesamtRisikoChart
         Return BlendBrush(colors, r, LinearGradientMode.Horizontal)
     End Function
 
-    Public Function update(ByVal data As GRData, ByVal doc As Evdavik.BaseData.IDocument) As String
+    Public Function update(ByVal data As GRData, ByVal doc As Evdavik.Documents.IDocument) As String
         Dim params As teldarel.data.IRisikoOptions = SimOptions.RisikoOptions
         ' The first two slots are zero, so only the Relevanz 3..5 options add to the
         ' probabilities.

@@ -1,5 +1,5 @@
 Imports System.Globalization
-Imports BaseData.Risk
+' (namespace declared nowhere) Imports BaseData.Risk
 
 Public Class UmsatzInput
 

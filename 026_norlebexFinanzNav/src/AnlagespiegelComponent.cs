@@ -1,20 +1,20 @@
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Evdavik.Model;
+// (namespace declared nowhere) using Evdavik.Model;
 using System.Resources;
 using System;
-using Evdavik.BaseModules;
-using Evdavik.Ratios;
-using Evdavik.Presentation;
+// (namespace declared nowhere) using Evdavik.BaseModules;
+// (namespace declared nowhere) using Evdavik.Ratios;
+// (namespace declared nowhere) using Evdavik.Presentation;
 using Evdavik.Aggr;
-using Evdavik.Data;
+// (namespace declared nowhere) using Evdavik.Data;
 using Evdavik.Sim;
-using Evdavik.Docs;
+// (namespace declared nowhere) using Evdavik.Docs;
 using Evdavik.Properties;
 using norlebex.Massnahmen;
 using teldarel.MJPlanung;
 using teldarel.data;
-using rangeproperties = Evdavik.Utilities.Range;
+// (declared nowhere, unused) using rangeproperties = Evdavik.Utilities.Range;
 using norlebex.Anlagespiegel;
 
 

@@ -1,14 +1,14 @@
 using System.Windows.Forms;
 using Evdavik.Aggr;
 using Evdavik.AppComposition;
-using Evdavik.BaseModules;
-using Evdavik.Data;
-using Evdavik.Docs;
+// (namespace declared nowhere) using Evdavik.BaseModules;
+// (namespace declared nowhere) using Evdavik.Data;
+// (namespace declared nowhere) using Evdavik.Docs;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
-using Evdavik.Presentation;
+// (namespace declared nowhere) using Evdavik.Presentation;
 using Evdavik.Properties;
-using norlebex.DropZone;
+// (namespace declared nowhere) using norlebex.DropZone;
 using teldarel.data;
 using teldarel.MJPlanung;
 

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using Evdavik.Services;
-using Evdavik.Configuration;
+// (namespace declared nowhere) using Evdavik.Configuration;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Properties;
@@ -13,12 +13,13 @@ using teldarel;
 
 namespace norlebex.FinanzNav
 {
-	using IKRating = norlebex.FinanzNav.IKRating.IKRating;
+	using IKRatingKatalog = norlebex.FinanzNav.IKRating.IKRating;
+	using IKRatingFunction = norlebex.FinanzNav.IKRating.IKRatingFunction;
 	using KreditInventar = norlebex.KreditSpiegel.Kreditinventar;
 	using norlebex.KreditSpiegel;
 	using Evdavik.Infrastructure.Attributes;
 	using Evdavik.AppComposition.Markup;
-	using Evdavik.ZZData;
+	// (namespace declared nowhere) using Evdavik.ZZData;
 	using Evdavik.AppComposition.Modules;
 	using Evdavik.Sim;
 	using teldarel.data;
@@ -27,17 +28,17 @@ namespace norlebex.FinanzNav
 	using Evdavik.Aggr.Tools;
 	using Evdavik.Infrastructure;
 	using Evdavik.Commands;
-	using Evdavik.Flow;
-	using Evdavik.UI;
+	// (namespace declared nowhere) using Evdavik.Flow;
+	// (namespace declared nowhere) using Evdavik.UI;
 	using Evdavik.Compiler;
 	using Evdavik.Documents;
-	using BuroCanvasExtension;
+	// (namespace declared nowhere) using BuroCanvasExtension;
 	using NavBase;
-	using ExcelImport;
+	// (namespace declared nowhere) using ExcelImport;
 
 
 	[Extension ("FNav", "Finanznavigator")]
-	[ConfigFile ("RN.Rating", "Finanznavigator Rating", typeof (IKRating))]
+	[ConfigFile ("RN.Rating", "Finanznavigator Rating", typeof (IKRatingKatalog))]
 	[KreditspiegelAttribute ("RatNav.Kreditspiegel", "FNAV Optionaler Kreditspiegel")]
 	public class FNExtension : Extension
 	{
@@ -66,11 +67,11 @@ namespace norlebex.FinanzNav
 		}
 
 
-		static readonly Key<Cat, IKRating> mykatalog = new Key<Cat, IKRating> ("RN.Rating");
+		static readonly Key<Cat, IKRatingKatalog> mykatalog = new Key<Cat, IKRatingKatalog> ("RN.Rating");
 
-		public static IKRating IKRating ()
+		public static IKRatingKatalog IKRating ()
 		{
-			return Evdavik.Services._CentralServices.Catalog (Evdavik.Central.Instance).Get<IKRating> (mykatalog);
+			return Evdavik.Services._CentralServices.Catalog (Evdavik.Central.Instance).Get<IKRatingKatalog> (mykatalog);
 		}
 		public override void OnCurrentDocumentChange (Evdavik.Documents.IDocument doc)
 		{
@@ -166,8 +167,8 @@ namespace norlebex.FinanzNav
 
 		public override void ClaimNDVE(EffectedPositions ep)
 		{
-			ep.Add ("langfristigeBankverbindlichkeiten");
-			ep.Add ("kurzfristigeBankverbindlichkeiten");
+			ep.Add ("langfristigeBankverbindlichkeiten", op.Read);
+			ep.Add ("kurzfristigeBankverbindlichkeiten", op.Read);
 		}
 
 		/// <summary>

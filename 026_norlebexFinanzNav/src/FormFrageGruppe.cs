@@ -1,13 +1,13 @@
-using Elements.Table;
+// (namespace declared nowhere) using Elements.Table;
 using Evdavik.BaseCtrl;
 using System.Collections.Generic;
 
-using Evdavik.Data;
+// (namespace declared nowhere) using Evdavik.Data;
 
 
 using System.ComponentModel;
 using System.Windows.Forms;
-using Evdavik.Docs;
+// (namespace declared nowhere) using Evdavik.Docs;
 using norlebex.FinanzNav.definition;
 
 namespace norlebex.FinanzNav

@@ -8,10 +8,10 @@ using norlebex.Risikofaktor;
 using Evdavik.Documents;
 using System.Windows.Forms;
 using Evdavik.Services;
-using Evdavik.Central;
-using norlebex.uprofil.data;
+using static Evdavik.Central;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using teldarel.data;
-using Evdavik.Key;
+using Evdavik;
 using Evdavik.Aggr;
 
 namespace norlebex.FinanzNav
@@ -39,7 +39,7 @@ namespace norlebex.FinanzNav
                     // skipped, so it produces no effect.
                     if (DateTime.Compare(kredit.anfang, zp.Bilanzintervalle[0].anfang) < 0)
                     {
-                        MessageBox.Show(string.Format(_CentralServices.Translator(Central.Instance)["VC.ABSIgnoriertAnfangsdatumVorPlanungszeitraum"], kredit.bezeichnung));
+                        MessageBox.Show(string.Format(_CentralServices.Translator(Evdavik.Central.Instance)["VC.ABSIgnoriertAnfangsdatumVorPlanungszeitraum"], kredit.bezeichnung));
                         continue;
                     }
                     for (int i = 0; i < zp.Bilanzintervalle.Length; i++)
@@ -148,7 +148,7 @@ namespace norlebex.FinanzNav
                     // skips the item after a message.
                     if (DateTime.Compare(k.anfang, zp.Bilanzintervalle[0].anfang) < 0)
                     {
-                        MessageBox.Show(string.Format(_CentralServices.Translator(Central.Instance)["VC.MezzanineIgnoriertAnfangsdatumVorPlanungszeitraum"], k.bezeichnung));
+                        MessageBox.Show(string.Format(_CentralServices.Translator(Evdavik.Central.Instance)["VC.MezzanineIgnoriertAnfangsdatumVorPlanungszeitraum"], k.bezeichnung));
                         continue;
                     }
 

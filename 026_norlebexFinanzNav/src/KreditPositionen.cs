@@ -1,10 +1,10 @@
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using Evdavik.Services;
 using norlebex.Divers;
 using norlebex.KreditSpiegel;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using teldarel.data;
 using System;
 using System.Linq;

@@ -2,7 +2,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using norlebex.KreditSpiegel;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 
 namespace norlebex.FinanzNav
 {

@@ -4,8 +4,8 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Fluctuation;
 using Evdavik.Framework.Simulation;
-using Evdavik.Framework.Prognose;
-using Evdavik.Framework.Expr;
+// (namespace declared nowhere) using Evdavik.Framework.Prognose;
+// (namespace declared nowhere) using Evdavik.Framework.Expr;
 using Evdavik.Sim;
 using Evdavik.Aggr;
 using Evdavik.Algebra;
@@ -13,15 +13,15 @@ using Evdavik.Services;
 using teldarel.data;
 using Evdavik.Algebra.Collections;
 
-using UPDokument = norlebex.uprofil.data.UProfilDoc;
-using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
+// (declared nowhere, unused) using UPDokument = norlebex.uprofil.data.UProfilDoc;
+// (declared nowhere, unused) using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
 using norlebex.Risiken;
 using norlebex.KreditSpiegel;
 using norlebex.Massnahmen;
 
 namespace norlebex.FinanzNav
 {
-    [Evdavik.Aggr.Frame("RFYear","Finanznavigator Simulation")]
+    [Evdavik.Infrastructure.Attributes.Frame("RFYear","Finanznavigator Simulation")]
 	public class RFFrame : norlebex.Risiken.AggregationFrame
 	{
         /// <summary>

@@ -2,16 +2,16 @@ using Evdavik.Documents;
 using Evdavik;
 using Evdavik.Algebra;
 using Evdavik.Formatting;
-using Evdavik.Banking;
+// (namespace declared nowhere) using Evdavik.Banking;
 using Evdavik.Sim;
 using Evdavik.Aggr;
-using Evdavik.Framework.Expr;
+// (namespace declared nowhere) using Evdavik.Framework.Expr;
 using teldarel.data;
 
-using p = norlebex.Risikofaktor.RFKeyProviderExtension;
-using IKindes = Evdavik.Utility.IInstanceCreator;
-using UPDokument = norlebex.uprofil.data.UProfilDoc;
-using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
+// (declared nowhere, unused) using p = norlebex.Risikofaktor.RFKeyProviderExtension;
+// (declared nowhere, unused) using IKindes = Evdavik.Utility.IInstanceCreator;
+// (declared nowhere, unused) using UPDokument = norlebex.uprofil.data.UProfilDoc;
+// (declared nowhere, unused) using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
 using norlebex.KreditSpiegel;
 
 namespace norlebex.FinanzNav

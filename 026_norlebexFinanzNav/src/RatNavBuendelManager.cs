@@ -5,7 +5,7 @@ using Evdavik.Documents;
 using norlebex.Anlagespiegel;
 using teldarel.data;
 using Evdavik.Services;
-using Evdavik.Central;
+using static Evdavik.Central;
 
 namespace norlebex.FinanzNav
 {
@@ -58,7 +58,7 @@ namespace norlebex.FinanzNav
 				// after the next group is built.
 				members.Clear();
 				foreach (Leasing l in anlage.Instrumente) 
-					members.Add(new BuendelManager.InstrumentGroupMember(l, string.Format(_CentralServices.Translator(Central.Instance)["VC.SaleAndLeaseBack"], l.bezeichnung), false));
+					members.Add(new BuendelManager.InstrumentGroupMember(l, string.Format(_CentralServices.Translator(Evdavik.Central.Instance)["VC.SaleAndLeaseBack"], l.bezeichnung), false));
 
 				if (members.Count > 0) 
 					yield return new BuendelManager.InstrumentGroup(anlage.bezeichnung, members);

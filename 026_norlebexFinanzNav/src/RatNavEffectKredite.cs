@@ -1,6 +1,6 @@
 using norlebex.Risikofaktor;
 using norlebex.KreditSpiegel;
-using norlebex.KreditSpiegel.KreditDoc;
+using static norlebex.KreditSpiegel.KreditDoc;
 
 namespace norlebex.FinanzNav
 {
@@ -34,9 +34,9 @@ namespace norlebex.FinanzNav
         override public void Claim(Evdavik.Properties.EffectedPositions ep)
         {
             base.Claim(ep);
-            // Claims the interest expense outside the credit line with op.NONE, on top of the
+            // Claims the interest expense outside the credit line with op.None, on top of the
             // positions the base module claims.
-            ep.Add("zinsaufwendungenNonDispo", Evdavik.Properties.op.NONE);
+            ep.Add("zinsaufwendungenNonDispo", Evdavik.Properties.op.None);
         }
     }
 }

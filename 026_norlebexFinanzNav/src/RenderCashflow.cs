@@ -6,7 +6,8 @@ using teldarel.common;
 using Evdavik;
 using Evdavik.Render;
 using Evdavik.Aggr;
-using Evdavik.Values;
+using Evdavik.Properties;
+// (namespace declared nowhere) using Evdavik.Values;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Infrastructure.Attributes;
@@ -50,12 +51,12 @@ namespace norlebex.FinanzNav
             if (Jahresabschluesse().Cast<Jahresabschluss>().ToArray().Length > 1)
             {
                 string s;
-                numberstyle ns = numberstyle.Double;
+                numberstyle ns = numberstyle.currency;
                 // Unknown format names fall back to Double. "unitless" shows as Int.
                 if (format == "percent")
                     ns = numberstyle.Percent;
                 if (format == "unitless")
-                    ns = numberstyle.Int;
+                    ns = numberstyle.unitless;
                 double v = value;
                 // NaN shows as "#ERR" instead of a formatted number. Negative values are red; NaN
                 // is not, because NaN < 0 is false.
@@ -121,7 +122,7 @@ namespace norlebex.FinanzNav
                 else
                 {
                     m_TemplateFormatter.year = jahre[jahre.Length - 1];
-                    TemplateItem ti = m_TemplateFormatter.tmpl.GetTemplate(kl.formatcontent1);
+                    PropertyValueTemplate ti = m_TemplateFormatter.tmpl.GetTemplate(kl.formatcontent1);
                     numberstyle format = CultureAttributes.NumberStyleFormat(ti);
                     double v;
                     switch (rt)
@@ -170,7 +171,7 @@ namespace norlebex.FinanzNav
         {
             TableRow row;
             row = table.AddRow();
-            row.AddCell(Services._CentralServices.Translator(Central.Instance)["VC.Geldflussrechnung"], false).colspan = m_span;
+            row.AddCell(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.Geldflussrechnung"], false).colspan = m_span;
             row.CopyProperties(TableStyles.Header);
             row = table.AddRow();
             row.AddCell();
@@ -262,7 +263,7 @@ namespace norlebex.FinanzNav
             // Compares the last account with the one before it. With a single account there is no
             // cash flow, and the subtotal rows are left out.
             if (doc.jahre.Length > 1)
-                m_cf = new CashflowRechnung(doc.jahre[doc.jahre.Length-1], doc.jahre[doc.jahre.Length - 2]);
+                m_cf = new CashflowRechnung((Jahresabschluss)doc.jahre[doc.jahre.Length-1], (Jahresabschluss)doc.jahre[doc.jahre.Length - 2]);
             else
                 m_cf = null;
         }

@@ -4,7 +4,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using Evdavik.Render;
-using Evdavik.Values;
+// (namespace declared nowhere) using Evdavik.Values;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
 using teldarel.common;
@@ -106,7 +106,7 @@ namespace norlebex.FinanzNav
             row = table.AddRow();
             row.AddCell("Risiken (zur Info)").fontsize = 10f;
             float rf;
-            teldarel.data.Risikoinventar ri = Services._RIServicesExtension.Risikoinventar(data.doc);
+            teldarel.data.Risikoinventar ri = Evdavik.Services._RIServicesExtension.Risikoinventar(data.doc);
             // The risk probability is turned into the same 1–5 scale as the soft facts.
             rf = BaseRatingData.P_To_R15(new GesamtRating1().RRisikoGesamtrating(ri.Risiken, SimOptions.RisikoOptions(), data.planungen[0]));
             row.AddCell(new RatingCell(ball, (float)(rf), 1f, 5f, true, 15f)).colspan = titles.Length;

@@ -32,7 +32,7 @@ namespace norlebex.FinanzNav
             if (comment != null
                && ((JAManager)m_ja.JAManager).AllPeriods.IndexOfReference(m_ja) < 1)
             {
-                comment = Services._CentralServices.Translator(Central.Instance)["VC.KeinVorjahr"];
+                comment = Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.KeinVorjahr"];
                 return false;
             }
             return true;
@@ -48,7 +48,7 @@ namespace norlebex.FinanzNav
                 jt = new JTree(new Jahresabschluss[] { list[i - 1], m_ja });
             else
                 jt = new JTree(m_ja);
-            ((RenderCashflow)ri[0]).SetData(new JJdoc(Services._AggrServicesExtension.Currency(m_document), jt, 0, 0));
+            ((RenderCashflow)ri[0]).SetData(new JJdoc(Evdavik.Services._AggrServicesExtension.Currency(m_document), jt, 0, 0));
         }
 
         private Jahresabschluss Jahresabschluss

@@ -6,9 +6,9 @@ using Evdavik.Nodes;
 using Evdavik.Documents;
 using Evdavik.Render;
 using Evdavik.Services;
-using App = Evdavik.App;
+// (declared nowhere, unused) using App = Evdavik.App;
 using teldarel.data;
-using SIDS = Evdavik.Infrastructure.Dynamics.Serialization;
+// (declared nowhere, unused) using SIDS = Evdavik.Infrastructure.Dynamics.Serialization;
 using SAC = Evdavik.Aggr.Allg;
 
 namespace norlebex.FinanzNav

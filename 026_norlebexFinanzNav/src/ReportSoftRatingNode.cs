@@ -5,7 +5,7 @@ using Evdavik;
 using Evdavik.Nodes;
 using Evdavik.Documents;
 using Evdavik.Render;
-using Action=Evdavik.Actions.Action;
+// (declared nowhere, unused) using Action=Evdavik.Actions.Action;
 using Evdavik.Elements.Table;
 
 namespace norlebex.FinanzNav

@@ -9,14 +9,14 @@ using teldarel.data;
 using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Properties;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using System.Windows.Forms;
-using ElementsChart = Elements.Chart;
-using norlebex.Risikofaktoren;
+// (declared nowhere, unused) using ElementsChart = Elements.Chart;
+// (namespace declared nowhere) using norlebex.Risikofaktoren;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
-using Htmlizer;
-using norlebex.RatingBase;
+// (namespace declared nowhere) using Htmlizer;
+// (namespace declared nowhere) using norlebex.RatingBase;
 
 namespace norlebex.FinanzNav
 {

@@ -1,6 +1,6 @@
 using System.Xml.Serialization;
 
-using Evdavik.Presentation;
+// (namespace declared nowhere) using Evdavik.Presentation;
 using Evdavik.Properties;
 
 

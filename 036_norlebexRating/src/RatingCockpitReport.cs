@@ -10,9 +10,9 @@ using Evdavik.Elements.Table;
 
 using Evdavik.Aggr;
 using Evdavik.Documents;
-using Evdavik.DBHelpers;
+// (namespace declared nowhere) using Evdavik.DBHelpers;
 using Evdavik.Render;
-using Evdavik.Render.Figures;
+// (namespace declared nowhere) using Evdavik.Render.Figures;
 
 namespace norlebex.Rating
 {

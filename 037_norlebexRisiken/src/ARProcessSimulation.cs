@@ -23,7 +23,7 @@ namespace norlebex.Risiken
 			public double begrenzung;
 			public double ewVorperiode;
 			public FullBufferedFixedItem results;
-			public Summary summary;
+			public Evdavik.DropZone.Summary summary;
 		}
 
 		readonly APeriod[] items;
@@ -119,7 +119,7 @@ namespace norlebex.Risiken
 			for (int i = 0; i < periods; i++)
 			{
 				items[i].results.GetVector(buffer);
-				var summary = new Summary(new ResultName("X"));
+				var summary = new Evdavik.DropZone.Summary(new ResultName("X", 0, 0));
 				summary.InitializeAll(buffer, nc, false, false);
 				items[i].summary = summary;
 			}
@@ -162,7 +162,7 @@ namespace norlebex.Risiken
 			}
 		}
 
-		public Summary Result(int period)
+		public Evdavik.DropZone.Summary Result(int period)
 		{
 			return items[period].summary;
 		}
@@ -244,12 +244,12 @@ namespace norlebex.Risiken
 			};
 
 			chart_.BeginInit();
-			var formatter = new PURangeChartFormatter(chart_);
+			var formatter = new PURangeChartFormatter(chart_, System.Globalization.CultureInfo.CurrentCulture);
 			formatter.BorderAndFrame();
 
 			var area = chart_.ChartAreas.Add("Default");
 			formatter.AreaBackground(area);
-			formatter.CreateSeries(new PeriodLabel(startyear), Enumerable.Range(0, periods).Select(i => Summary(i, basis)).ToArray(), .05, Color.Blue, fill: true);
+			formatter.CreateSeries(new PeriodLabel(startyear), Enumerable.Range(0, periods).Select(i => Summary(i, basis)).ToArray(), .05, Color.Blue, true);
 			formatter.Axis(area);
 
 			{

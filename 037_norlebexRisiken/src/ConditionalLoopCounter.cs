@@ -2,7 +2,7 @@ using System;
 
 using Evdavik.Aggr;
 using Evdavik.Threading;
-using norlebex.uprofil.data.Data;
+// (namespace declared nowhere) using norlebex.uprofil.data.Data;
 using Evdavik.Sim;
 using Evdavik.Properties;
 

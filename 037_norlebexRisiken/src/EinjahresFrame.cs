@@ -4,7 +4,7 @@ using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.CustomFormulas;
+// (namespace declared nowhere) using Evdavik.Aggr.CustomFormulas;
 using Evdavik.Documents;
 using Evdavik.Framework.Simulation;
 using Evdavik.Fluctuation;
@@ -15,7 +15,7 @@ using norlebex.Jitter;
 
 namespace norlebex.Risiken
 {
-    [Frame("SingleYear", "Einjahressimulation")]
+    [Evdavik.Infrastructure.Attributes.Frame("SingleYear", "Einjahressimulation")]
     public class EinjahresFrame : AggregationFrame
     {
         public bool nonormalization;

@@ -1,7 +1,7 @@
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.BasicApp;
-using norlebex.Risiken.Properties;
+// (namespace declared nowhere) using norlebex.Risiken.Properties;
 
 namespace norlebex.Risiken
 {

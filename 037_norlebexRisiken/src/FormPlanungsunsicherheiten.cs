@@ -1,4 +1,4 @@
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseCtrl;

@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-using norlebex.Risiken.Properties;
+// (namespace declared nowhere) using norlebex.Risiken.Properties;
 using System.Drawing;
 using Evdavik.Aggr;
 using teldarel.data;

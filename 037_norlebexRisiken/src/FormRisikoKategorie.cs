@@ -10,7 +10,7 @@ using System.Linq;
 using System.Windows.Forms;
 
 using teldarel.data;
-using teldarel.odm;
+// (namespace declared nowhere) using teldarel.odm;
 
 namespace norlebex.Risiken
 {

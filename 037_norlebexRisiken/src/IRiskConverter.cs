@@ -7,6 +7,6 @@ namespace norlebex.Risiken
         /// <summary>
         /// One input risk can yield several simulation risks, hence the array.
         /// </summary>
-        Risiko[] Convert(teldarel.data.Risiko risiko);
+        SimRisiko[] Convert(teldarel.data.Risiko risiko);
     }
 }

@@ -10,11 +10,11 @@ using Evdavik.Sim;
 using Evdavik.Framework.Simulation;
 using Evdavik.Services;
 using Evdavik.DropZone;
-using Evdavik.Logging;
+// (namespace declared nowhere) using Evdavik.Logging;
 using teldarel.MJPlanung;
-using Evdavik.Summary;
-using Evdavik.Excel;
-using Evdavik.Documents.Persistence;
+// (namespace declared nowhere) using Evdavik.Summary;
+// (namespace declared nowhere) using Evdavik.Excel;
+// (namespace declared nowhere) using Evdavik.Documents.Persistence;
 using teldarel;
 using teldarel.data;
 using Evdavik.Properties;
@@ -24,7 +24,7 @@ namespace norlebex.Risiken
     /// <summary>
     /// Frame für einjährige Simulation (inkrementelle Simulation).
     /// </summary>
-    [Evdavik.Aggr.Frame("Incremental", "InkrementelleSimulation")]
+    [Evdavik.Infrastructure.Attributes.Frame("Incremental", "InkrementelleSimulation")]
     public class IncrementalFrame : EinjahresFrame
     {
         /// <summary>
@@ -62,7 +62,7 @@ namespace norlebex.Risiken
 
 
             //RisikoSimulatorComponent
-            result.AddComponent(new RisikoSimulatorComponent(dominant: true, new RiskConverterMitWirkung(Central.Instance)) { name = "RisikoSimulator" });
+            result.AddComponent(new RisikoSimulatorComponent(true, new RiskConverterMitWirkung(Central.Instance)) { name = "RisikoSimulator" });
 
             //PlanschwankungsComponent
             result.AddComponent(new PlanschwankungenComponent(true)

@@ -1,11 +1,12 @@
-using NORLEBEX.AnwenderMenu.MikroSimulation;
-using teldarel.data.Risiken;
-using teldarel.data.Risiken.AbstractDefinition;
+// (namespace declared nowhere) using NORLEBEX.AnwenderMenu.MikroSimulation;
+// (namespace declared nowhere) using teldarel.data.Risiken;
+// (namespace declared nowhere) using teldarel.data.Risiken.AbstractDefinition;
 using Evdavik.Aggr;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
 using Evdavik.DropZone;
-using Evdavik.Erfolgsrisiko;
+using SimOptions = Evdavik.Aggr.SimOptions;
+// (namespace declared nowhere) using Evdavik.Erfolgsrisiko;
 using Evdavik.Sim;
 using System;
 using System.Collections.Generic;
@@ -53,7 +54,7 @@ namespace norlebex.Risiken
             }
 
             long samples = 0L;
-            foreach (Risiko risk in rw.Risiken)
+            foreach (SimRisiko risk in rw.Risiken)
             {
                 long rec = risk.RecommendedSample(out double pos, out int loop);
                 // Strictly greater keeps the first risk on ties, and possibility and loops always
@@ -152,7 +153,7 @@ namespace norlebex.Risiken
         /// Soll mehrere Risiken so simulieren, dass deren Kovarianzen berücksichtigt werden.
         /// </summary>
         public static Evdavik.Sim.Result MultiRiskSimulation(Evdavik.Sim.ResultName name
-            , Risiko[] risiken
+            , SimRisiko[] risiken
             , int loops
             , double[] quantile
             )
@@ -188,7 +189,7 @@ namespace norlebex.Risiken
             destiny.CreateDispensation(rak, pp, rak.Thread, 1);
 
             // Generierungsfälle initialisieren
-            destiny.Start(loops);
+            destiny.Start(loops, 1);
 
             // die Periode auf Risiko Null
             rak.SetPeriod(0);

@@ -5,7 +5,7 @@ using System.Linq;
 using System.Runtime.ExceptionServices;
 using System.Windows.Forms;
 
-using Jitter;
+// (namespace declared nowhere) using Jitter;
 
 using teldarel.data;
 
@@ -14,9 +14,9 @@ using Evdavik.Aggr;
 using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Money;
+// (namespace declared nowhere) using Evdavik.Money;
 using Evdavik.Services;
-using Evdavik.Summary;
+// (namespace declared nowhere) using Evdavik.Summary;
 
 using norlebex.Risiken.Schwankungen;
 

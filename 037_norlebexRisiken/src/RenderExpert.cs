@@ -1,14 +1,16 @@
 using System.Collections.Generic;
+using System.Linq;
+using Evdavik.Elements.Table;
 using Evdavik;
 using Evdavik.Documents;
-using Evdavik.Element;
+// (namespace declared nowhere) using Evdavik.Element;
 using Evdavik.GlobalRes;
 using Evdavik.Aggr;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Interfaces.Global;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Interfaces.Global;
 using Evdavik.Render;
 using Evdavik.Sim;
-using Evdavik.Infrastructure.Aggr;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Aggr;
 using Evdavik.Services;
 using teldarel.data;
 
@@ -64,6 +66,55 @@ namespace norlebex.Risiken
     	{
     		(link as Risikokategorie).OnActivate();
     	}
+
+        /// <summary>
+        /// One block per risk: the measures it has (marked when they come from the catalogue),
+        /// then the catalogue's measures it does not have yet, as recommendation. The risk and
+        /// category cells open their pages.
+        /// </summary>
+        public override void RenderTable(RenderLayoutArgs r)
+        {
+            table = new TableDef();
+            var t = Evdavik.Central.Instance.Translator();
+            TableRow row = table.AddRow(new TableRow());
+            row.CopyProperties(TableStyles.Title);
+            row.AddCell(t["Expert.Report"]).colspan = 5;
+            row = table.AddRow();
+            row.CopyProperties(TableStyles.Header);
+            foreach (var h in new[] { "Nr.", "Risiko", "Kategorie", "Maßnahme", "Katalog" }) row.AddCell(h);
+            foreach (var l in m_data ?? new RisikoLegende[0])
+            {
+                row = table.AddRow();
+                row.AddCell(l.nr.ToString());
+                var risk = row.AddCell(l.risk.bezeichnung());
+                risk.link = l.risk;
+                risk.Clicked += OnRiskClicked;
+                var kat = row.AddCell(l.kategorie?.bezeichnung ?? l.risk.cat);
+                kat.link = l.kategorie;
+                if (l.kategorie != null) kat.Clicked += OnRiskKategoryClicked;
+                var massnahmen = l.risk.praeventiv.Cast<Massnahme>().Concat(l.risk.reaktiv).ToList();
+                bool first = true;
+                foreach (var m in massnahmen)
+                {
+                    if (!first) { row = table.AddRow(); row.AddCell(); row.AddCell(); row.AddCell(); }
+                    row.AddCell(m.bezeichnung);
+                    row.AddCell(IsKatalogMassnahme(l.risk, m) ? "x" : "");
+                    first = false;
+                }
+                var kr = Evdavik.Central.Instance.Catalog().RisikoKategorien().FromKatalog(l.risk);
+                foreach (var km in (kr?.massnahmen ?? new KatalogMassnahme[0]).Where(km => !massnahmen.Any(m => m.bezeichnung_x == km.bezeichnung_x)))
+                {
+                    if (!first) { row = table.AddRow(); row.AddCell(); row.AddCell(); row.AddCell(); }
+                    row.AddCell(km.bezeichnung_x).italic = true;
+                    row.AddCell(t["Expert.Empfohlen"]);
+                    first = false;
+                }
+                if (first) { row.AddCell(); row.AddCell(); }
+            }
+            TableStyles.DefaultTableFrame(table);
+            table.Render(r.g);
+            table.usefullwidth(r.g, System.Convert.ToInt32(System.Math.Round(r.pagewidth)));
+        }
 
         void IRenderDocument.SetDocument(IDocument doc)
         {

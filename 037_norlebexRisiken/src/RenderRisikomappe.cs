@@ -3,20 +3,20 @@ using Microsoft.VisualBasic.CompilerServices;
 using teldarel.common;
 using teldarel.data;
 using Evdavik;
-using Evdavik.Actions;
+// (namespace declared nowhere) using Evdavik.Actions;
 using Evdavik.Aggr;
 using Evdavik.Destiny;
 using Evdavik.Documents;
 using Evdavik.Elements.Table;
-using Evdavik.Invariant;
+// (namespace declared nowhere) using Evdavik.Invariant;
 using Evdavik.Render;
-using Evdavik.Reporting;
+// (namespace declared nowhere) using Evdavik.Reporting;
 using Evdavik.Services;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
-using static Evdavik.Logging.CoreLoggingComponents;
+// (namespace declared nowhere) using static Evdavik.Logging.CoreLoggingComponents;
 
 namespace norlebex.Risiken
 {
@@ -390,7 +390,7 @@ namespace norlebex.Risiken
         private void RenderSortedSchaeden()
         {
             ILocalizeString s = _CentralServices.Translator(Central.Instance);
-            int n = _data.schaeden.Length;  //Anzahl der Szenarien
+            int n = _data.schaeden.Count;  //Anzahl der Szenarien
 
             //Labels erzeugen
             if (Labels == null)

@@ -7,6 +7,8 @@ using Evdavik.Aggr;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
 using Evdavik.DropZone;
+using SimOptions = Evdavik.Aggr.SimOptions;
+using Likeliness = Evdavik.Sim.Likeliness;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Sim;

@@ -6,6 +6,7 @@ using System.Linq;
 using Evdavik.Aggr;
 using Evdavik.BasicApp;
 using Evdavik.Commands;
+using UserSettings = Evdavik.Commands.UserSettings;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Render;
 

@@ -2,7 +2,7 @@ namespace norlebex.Risiken
 {
 	using Evdavik;
 	using Evdavik.Algebra;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Destiny;
 	using Evdavik.Documents;
 	using Evdavik.Elements.Chart;
@@ -12,8 +12,8 @@ namespace norlebex.Risiken
 	using Evdavik.Nodes;
 	using Evdavik.Render;
 	using Evdavik.Services;
-	using Evdavik.Summary.Data;
-	using Evdavik.TreeNodes;
+	// (namespace declared nowhere) using Evdavik.Summary.Data;
+	// (namespace declared nowhere) using Evdavik.TreeNodes;
 	using System.Linq;
 	/// <summary>
 	/// Landscape report with one column per risk category: a division header row, a category header

@@ -2,7 +2,7 @@ using System.CodeDom.Compiler;
 
 using Evdavik.Destiny;
 using teldarel.func;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using Evdavik;
 using Evdavik.Properties;
 using Int = Evdavik.Int<Evdavik.Destiny.Dispenser>;
@@ -76,7 +76,7 @@ namespace norlebex.Risiken
     /// Definition für ein Risiko, ist entweder ein Einzelereignis oder ein Teilportfolio.
     /// Letzteres kann wiederum in Explizit oder Dedektiv unterscheiden werden.
     /// </summary>
-    public abstract class Risiko
+    public abstract class SimRisiko
     {
         /// <summary>
         /// Berechnet für Einzelschäden die Wirkung.
@@ -118,7 +118,7 @@ namespace norlebex.Risiken
         /// <summary>
         /// Standardkonstruktor für ein Risiko
         /// </summary>
-        protected Risiko()
+        protected SimRisiko()
 		{
 		}
 
@@ -181,7 +181,7 @@ namespace norlebex.Risiken
     /// Allgemeiner Basiscontainer für ein Risiko.
     /// Speichert die relevanten Informationen für die Berechnung des Risikos als Schadenssumme in Summa.
     /// </summary>
-    public class RisikoEinzelnOhneVersicherung : Risiko
+    public class RisikoEinzelnOhneVersicherung : SimRisiko
 	{
         /// <summary>
         /// ODM selbst

@@ -2,10 +2,10 @@ using teldarel.data;
 using teldarel.func;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.Log;
+// (namespace declared nowhere) using Evdavik.Aggr.Log;
 using Evdavik.Matrix;
 using Evdavik.Sim;
-using teldarel.data.Managed;
+// (namespace declared nowhere) using teldarel.data.Managed;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -130,11 +130,11 @@ namespace norlebex.Risiken
 
         public class RisikoMitVersicherung
         {
-            private readonly System.Collections.Generic.Dictionary<Risiko, InsuranceApplicator> risks;
+            private readonly System.Collections.Generic.Dictionary<SimRisiko, InsuranceApplicator> risks;
             public SimVersicherungen Versicherungen { get; internal set; }
 
-            public RisikoMitVersicherung() { risks = new Dictionary<Risiko, InsuranceApplicator>(); }
-            public void Add(IEnumerable<Risiko> risiken, IEnumerable<teldarel.func.Versicherung> versicherungen)
+            public RisikoMitVersicherung() { risks = new Dictionary<SimRisiko, InsuranceApplicator>(); }
+            public void Add(IEnumerable<SimRisiko> risiken, IEnumerable<teldarel.func.Versicherung> versicherungen)
             {
                 var apply = InsuranceApplicator.Create(versicherungen.ToArray());
                 foreach (var risk in risiken)
@@ -144,7 +144,7 @@ namespace norlebex.Risiken
                     risks.Add(risk, apply);
                 }
             }
-            public InsuranceApplicator Applicator(Risiko risk)
+            public InsuranceApplicator Applicator(SimRisiko risk)
             {
                 // Throws KeyNotFoundException for a risk that was never added.
                 return risks[risk];

@@ -2,15 +2,15 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Evdavik.Aggr;
-using Evdavik.Element;
+// (namespace declared nowhere) using Evdavik.Element;
 using Evdavik.Elements.Table;
 using Evdavik.Render;
 using teldarel.data;
-using Evdavik.Renderings;
+// (namespace declared nowhere) using Evdavik.Renderings;
 using Evdavik.GlobalRes;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Interfaces.Global;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Interfaces.Global;
 using Evdavik.BaseCtrl;
 using Evdavik.Sim;
 using Evdavik.Services;
@@ -27,7 +27,7 @@ namespace norlebex.Risiken
 	{
 		public override Control control()
 		{
-			((EvdavikDataForm)this.Form).BackColor = Color.White;
+			this.Form.BackColor = Color.White;
 			return this.Form;
 		}
 

@@ -194,7 +194,7 @@ namespace norlebex.Risiken
 		#endregion
 	}
 
-	[Evdavik.BaseCtrl.Help("A8.html")]
+	[Evdavik.Infrastructure.Attributes.Help("A8.html")]
 	[Evdavik.Infrastructure.Attributes.Node("RUeberwachung", "Risikoüberwachung")]
 	public class RisikoUeberwachungNode : Evdavik.Nodes.FormNode, IRisikoChild
 	{
@@ -283,7 +283,7 @@ namespace norlebex.Risiken
 	}
 
 
-    [Evdavik.BaseCtrl.Help("A8.html")]
+    [Evdavik.Infrastructure.Attributes.Help("A8.html")]
 	[Evdavik.Infrastructure.Attributes.Node("Risikomassnahme", "Risikomassnahme")]
 	public class RisikoMassnahmeNode : Evdavik.Nodes.FormNode, IRisikoChild
 	{

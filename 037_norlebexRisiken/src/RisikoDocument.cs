@@ -6,9 +6,10 @@ using Evdavik.Documents;
 using Evdavik.Aggr;
 using Evdavik.Services;
 using teldarel.data;
-using teldarel.data.Helper;
+// (namespace declared nowhere) using teldarel.data.Helper;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
+using Schaden = Evdavik.Distribution.Schaden; // the loss distribution, not teldarel.data.Schaden
 
 namespace norlebex.Risiken
 {
@@ -34,7 +35,7 @@ namespace norlebex.Risiken
             Versicherungen = Document.Versicherungen();
         }
 
-        public IEnumerable<Risiko> Fremdwaehrung()
+        public IEnumerable<SimRisiko> Fremdwaehrung()
         {
             teldarel.data.PlanParameter pp = this.PlanParameter;
             RisikoWirkung w = null;
@@ -45,7 +46,7 @@ namespace norlebex.Risiken
             {
                 w = new RisikoWirkung(teldarel.data.PlanParameter.Fremdwaehrungsposition, 1.0, ImpactType.add);
             }
-            List<Risiko> ret = new List<Risiko>();
+            List<SimRisiko> ret = new List<SimRisiko>();
             ret.AddRange(AddFremdwaehrung("Fremdwährung 1", "_FW1_", pp.Saldo1, w));
             ret.AddRange(AddFremdwaehrung("Fremdwährung 2", "_FW2_", pp.Saldo2, w));
             return ret;
@@ -55,7 +56,7 @@ namespace norlebex.Risiken
         /// Turns one foreign-currency balance into a risk with a normal loss around zero whose
         /// sigma is the balance's standard deviation.
         /// </summary>
-        protected Risiko[] AddFremdwaehrung(string name, string id, WertMitStdAbw Saldo, RisikoWirkung w)
+        protected SimRisiko[] AddFremdwaehrung(string name, string id, WertMitStdAbw Saldo, RisikoWirkung w)
         {
             double f = Saldo.wert;
             // Wenn Betrag und Standardabweichung ungleich 0, dann machen
@@ -77,14 +78,14 @@ namespace norlebex.Risiken
                     s = s2;
                 }
                 // Erzeuge Fremdwährungsschaden
-                var ret = new Risiko[1]
+                var ret = new SimRisiko[1]
                 {
                     new RisikoFremdwährung(name, id, s, Saldo.ARParam, f)
                 };
                 return ret;
             }
             else
-                return new Risiko[] { };
+                return new SimRisiko[] { };
         }
 
         /// <summary>

@@ -6,15 +6,15 @@ using Evdavik.Aggr;
 using Evdavik.BaseCtrl;
 using Evdavik.Distribution;
 using Evdavik.Documents;
-using Evdavik.Elements.List;
-using Evdavik.EmbeddedProps;
+// (namespace declared nowhere) using Evdavik.Elements.List;
+// (namespace declared nowhere) using Evdavik.EmbeddedProps;
 using Evdavik.Formatting;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Render;
 using Evdavik.Services;
-using Evdavik.Central.BasicApp;
-using Evdavik.Central;
+// (namespace declared nowhere) using Evdavik.Central.BasicApp;
+using static Evdavik.Central;
 
 namespace norlebex.Risiken
 {

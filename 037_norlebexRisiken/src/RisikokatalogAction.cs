@@ -1,5 +1,5 @@
 using norlebex.uprofil;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using System;
 using Evdavik.Properties;
 using Evdavik.Destiny;

@@ -6,7 +6,9 @@ using System.Drawing;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Telerik.UI;
+using Evdavik.Commands; // UserSettings
+using UserSettings = Evdavik.Commands.UserSettings;
+// using Evdavik.Telerik.UI;
 
 namespace norlebex.Risiken
 {

@@ -1,10 +1,10 @@
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.Options;
+// (namespace declared nowhere) using Evdavik.Aggr.Options;
 using Evdavik.BasicApp;
 using Evdavik.Documents;
-using Evdavik.Framework.Scheme.Options;
+// (namespace declared nowhere) using Evdavik.Framework.Scheme.Options;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
 

@@ -1,7 +1,7 @@
 using System.Linq;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.Log;
+// (namespace declared nowhere) using Evdavik.Aggr.Log;
 using Evdavik.DropZone;
 using Evdavik.Sim;
 using Evdavik.Sim.Conditions;
@@ -53,7 +53,7 @@ namespace norlebex.Risiken
                     if (qm.List.FirstOrDefault(x => x.Name == result.Name) != null)
                     {
                         IValueSource<double> vs = oco.GetResult(result.Name);
-                        ResultRequest rr = new ResultRequest(result.Name, ini) { Source = vs, Field = { Results = Evdavik.DropZone.ResultType.simulated, ReverseNiveau = false } };
+                        ResultRequest rr = new ResultRequest(result.Name, ini.Period, ini.Alternative) { Source = vs, Field = { Results = Evdavik.DropZone.ResultType.simulated, ReverseNiveau = false } };
 
                         ini.ResultInitializer.AddResult(rr);
                     }

@@ -1,7 +1,7 @@
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Interfaces.Global;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Interfaces.Global;
 using teldarel.data;
-using Evdavik.Element;
+// (namespace declared nowhere) using Evdavik.Element;
 using Evdavik.Aggr;
 using Evdavik.GlobalRes;
 

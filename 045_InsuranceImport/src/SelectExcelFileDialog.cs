@@ -3,6 +3,7 @@ using System.IO;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Services;
+using Evdavik.ExcImport;
 
 namespace InsuranceImport
 {

@@ -1,3 +1,5 @@
+using Evdavik.ExcImport;
+
 namespace InsuranceImport
 {
     /// <summary>
@@ -10,6 +12,7 @@ namespace InsuranceImport
         public ImportMode ImportMode { get; set; }
     }
 
+#if OWN_IMPORTMODE // one ImportMode with 018: Evdavik.ExcImport.ImportMode (018_EvdavikExcImport/src/ImportMode.cs)
     /// <summary>
     /// Overwrite clears existing policies before adding.
     /// </summary>
@@ -18,4 +21,5 @@ namespace InsuranceImport
         Append,
         Overwrite
     }
+#endif
 }

@@ -1,6 +1,7 @@
 using teldarel.data;
 using Evdavik.Documents;
 using Evdavik.Services;
+using Evdavik.ExcImport;
 using System;
 using System.Linq;
 

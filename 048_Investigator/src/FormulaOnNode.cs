@@ -13,7 +13,7 @@ namespace Investigator
     {
         readonly Evdavik.FlowLayoutDoc.FlowLayoutDocument doc;
 
-        internal FormulaOnNode(string id, Microsoft.Msagl.Splines.ICurve curve, Evdavik.FlowLayoutDoc.FlowLayoutDocument doc)
+        internal FormulaOnNode(string id, Microsoft.Msagl.Core.Geometry.Curves.ICurve curve, Evdavik.FlowLayoutDoc.FlowLayoutDocument doc)
             : base(id, curve)
         {
             this.doc = doc;
@@ -31,7 +31,7 @@ namespace Investigator
             var labelHeightPlusTwiceYMargin = rect.Height + 2;
 
 
-            Microsoft.Msagl.Splines.ICurve boundary = Microsoft.Msagl.Splines.CurveFactory.CreateBox((float)labelWidthPlusTwiceXMargin, (float)labelHeightPlusTwiceYMargin, 2, 2, new Microsoft.Msagl.Point());
+            Microsoft.Msagl.Core.Geometry.Curves.ICurve boundary = Microsoft.Msagl.Core.Geometry.Curves.CurveFactory.CreateRectangleWithRoundedCorners((float)labelWidthPlusTwiceXMargin, (float)labelHeightPlusTwiceYMargin, 2, 2, new Microsoft.Msagl.Core.Geometry.Point());
 
             var geometryNode = new FormulaOnNode(node.Id, boundary, doc);
 
@@ -103,12 +103,12 @@ namespace Investigator
 
         }
 
-        internal static System.Drawing.Drawing2D.GraphicsPath FillTheGraphicsPath(Microsoft.Msagl.Splines.ICurve iCurve)
+        internal static System.Drawing.Drawing2D.GraphicsPath FillTheGraphicsPath(Microsoft.Msagl.Core.Geometry.Curves.ICurve iCurve)
         {
-            Microsoft.Msagl.Splines.Curve curve = iCurve as Microsoft.Msagl.Splines.Curve;
+            Microsoft.Msagl.Core.Geometry.Curves.Curve curve = iCurve as Microsoft.Msagl.Core.Geometry.Curves.Curve ?? (iCurve as Microsoft.Msagl.Core.Geometry.Curves.RoundedRect)?.Curve;
 
             System.Drawing.Drawing2D.GraphicsPath p = new System.Drawing.Drawing2D.GraphicsPath();
-            foreach (Microsoft.Msagl.Splines.ICurve seg in curve.Segments)
+            foreach (Microsoft.Msagl.Core.Geometry.Curves.ICurve seg in curve.Segments)
             {
                 AddSegmentToPath(seg, ref p);
             }
@@ -122,17 +122,17 @@ namespace Investigator
         /// <summary>
         /// Line, cubic Bezier and ellipse segments are handled. Other segment types add nothing.
         /// </summary>
-        internal static void AddSegmentToPath(Microsoft.Msagl.Splines.ICurve seg, ref System.Drawing.Drawing2D.GraphicsPath p)
+        internal static void AddSegmentToPath(Microsoft.Msagl.Core.Geometry.Curves.ICurve seg, ref System.Drawing.Drawing2D.GraphicsPath p)
         {
 
-            Microsoft.Msagl.Splines.LineSegment line = seg as Microsoft.Msagl.Splines.LineSegment;
+            Microsoft.Msagl.Core.Geometry.Curves.LineSegment line = seg as Microsoft.Msagl.Core.Geometry.Curves.LineSegment;
             if (line != null)
             {
                 p.AddLine(PointF(line.Start), PointF(line.End));
             }
             else
             {
-                Microsoft.Msagl.Splines.CubicBezierSegment bs = seg as Microsoft.Msagl.Splines.CubicBezierSegment;
+                Microsoft.Msagl.Core.Geometry.Curves.CubicBezierSegment bs = seg as Microsoft.Msagl.Core.Geometry.Curves.CubicBezierSegment;
                 if (bs != null)
                 {
 
@@ -144,7 +144,7 @@ namespace Investigator
                 }
                 else
                 {
-                    Microsoft.Msagl.Splines.Ellipse ellipse = seg as Microsoft.Msagl.Splines.Ellipse;
+                    Microsoft.Msagl.Core.Geometry.Curves.Ellipse ellipse = seg as Microsoft.Msagl.Core.Geometry.Curves.Ellipse;
                     if (ellipse != null)
                     {
                         // ParStart and ParEnd are in radians, while AddArc takes a start angle and
@@ -163,7 +163,7 @@ namespace Investigator
 
         }
 
-        internal static PointF PointF(Microsoft.Msagl.Point p) { return new PointF((float)p.X, (float)p.Y); }
+        internal static PointF PointF(Microsoft.Msagl.Core.Geometry.Point p) { return new PointF((float)p.X, (float)p.Y); }
 
 
 

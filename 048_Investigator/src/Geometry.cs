@@ -1,7 +1,7 @@
 using Microsoft.Msagl;
 using Microsoft.Msagl.Drawing;
 using Microsoft.Msagl.GraphViewerGdi;
-using Microsoft.Msagl.Splines;
+using Microsoft.Msagl.Core.Geometry.Curves;
 using System;
 using System.Drawing;
 
@@ -65,7 +65,7 @@ namespace Investigator
 
         // creates node geometry based on the drawing node geometry, assigns it to the geometry graph and to the drawing node
 
-        public static Microsoft.Msagl.Node CreateNodeGeometry(GeometryGraph graph, Microsoft.Msagl.Drawing.Node node, Microsoft.Msagl.Point center)
+        public static Microsoft.Msagl.Node CreateNodeGeometry(GeometryGraph graph, Microsoft.Msagl.Drawing.Node node, Microsoft.Msagl.Core.Geometry.Point center)
         {
             double width, height;
             StringMeasure.MeasureWithFont(node.Label.Text, new Font(node.Label.FontName, (float)node.Label.FontSize), out width, out height);
@@ -87,7 +87,7 @@ namespace Investigator
 
             node.Attr.GeometryNode = Microsoft.Msagl.Drawing.CreateLayoutGraph.CreateGeometryNode(graph, node, Connection.Connected);
             // The boundary is built around the origin and then moved to center.
-            node.Attr.GeometryNode.BoundaryCurve = Microsoft.Msagl.Drawing.NodeBoundaryCurves.GetNodeBoundaryCurve(node, width, height).Translate(center);
+            node.Attr.GeometryNode.BoundaryCurve = Microsoft.Msagl.Drawing.NodeBoundaryCurves.GetNodeBoundaryCurve(node, width, height).Transform(new PlaneTransformation(1, 0, center.X, 0, 1, center.Y));
             node.Attr.GeometryNode.Center = center;
             return node.Attr.GeometryNode;
         }

@@ -22,8 +22,8 @@ namespace Investigator
         }
 
         public string Group { get; set; }
-        public Requirement(string name, Type dataType, ExpectedSource source)
-            : base(name, dataType)
+        public Requirement(string name, Type dataType = null, ExpectedSource source = ExpectedSource.Unknown)
+            : base(name, dataType ?? typeof(double))
         {
             this.name = name;
             this.source = source;

@@ -99,7 +99,7 @@ namespace Investigator
             foreach (var node in graph.NodeMap.Values)
             {
                 if (!m_gg.NodeMap.TryGetValue(node.Id, out Microsoft.Msagl.Node geometryNode))
-                    geometryNode = Geometry.CreateNodeGeometry(m_gg, node, new Microsoft.Msagl.Point());
+                    geometryNode = Geometry.CreateNodeGeometry(m_gg, node, new Microsoft.Msagl.Core.Geometry.Point());
 
                 if (geometryNode.BoundaryCurve == null)
                 {

@@ -516,7 +516,7 @@ namespace Investigator
                     {
                         // The symbol is given as a UTF-16 code: 8721 is U+2211 (∑) for sum and
                         // 8719 is U+220F (∏) for prod.
-                        return new MajusculeElement(ParseEnum(e.GetAttribute("mode"), MajusculeMode.Center)
+                        return new MajusculeElement(ParseEnum(e.GetAttribute("mode"), MajusculeMode.simple)
                                 , (short)(e.Name.ToLower() == "sum" ? 8721 : 8719))
                         {
                             IndexFrom = CreateLine(e["indexfrom"], cf),
@@ -534,7 +534,7 @@ namespace Investigator
                     {
                         // The border, stripe and line style attributes are merged into one flags
                         // value; only border has a non-empty default (All).
-                        return new BoxElement(CreateLine(e, cf), ParseEnum(e.GetAttribute("border"), BoxSide.All) | ParseEnum(e.GetAttribute("stripe"), BoxSide.None) | ParseEnum(e.GetAttribute("linestyle"), BoxSide.None));
+                        return new BoxElement(CreateLine(e, cf), ParseEnum(e.GetAttribute("border"), BoxSide.all) | ParseEnum(e.GetAttribute("stripe"), BoxSide.none) | ParseEnum(e.GetAttribute("linestyle"), BoxSide.none));
                     }
                 #endregion
 
@@ -559,8 +559,8 @@ namespace Investigator
 
                 case "bracket":
                     {
-                        BracketMode bracketmode = ParseEnum(e.GetAttribute("mode"), BracketMode.Round);
-                        BracketSide side = ParseEnum(e.GetAttribute("side"), BracketSide.Left | BracketSide.Right);
+                        BracketMode bracketmode = ParseEnum(e.GetAttribute("mode"), BracketMode.round);
+                        BracketSide side = ParseEnum(e.GetAttribute("side"), BracketSide.left | BracketSide.right);
                         return new BracketElement(bracketmode, side, CreateLine(e, cf));
                     }
 
@@ -581,7 +581,7 @@ namespace Investigator
 
                         return new MatrixElement()
                         {
-                            Sizemode = ParseEnum(e.GetAttribute("sizemode"), SizeMode.FitToParent),
+                            Sizemode = ParseEnum(e.GetAttribute("sizemode"), SizeMode.compact),
                             Alignment = ParseEnum(e.GetAttribute("alignment"), ContentAlignment.MiddleCenter),
                             Cells = rows.ToArray()
                         };

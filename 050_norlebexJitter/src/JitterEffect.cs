@@ -38,7 +38,7 @@ namespace norlebex.Jitter
 
 				foreach (var faktor in m_faktoren)
 				{
-					Int<Dispenser> fa = ini.destiny.RegisterA(faktor.Def.CreateAllocator(), Evdavik.Destiny.Destiny.DrawingType.Permutation, AllocationType.Default, faktor.Name);
+					Int<Dispenser> fa = ini.destiny.RegisterA(faktor.Def.CreateAllocator(), Evdavik.Destiny.Destiny.DrawingType.Permutation, AllocationType.Default, faktor.Name + "_X");
 					// Factor names must match the names passed to KorrelationInitializer2 in the
 					// constructor.
 					m_ki?.CreateKorrelation(faktor.Name, ini.destiny, fa);

@@ -86,17 +86,17 @@ namespace teldarel.KRahmen
 			get
 			{
 				return new Kreditrahmen() {
-                    mobileSA = this.mobileSA.DoubleValue.GetValueOrDefault(),
-					immobileSA = this.immobileSA.DoubleValue.GetValueOrDefault(),
-					andereAnlagen = this.andereAnlagen.DoubleValue.GetValueOrDefault(),
-					geleisteteAnzahlungenSA = this.geleisteteAnzahlungenSA.DoubleValue.GetValueOrDefault(),
-					forderungen = this.Forderungen.DoubleValue.GetValueOrDefault(),
-					vorratsvermoegen = this.vorratsvermoegen.DoubleValue.GetValueOrDefault(),
-					wertpapiereuv = this.WertpapiereUV.DoubleValue.GetValueOrDefault(),
-					liquidemittel = this.liquideMittel.DoubleValue.GetValueOrDefault(),
-					EBIT = this.EBIT.DoubleValue.GetValueOrDefault(),
-					FCF = this.FCF.DoubleValue.GetValueOrDefault(),
-					gewinn = this.Gewinn.DoubleValue.GetValueOrDefault()
+                    mobileSA = this.mobileSA.DoubleValue,
+					immobileSA = this.immobileSA.DoubleValue,
+					andereAnlagen = this.andereAnlagen.DoubleValue,
+					geleisteteAnzahlungenSA = this.geleisteteAnzahlungenSA.DoubleValue,
+					forderungen = this.Forderungen.DoubleValue,
+					vorratsvermoegen = this.vorratsvermoegen.DoubleValue,
+					wertpapiereuv = this.WertpapiereUV.DoubleValue,
+					liquidemittel = this.liquideMittel.DoubleValue,
+					EBIT = this.EBIT.DoubleValue,
+					FCF = this.FCF.DoubleValue,
+					gewinn = this.Gewinn.DoubleValue
 				};
 			}
 		}

@@ -8,6 +8,7 @@ using teldarel.data;
 using System.Xml.Schema;
 using Evdavik.Documents;
 using Evdavik.Services;
+using Evdavik.Aggr;
 
 namespace norlebex.KreditSpiegel
 {
@@ -255,7 +256,7 @@ namespace norlebex.KreditSpiegel
 
     protected void OnPhaseModified(KreditPhase ph) => OnModified();
 
-    protected void OnZinsModified(norlebex.Divers.ZinsDefinition zins) => OnModified();
+    protected void OnZinsModified(norlebex.Risikofaktor.ZinsDefinition zins) => OnModified();
 
     public IPhaseControl[] PhaseControls(BaseKredit k, IDocument doc)
     {
@@ -365,6 +366,7 @@ namespace norlebex.KreditSpiegel
 
     [XmlIgnore]
     public Mix Mixe { get => m_Mixe; set { if (value != m_Mixe) { m_Mixe = value; OnModified(); } } }
+    public bool IsInMix(Mix mix) => (Mixe & mix) != 0;
 
     /// <summary>
     /// Serializes the Mix flags as an integer attribute; setting it goes straight to the field and

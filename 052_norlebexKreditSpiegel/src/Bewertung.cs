@@ -70,8 +70,8 @@ namespace norlebex.KreditSpiegel
 
       double laufzeitAnpassung = b(ausfall);
 
-      double EKA = ((dnorm((1 / Math.Sqrt(1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(ausfall) +
-        Math.Sqrt(rEK / (1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(0.999))) - ausfall)
+      double EKA = ((dnorm((1 / Math.Sqrt(1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(ausfall, 0, 1) +
+        Math.Sqrt(rEK / (1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(0.999, 0, 1))) - ausfall)
                      * (1 + (mT - 2.5) * laufzeitAnpassung) / (1 - 1.5 * laufzeitAnpassung);
 
       if (IndikatorExpectedLoss)
@@ -130,7 +130,7 @@ namespace norlebex.KreditSpiegel
       {
         Result r = sim.Result[bw.kr.kredit.id + (bw.mitsanierung ? "_DispowertMit" : "_DispowertOhne")];
         if (r == null) return double.NaN;
-        return ((Summary)r).mw;
+        return ((Evdavik.DropZone.Summary)r).mw;
       }
 
       double t = 0;
@@ -223,7 +223,7 @@ namespace norlebex.KreditSpiegel
       return b.KreditwertSummeX(ausfall, sim, ki, o);
     }
 
-    protected double KreditwertSummeX(double[] ausfall, Findings sim, Bewertungskredite ki, options o, Mix mix = Mix.xNOT00)
+    protected double KreditwertSummeX(double[] ausfall, Findings sim, Bewertungskredite ki, options o, teldarel.data.Mix mix = teldarel.data.Mix.xNOT00)
     {
       double s = 0; // Summe
 

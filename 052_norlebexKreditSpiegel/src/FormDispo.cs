@@ -1,4 +1,5 @@
 using norlebex.Divers;
+using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Basics;

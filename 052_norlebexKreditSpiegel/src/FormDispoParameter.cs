@@ -7,12 +7,12 @@ using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Formatting;
 using Evdavik.BaseCtrl;
-using SKT = Evdavik.Translated;
-using Evdavik.FoundationCtrl;
-using Evdavik.NAFoundationCtrl;
+// (type declared nowhere, unused) using SKT = Evdavik.Translated;
+// (namespace declared nowhere) using Evdavik.FoundationCtrl;
+// (namespace declared nowhere) using Evdavik.NAFoundationCtrl;
 
 using norlebex.Divers;
-using KS;
+// (namespace declared nowhere; the keys are KS.*) using KS;
 namespace norlebex.KreditSpiegel
 {
 	#region implementation
@@ -55,7 +55,7 @@ namespace norlebex.KreditSpiegel
 		/// </summary>
 		public void OnCultureChanged()
 		{
-			ILocalizeString T = Services._CentralServices.Translator(Central.Instance);
+			ILocalizeString T = Evdavik.Services._CentralServices.Translator(Central.Instance);
 			AbsolutButton.Text = T["VC.AbsolutGleichverteilt"];
 			GewichtButton.Text = T["VC.ProportionalAushaftung"];
 			ZinsButton.Text = T["VC.NachZinssatz"];

@@ -522,7 +522,7 @@ namespace norlebex.KreditSpiegel
 				// in the same loops, so their MappingNames match.
 				int instrumentCount = m_MitInstrumenten ? m_kredit.Instrumente.Length : 0;
 
-				ILocalizeString S=Services._CentralServices.Translator(Central.Instance);
+				ILocalizeString S=Evdavik.Services._CentralServices.Translator(Central.Instance);
 				dt2=new System.Data.DataTable("bilanz");
 				dt2.Columns.Add(new DataColumn("Datum",typeof(System.String)));
 				dt2.Columns.Add(new DataColumn("Tilgung",typeof(System.Double)));
@@ -617,7 +617,7 @@ namespace norlebex.KreditSpiegel
 				DataGrid1.DataSource=dt.DefaultView;
 
 				DataGrid1.TableStyles.Clear(); 
-				ILocalizeString S=Services._CentralServices.Translator(Central.Instance);
+				ILocalizeString S=Evdavik.Services._CentralServices.Translator(Central.Instance);
 				DataGridTableStyle tableStyle=new DataGridTableStyle();
 				tableStyle.MappingName="kredit";
          
@@ -704,7 +704,7 @@ namespace norlebex.KreditSpiegel
 
 		public void OnCultureChanged()
 		{
-			ILocalizeString S=Services._CentralServices.Translator(Central.Instance);
+			ILocalizeString S=Evdavik.Services._CentralServices.Translator(Central.Instance);
 			Label1.Text=S["VC.Bezeichnung"];
 			Label2.Text=S["VC.Nominalbetrag"];
 			Label3.Text=S["VC.Waehrung"];
@@ -795,7 +795,7 @@ namespace norlebex.KreditSpiegel
 				// eine passende Meldung und die Ausgangssituation bleibt unverändert (dh. die Tilgung bleibt nach "Update Zahlungsreihe" erhalten)
 				else
 				{
-					System.Windows.Forms.MessageBox.Show(Services._CentralServices.Translator(Central.Instance)["VC.TilgungInTilgungsfreiemJahrNichtMöglich"],NavBase.Program.AppName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+					System.Windows.Forms.MessageBox.Show(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.TilgungInTilgungsfreiemJahrNichtMöglich"],NavBase.Program.AppName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 				}
 
 				// Refreshes values in the existing rows instead of rebuilding the tables, so the
@@ -841,11 +841,11 @@ namespace norlebex.KreditSpiegel
 				// 99999.9995 reports nothing.
 				if(_sum-m_kredit.nominal < -0.001)
 				{
-					l.Add(string.Format(Services._CentralServices.Translator(Central.Instance)["VC.FormatUngetilgteRestschuld"],m_kredit.nominal-_sum));
+					l.Add(string.Format(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.FormatUngetilgteRestschuld"],m_kredit.nominal-_sum));
 				}
 				if(_sum-m_kredit.nominal > 0.001)
 				{
-					l.Add(string.Format(Services._CentralServices.Translator(Central.Instance)["VC.FormatZuVielTilgung"],_sum-m_kredit.nominal));
+					l.Add(string.Format(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.FormatZuVielTilgung"],_sum-m_kredit.nominal));
 				}
 				
 				if(m_MitInstrumenten)
@@ -854,14 +854,14 @@ namespace norlebex.KreditSpiegel
 					{
 						if(DateTime.Compare(instr._Anfang, m_kredit.anfang)<0)
 						{
-							l.Add(string.Format(Services._CentralServices.Translator(Central.Instance)["VC.FromatInstrumentBeginntVorKredit"],instr.Bezeichnung));
+							l.Add(string.Format(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.FromatInstrumentBeginntVorKredit"],instr.Bezeichnung));
 						}
 						
 						// Assumes ZinsParam is set and has at least one balance interval;
 						// otherwise this throws.
 						if(DateTime.Compare(instr._Anfang, this.ZinsParam.Bilanzintervalle[0].anfang)<0)
 						{
-							l.Add(string.Format(Services._CentralServices.Translator(Central.Instance)["VC.FormatInstrumentBeginntVorSanierungsperiode"],instr.Bezeichnung));
+							l.Add(string.Format(Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.FormatInstrumentBeginntVorSanierungsperiode"],instr.Bezeichnung));
 						}
 						
 					}
@@ -939,7 +939,7 @@ namespace norlebex.KreditSpiegel
 					m_kredit.IsValid(l);
 
 					double _sum=m_kredit.GesamtTilgung(this.ZinsParam);
-					ILocalizeString S=Services._CentralServices.Translator(Central.Instance);
+					ILocalizeString S=Evdavik.Services._CentralServices.Translator(Central.Instance);
 					if(_sum-m_kredit.nominal < -0.001)
 					{
 						l.Add(string.Format(S["VC.FormatUngetilgteRestschuld"],m_kredit.nominal-_sum));
@@ -1014,7 +1014,7 @@ namespace norlebex.KreditSpiegel
 			}
 			catch(Exception ex)
 			{
-				Services._CentralServices.ErrorHandler(Central.Instance).ReportError(ex);
+				Evdavik.Services._CentralServices.ErrorHandler(Central.Instance).ReportError(ex);
 			}
 		}
 

@@ -2,10 +2,10 @@ using System;
 using System.Windows.Forms;
 using System.Data;
 using Evdavik;
-using Evdavik.Base;
+// (namespace declared nowhere) using Evdavik.Base;
 using Evdavik.BaseCtrl;
 using Evdavik.Formatting;
-using norlebex.Common;
+// (namespace declared nowhere) using norlebex.Common;
 using norlebex.Divers;
 using norlebex.uprofil;
 using teldarel.data;
@@ -56,7 +56,7 @@ namespace norlebex.KreditSpiegel
       if (m_doc != null)
       {
         currencyFormatter = new CurrencyFormatterWithoutUnit(m_doc.Currency());
-        f = numberstyle.en_numberstyle_currency.ToString();
+        f = numberstyle.currency.ToString();
       }
       dt3 = new DataTable("bilanz");
       dt3.Columns.Add(new DataColumn("Datum"));
@@ -118,7 +118,7 @@ namespace norlebex.KreditSpiegel
         return;
       DispoParameter prm =  m_doc.Get<DispoParameter>(KS.DispoParameter);
       DispoKennzahl dk = KSSetup.Dispokennzahlen().Find(prm.abskennzahl);
-      ((FormABS)m_Controls[0]).setlabel(dk.ScaleDescription, Central.Instance.GlobalTemplates().isttemplate.SourceTemplate.GetTemplate(dk.member).NumberStyleFormat());
+      ((FormABS)m_Controls[0]).setlabel(dk.ScaleDescription, Evdavik.Aggr.CultureAttributes.NumberStyleFormat(Central.Instance.GlobalTemplates().isttemplate.SourceTemplate.GetTemplate(dk.member)));
       dt3.Clear();
 
       try

@@ -5,13 +5,13 @@ using System.Diagnostics;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.BaseCtrl;
-using Evdavik.Base;
+// (namespace declared nowhere) using Evdavik.Base;
 using norlebex.Divers;
 using norlebex.uprofil;
 
 using Evdavik.Render;
 using Evdavik.Documents;
-using norlebex.Common;
+// (namespace declared nowhere) using norlebex.Common;
 using teldarel.data;
 using Evdavik.Services;
 

@@ -5,7 +5,7 @@ using Divers;
     using Evdavik;
 	using Evdavik.Basics;
 using Evdavik.Services;
-	using Risk;
+	// (namespace declared nowhere) using Risk;
 	using System;
 	using System.Drawing;
 	using System.Windows.Forms;
@@ -308,7 +308,7 @@ using Evdavik.Services;
 		}
 
     public void OnCultureChanged() {
-      ILocalizeString trans=Services._CentralServices.Translator(Central.Instance);
+      ILocalizeString trans=Evdavik.Services._CentralServices.Translator(Central.Instance);
 	  ErtraegeBox.Text = trans["VC.Ertraege"];
 	  InAreasFixing.Text = trans["VC.InArrearsFixing"];
 	  Label11.Text = trans["VC.Zahlungsintervall"];

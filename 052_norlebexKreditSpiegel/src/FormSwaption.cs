@@ -1,6 +1,6 @@
 using norlebex.Divers;
 using norlebex.KreditSpiegel.Properties;
-using apm.boctrl;
+// (namespace declared nowhere) using apm.boctrl;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -381,7 +381,7 @@ namespace norlebex.KreditSpiegel {
 		/// Texte auf Landessprache setzen
 		/// </summary>
 		public void OnCultureChanged() {
-			Evdavik.ILocalizeString texter = Services._CentralServices.Translator(Central.Instance);
+			Evdavik.ILocalizeString texter = Evdavik.Services._CentralServices.Translator(Central.Instance);
 			ErtraegeBox.Text				= texter["VC.Ertraege"];
 			InAreasFixing.Text				= texter["VC.InArrearsFixing"];
 			Label11.Text					= texter["VC.Zahlungsintervall"];

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Basics;
 using Evdavik.Formatting;
-using Evdavik.SimBody;
+// (namespace declared nowhere) using Evdavik.SimBody;
 
 namespace norlebex.KreditSpiegel {
 	/// <summary>
@@ -212,7 +212,7 @@ namespace norlebex.KreditSpiegel {
 		/// Alle Texte auf Landessprache setzen
 		/// </summary>
 		public void OnCultureChanged() {
-			Evdavik.ILocalizeString texter 	= Services._CentralServices.Translator(Central.Instance);
+			Evdavik.ILocalizeString texter 	= Evdavik.Services._CentralServices.Translator(Central.Instance);
 			Label7.Text						= texter["VC.Zahlungsweise"];
 			Label5.Text						= texter["VC.Tilgung"];
 			Duration.Text					= texter["VC.TilgungBis"];

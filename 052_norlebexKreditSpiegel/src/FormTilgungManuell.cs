@@ -80,7 +80,7 @@ namespace norlebex.KreditSpiegel
             this.FlexZins = new norlebex.Divers.FlexZinsControl();
             this.Duration = new norlebex.Divers.DurationControl();
             this.Panel1 = new Panel();
-            this.ErrorProvider1.BeginInit();
+            ((System.ComponentModel.ISupportInitialize)(this.ErrorProvider1)).BeginInit();
             base.SuspendLayout();
             this.ErrorProvider1.ContainerControl = this;
             this.ErrorProvider1.DataMember = "";
@@ -119,7 +119,7 @@ namespace norlebex.KreditSpiegel
             this.Controls.Add(this.Panel1);
             this.Name = "FormTilgungManuell";
             base.Size = new Size(0x2ed, 0x2d);
-            this.ErrorProvider1.EndInit();
+            ((System.ComponentModel.ISupportInitialize)(this.ErrorProvider1)).EndInit();
             base.ResumeLayout(false);
         }
 

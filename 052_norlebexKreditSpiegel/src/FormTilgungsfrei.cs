@@ -75,7 +75,7 @@ namespace norlebex.KreditSpiegel
             this.RadioPeriode = new RadioButton();
             this.Label1 = new Label();
             this.Panel1 = new Panel();
-            this.ErrorProvider1.BeginInit();
+            ((System.ComponentModel.ISupportInitialize)(this.ErrorProvider1)).BeginInit();
             base.SuspendLayout();
             this.ErrorProvider1.ContainerControl = this;
             this.ErrorProvider1.DataMember = "";
@@ -134,7 +134,7 @@ namespace norlebex.KreditSpiegel
             this.Controls.Add(this.Panel1);
             this.Name = "FormTilgungsfrei";
             base.Size = new Size(0x2e0, 0x2d);
-            this.ErrorProvider1.EndInit();
+            ((System.ComponentModel.ISupportInitialize)(this.ErrorProvider1)).EndInit();
             base.ResumeLayout(false);
         }
 

@@ -1,5 +1,5 @@
 using Evdavik;
-using Evdavik.Instruments;
+// (namespace declared nowhere) using Evdavik.Instruments;
 using System.Windows.Forms;
 
 namespace norlebex.KreditSpiegel

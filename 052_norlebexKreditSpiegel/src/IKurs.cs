@@ -1,8 +1,8 @@
 using System.Windows.Forms;
 using Evdavik;
-using Evdavik.Instruments;
+// (namespace declared nowhere) using Evdavik.Instruments;
 using norlebex.uprofil;
-using TD = Evdavik.HashTableOfDouble;
+// (type declared nowhere, unused) using TD = Evdavik.HashTableOfDouble;
 
 
 namespace norlebex.KreditSpiegel

@@ -12,6 +12,8 @@ namespace norlebex.KreditSpiegel
 
         KreditPhase Phase { get; set; }
 
+        DockStyle Dock { get; set; }
+
         void SetErrorProvider(ErrorProvider ep);
 
         void SetStart(System.DateTime start);

@@ -324,7 +324,7 @@ namespace norlebex.KreditSpiegel
       public static int TranslateColumnNameToIndex(string name)
       {
         int def = 0;
-        char[] cs = name.ToUpperInvariant().ToCharArray().Reverse().ToArray();
+        char[] cs = Enumerable.Reverse(name.ToUpperInvariant().ToCharArray()).ToArray();
         for (int i = 0; i < cs.Length; i++)
         {
           int q = cs[i] - 64;

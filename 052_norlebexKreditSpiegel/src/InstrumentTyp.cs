@@ -51,6 +51,11 @@ namespace norlebex.KreditSpiegel
 		/// <summary>
 		/// Sonderzahlung
 		/// </summary>
-		Sonderzahlung = 256
+		Sonderzahlung = 256,
+
+		/// <summary>
+		/// Garantie (the instruments offered for overdraft credits)
+		/// </summary>
+		Garantie = 512
 	}
 }

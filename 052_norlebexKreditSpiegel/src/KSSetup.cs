@@ -131,7 +131,7 @@ namespace norlebex.KreditSpiegel
 		public static BaseInstrument CreateInstrumentKreditzins(BaseKredit kredit)
 		{
 			// The new rate change starts preset to 0.01.
-			var result = new InstrumentKreditzins(){Zins = new norlebex.Divers.ZinsDefinition(0.01)};
+			var result = new InstrumentKreditzins(){Zins = new norlebex.Risikofaktor.ZinsDefinition(0.01)};
 			return result;
 		}
 

@@ -1,5 +1,6 @@
-using Evdavik.Aggr.BuendelManager;
+using static Evdavik.Aggr.BuendelManager;
 using teldarel.data;
+using Evdavik.Aggr;
 using System.Collections.Generic;
 
 namespace norlebex.KreditSpiegel

@@ -3,17 +3,17 @@ using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Basics;
 using Evdavik.Destiny;
-using Evdavik.FoundationCtrl;
+// (namespace declared nowhere) using Evdavik.FoundationCtrl;
 using Evdavik.Properties;
 
-using KS;
+// (namespace declared nowhere; the keys are KS.*) using KS;
 
 namespace norlebex.KreditSpiegel {
 	public class KreditMaxLimitComputation : IComputedMember<double> {
 		FastWrap<KreditrahmenParameter> dp;
 		/*##################################################################################################*/ 
 		public void SetDocument(IDocument doc) {
-			dp = KreditrahmenParameter.Wrap(doc);
+			dp = KS.KreditrahmenParameter.Wrap(doc);
 		}
 		/*##################################################################################################*/
 		double IComputedMember<double>.Compute() {
@@ -26,7 +26,7 @@ namespace norlebex.KreditSpiegel {
 		FastWrap<DispoParameter> dp;
 		/*##################################################################################################*/ 
 		public void SetDocument(IDocument doc) {
-			dp = DispoParameter.Wrap(doc);
+			dp = KS.DispoParameter.Wrap(doc);
 		}
 		/*##################################################################################################*/
 		double IComputedMember<double>.Compute() {

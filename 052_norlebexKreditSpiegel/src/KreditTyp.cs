@@ -43,6 +43,10 @@ namespace norlebex.KreditSpiegel
 		/// <summary>
 		/// Annuitätendarlehen Verrechung
 		/// </summary>
-		AnnuitaetEnde = 256//Verrechung erstes Rückzahlungsjahr auf letzte Rate
+		AnnuitaetEnde = 256,//Verrechung erstes Rückzahlungsjahr auf letzte Rate
+		/// <summary>
+		/// alle Kreditarten
+		/// </summary>
+		AlleKredite = Kontokorrent | Tilgung | Annuitaet | endfaellig | manuell | anleihe | mezzanine | abs | AnnuitaetEnde
 	}
 }

@@ -47,6 +47,12 @@ namespace norlebex.KreditSpiegel
         /// <summary>
         /// Max Dispokredit, bei offenen Dispo Darlehen basiert optional auf einem Prozentsatz, einer absoluten Zahl
         /// </summary>
-        MaxDispo
+        MaxDispo,
+
+        /// <summary>
+        /// Styles of older files (TestNotOnlyKK / TestOnlyKK); the credit line is the formula value.
+        /// </summary>
+        KKFaktorUntergrenzePlusOberZielreserveOberLiqReserve,
+        KKFaktorObergrenzePlusOberZielreserveOberLiqReserve
     }
 }

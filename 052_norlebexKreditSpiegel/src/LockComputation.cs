@@ -1,11 +1,11 @@
 using Evdavik;
 using Evdavik.Algebra;
-using Evdavik.Base;
+// (namespace declared nowhere) using Evdavik.Base;
 using Evdavik.Documents;
 using Evdavik.Infrastructure;
-using rtm.Controls;
-using rtm.Extension;
-using rtm.Summary;
+// (namespace declared nowhere) using rtm.Controls;
+// (namespace declared nowhere) using rtm.Extension;
+// (namespace declared nowhere) using rtm.Summary;
 
 namespace norlebex.KreditSpiegel
 {

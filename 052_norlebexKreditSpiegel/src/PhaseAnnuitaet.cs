@@ -4,6 +4,7 @@ using Evdavik.Documents;
 using System.ComponentModel;
 using norlebex.uprofil;
 using norlebex.Divers;
+using norlebex.Risikofaktor;
 
 namespace norlebex.KreditSpiegel
 	{

@@ -4,13 +4,14 @@ namespace norlebex.KreditSpiegel
 	using System.Windows.Forms;
 
 	using Evdavik.Documents;
-	using Evdavik.SimFoundation;
+	// (namespace declared nowhere) using Evdavik.SimFoundation;
 	using Evdavik.Sim;
-	using Evdavik.Summary;
+	// (namespace declared nowhere) using Evdavik.Summary;
 	using Evdavik.Aggr;
 
 	using teldarel.data;
 	using norlebex.Divers;
+	using norlebex.Risikofaktor;
 
 	/// <summary>
 	/// Derived phase for Mezzanine credit.

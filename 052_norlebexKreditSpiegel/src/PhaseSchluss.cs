@@ -4,6 +4,7 @@ namespace norlebex.KreditSpiegel
 	using System.Windows.Forms;
 
 	using norlebex.Divers;
+	using norlebex.Risikofaktor;
 	using teldarel.data;
 	using Evdavik.Documents;
 	using Evdavik.Sim;

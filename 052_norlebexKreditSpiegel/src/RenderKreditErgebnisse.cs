@@ -43,7 +43,7 @@ namespace norlebex.KreditSpiegel
             row.AddCell(string.Format("{0:#,##0} {1}", kredit.nominal, kredit.waehrung), false);
             row.AddCell(kredit.Haftungskredit ? "x" : string.Empty, false).align = ContentAlignment.MiddleCenter;
             row.AddCell(string.Format("{0}-{1}", kredit.anfang.ToShortDateString(), kredit.Kreditphasen.ende.ToShortDateString()), false);
-            var curr = Aggr.Allg.CURRENCY.Wrap(kd.doc).Content;
+            var curr = Evdavik.Aggr.Allg.CURRENCY.Wrap(kd.doc).Content;
             if (sim != null)
             {
                 ZinsParam zp = kd.ZinsParam();
@@ -94,7 +94,7 @@ namespace norlebex.KreditSpiegel
             TableRow title = table.AddRow();
             title.CopyProperties(Evdavik.Elements.Table.TableStyles.Title);
             double[] sums0 = null;
-            var currency = Aggr.Allg.CURRENCY.Wrap(kd.doc).Content;
+            var currency = Evdavik.Aggr.Allg.CURRENCY.Wrap(kd.doc).Content;
             // Column count for the sums: the opening value plus one per simulated period, or 1
             // with no simulation.
             var phasenzahl = sim == null ? 1 : sim.MaxPeriods + 1;

@@ -6,13 +6,13 @@ using System.Data;
 
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Documents;
 using Evdavik.Nodes;
 using Evdavik.Services;
 using norlebex.Risikofaktor;
-using Evdavik.Summary;
-using Evdavik.SimData;
+// (namespace declared nowhere) using Evdavik.Summary;
+// (namespace declared nowhere) using Evdavik.SimData;
 using Evdavik.Infrastructure;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Sim;
@@ -21,7 +21,7 @@ using Evdavik.Properties;
 using RF = norlebex.Risikofaktor.RF;
 using JA = teldarel.data.JA;
 using teldarel.data;
-using norlebex.shdi;
+// (namespace declared nowhere) using norlebex.shdi;
 
 namespace norlebex.KreditSpiegel
 {

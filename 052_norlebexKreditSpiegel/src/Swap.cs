@@ -1,6 +1,7 @@
 using System;
 using System.Xml.Serialization;
 using norlebex.Divers;
+using norlebex.Risikofaktor;
 
 namespace norlebex.KreditSpiegel
 {

@@ -45,6 +45,10 @@ namespace RemoteControl
             m_mainwindow = mw ?? throw new ArgumentNullException();
 
             fnOpen = fnOpenCommand ?? throw new ArgumentNullException();
+
+            // The remote-control client starts the program with -r<port>; open the channel under that name.
+            var remoteOpt = Environment.GetCommandLineArgs().Skip(1).FirstOrDefault(a => a.StartsWith("-r"));
+            if (remoteOpt != null) RemoteServer.Initialize(remoteOpt.Substring(2));
         }
 
         /// <summary>

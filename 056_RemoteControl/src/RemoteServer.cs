@@ -22,6 +22,9 @@ namespace RemoteControl
         /// <param name="channelname">IpcChannel Name that is globally valid in this machine.</param>
         public RemoteServer(string channelname)
         {
+            // Under Mono the IPC channel is a Unix socket in the temp folder that outlives its program.
+            var socket = System.IO.Path.Combine(System.IO.Path.GetTempPath(), channelname);
+            if (System.IO.File.Exists(socket)) System.IO.File.Delete(socket);
             m_serverChannel = new IpcServerChannel(channelname);
 
             System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(m_serverChannel, false);

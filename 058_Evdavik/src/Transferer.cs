@@ -20,7 +20,9 @@ namespace Evdavik {
         public enum transferstatus {
             inaktiv = 0,
             toform = 1,
-            fromform = 2
+            fromform = 2,
+            // no transfer running (039 PlanGuvNode)
+            ok = inaktiv
         }
         protected List<TransferItem> items;
         public bool AutoUpdate;

@@ -1,8 +1,8 @@
-using norlebex.Aggr;
+// (namespace declared nowhere) using norlebex.Aggr;
 using Evdavik.BasicApp;
 using Evdavik.Distribution;
 using Evdavik.Documents;
-using EvdavikAdaptions;
+// (namespace declared nowhere) using EvdavikAdaptions;
 
 namespace RiskExport
 {

@@ -100,7 +100,7 @@ static class RiskCatalogBuilder
         // lookups depend on.
         var schaeden = risiko.schaeden.ToArray();
         Array.Sort( schaeden );
-        if( sortOrder == SortOrder.Desc )
+        if( sortOrder == SortOrder.Descending )
         {
             Array.Reverse( schaeden );
         }
@@ -131,7 +131,7 @@ static class RiskCatalogBuilder
                 Title = localize("Risikoreport.Risikobewertung"),
                 Evaluations = schaeden.Select( ( s, i ) => new RiskEvaluation
                                 {
-                                    Title = GetEvaluationTitle( localize, sortOrder == SortOrder.Desc ? schaeden.Length - i - 1 : i ),
+                                    Title = GetEvaluationTitle( localize, sortOrder == SortOrder.Descending ? schaeden.Length - i - 1 : i ),
                                     Occurence = RenderOccurence( localize, s ),
                                     Damage = s.VerteilungsParameter.Description( currency )
                                 } ).ToArray()
@@ -178,7 +178,7 @@ static class RiskCatalogBuilder
 
         // The scenario taken is the one last in ascending order: the last element when ascending,
         // the first after reversal when descending. Empty scenario lists yield no savings block.
-        var schaden = sortOrder == SortOrder.Desc ? schaeden.FirstOrDefault() : schaeden.LastOrDefault();
+        var schaden = sortOrder == SortOrder.Descending ? schaeden.FirstOrDefault() : schaeden.LastOrDefault();
         if( schaden is null )
         {
             return null;

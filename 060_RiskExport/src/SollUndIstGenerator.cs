@@ -46,7 +46,7 @@ namespace RiskExport {
 			return WordGenerator.WTable.GenerateTable(tableProperties, WordGenerator.WTable.GenerateTableGrid(columns), tableRows);
 		}
 
-		public static DT.Shading ToShading(teldarel.data.VersicherungSollIstVergleich vergleich) {
+		public static DT.Shading ToShading(this teldarel.data.VersicherungSollIstVergleich vergleich) {
 			switch (vergleich) {
 			case teldarel.data.VersicherungSollIstVergleich.AChtSCHUTZ_VERSTAERKEN:
 				return WordGenerator.WTable.GeneratePlaingShading("92D050");
@@ -71,7 +71,7 @@ namespace RiskExport {
 		/// This must cover the same enum values as ToShading and the check in RenderSollUndIstData.
 		/// Any value missing here throws ArgumentOutOfRangeException.
 		/// </summary>
-		public static DT.Color ToColor(teldarel.data.VersicherungSollIstVergleich vergleich) {
+		public static DT.Color ToColor(this teldarel.data.VersicherungSollIstVergleich vergleich) {
 			switch (vergleich) {
 			case teldarel.data.VersicherungSollIstVergleich.AChtSCHUTZ_VERSTAERKEN:
 				return null;

@@ -54,6 +54,34 @@ namespace RiskExport
 
             try
             {
+                var exportResult = CreateReport(wordTemplateDocument, wordRepordDocument);
+                // A failed or empty export leaves the disposed copy closed, so the file can be
+                // deleted here.
+                switch (exportResult)
+                {
+                    case QueryExportDataResult.Success:
+                        // Open folder of created report
+                        OpenFolderOfWordDocument(wordRepordDocument);
+                        break;
+                    case QueryExportDataResult.EmptyResult:
+                        // An empty risk catalogue discards the whole report, even when the other
+                        // sections have content.
+                        File.Delete(wordRepordDocument);
+                        Central.Instance.LocaleConsole().Prompt("WordExport.Error2", ConsoleCategory.Info);
+                        break;
+                }
+            }
+            catch (IOException)
+            {
+                Central.Instance.LocaleConsole().Prompt("WordExport.Error1", ConsoleCategory.Warning);
+            }
+        }
+
+        /// <summary>
+        /// The export of Run without its dialogs: fills a copy of the template at the report path.
+        /// </summary>
+        internal static QueryExportDataResult CreateReport(string wordTemplateDocument, string wordRepordDocument)
+        {
                 var exportSettings = RiskExportSettings.InstanceOrDefault();
                 // This is set on the settings before any builder runs, so all sections use the
                 // same option.
@@ -78,26 +106,7 @@ namespace RiskExport
                         InsertExportDataIntoPlaceholders(templateStyles, placeholders, exportData.Item2, exportData.Item3, exportData.Item4, exportData.Item5);
                     }
                 }
-                // A failed or empty export leaves the disposed copy closed, so the file can be
-                // deleted here.
-                switch (exportResult)
-                {
-                    case QueryExportDataResult.Success:
-                        // Open folder of created report
-                        OpenFolderOfWordDocument(wordRepordDocument);
-                        break;
-                    case QueryExportDataResult.EmptyResult:
-                        // An empty risk catalogue discards the whole report, even when the other
-                        // sections have content.
-                        File.Delete(wordRepordDocument);
-                        Central.Instance.LocaleConsole().Prompt("WordExport.Error2", ConsoleCategory.Info);
-                        break;
-                }
-            }
-            catch (IOException)
-            {
-                Central.Instance.LocaleConsole().Prompt("WordExport.Error1", ConsoleCategory.Warning);
-            }
+                return exportResult;
         }
 
         private static void CreateReportDocument(string wordTemplateDocument, string wordRepordDocument)

@@ -22,7 +22,7 @@ namespace RiskExport
         /// Returns (level, styleId) pairs for heading styles whose name ends in a number; empty
         /// when the document has no styles part or styles.
         /// </summary>
-        public static IEnumerable<Tuple<int, string>> LocateHeadlineStyles(WordprocessingDocument document)
+        public static IEnumerable<Tuple<int, string>> LocateHeadlineStyles(this WordprocessingDocument document)
         {
             if (document.MainDocumentPart.StyleDefinitionsPart == null)
                 return Enumerable.Empty<Tuple<int, string>>();
@@ -45,7 +45,7 @@ namespace RiskExport
         /// Returns the id of the single table style that has no BasedOn, or an empty string when
         /// there is none.
         /// </summary>
-        public static string LocateTableBaseStyle(WordprocessingDocument document)
+        public static string LocateTableBaseStyle(this WordprocessingDocument document)
         {
             if (document.MainDocumentPart.StyleDefinitionsPart == null)
                 return string.Empty;
@@ -104,7 +104,7 @@ namespace RiskExport
         /// Inserts the new elements where the placeholder stood, keeping their given order, then
         /// removes the placeholder. The old element must still have a parent.
         /// </summary>
-        public static void ExchangePlaceholderWith(OpenXmlElement oldElement, params OpenXmlElement[] newElements)
+        public static void ExchangePlaceholderWith(this OpenXmlElement oldElement, params OpenXmlElement[] newElements)
         {
             var self = oldElement;
             var previous = self.PreviousSibling();
@@ -112,14 +112,14 @@ namespace RiskExport
             {
                 // Inserting each at index 0 in reverse order leaves them in original order at the
                 // front, e.g. A,B,C: C, then B before C, then A before B.
-                foreach (var newElement in newElements.Reverse())
+                foreach (var newElement in newElements.AsEnumerable().Reverse())
                     self.Parent.InsertAt(newElement, 0);
             }
             else
             {
                 // Each InsertAfterSelf on the same previous sibling pushes earlier inserts right,
                 // so reversing keeps the given order.
-                foreach (var newElement in newElements.Reverse())
+                foreach (var newElement in newElements.AsEnumerable().Reverse())
                     previous.InsertAfterSelf(newElement);
             }
             // Removed last so the placeholder's position and parent stay valid while inserting.

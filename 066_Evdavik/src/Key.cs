@@ -27,6 +27,15 @@ namespace Evdavik
 		public Key(string name) : base(name) { }
 		public Key(IDType<TID> id) : base(id) { }
 
+		/// <summary>
+		/// A key stands for its ID, so calls overloaded on Key and on IDType (e.g.
+		/// IReadonlyDoc.Get&lt;T&gt;) resolve to the typed Key overload.
+		/// </summary>
+		public static implicit operator IDType<TID>(Key<TID, TElementType> key)
+		{
+			return key.ID;
+		}
+
 		public override string Name
 		{
 			get { return ID.Name; }

@@ -42,7 +42,7 @@ namespace Evdavik
 	public interface IConsole
 	{
 		void Log(string message, ConsoleCategory category);
-		void Prompt(string message, ConsoleCategory category);
+		void Prompt(string message, ConsoleCategory category = ConsoleCategory.Information);
 		ConsoleResult Question(string message, ConsoleResult possibleResults, ConsoleCategory category = ConsoleCategory.Question);
 		void Status(StatusMessage message);
 	}

@@ -37,7 +37,25 @@ namespace Evdavik.DropZone
         QualityCheck = 0x400000,
         // names the simulation reads the same flags under
         Verteilung = Full,
+        /// <summary>keeps every loop's value (read back as a vector)</summary>
+        Vector = Full,
+        /// <summary>mean and quantiles of a simulated value</summary>
+        simulated = Quantile,
         ValNZ = HistogramSkipZeros,
-        singleprecision = HalfPrec
+        singleprecision = HalfPrec,
+        // names 084 (valuation) uses: plan values per scenario are their mean; the split-year risk
+        // measure is filled only by its own target; summary = mean and quantiles, allvalues = every loop
+        Planungen = Mittelwert,
+        Splitted = CustomTargetOnly,
+        summary = Quantile,
+        allvalues = Full,
+        // risk-profile observation (084 RisikoprofilResult): quantiles and histogram of a number,
+        // all loops kept only with KeepAll (Capacity)
+        Metric = Quantile,
+        Henge = Histogram,
+        Alternative = Mittelwert,
+        Capacity = Full,
+        Repository = Mittelwert,
+        Numeric = Mittelwert
     }
 }

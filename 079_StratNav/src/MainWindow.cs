@@ -4,7 +4,7 @@ using Evdavik.Aggr;
 using Evdavik.BasicApp;
 using System.Windows.Forms;
 using Evdavik;
-using Evdavik.Nodes.LControls;
+
 using Evdavik.Properties;
 using Evdavik.Documents;
 using Evdavik.Services;
@@ -21,6 +21,25 @@ namespace StratNav
 		public MainWindow()
 		{
 			InitializeComponent();
+		}
+
+		private readonly string[] m_args;
+
+		/// <summary>
+		/// The program's window (Main): it becomes the program's MainWindow, and a file named in the
+		/// remaining arguments is opened when the window loads.
+		/// </summary>
+		public MainWindow(string[] args) : this()
+		{
+			m_args = args ?? new string[0];
+			Central.Instance.Get(NavBase.Program.ProgramKey).MW = this;
+		}
+
+		protected override void OnLoad(System.EventArgs e)
+		{
+			base.OnLoad(e);
+			if (m_args != null && m_args.Length > 0 && System.IO.File.Exists(m_args[0]))
+				Central.Instance.Get(NavBase.Program.DocumentHandlerKey).DoFileOpen(m_args[0], false, null);
 		}
 
 		protected virtual bool navigationright => GeneralOptions.CurrentInstance.navigationright;
@@ -66,7 +85,7 @@ namespace StratNav
 			var settings = central.Settings().Get<HistNav.FavoriteFolder>(HistNav.FavoriteFolder.DefaultSettingsName);
 			settings.Validate(new Evdavik.Nodes.NodeResolver(TreeView1, sender.Document));
 		}
-		protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+		protected override bool ProcessCmdKey(ref System.Windows.Forms.Message msg, Keys keyData)
 		{
 			var result = base.ProcessCmdKey(ref msg, keyData);
 			// Only keys that the base class did not already handle are checked here.

@@ -116,7 +116,7 @@ namespace StratNav
                     SettingsScope.User,
                     new FileHandlingOptions()));
             settingsRegister.AddDefinition(new UserSettingsDefinition<System.Drawing.Printing.PageSettings>(
-                    PrintManager.SettingsKey.Name,
+                    Evdavik.Render.PrintManager.SettingsKey.Name,
                     SettingsScope.User,
                     new System.Drawing.Printing.PageSettings()));
             settingsRegister.AddDefinition(new UserSettingsDefinition<WindowOptions>(
@@ -190,9 +190,8 @@ namespace StratNav
 
             // These assemblies are loaded by name after the licence check and before RIKOProgram
             // is built.
+            // norlebex.uprofil.data and norlebex.gesamtrating are built into norlebex.Risiken.
             AppDomain.CurrentDomain.Load("norlebex.Risiken");
-            AppDomain.CurrentDomain.Load("norlebex.uprofil.data");
-            AppDomain.CurrentDomain.Load("norlebex.gesamtrating");
 
             // 5) Create the RIKOProgram for configuration & splash screens
             RIKOProgram RIKP = new RIKOProgram();

@@ -121,10 +121,10 @@ namespace StratNav {
             }
         }
         protected void CmdChangeConfig(object sender, EventArgs e) {
-            ((RIKOProgram)Evdavik.Services._CentralServices.Program(Evdavik.Central.Instance)).ChooseConfig(true);
+            ((RIKOProgram)Evdavik.Central.Instance.Get(NavBase.Program.ProgramKey)).ChooseConfig(true);
         }
         protected void CmdChangeConfigStack(object sender, EventArgs e) {
-            ((RIKOProgram)Evdavik.Services._CentralServices.Program(Evdavik.Central.Instance)).ChooseConfigStack(true);
+            ((RIKOProgram)Evdavik.Central.Instance.Get(NavBase.Program.ProgramKey)).ChooseConfigStack(true);
         }
 
         private void CmdAttachments() {
@@ -199,10 +199,10 @@ namespace StratNav {
             var doc = NavBase.Program.CurrentDocumentInformation.Document as Evdavik.Documents.XMLBasedDocument;
             if(doc != null) {
                 var central = Central.Instance;
-                var pg = Evdavik.Services._CentralServices.Program(central);
+                var pg = central.Get(NavBase.Program.ProgramKey);
                 var streamer = new IO.DocumentStreamer();
                 var dh = new StratNav.IO.DocumentHandler(NavBase.Program.DefaultFilename, NavBase.Program.DefaultExtension, streamer, pg,
-                        Evdavik.Services._DocumentsExtension.CurrentDocumentInformation(central), NavBase.Program.AppName);
+                        NavBase.Program.CurrentDocumentInformation, NavBase.Program.AppName);
                 var ncurrent = new Evdavik.BasicApp.CurrentDocument();
                 var ndh = new StratNav.IO.DocumentHandler(NavBase.Program.DefaultFilename, NavBase.Program.DefaultExtension, streamer, pg, ncurrent, NavBase.Program.AppName);
                 // The file is opened into a separate CurrentDocument, so the open document stays
@@ -258,7 +258,7 @@ namespace StratNav {
         /// </summary>
         private void CmdFileSaveWithDate() {
             Evdavik.BasicApp.DocumentHandler dh = Central.Instance.Get<Evdavik.BasicApp.DocumentHandler>(NavBase.Program.DocumentHandlerKey);
-            Evdavik.BasicApp.CurrentDocument cur = Evdavik.Services._DocumentsExtension.CurrentDocumentInformation(Central.Instance);
+            Evdavik.BasicApp.CurrentDocument cur = NavBase.Program.CurrentDocumentInformation;
             FileInfo fi = cur.CurrentFileInfo;
 
             if(fi == null) {
@@ -323,7 +323,7 @@ namespace StratNav {
                 rdoc.doc.Risikoinventar())).CmdRisikoImport();
         }
         public void CmdSaveAsHTML(object sender, EventArgs e) {
-            var form = Evdavik.Services._CentralServices.Program(Evdavik.Central.Instance).CurrentNode;
+            var form = Evdavik.Central.Instance.Get(NavBase.Program.ProgramKey).CurrentNode;
             var arg = new Evdavik.Render.ParagraphCreationArguments(true, form.Document);
             var report = form.GetTreeReport(arg);
             report.SetDocument(form.Document);
@@ -380,7 +380,7 @@ namespace StratNav {
         private void OnImpressum(Form sender) {
             // With no Impressum set, the link does nothing and the about box stays open.
             if(!string.IsNullOrEmpty(Impressum)) {
-                Evdavik.Services._CentralServices.Program(Evdavik.Central.Instance).Help.ContextHelp(Impressum);
+                Evdavik.Central.Instance.Get(NavBase.Program.ProgramKey).Help.ContextHelp(Impressum);
                 sender.Close();
             }
         }

@@ -6,7 +6,6 @@ using Evdavik.BasicApp;
 using Evdavik.Commands;
 using Evdavik.DynXML;
 using Evdavik.Services;
-using Evdavik.Templates;
 using StratNav.Forms;
 using System;
 using System.Collections.Generic;
@@ -99,7 +98,7 @@ namespace StratNav
 		/// </summary>
 		private static void AddLicenseConfiguration(Frame.Config.ConfigStack configstack)
 		{
-			var dtFileName = Directory.EnumerateFiles(System.Windows.Forms.Application.LocalUserAppDataPath + "\\\\..\\\\").FirstOrDefault(filename => filename.EndsWith(".dat"));
+			var dtFileName = Directory.EnumerateFiles(Path.Combine(System.Windows.Forms.Application.LocalUserAppDataPath, "..")).FirstOrDefault(filename => filename.EndsWith(".dat"));
 
 			if (dtFileName != null)
 			{
@@ -160,7 +159,7 @@ namespace StratNav
 		/// The getters always return the running program's values, so a saved file records the
 		/// current state. The setters keep the values read from the file apart from them.
 		/// </summary>
-		public class DocumentInfo : BaseDocumentInfo
+		public class DocumentInfo : Evdavik.Documents.BaseDocumentInfo
 		{
 			public override string appname
 			{
@@ -227,16 +226,16 @@ namespace StratNav
 		public override void InitColors()
 		{
 			base.InitColors();
-			Evdavik.BaseCtrl.BaseColors["MRC0"] = Color.Green;
-			Evdavik.BaseCtrl.BaseColors["MRC1"] = Color.LightGreen;
-			Evdavik.BaseCtrl.BaseColors["MRC2"] = Color.GreenYellow;
-			Evdavik.BaseCtrl.BaseColors["MRC3"] = Color.YellowGreen;
-			Evdavik.BaseCtrl.BaseColors["MRC4"] = Color.Yellow;
-			Evdavik.BaseCtrl.BaseColors["MRC5"] = Color.LightGoldenrodYellow;
-			Evdavik.BaseCtrl.BaseColors["MRC6"] = Color.DarkOrange;
-			Evdavik.BaseCtrl.BaseColors["MRC7"] = Color.Orange;
-			Evdavik.BaseCtrl.BaseColors["MRC8"] = Color.Red;
-			Evdavik.BaseCtrl.BaseColors["MRC9"] = Color.LightCoral;
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC0", Color.Green);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC1", Color.LightGreen);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC2", Color.GreenYellow);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC3", Color.YellowGreen);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC4", Color.Yellow);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC5", Color.LightGoldenrodYellow);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC6", Color.DarkOrange);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC7", Color.Orange);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC8", Color.Red);
+			Evdavik.BaseCtrl.BaseColors.set_Item("MRC9", Color.LightCoral);
 		}
 
 		public override void InitCulture()
@@ -342,10 +341,10 @@ namespace StratNav
 		public virtual void InitJA()
 		{
 			var jacfg = Central.Instance.Catalog().JAConfig();
-			var newFlucts = new List<SchwankungsDefinition>();
+			var newFlucts = new List<teldarel.data.SchwankungsDefinition>();
 			var config = jacfg.Wirkungsdefinition;
 			// An empty array replaces null so that the Where and Union below can run.
-			config.schwankungen ??= new SchwankungsDefinition[0];
+			config.schwankungen ??= new teldarel.data.SchwankungsDefinition[0];
 			var jadata = jacfg.Daten["Ist"].data;
 
 			for (int i = 0; i < jadata.Length; i++)
@@ -356,11 +355,11 @@ namespace StratNav
 					jacfg.Wirkungsdefinition.schwankungen.Where(x => x.name.Name == d.name).Any())
 					continue;
 
-				SchwankungsDefinition sd = new SchwankungsDefinition();
+				teldarel.data.SchwankungsDefinition sd = new teldarel.data.SchwankungsDefinition();
 				sd.name = Evdavik.Properties.StringID<norlebex.Jitter.Fluct>.Create(d.name);
 				sd.Normal = false;
 				sd.Dreieck = false;
-				sd.wirkungen = new[] {new WirkungsPosition() {Position = d.name}};
+				sd.wirkungen = new[] {new teldarel.data.WirkungsPosition() {Position = d.name}};
 				// Values below zero are allowed only when the position has allownegative set to
 				// true.
 				sd.BelowZero = string.Equals(d.attribute("allownegative"), "true", StringComparison.OrdinalIgnoreCase);
@@ -580,7 +579,7 @@ namespace StratNav
 			Central central = Central.Instance;
 
 			IO.DocumentStreamer streamer = new IO.DocumentStreamer();
-			var documentHandler = new IO.DocumentHandler(DefaultFilename, DefaultExtension, streamer, this, central.CurrentDocumentInformation(), AppName);
+			var documentHandler = new IO.DocumentHandler(DefaultFilename, DefaultExtension, streamer, this, CurrentDocumentInformation, AppName);
 
 			// The document always counts as changed.
 			documentHandler.AlwaysDirty = true;
@@ -608,7 +607,7 @@ namespace StratNav
 			commandAgent.SetCommand("EditOptions", OnCmdOptions);
 			commandAgent.SetCommand("SimBerater", OnCmdSimBerater);
 			commandAgent.SetCommand("Refresh", CmdRefresh);
-			commandAgent.SetCommand("ImportVersicherungen", () => InsuranceImport.Import.Run(this.CurrentDocument));
+			commandAgent.SetCommand("ImportVersicherungen", () => InsuranceImport.Import.Run(CurrentDocument));
 			commandAgent.SetCommand("RisikoberichtWord", () => RiskExport.WordExport.Run(new RiskExport.CurrentDocumentAdapter(documentHandler as Evdavik.BasicApp.DocumentHandler)));
 		}
 
@@ -633,6 +632,8 @@ namespace StratNav
 
 			norlebex.UWert.Reports.BewertungsreportNode.Initialize();
 			teldarel.data.RisikoOptions.Setup(Central.Instance);
+			// the risk factor processes of the loaded modules ([YProcess], [EpsProcess], [XProcess])
+			Evdavik.TimeSeries.TSSetup.RegisterProcesses(Central.Instance.Get(Evdavik.AppComposition.Markup.AppSetup.LoadedModules));
 
 			var dist = (Evdavik.Distribution.Distributions)Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
 			// Older element names in the distribution specifications are mapped to their current
@@ -677,7 +678,7 @@ namespace StratNav
 		{
 			if (link.StartsWith("http://"))
 			{
-				BaseCtrl.DocumentLinkItemHandler.OpenDocument(link);
+				Evdavik.BaseCtrl.DocumentLinkItemHandler.OpenDocument(link);
 			}
 			else if (link.StartsWith("help://"))
 				Help.ContextHelp(link.Substring("help://".Length));

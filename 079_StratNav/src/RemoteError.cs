@@ -9,7 +9,7 @@ using Evdavik.Services;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
 using Evdavik.Diagnostic.Simple;
-using Evdavik.Services.Extensions;
+
 using System.Net;
 
 namespace StratNav

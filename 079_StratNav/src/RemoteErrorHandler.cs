@@ -1,7 +1,7 @@
 using System;
 using Evdavik;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Nodes.LControls;
+
 using Evdavik.Properties;
 using Evdavik.Services;
 using Evdavik.Diagnostic;

@@ -5,9 +5,9 @@ using Evdavik.AppComposition.Markup;
 using System.Linq;
 using Evdavik;
 using Evdavik.Services;
-using Evdavik.Services.Extensions;
+
 using System.Threading.Tasks;
-using Evdavik.Simulations;
+
 
 namespace StratNav
 {
@@ -30,7 +30,7 @@ namespace StratNav
 			
 			var nodeCreator = new BetterNodeCreator(doc);
 
-			Func<Object, Evdavik.Nodes.FormNode> FNC = x => Evdavik.Nodes.FormNode.CreateNode(nodeCreator, (Evdavik.AppComposition.Markup.AppNode)x, Evdavik.Nodes.FormNode.CreationMode.Normal);
+			Func<Object, Evdavik.Nodes.FormNode> FNC = x => Evdavik.Nodes.FormNode.CreateNode(nodeCreator, (Evdavik.AppComposition.Markup.AppNode)x, Evdavik.Nodes.FormNode.CreationMode.InstantiateTemplate);
 
 			System.Collections.Generic.List<Task<Evdavik.Nodes.FormNode>> tasks = new System.Collections.Generic.List<Task<Evdavik.Nodes.FormNode>>();
 			// start them all

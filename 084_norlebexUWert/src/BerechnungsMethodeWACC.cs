@@ -1,8 +1,8 @@
 using Evdavik;
-using Managers.UWert;
-using Managers.UWert.Oberflaechen;
+// (namespace declared nowhere) using Managers.UWert;
+// (namespace declared nowhere) using Managers.UWert.Oberflaechen;
 using Evdavik.Aggr;
-using Evdavik.Fluctuation.Default;
+// (namespace declared nowhere) using Evdavik.Fluctuation.Default;
 using Evdavik.Services;
 
 namespace norlebex.UWert

@@ -1,7 +1,7 @@
 using System.Windows.Forms;
-using Managers.UWert;
+// (namespace declared nowhere) using Managers.UWert;
 using Evdavik.Aggr;
-using Evdavik.ConfigurableObjects;
+// (namespace declared nowhere) using Evdavik.ConfigurableObjects;
 
 namespace norlebex.UWert
 {
@@ -128,7 +128,7 @@ namespace norlebex.UWert
 	/// </summary>
 	public enum EKKParameterRequested
 	{
-		none, FirstYear, CurrentYear
+		none, None = none, FirstYear, CurrentYear
 	}
 
 	/// <summary>
@@ -241,7 +241,7 @@ namespace norlebex.UWert
 		double? _pensionsrueckstellungen;
 		double? _verzinslicheVerbindlichkeiten;
 
-		public WACCParamPerSimYear(SimResultAlternative sra, XRisikomengen ekb, int year)
+		public WACCParamPerSimYear(SimResultAlternative sra, XRisikomengen ekb, int year = 0)
 		{
 			m_ekb = ekb;
 			m_year = year;

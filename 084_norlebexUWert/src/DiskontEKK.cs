@@ -10,7 +10,7 @@ namespace norlebex.UWert
     /// </summary>
     public static class DiskontEKK
     {
-        public static IDiskont CreateDiskont(IEKK ek, Evdavik.Aggr.SimResultAlternative sim, double rlz)
+        public static IDiskont CreateDiskont(IEKK ek, SimResultAlternative sim, double rlz)
         {
 
             if (ek.ParameterRequested() == EKKParameterRequested.FirstYear) return new DiskontConstant1Neg(ek.Eigenkapitalkosten(new EKKResult(sim, 0)), rlz);

@@ -1,7 +1,7 @@
 using System;
 using Investigator;
 using Evdavik.TimeSeries;
-using norlebex.Bewertung;
+// (namespace declared nowhere) using norlebex.Bewertung;
 
 namespace norlebex.UWert
 {

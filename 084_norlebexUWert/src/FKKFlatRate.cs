@@ -1,10 +1,10 @@
 using System.Diagnostics.CodeAnalysis;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.App;
-using Evdavik.Base;
-using Evdavik.Kernel.Documents;
-using Evdavik.SimBody;
+// (namespace declared nowhere) using Evdavik.App;
+// (namespace declared nowhere) using Evdavik.Base;
+// (namespace declared nowhere) using Evdavik.Kernel.Documents;
+// (namespace declared nowhere) using Evdavik.SimBody;
 
 namespace norlebex.UWert
 {
@@ -14,11 +14,11 @@ namespace norlebex.UWert
     /// </summary>
     public enum UWMethod { Risikozuschlag, SAQ, Exitpreis }
     public enum UWertAlternative { OhneMassnahmen, MitMassnahmen }
-    public enum WACCTyp { marktorientiert, bilanzsumme, risikoadjustiert, zielkapitalstruktur }
+    public enum WACCTyp { marktorientiert, marktbasiert = marktorientiert, bilanzsumme, risikoadjustiert, zielkapitalstruktur }
     public enum RRXType { WACC, PD, SigmaEBIT }
     public enum RRYType { ROCE, implizenteRendite }
-    public enum RisikomassTyp { none, var, cvar, dvar, dcvar, stdabw }
-    public enum PDAnpassen { none, finanzrating, finanzratingmw, abortcondition }
+    public enum RisikomassTyp { none, F = none, var, cvar, dvar, dcvar, stdabw }
+    public enum PDAnpassen { none, finanzrating, Finanzrating = finanzrating, finanzratingmw, FinanzratingMittelwert = finanzratingmw, abortcondition, Clausula = abortcondition }
     public enum FKZinsTyp { manuell, Zinsen, Kosten }
     public enum Verkaufstyp { None, Fiktiv, Real }
 

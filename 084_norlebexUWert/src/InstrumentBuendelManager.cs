@@ -1,8 +1,9 @@
 using norlebex.KreditSpiegel;
 using norlebex.Massnahmen;
+using Massnahme = norlebex.Massnahmen.Massnahme;
 using teldarel.data;
 using Evdavik.Aggr;
-using Evdavik.Aggr.BuendelManager;
+// (namespace declared nowhere) using Evdavik.Aggr.BuendelManager;
 using Evdavik.Documents;
 using System.Collections.Generic;
 using System.Linq;

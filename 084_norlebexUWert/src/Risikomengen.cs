@@ -6,7 +6,7 @@ using Evdavik.Aggr;
 using Evdavik.DropZone;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using TimeSeries;
+using Evdavik.TimeSeries;
 
 namespace norlebex.UWert
 {

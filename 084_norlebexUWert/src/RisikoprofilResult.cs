@@ -1,9 +1,10 @@
 using System;
 using Evdavik.Aggr;
 using Evdavik.DropZone;
-using Evdavik.DropZone.DropVector;
+// (namespace declared nowhere) using Evdavik.DropZone.DropVector;
 using Evdavik.Sim;
 using Evdavik.Properties;
+using SimOptions = Evdavik.DropZone.SimOptions;
 
 namespace norlebex.UWert
 {
@@ -69,7 +70,7 @@ namespace norlebex.UWert
 				m_name = name;
 			}
 
-			ICompetence IAction.Competence { get { return Competence.Any; } }
+			ICompetence IAction.Competence { get { return Evdavik.Sim.Competence.Any; } }
 
 			void IAction.Action(ActionParameter param)
 			{

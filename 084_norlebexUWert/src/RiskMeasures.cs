@@ -4,11 +4,12 @@ using Evdavik.DropZone;
 using Evdavik.TimeSeries;
 using Investigator;
 using Evdavik.Sim;
+using Evdavik.Filters;
 using Evdavik.Destiny;
 
 namespace norlebex.UWert
 {
-   public abstract class Risikomass
+   public abstract class Risikomass : IRisikomass
    {
       /// <summary>
       /// Unknown or default selections fall back to VaR.

@@ -1,4 +1,4 @@
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using Evdavik.Documents;
 using Evdavik.Sim;
 

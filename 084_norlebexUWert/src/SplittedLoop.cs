@@ -1,10 +1,11 @@
 using System;
 using System.Linq;
 using Evdavik.Sim;
-using Evdavik.Sim.AdHoc;
+// (namespace declared nowhere) using Evdavik.Sim.AdHoc;
 using Evdavik.Destiny;
 using Evdavik.Fluctuation;
 using Evdavik.DropZone;
+using Evdavik.Filters;
 using Evdavik.Aggr;
 using System.Diagnostics;
 using Evdavik.Properties;

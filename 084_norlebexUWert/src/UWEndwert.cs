@@ -1,22 +1,22 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using KreditSpiegel;
-using Massnahmen;
-using teldarel.Risikofaktor;
-using Risikofaktor;
+using norlebex.KreditSpiegel;
+using norlebex.Massnahmen;
+// (namespace declared nowhere) using teldarel.Risikofaktor;
+using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.Dokument;
+// (namespace declared nowhere) using Evdavik.Aggr.Dokument;
 using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
 using Evdavik.Formatting;
-using Evdavik.Formatting.Style;
-using Evdavik.Key;
+// (namespace declared nowhere) using Evdavik.Formatting.Style;
+// (Key is a type, not a namespace) using Evdavik.Key;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Validation;
+// (namespace declared nowhere) using Validation;
 
 namespace norlebex.UWert
 {

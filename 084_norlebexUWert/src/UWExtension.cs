@@ -8,9 +8,10 @@ using Evdavik.GlobalRes;
 using Evdavik.Formatting;
 using teldarel.data;
 using norlebex.Massnahmen;
-using Evdavik.ParSim;
+// (namespace declared nowhere) using Evdavik.ParSim;
 using Evdavik.Documents;
 using Evdavik.Collections;
+using Evdavik.Properties;
 
 namespace norlebex.UWert
 {
@@ -37,8 +38,8 @@ namespace norlebex.UWert
           
             // The definition is added only when the setting has no value yet, so a value already
             // stored in the workspace is kept and the default of 1 is not applied over it.
-            if (!Central.Instance.Settings().HasValue((string)VC.cash))
-                (Central.Instance.Get(My.SettingsRegister)).AddDefinition(new UserSettingsDefinition<double>((string)VC.cash, SettingsScope.Workspace, cashdefault));
+            if (!Central.Instance.Settings().HasValue((string)VC.cash.ID))
+                (Central.Instance.Get(My.SettingsRegister)).AddDefinition(new UserSettingsDefinition<double>((string)VC.cash.ID, SettingsScope.Workspace, cashdefault));
 			// This replaces the default alternative naming with the variant for this extension.
 			AddSpecification( new CachedComputedMemberSpecification<IAlternativeLabel,AlternativeNamingUwert>(AlternativeNamingDefault.AlternativeNamingMember));
 

@@ -2,14 +2,14 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using teldarel.data;
-using teldarel.stat;
+// (namespace declared nowhere) using teldarel.stat;
 using Evdavik;
 using Evdavik.Services;
 using Evdavik.Properties;
 using Evdavik.Algebra;
 using Evdavik.Formatting;
 using Evdavik.Aggr;
-using Evdavik.XValue;
+// (namespace declared nowhere) using Evdavik.XValue;
 using Evdavik.Documents;
 using Evdavik.TimeSeries;
 using Investigator;
@@ -202,11 +202,11 @@ namespace norlebex.UWert
                         var plan = ((IReadonlyDoc)m_doc).PlanJahresabschluesse();
                         var fkk = u.FKK();
                         var arrPlanungen = plan.ItemArray.ToArray();
-                        var DF = DiskontFKK.Formula( new ExternalSupply( u ), DiskontFKK.CreateDiskont( fkk, arrPlanungen ), type, u.FKK(), UWDescription.rlz, UWDescription.zahlung );
+                        var DF = DiskontFKK.Formula( new ExternalSupply( u ), (IMath)DiskontFKK.CreateDiskont( fkk, arrPlanungen ), type, u.FKK(), UWDescription.rlz, UWDescription.zahlung );
                         var taxshield = new DescriptionItem("taxshield", typeof(double),"TS".Index("t")
                             , string.Format("{0}<symbol>sdot</symbol>{1}<symbol>sdot</symbol>{2}<symbol>sdot</symbol>E({3})",
                             UWDescription.steuersatz.Description(DescriptionType.symbolic), UWDescription.steuersatz0b.Description(DescriptionType.symbolic), "k".Index("FK, t"), CulturePositionLabel.GetLabel("verbindlichkeitenBanken")));
-                        var dtaxshield = new DescriptionItem("dtaxshield", typeof(double),"D".Index("TS, t"), DiskontEKK.Formula( DiskontEKK.CreateDiskont(u.EKK(), m_sra, u.rlz), type, u.EKK(), UWDescription.rlz, taxshield
+                        var dtaxshield = new DescriptionItem("dtaxshield", typeof(double),"D".Index("TS, t"), DiskontEKK.Formula( (IMath)DiskontEKK.CreateDiskont(u.EKK(), m_sra, u.rlz), type, u.EKK(), UWDescription.rlz, taxshield
                            , new ExternalSupply( u ) ));
                         var dz = new DescriptionItem("dz", typeof(double), "D".Index("Z, t"), DF);
                         // This builds the sum over the plan years of SEQ divided by the debt
@@ -215,7 +215,7 @@ namespace norlebex.UWert
                            zahlung,DF,dtaxshield.Formula(DescriptionType.symbolic,new NamedMathParameters(),new ExternalSupply(u)),taxshield.Formula(DescriptionType.symbolic,new NamedMathParameters(),new ExternalSupply(u))));
                         content.Add(string.Format("SA({6}) = {4} + {1}<symbol>sdot</symbol>E({6}) + {2}<symbol>sdot</symbol>E({7}) + {3}<symbol>sdot</symbol>{5}<symbol>sdot</symbol>{0}",
                             (new MarktRisiko(u,m_doc)).Formula(type,new NamedMathParameters(),new ExternalSupply(u)), UWDescription.SAF1.Description(type), UWDescription.SAF2.Description(type),
-                            UWDescription.SAF3.Description(type), UWDescription.Sicherheitsabschlag.Description(type),new DivRisikomenge(u,m_doc).Formula(type,new NamedMathParameters(),new ExternalSupply(u)),zahlung, CulturePositionLabel.GetLabel("umsatz")));
+                            UWDescription.SAF3.Description(type), UWDescription.Sicherheitsabschlag.Description(type),((IMath)new DivRisikomenge(u,m_doc)).Formula(type,new NamedMathParameters(),new ExternalSupply(u)),zahlung, CulturePositionLabel.GetLabel("umsatz")));
                         content.Add(string.Format("SEQ({0}) = E({0}) - SA({0})",zahlung));
                         content.Add(taxshield.Formula(DescriptionType.assign,new NamedMathParameters(),new ExternalSupply(u)));
                         content.Add(dtaxshield.Formula(DescriptionType.assign, new NamedMathParameters(), new ExternalSupply(u)));

@@ -1,18 +1,18 @@
 using System;
 using System.Xml.Serialization;
 using Investigator;
-using Evdavik.Activity;
+// (namespace declared nowhere) using Evdavik.Activity;
 using Evdavik.Aggr;
 using Evdavik.Basics;
 using Evdavik.DropZone;
 using Evdavik.Documents;
-using Evdavik.Security;
+// (namespace declared nowhere) using Evdavik.Security;
 using Evdavik.Sim;
-using Evdavik.SimBody;
-using Evdavik.SimFoundation;
-using Evdavik.Xml;
-using norlebex.Basics;
-using norlebex.UProfil.Data;
+// (namespace declared nowhere) using Evdavik.SimBody;
+// (namespace declared nowhere) using Evdavik.SimFoundation;
+// (namespace declared nowhere) using Evdavik.Xml;
+// (namespace declared nowhere) using norlebex.Basics;
+// (namespace declared nowhere) using norlebex.UProfil.Data;
 using teldarel.data;
 using norlebex.gesamtrating;
 
@@ -86,5 +86,6 @@ namespace norlebex.UWert
 		protected IJahresabschluesse Planungen => m_planungen;
 
 		public UnternehmenswertParameter u => m_uw;
+		public UnternehmenswertParameter UWParameter => m_uw;
  		}
 }

@@ -6,7 +6,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Services;
 using Evdavik.Sim;
-using Evdavik.SimFoundation;
+// (namespace declared nowhere) using Evdavik.SimFoundation;
 using Evdavik.Properties;
 using norlebex.Risiken;
 using teldarel.data;

@@ -1,8 +1,8 @@
 using Investigator;
 using Evdavik.Documents;
-using Evdavik.Xml;
+// (namespace declared nowhere) using Evdavik.Xml;
 using norlebex.Risikofaktor;
-using norlebex.UProfil.Data;
+// (namespace declared nowhere) using norlebex.UProfil.Data;
 using teldarel.data;
 using System.Xml.Serialization;
 

@@ -1,5 +1,5 @@
 using Evdavik.Documents;
-using norlebex.UProfil.Data;
+// (namespace declared nowhere) using norlebex.UProfil.Data;
 using Evdavik.Aggr;
 using teldarel.data;
 

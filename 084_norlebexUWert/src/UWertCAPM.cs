@@ -1,5 +1,5 @@
 using Evdavik.Aggr;
-using Evdavik.Aggr.ZielwertSuche;
+using static Evdavik.Aggr.ZielwertSuche;
 using System;
 
 namespace norlebex.UWert

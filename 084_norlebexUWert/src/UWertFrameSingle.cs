@@ -7,10 +7,11 @@ using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
-using Evdavik.Fluctuation.Calibration;
+// (namespace declared nowhere) using Evdavik.Fluctuation.Calibration;
 using Evdavik.Properties;
 using Evdavik.Services;
 using Evdavik.Sim;
+using Evdavik.Infrastructure.Attributes;
 
 namespace norlebex.UWert
 {

@@ -83,7 +83,7 @@ namespace norlebex.UWert
                                                             int alternative)
         {
             List<EffectMezzanine> liste = new List<EffectMezzanine>();
-            MMix m = MMix.FromIndex(alternative);
+            var m = MMix.FromIndex(alternative);
             // The years array is shared by all loans in this loop and is overwritten for every
             // interval before each use.
             double[] years = new double[zp.Bilanzintervalle.Length];
@@ -138,7 +138,7 @@ namespace norlebex.UWert
                                                 int alternative, DispoKennzahl dk)
         {
             List<EffectABS> liste = new List<EffectABS>();
-            MMix m = MMix.FromIndex(alternative);
+            var m = MMix.FromIndex(alternative);
             double[] years = new double[zp.Bilanzintervalle.Length];
             foreach (BaseKredit bk in ki.NichtDispoKredite.kredite)
             {

@@ -6,7 +6,7 @@ using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Evdavik.Summary;
+// (namespace declared nowhere) using Evdavik.Summary;
 
 namespace norlebex.UWert
 {

@@ -1,4 +1,5 @@
 using norlebex.Risikofaktor;
+using norlebex.Jitter;
 using norlebex.KreditSpiegel;
 using norlebex.Massnahmen;
 using teldarel.data;
@@ -6,7 +7,7 @@ using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
-using Evdavik.Fluctuation.Calibration;
+// (namespace declared nowhere) using Evdavik.Fluctuation.Calibration;
 using Evdavik.Properties;
 using Evdavik.Services;
 using Evdavik.Sim;
@@ -57,7 +58,7 @@ namespace norlebex.UWert
             }
             else
                 throw new System.InvalidOperationException(string.Format("{0} fehlt", KS.MaxLimit.ID));
-            m_zinsaufwand = new ZinsaufwandMitTilgung(zinssatze, template => (fie.ReadOnlyAccessorOf(template, Schwankung.zins)),maxlimi);
+            m_zinsaufwand = new ZinsaufwandMitTilgung(zinssatze, template => (fie.ReadOnlyAccessorOf(template, Schwankung.zins.ID)),maxlimi);
             return m_zinsaufwand;
         }
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)

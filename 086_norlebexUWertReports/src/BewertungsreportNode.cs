@@ -20,7 +20,8 @@ namespace norlebex.UWert.Reports {
     /// are generated twice per save.
     /// </summary>
     public static void Initialize() {
-      Central.Instance.Get(NavBase.Program.DocumentHandlerKey).PrepareSave += DocumentHandler_PrepareSave;
+      // the program's document handler raises PrepareSave(sender, e); the document is the current one
+      Central.Instance.Get(NavBase.Program.DocumentHandlerKey).PrepareSave += (s, e) => DocumentHandler_PrepareSave(null, e, Central.Instance.Get(Evdavik.Documents.Only.CurrentDocumentInformation) as CurrentDocument);
     }
 
     private static void DocumentHandler_PrepareSave(DocumentHandler sender, CancelEventArgs e, CurrentDocument doc) {

@@ -5,7 +5,7 @@ using System.Linq;
 using Evdavik;
 using Evdavik.Formatting;
 using Evdavik.Aggr;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Services;
 using Evdavik.TimeSeries;
 

@@ -6,13 +6,14 @@ using Evdavik.DropZone;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Render;
-using Evdavik.Rendering;
+// (namespace declared nowhere) using Evdavik.Rendering;
 using Evdavik.Sim;
-using Evdavik.Sim.Filter;
+// (namespace declared nowhere) using Evdavik.Sim.Filter;
 using System.Windows.Forms.DataVisualization.Charting;
 using Evdavik.Documents;
 
 
+using SimOptions = Evdavik.Aggr.SimOptions;
 namespace norlebex.UWert.Reports
 {
     /// <summary>

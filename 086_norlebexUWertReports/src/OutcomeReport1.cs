@@ -1,17 +1,17 @@
-using Evdavik.Infrastructure.Extensions;
-using Evdavik.Infrastructure.Language;
-using Evdavik.Infrastructure.Tables;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Extensions;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Language;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Tables;
 using Evdavik.Render;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
-using teldarel.xirr;
+// (namespace declared nowhere) using teldarel.xirr;
 using teldarel.MJPlanung;
 
 namespace norlebex.UWert.Reports
 {
     public class OutcomeReport1 : OutcomeReportDefinition
     {
-        public OutcomeReport1(UWDocument doc, teldarel.MJPlanung.FormulasVariationskoeffizient f)
+        public OutcomeReport1(UWDocument doc, FormulasVariationskoeffizient f)
         {
             this.context = "Variationskoeffizient1";
 
@@ -23,7 +23,7 @@ namespace norlebex.UWert.Reports
         /// Adds the key-result lines. The context value set before Fill identifies this group when
         /// its values are stored.
         /// </summary>
-        public void Fill(UWDocument doc, teldarel.MJPlanung.FormulasVariationskoeffizient f)
+        public void Fill(UWDocument doc, FormulasVariationskoeffizient f)
         {
 
             /// zusammenfassung in Stichpunkten

@@ -1,10 +1,10 @@
-using Evdavik.Infrastructure.Extensions;
-using Evdavik.Infrastructure.Language;
-using Evdavik.Infrastructure.Tables;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Extensions;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Language;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Tables;
 using Evdavik.Render;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
-using teldarel.xirr;
+// (namespace declared nowhere) using teldarel.xirr;
 using teldarel.MJPlanung;
 using Evdavik.Properties;
 

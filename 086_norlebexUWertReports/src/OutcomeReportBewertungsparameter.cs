@@ -1,13 +1,13 @@
-using Evdavik.Infrastructure.Extensions;
-using Evdavik.Infrastructure.Language;
-using Evdavik.Infrastructure.Tables;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Extensions;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Language;
+// (namespace declared nowhere) using Evdavik.Infrastructure.Tables;
 using Evdavik.Render;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
-using teldarel.xirr;
+// (namespace declared nowhere) using teldarel.xirr;
 using teldarel.MJPlanung;
 using teldarel.data;
-using teldarel.Bewertung;
+// (namespace declared nowhere) using teldarel.Bewertung;
 
 namespace norlebex.UWert.Reports
 {
@@ -20,7 +20,7 @@ namespace norlebex.UWert.Reports
             Fill(doc, f);
         }
 
-        public void Fill(UWDocument doc, teldarel.MJPlanung.Formulas f)
+        public void Fill(UWDocument doc, Formulas f)
         {
             Add(new HeaderLine("Bewertungsparameter"));
 
@@ -38,7 +38,7 @@ namespace norlebex.UWert.Reports
             // The target rating classifies 1 - Niveau, so a level of 0.99 is rated as a default
             // probability of 0.01.
             Add("Zielrating", scet.Classify(1.0 - doc.UWParameter.Niveau)?.rating);
-            if (teldarel.Bewertung.UnternehmenswertParameter.UsePslSteuer)
+            if (UnternehmenswertParameter.UsePslSteuer)
             {
                 // The listed figure is 1 minus the stored factor, and this holds in both branches.
                 Add("Diversifikationsfaktor", 1.0 - doc.UWParameter.Diversifikationsfaktor);

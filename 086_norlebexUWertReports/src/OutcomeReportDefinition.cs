@@ -1,3 +1,4 @@
+using Evdavik.TimeSeries; // XmlDocFlowParser
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Elements.Table;

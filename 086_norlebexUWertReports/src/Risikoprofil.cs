@@ -1,15 +1,16 @@
+using Evdavik.TimeSeries; // XmlDocFlowParser
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Evdavik.Communication;
+// (namespace declared nowhere) using Evdavik.Communication;
 using Evdavik.Aggr;
 using Evdavik.Render;
-using Evdavik_Communication;
+// (namespace declared nowhere) using Evdavik_Communication;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-using Evdavik.Scripting;
+// (namespace declared nowhere) using Evdavik.Scripting;
 using Evdavik.Infrastructure.Attributes;
 
 namespace norlebex.UWert.Reports
@@ -39,7 +40,7 @@ namespace norlebex.UWert.Reports
 
             // A null entry yields a null text, so gaps such as the unused total slot print as
             // empty cells.
-            object[] values = outcome.value.Cast<object>().ToArray();
+            object[] values = ((System.Collections.IEnumerable)outcome.value).Cast<object>().ToArray();
 
             for (int ii = 0; ii < values.Length; ii++)
             {

@@ -1,18 +1,19 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Evdavik.Communication;
+// (namespace declared nowhere) using Evdavik.Communication;
 using Evdavik.Aggr;
 using Evdavik.Render;
-using Evdavik_Communication;
+// (namespace declared nowhere) using Evdavik_Communication;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-using Evdavik.Scripting;
+// (namespace declared nowhere) using Evdavik.Scripting;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.TimeSeries;
 
+using SimOptions = Evdavik.Aggr.SimOptions;
 namespace norlebex.UWert.Reports
 {
     [Report("BewertungsreportSAQ", "Bewertungsreport SAQ")]

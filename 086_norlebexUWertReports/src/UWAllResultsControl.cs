@@ -1,14 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using norlebex.UProfil.Data;
+// (namespace declared nowhere) using norlebex.UProfil.Data;
 using Investigator;
-using FlowLayoutDoc;
-using Elements.Table;
+// (namespace declared nowhere) using FlowLayoutDoc;
+// (namespace declared nowhere) using Elements.Table;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using System.Globalization;
-using norlebex.UWert.Render;
+// (namespace declared nowhere) using norlebex.UWert.Render;
 using Evdavik;
 using Evdavik.Services;
 using System.ComponentModel;

@@ -1,5 +1,5 @@
 using System.Windows.Forms;
-using norlebex.UProfil.Data;
+// (namespace declared nowhere) using norlebex.UProfil.Data;
 using Investigator;
 using Evdavik.Documents;
 using Evdavik.Nodes;

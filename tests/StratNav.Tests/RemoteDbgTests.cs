@@ -17,11 +17,15 @@ namespace StratNav.Tests
             try
             {
                 Assert.Equal("ready", viewer.StandardOutput.ReadLine());
+                // Other tests of this process may have left their IPC channels registered.
+                foreach (var channel in System.Runtime.Remoting.Channels.ChannelServices.RegisteredChannels)
+                    System.Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(channel);
                 var session = new DebugSession();
                 Assert.True(session.Open("Doc1"));
                 var table = new DebugTable(session, "Risks", new[] { "Name", "Value" });
                 table.WriteTableRow(new[] { "Fire", "12.5" });
                 session.EndSession();
+                ((System.IDisposable)session).Dispose();
             }
             finally
             {

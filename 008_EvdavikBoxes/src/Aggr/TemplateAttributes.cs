@@ -16,6 +16,9 @@ namespace Evdavik.Aggr
         public static string LangEn(PropertyValueTemplate pvt) => pvt.GetAttribute(LangEnAttribute) ?? LangDe(pvt);
         /// <summary>French label, else the German one.</summary>
         public static string LangFr(PropertyValueTemplate pvt) => pvt.GetAttribute(LangFrAttribute) ?? LangDe(pvt);
+        /// <summary>Number style named by the "format" attribute (currency, percent, ...); currency when none or unknown.</summary>
+        public static Evdavik.Formatting.numberstyle NumberStyleFormat(PropertyValueTemplate pvt)
+            => System.Enum.TryParse(pvt?.GetAttribute(Tools.TemplateAttributes.FormatAttribute), true, out Evdavik.Formatting.numberstyle ns) ? ns : Evdavik.Formatting.numberstyle.currency;
     }
 }
 
@@ -32,8 +35,25 @@ namespace Evdavik.Aggr.Tools
 
         public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute);
 
+        /// <summary>"false" keeps a member out of the positions offered as results/conditions (037 DispenserControl); others are allowed.</summary>
+        public static readonly AttrID<Prop, string> AllowResultAttribute = new AttrID<Prop, string>("allowresult");
+        public static bool AllowResult(PropertyValueTemplate pvt) => pvt != null && !string.Equals(pvt.GetAttribute(AllowResultAttribute), "false", System.StringComparison.OrdinalIgnoreCase);
+
         /// <summary>"true" when lower values are better, so quantile levels of results are reversed (040 FinanzratingResultsComponent).</summary>
         public static readonly AttrID<Prop, string> ReverseQuantilNiveauAttribute = new AttrID<Prop, string>("reverseniveau");
         public static bool ReverseQuantilNiveau(PropertyValueTemplate pvt) => pvt != null && string.Equals(pvt.GetAttribute(ReverseQuantilNiveauAttribute), "true", System.StringComparison.OrdinalIgnoreCase);
+    }
+}
+
+namespace Evdavik
+{
+    public static class NumberStyleExtension
+    {
+        /// <summary>Number style of a position from its "format" attribute (currency, percent, unitless, ...); currency when none is set (039 input forms, 040 JAConfig).</summary>
+        public static Evdavik.Formatting.numberstyle NumberStyleFormat(this Evdavik.Properties.PropertyValueTemplate pvt)
+        {
+            var f = pvt?.GetAttribute(Evdavik.Aggr.Tools.TemplateAttributes.FormatAttribute);
+            return System.Enum.TryParse(f, true, out Evdavik.Formatting.numberstyle ns) ? ns : Evdavik.Formatting.numberstyle.currency;
+        }
     }
 }

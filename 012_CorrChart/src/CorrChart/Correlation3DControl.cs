@@ -9,18 +9,18 @@ using static Plot3D.Graph3D;
 using Evdavik.BaseCtrl;
 using Plot3D;
 using Evdavik.Aggr;
-using Evdavik.Aggr.PositionList;
+using static Evdavik.Aggr.PositionList;
 using Evdavik.Aggr.TreeHelper;
 using Evdavik.Sim;
-using DropZone.Attributes;
+// (namespace declared nowhere) using DropZone.Attributes;
 using Evdavik.DropZone;
 using System.Drawing;
 using Evdavik.Documents;
-using Evdavik.SimBody.Results;
-using Evdavik.Service;
+// (namespace declared nowhere) using Evdavik.SimBody.Results;
+// (namespace declared nowhere) using Evdavik.Service;
 using Evdavik.Services;
 using ResultLabel = Evdavik.Formatting.ResultLabel;
-using Render;
+// (namespace declared nowhere) using Render;
 
 namespace CorrChart
 {

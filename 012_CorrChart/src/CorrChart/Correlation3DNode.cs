@@ -1,8 +1,8 @@
 using System.Windows.Forms;
-using Render;
+// (namespace declared nowhere) using Render;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.PositionList;
+using static Evdavik.Aggr.PositionList;
 using Evdavik.DropZone.Results;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;

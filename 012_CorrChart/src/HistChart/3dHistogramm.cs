@@ -1,20 +1,20 @@
-using Drawing;
-using Render;
+// (namespace declared nowhere) using Drawing;
+// (namespace declared nowhere) using Render;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.PositionList;
+using static Evdavik.Aggr.PositionList;
 using Evdavik.Basics;
-using Evdavik.Drawing;
+// (namespace declared nowhere) using Evdavik.Drawing;
 using Evdavik.DropZone;
 using Evdavik.DropZone.Results;
-using Evdavik.DropZone.Risiken;
+// (namespace declared nowhere) using Evdavik.DropZone.Risiken;
 using Evdavik.Documents;
-using Evdavik.Find;
+// (namespace declared nowhere) using Evdavik.Find;
 using Evdavik.Formatting;
-using Evdavik.SimBody;
+// (namespace declared nowhere) using Evdavik.SimBody;
 using Evdavik.Sim;
-using Evdavik.Main;
-using Evdavik.UI;
+// (namespace declared nowhere) using Evdavik.Main;
+// (namespace declared nowhere) using Evdavik.UI;
 using Evdavik.Nodes;
 using System;
 using System.Collections.Generic;
@@ -88,7 +88,7 @@ namespace HistChart
 		        {
 		            // The bit 0x40000000 is ORed onto the alternative index when reading the
 		            // result.
-		            var w = (Summary)sim.Result[Position, period, Alternative | 0x40000000];
+		            var w = (Evdavik.DropZone.Summary)sim.Result[Position, period, Alternative | 0x40000000];
 		            var hist = w?.Histogram2;
 		            // Periods are read until the first one without a histogram, so a gap ends the
 		            // series.

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Evdavik.Aggr;
-using Evdavik.Aggr.PositionList;
+using static Evdavik.Aggr.PositionList;
 using Evdavik.Framework.Simulation;
 using Evdavik.Sim;
 using Evdavik.Framework;

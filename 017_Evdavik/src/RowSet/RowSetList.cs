@@ -5,7 +5,7 @@ namespace RowSet
 	/// <summary>
 	/// A list of rows that a RowsetFormatter edits; new rows come from CreateObject.
 	/// </summary>
-	public abstract class RowSetList<T> : IRowset<T>
+	public abstract class RowSetList<T> : IRowset<T>, IEnumerable<T>
 	{
 		protected List<T> list = new List<T>();
 
@@ -23,5 +23,7 @@ namespace RowSet
 		public void AddRange(IEnumerable<T> items) { list.AddRange(items); }
 		public void Clear() { list.Clear(); }
 		public T[] ToArray() { return list.ToArray(); }
+		public IEnumerator<T> GetEnumerator() { return list.GetEnumerator(); }
+		System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return list.GetEnumerator(); }
 	}
 }

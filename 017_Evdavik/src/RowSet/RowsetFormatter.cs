@@ -21,11 +21,12 @@ namespace RowSet
 
 		MemberInfo Member
 		{
-			get { return (MemberInfo)RowType.GetProperty(MemberName) ?? RowType.GetField(MemberName); }
+			get { return MemberName == null ? null : (MemberInfo)RowType.GetProperty(MemberName) ?? RowType.GetField(MemberName); }
 		}
+		/// <summary>A column without member (filled by an overridden SetLine) holds any value.</summary>
 		public Type ValueType
 		{
-			get { var m = Member; return m is PropertyInfo p ? p.PropertyType : ((FieldInfo)m).FieldType; }
+			get { var m = Member; return m is PropertyInfo p ? p.PropertyType : m is FieldInfo f ? f.FieldType : typeof(object); }
 		}
 		/// <summary>A property without setter is shown but not written back.</summary>
 		public bool bReadOnly

@@ -9,7 +9,7 @@ namespace norlebex.FRegeln.forms {
     using System.Windows.Forms;
     
     
-    public class FaustregelnZiele : BaseControl {
+    public class FaustregelnZiele : BaseControl, Evdavik.ICultureChanged {
         
         private System.ComponentModel.IContainer components;
         
@@ -175,7 +175,7 @@ namespace norlebex.FRegeln.forms {
         /// <summary>
         ///called when the culture is changed to update the displayed texts
         ///</summary>
-        public override void OnCultureChanged() {
+        public void OnCultureChanged() {
             Evdavik.ILocalizeString l = _CentralServices.Translator(Evdavik.Central.Instance);
             Label1.Text = l["VC.WelcheUnternehmensziele"];
             Auswerten.Text = l["VC.Auswerten"];

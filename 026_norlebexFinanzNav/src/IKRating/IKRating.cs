@@ -6,7 +6,7 @@ namespace norlebex.FinanzNav.IKRating {
 	using Evdavik.Documents;
 	using Evdavik.Formatting;
 	using Evdavik.Properties;
-	using Evdavik.Tags;
+	// (namespace declared nowhere) using Evdavik.Tags;
 	using System;
 
 	/// <summary>

@@ -1,7 +1,7 @@
 using norlebex.Risiken.Zielwert;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.PositionList;
+//using Evdavik.Aggr.PositionList;
 using Evdavik.Aggr.TreeHelper;
 using Evdavik.Basics;
 using Evdavik.Documents;

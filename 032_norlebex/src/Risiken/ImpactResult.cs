@@ -1,5 +1,5 @@
 using Evdavik;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Formatting;
 using System;
 using System.Collections.Generic;

@@ -19,5 +19,6 @@ namespace norlebex.Risiken
     public static IDType<Prop> Finanzrating = "Finanzrating";
 
     public static IDType<Prop> impliziterZinssatz = "ImpliziterZinssatz";
+    public static IDType<Prop> verbindlichkeitenBankenGesamt = (IDType<Prop>)"verbindlichkeitenBankenGesamt";
   }
 }

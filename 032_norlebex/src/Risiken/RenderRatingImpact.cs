@@ -9,7 +9,7 @@ using Evdavik.Elements.Table;
 using Services = Evdavik.Services;
 using Evdavik.Aggr;
 using Evdavik.Formatting;
-using Evdavik.Datentypen;
+//using Evdavik.Datentypen;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Documents;
 using System.Drawing;

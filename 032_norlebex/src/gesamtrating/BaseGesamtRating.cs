@@ -4,7 +4,7 @@ using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik.Aggr;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Patterns;
+//using Evdavik.Infrastructure.Patterns;
 using Evdavik.Properties;
 using System;
 using System.Linq;

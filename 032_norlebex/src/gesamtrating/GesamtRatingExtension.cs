@@ -3,9 +3,10 @@ using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
 using teldarel.data;
+using teldarel.rating;
 using Evdavik.Services;
 using static teldarel.MJPlanung.FinanzratingFunction;
-using Evdavik.Expressions;
+//using Evdavik.Expressions;
 using norlebex.Risiken;
 using System.Windows.Forms;
 namespace norlebex.gesamtrating {

@@ -1,7 +1,7 @@
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Sim;
-using Evdavik.SimFoundation;
+//using Evdavik.SimFoundation;
 using System;
 using teldarel.data;
 using System.Linq;

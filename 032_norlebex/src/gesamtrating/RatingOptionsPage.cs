@@ -4,10 +4,11 @@ using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Sim;
 using Evdavik.BasicApp;
-using Surveys;
+//using Surveys;
 using Evdavik;
 using static teldarel.MJPlanung.FinanzratingFunction;
 using teldarel.data;
+using teldarel.rating;
 namespace norlebex.gesamtrating {
 	[OptionsPage("GesamtratingProjekt", "GesamtratingProjekt")]
 	public class RatingOptionsPage: OptionsPageDefinition {
@@ -16,6 +17,6 @@ namespace norlebex.gesamtrating {
 		/// The page edits the future-potential data stored under this key, which differs from the
 		/// key the extension registers.
 		/// </summary>
-		public override UserControl CreatePage(IFormOptions form, IDocument doc) =>new RatingPage((FormOptions)form, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content);
+		public override UserControl CreatePage(IFormOptions form, IDocument doc) =>new RatingPage((FormOptions)form, rconstants.ZukunftspotentialIntern, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content);
 	}
 }

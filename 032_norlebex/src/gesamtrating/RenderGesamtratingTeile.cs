@@ -49,7 +49,7 @@ namespace norlebex.gesamtrating
 
                 // DisplayValue is negated and passed together with the bounds -5 and -1. The cell
                 // spans the five scale columns.
-                var c = row.AddCell(new Evdavik.Render.RatingCell(ball, (float)(-part.DisplayValue), -5, -1, true, 15));
+                var c = row.AddCell(new Evdavik.Elements.Chart.RatingCell(ball, (float)(-part.DisplayValue), -5, -1, true, 15));
                 c.colspan = 5;
 
                 row.AddCell(part.InternalValue.ToString("0.#")).align = ContentAlignment.MiddleRight;

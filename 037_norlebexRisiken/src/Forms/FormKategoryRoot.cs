@@ -1,6 +1,6 @@
 using Evdavik;
 using Evdavik.BaseCtrl;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Nodes.forms;
 using Evdavik.Services;
 using System;
@@ -11,6 +11,7 @@ using System.Windows.Forms;
 using Evdavik.Infrastructure;
 using Evdavik.Aggr;
 using teldarel.data;
+using norlebex.uprofil;
 
 namespace norlebex.Risiken.Forms
 {

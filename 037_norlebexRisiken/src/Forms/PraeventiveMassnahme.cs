@@ -9,6 +9,7 @@ using teldarel.data;
 using ICentralServiceProvider = Evdavik.ICentralServiceProvider;
 using Evdavik.Services;
 using Central = Evdavik.Central;
+using Services = Evdavik.Services;
 
 namespace norlebex.Risiken.Forms
 {

@@ -6,10 +6,11 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using DDT;
-using norlebex.Analysen;
+using IDropTarget = DDT.IDropTarget; // not System.Windows.Forms.IDropTarget
+// (namespace declared nowhere) using norlebex.Analysen;
 using teldarel.data;
 using Evdavik;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;

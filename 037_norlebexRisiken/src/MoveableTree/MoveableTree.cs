@@ -566,7 +566,7 @@ namespace norlebex.Risiken.MoveableTree
 			//Wenn JA-Config mit ubergeben wird, müssen die Berechnungsvorschriften erstellt werden. Ansonsten reichen die Templates.
 			try
 			{
-				Evdavik.Services.Catalog catalog = Evdavik.Services._CentralServices.Catalog(Central.Instance);
+				var catalog = Evdavik.Services._CentralServices.Catalog(Central.Instance);
 
 				var jaconfig = catalog.JAConfig();
 

@@ -18,6 +18,9 @@ namespace norlebex.Risiken.RisikoInventar
         Qantif = 1 << 5,
         NonQuantif = 1 << 6,
         AnyQuanti = Qantif | NonQuantif,
-        All = AnyRisk | AnyQuanti
+        All = AnyRisk | AnyQuanti,
+        // Names the importer (079 ImportRisiken) reads: relevance classes and with/without losses.
+        Relevanz1 = Risiko1, Relevanz2 = Risiko2, Relevanz3 = Risiko3, Relevanz4 = Risiko4, Relevanz5 = Risiko5,
+        WithSchaden = Qantif, WithoutSchaden = NonQuantif
     }
 }

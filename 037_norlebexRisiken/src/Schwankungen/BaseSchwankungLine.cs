@@ -84,7 +84,7 @@ namespace norlebex.Risiken.Schwankungen
                 m_arp.SetPU(Unsicherheiten);
                 m_arp.Run();
 
-                Summary result = m_arp.Result(Unsicherheiten.CurrentPeriod);
+                Evdavik.DropZone.Summary result = m_arp.Result(Unsicherheiten.CurrentPeriod);
                 // The simulation works on relative values, so the mean absolute deviation is
                 // scaled by the base value; e.g. mabw 0.04 at base 500 shows 20.
                 m_absolut.Text = m_formatstring.Format(result.mabw * BaseValue,false);

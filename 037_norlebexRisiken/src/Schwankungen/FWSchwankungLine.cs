@@ -158,7 +158,7 @@ namespace norlebex.Risiken.Schwankungen
                 // without a null check.
                 m_basevalue.SetDoubleValue(unsicherheiten.BaseValue);
                 // A currency not in CurrencyItems leaves the combo's previous selection unchanged.
-                var idx = CurrencyItems.IndexOf(unsicherheiten.Currency);
+                var idx = System.Array.IndexOf(CurrencyItems, unsicherheiten.Currency);
                 if (idx >= 0)
                     m_combo.SelectedIndex = idx;
             }

@@ -1,3 +1,4 @@
+using teldarel.data;
 using norlebex.Jitter;
 using Evdavik.Aggr;
 using Evdavik.Properties;

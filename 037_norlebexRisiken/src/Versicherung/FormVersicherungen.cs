@@ -62,7 +62,7 @@ namespace norlebex.Risiken.Versicherung
                 int polizzenbottom = headerbutton.Bottom;
 
                 if (value.items != null)
-                foreach (Versicherung item in value.items)
+                foreach (teldarel.data.Versicherung item in value.items)
                     if (item.kategorie == kategorien.items[s].index)
                     {
                         Label bullet = new Label()

@@ -1,7 +1,7 @@
 using Evdavik.Attachments;
 using Evdavik.Aggr;
 using Evdavik.BaseCtrl;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik;
 using Evdavik.Services;
 using System;

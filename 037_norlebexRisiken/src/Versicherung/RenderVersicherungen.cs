@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using Evdavik.Documents;
 using Evdavik.Render;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Elements.Table;
 using Evdavik;

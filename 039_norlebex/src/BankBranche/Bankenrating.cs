@@ -6,6 +6,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.Render;
 using Evdavik.Elements.Table;
 using teldarel.data;
+using Services = Evdavik.Services;
 
 namespace norlebex.BankBranche
 {

@@ -5,6 +5,7 @@ using Evdavik.Nodes;
 using teldarel.data;
 using Evdavik.Render;
 using Evdavik.BaseCtrl;
+using Services = Evdavik.Services;
 
 namespace norlebex.BankBranche
 {

@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;

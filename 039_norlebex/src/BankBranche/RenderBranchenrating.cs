@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
@@ -72,7 +73,7 @@ namespace norlebex.BankBranche
         TableRow row = table.AddRow();
         row.AddCell( loc[ "BB.GesamtBranche" ] ).bold = true;
         // Total score on a scale from -5 to -1, one step lower than the question scale.
-        TableCell c = row.AddCell( new RatingCell( ball, -branchenrating.gesamt( true, BrancheExtension.branchenfragenkatalog ), -5, -1, true, 12.0f ) );
+        TableCell c = row.AddCell( new RatingCell( ball, (float)-branchenrating.gesamt( true, BrancheExtension.branchenfragenkatalog ), -5, -1, true, 12.0f ) );
         c.colspan = 2;
         row.TopPadding = 4;
         row.BottomPadding = 4;

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using norlebex.EP;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;

@@ -1,4 +1,5 @@
 using System.Drawing;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;

@@ -1,4 +1,5 @@
 using System.Linq;
+using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;

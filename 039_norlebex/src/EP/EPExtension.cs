@@ -5,7 +5,7 @@ using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
-using Evdavik.Support;
+//using Evdavik.Support;
 using System;
 using System.Windows.Forms;
 

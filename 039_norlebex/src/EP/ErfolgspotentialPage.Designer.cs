@@ -8,6 +8,7 @@ using Evdavik.Controls;
 using Evdavik.Basics;
 using Evdavik;
 using teldarel.data.erfolgspotentiale;
+using Services = Evdavik.Services;
 
 namespace norlebex.EP
 {

@@ -10,6 +10,10 @@ using System.Drawing;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
 using MRend = Evdavik.Render;
+using Perspektive = teldarel.data.erfolgspotentiale.definition.Perspektive;
+using Evdavik.Services;
+using TableRow = norlebex.EP.Edit.TableRow;
+using TableCell = norlebex.EP.Edit.TableCell;
 
 namespace norlebex.EP
 {
@@ -46,7 +50,7 @@ namespace norlebex.EP
         protected override void OnSetDocument()
         {
             base.OnSetDocument();
-            var content = Central.Instance.Catalogs.Get<norlebex.EP.ErfolgspotentialeChecklist>("eperpscktxt");
+            var content = Central.Instance.Catalog().Get<norlebex.EP.ErfolgspotentialeChecklist>("eperpscktxt");
             // A perspective text from the checklist catalogue replaces the template text when
             // available.
             if (content != null) roottextcontrol.FormatedText = content.PerspektivenText(perspektive);
@@ -56,7 +60,7 @@ namespace norlebex.EP
             // the same group are listed; the current one is skipped.
             foreach (var s in definition.perspektiven)
                  if (s.Equals(perspektive)) { }
-                else if (((s.nr / 10) > 5 && (perspektive.nr / 10) > 5) || ((s.nr / 10) <=5 && (perspektive.nr / 10) <=5))
+                else if (((int.Parse(s.nr) / 10) > 5 && (int.Parse(perspektive.nr) / 10) > 5) || ((int.Parse(s.nr) / 10) <=5 && (int.Parse(perspektive.nr) / 10) <=5))
                     foreach (var frage in s.fragen)
                     {
                         TableRow tr = chartcontrol.Chart.AddRow();
@@ -83,7 +87,7 @@ namespace norlebex.EP
                                                          Content=new MRend.PlainText{ Text="  ○  "+ Central.Instance.Translator()["EP.Wichtung0"] + ",  " +
                                                                                                     Central.Instance.Translator()["EP.Wichtung1"] +":  " + 
                                                                                                     Central.Instance.Translator()["EP.Antwort" + 
-                                                                                                    definition.ResultToOption(frage.nr,doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr))] +",   " +
+                                                                                                    definition.ResultToOption(frage.nr,doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())] +",   " +
                                                                                                     Central.Instance.Translator()["EP.Wichtung2"], Font = this.Font, TextColor = Color.Black }
                             });
                         else if (doc.Get<Erfolgspotential>(UP.EP).get_wichtung(frage.nr) == 1)
@@ -92,7 +96,7 @@ namespace norlebex.EP
                                 align=ContentAlignment.MiddleLeft,
                                 Content=new MRend.PlainText { Text = "  ○  " + Central.Instance.Translator()["EP.Wichtung0"] + ",  " +
                                                                                 Central.Instance.Translator()["EP.Wichtung1"]+ ":  " +
-                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr))]+ ",   " +
+                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())]+ ",   " +
                                                                                 Central.Instance.Translator()["EP.Wichtung2"] , TextColor = Color.Black },
                             });
                         else
@@ -102,7 +106,7 @@ namespace norlebex.EP
                                 Content=new MRend.PlainText { Text = "  ○  " + Central.Instance.Translator()["EP.Wichtung0"] + ",  " + 
                                                                                 Central.Instance.Translator()["EP.Wichtung1"]+ ",   " +
                                                                                 Central.Instance.Translator()["EP.Wichtung2"]+":  " +
-                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr))], TextColor = Color.Black }
+                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())], TextColor = Color.Black }
                             });
                         tr.AutoSubBorder = 1;
                     }

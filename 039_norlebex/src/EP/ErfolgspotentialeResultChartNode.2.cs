@@ -3,7 +3,7 @@ using teldarel.data.erfolgspotentiale;
 using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Controls;
-using Evdavik.Controls.Renderer;
+//using Evdavik.Controls.Renderer;
 using Evdavik.Documents;
 using Evdavik.Nodes;
 using Evdavik.Render;

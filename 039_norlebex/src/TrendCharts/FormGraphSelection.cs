@@ -8,6 +8,7 @@ using System.Drawing;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
+using Services = Evdavik.Services;
 
 namespace norlebex.TrendCharts;
 [ComVisible(false)]

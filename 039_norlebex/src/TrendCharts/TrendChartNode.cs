@@ -9,6 +9,7 @@ using Evdavik.Aggr.Charts;
 using Evdavik.Services;
 using teldarel.data;
 using Evdavik.Aggr;
+using Evdavik.Commands;
 
 namespace norlebex.TrendCharts
 {

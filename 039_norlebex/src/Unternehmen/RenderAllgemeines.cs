@@ -5,7 +5,7 @@ using Evdavik.Documents;
 using Evdavik.Render;
 using Evdavik.Elements.Table;
 
-using norlebex.UPR;
+//using norlebex.UPR;
 using teldarel.data;
 using teldarel.common;
 using Evdavik.Infrastructure.Attributes;

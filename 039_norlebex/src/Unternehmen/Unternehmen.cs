@@ -18,12 +18,15 @@ using Evdavik.Services;
 using Evdavik.Infrastructure.Attributes;
 using teldarel.common;
 using teldarel.data;
-using Evdavik.KnowledgeSystem;
+//using Evdavik.KnowledgeSystem;
 using Evdavik.Render;
 using Evdavik.Infrastructure;
-using Evdavik.KnowledgeSystem.Expressions;
+//using Evdavik.KnowledgeSystem.Expressions;
 using static norlebex.Unternehmen.AllgExtension;
 using RowSet;
+using CentralServices = Evdavik.Services._CentralServices;
+using AggrServicesExtension = Evdavik.Services._AggrServicesExtension;
+using JAMemberExtension = Evdavik.Services._AggrServicesExtension;
 
 namespace norlebex.Unternehmen
 {
@@ -128,15 +131,15 @@ public class AllgExtension : Extension
 
     // Currency is merged together with the Allgemeines member. It is exposed externally as
     // "Currency".
-    var curspec = Allg.CURRENCYChangable.DefaultSpecification(new DefaultOverwriteMerger(Allg.CURRENCY, "Währung", UP.Allgemeines));
+    var curspec = Allg.CURRENCYChangable.DefaultSpecification(new DefaultOverwriteMerger(Allg.CURRENCY, "Währung", UP.Allgemeines.Name));
     curspec.ExternalName = "Currency";
     AddSpecification(curspec);
-    AddSpecification(Allg.MITARBEITER.DefaultSpecification("Mitarbeiter", new DefaultOverwriteMerger(Allg.MITARBEITER, "Mitarbeiter", UP.Allgemeines)));
+    AddSpecification(Allg.MITARBEITER.DefaultSpecification("Mitarbeiter", new DefaultOverwriteMerger(Allg.MITARBEITER, "Mitarbeiter", UP.Allgemeines.Name)));
 
     // The industry figure is computed from size and industry index, and the result is cached.
     AddSpecification(new CachedComputedMemberSpecification<teldarel.data.Branchenkennzahl, BranchenkennzahlComputation>(UP.Branchenkennzahl.Name));
 
-    AddSpecification(new ComputedMemberSpecification<IResultPositionLabel>(Allg.CULTURE, CreateCulture));
+    AddSpecification(new ComputedMemberSpecification<IResultPositionLabel>(Allg.CULTURE.Name, CreateCulture, false));
   }
 #endregion
 

@@ -13,18 +13,19 @@ using Evdavik.Documents;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Controls;
-using Evdavik.Chart;
-using Evdavik.Transform;
+//using Evdavik.Chart;
+//using Evdavik.Transform;
 using Evdavik.Nodes;
 using Evdavik.Render;
-using Evdavik.Nodes.MemberAccess;
+//using Evdavik.Nodes.MemberAccess;
 using Evdavik.Infrastructure.Attributes;
 using teldarel.data;
 using norlebex.EP;
 using Evdavik.Services;
 using Evdavik.Fluctuation;
 using RowSet;
-using norlebex.data;
+using CentralServices = Evdavik.Services._CentralServices;
+//using norlebex.data;
 
 namespace norlebex.WK
 {

@@ -9,10 +9,10 @@ using Evdavik.BaseCtrl;
 using Evdavik.Documents;
 using Evdavik.Elements.Table;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Config;
+//using Evdavik.Infrastructure.Config;
 using Evdavik.Nodes;
 using Evdavik.Render;
-using Evdavik.Transferer;
+using static Evdavik.Transferer;
 using Evdavik.Services;
 using Evdavik.Formatting;
 

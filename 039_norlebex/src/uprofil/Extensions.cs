@@ -1,7 +1,7 @@
 namespace norlebex.uprofil
 {
 	using Evdavik;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Nodes;
 	using Evdavik.Services;
 	using Evdavik.Documents;

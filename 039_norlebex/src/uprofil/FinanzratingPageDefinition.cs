@@ -6,8 +6,8 @@ namespace norlebex.uprofil
 	using Evdavik.Elements.Table;
 	using Evdavik.Render;
 	using Evdavik.Aggr;
-	using Evdavik.Aggr.ColumnTemplates;
-	using Evdavik.Central;
+	//using Evdavik.Aggr.ColumnTemplates;
+	using static Evdavik.Central;
 	using Evdavik.Infrastructure.Attributes;
 	using Evdavik.Documents;
 	using Evdavik.Formatting;

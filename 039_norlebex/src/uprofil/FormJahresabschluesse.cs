@@ -6,10 +6,10 @@ namespace norlebex.uprofil
 	using Evdavik.BaseCtrl;
 	using Evdavik.Render;
 	using Evdavik.Aggr;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Nodes;
 	using Evdavik.Services;
-	using Evdavik.Toolbars;
+	//using Evdavik.Toolbars;
 	using Evdavik.Infrastructure.Attributes;
 
 	using teldarel.data;
@@ -263,7 +263,7 @@ namespace norlebex.uprofil
 		private void RenameJahresabschluss(Jahresabschluss j)
 		{
 			if (j == m_ja)
-				Rename(j.jahrgang);
+				Rename(j.jahrgang.ToString());
 		}
 
 		public override void ToForm()

@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using Evdavik;
-using Evdavik.Transparency;
+//using Evdavik.Transparency;
 using Evdavik.Render;
 using Evdavik.Controls;
-using Evdavik.Forms.NodeTypes;
+//using Evdavik.Forms.NodeTypes;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
@@ -16,10 +16,11 @@ using Evdavik.Services;
 using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik.Nodes;
-using Evdavik.Forms;
-using Evdavik.Options;
-using Evdavik.Aggr.Transfer;
-using Evdavik.Extensions;
+using Evdavik.Properties;
+//using Evdavik.Forms;
+//using Evdavik.Options;
+//using Evdavik.Aggr.Transfer;
+//using Evdavik.Extensions;
 
 namespace norlebex.uprofil
 {

@@ -2,10 +2,10 @@ using System;
 using System.Windows.Forms;
 
 using Evdavik;
-using Evdavik.Transparency;
+//using Evdavik.Transparency;
 using Evdavik.Render;
 using Evdavik.Controls;
-using Evdavik.Forms.NodeTypes;
+//using Evdavik.Forms.NodeTypes;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
@@ -15,10 +15,10 @@ using Evdavik.Services;
 using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik.Nodes;
-using Evdavik.Forms;
-using Evdavik.Options;
-using Evdavik.Aggr.Transfer;
-using Evdavik.Extensions;
+//using Evdavik.Forms;
+//using Evdavik.Options;
+//using Evdavik.Aggr.Transfer;
+//using Evdavik.Extensions;
 using Evdavik.Properties;
 
 namespace norlebex.uprofil
@@ -27,7 +27,7 @@ namespace norlebex.uprofil
 	/// Input screen for the actual profit-and-loss account of one annual statement.
 	/// </summary>
 	[Node ("IstGuV", "Ist-Guv")]
-	[Evdavik.BaseCtrl.Help("U4.html")]
+	[Evdavik.Infrastructure.Attributes.Help("U4.html")]
 	public class IstGuVNode : PrintableNode, IRendering, IJahresabschlussChild
 	{
 		/// <summary>

@@ -1,5 +1,5 @@
 using Evdavik;
-using Evdavik.Export;
+//using Evdavik.Export;
 using Evdavik.Formatting;
 using Evdavik.Properties;
 using Evdavik.BaseCtrl;

@@ -8,9 +8,9 @@ namespace norlebex.uprofil
 	using Evdavik;
 	using Evdavik.Aggr;
 	using Evdavik.Render;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Services;
-	using Evdavik.Document;
+	//using Evdavik.Document;
 	using Evdavik.Documents;
 	using Evdavik.Properties;
 	using Evdavik.Infrastructure.Attributes;

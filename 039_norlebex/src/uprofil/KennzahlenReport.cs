@@ -5,6 +5,7 @@ using Evdavik.Render;
 using Evdavik.Aggr;
 using teldarel.MJPlanung;
 using teldarel.data;
+using JAConfig = teldarel.MJPlanung.JAConfig;
 
 namespace norlebex.uprofil
 {
@@ -34,7 +35,7 @@ namespace norlebex.uprofil
 
 			// A selection of none is rejected here, so SetData can rely on at least one flag being
 			// set.
-			if (m_auswahl == Jahresauswahl.none)
+			if (m_auswahl == Jahresauswahl.None)
 				throw new InvalidOperationException("keine Jahresauswahl in appdef vorgenommen");
 
 			m_MitMasnahmen = MitMassnahmen;

@@ -7,8 +7,8 @@ using Evdavik.Documents;
 using Evdavik.Elements.Table;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Tools;
-using Evdavik.Transferer;
-using Evdavik.Plausibility;
+using static Evdavik.Transferer;
+//using Evdavik.Plausibility;
 using Evdavik.Nodes;
 using Evdavik.Render;
 using Evdavik.Services;
@@ -18,7 +18,7 @@ using Evdavik.Properties;
 using teldarel.data;
 using teldarel.uprofil.data;
 using teldarel;
-using norlebex.uprofil.Forms.PlanInput;
+using static norlebex.uprofil.Forms.PlanInput;
 using norlebex.uprofil.Forms;
 
 using Evdavik.Formatting;
@@ -53,7 +53,7 @@ namespace norlebex.uprofil
     {
       get
       {
-        return m_data == null ? null : m_data.j;
+        return m_data == null ? null : m_data.j as Jahresabschluss;
       }
 
       // Assigning a statement replaces all plan data, and the second PlanData argument is null.
@@ -80,7 +80,7 @@ namespace norlebex.uprofil
 
     public Planjahr Planung
     {
-      get { return m_data == null ? null : m_data.j; }
+      get { return m_data == null ? null : m_data.j as Planjahr; }
     }
 
     public override void Activate ()
@@ -130,12 +130,12 @@ namespace norlebex.uprofil
       if (form == null)
       {
         CreateForm ();
-        m_transfer = new Evdavik.Transferer.Transferer ((Control)form);
+        m_transfer = new Evdavik.Transferer ((Control)form);
         m_transfer.AutoUpdate = true;
 
         form.CreateTransferers (m_transfer, m_data.j);
 
-        m_data.VorgabeTransfer = new Evdavik.Transferer.Transferer ((Control)form);
+        m_data.VorgabeTransfer = new Evdavik.Transferer ((Control)form);
         form.CreateTransferersVorgaben (m_data.VorgabeTransfer, m_data.Vorjahr);
         form.ForceDataToForm += new ForceDataToFormEventHandler (OnForceUpdate);
       }
@@ -146,7 +146,7 @@ namespace norlebex.uprofil
     public virtual void CreateForm ()
     {
       // Takes the shared static form if one exists; otherwise builds it from this node's template.
-      form = m_form ?? (m_form = new PlanGuv (m_data.j.Template));
+      form = m_form ?? (m_form = new PlanGuv ((PropertyTemplate)m_data.j.Template));
     }
 
     public override Paragraph CreateRenderInfo (bool printing)

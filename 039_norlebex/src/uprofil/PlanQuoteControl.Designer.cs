@@ -1,6 +1,6 @@
 using Evdavik.BaseCtrl;
 using Evdavik.Formatting;
-using Evdavik.Formatting.Definitions;
+//using Evdavik.Formatting.Definitions;
 using System.Windows.Forms;
 
 namespace norlebex.uprofil

@@ -1,7 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Evdavik.Formatting.Definitions;
+//using Evdavik.Formatting.Definitions;
 using Evdavik.Formatting;
 using Evdavik.BaseCtrl;
 using Evdavik.Properties;

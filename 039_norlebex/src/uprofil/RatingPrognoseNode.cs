@@ -4,7 +4,7 @@ namespace norlebex.uprofil
 
 	using Evdavik;
 	using Evdavik.Aggr;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Render;
 	using Evdavik.Nodes;
 	using Evdavik.Aggr.Charts;

@@ -8,7 +8,8 @@ using Evdavik.Services;
 using System.Drawing;
 using teldarel.uprofil.data;
 using Evdavik.Aggr.Charts;
-using Evdavik.Aggr.Reports.LayoutWrapper;
+//using Evdavik.Aggr.Reports.LayoutWrapper;
+using JAConfig = teldarel.data.JAConfig;
 
 namespace norlebex.uprofil
 {
@@ -34,7 +35,7 @@ namespace norlebex.uprofil
 		/// Adds a red, centred note across the given span when the adjustment is off. It can
 		/// optionally be followed by a blank spacer row.
 		/// </summary>
-		public static void AddBereinigungHinweis(bool BereinigungIMM, TableDef table, int span, bool addemptyline)
+		public static void AddBereinigungHinweis(bool BereinigungIMM, TableDef table, int span, bool addemptyline = false)
 		{
 			if (!BereinigungIMM)
 			{

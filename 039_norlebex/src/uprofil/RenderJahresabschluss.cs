@@ -7,7 +7,7 @@ using Evdavik;
 using teldarel.data;
 using Evdavik.Elements.Table;
 using Evdavik.Render;
-using Evdavik.Forms;
+//using Evdavik.Forms;
 using Evdavik.BaseCtrl;
 using Evdavik.Properties;
 using teldarel.MJPlanung;

@@ -50,7 +50,7 @@ namespace norlebex.uprofil
             // Percent-styled members print as percent, e.g. 0.1234 shows as 12.34%; others print
             // with grouping, e.g. 1234.5 as 1,234.5.
             var fmt = pt.NumberStyleFormat() == numberstyle.Percent ? "{0:#,##0.##%}" : "{0:#,##0.##}";
-            row.AddCell(string.Format(fmt, property.GetAccessor().Value(j)));
+            row.AddCell(string.Format(fmt, property.GetAccessor().get_Value(j)));
             row.AddCell(string.Format(fmt, doc.planungen[0][member]));
             // Benchmark cell only when a benchmark exists, so the row has as many cells as the
             // header has columns.

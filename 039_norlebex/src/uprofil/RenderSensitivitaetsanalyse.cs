@@ -9,7 +9,7 @@ namespace norlebex.uprofil
 
 	using Evdavik;
 	using Evdavik.Aggr;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Render;
 	using Evdavik.Nodes;
 	using Evdavik.BaseCtrl;
@@ -22,6 +22,7 @@ namespace norlebex.uprofil
 	using teldarel.data;
 	using teldarel.MJPlanung;
 
+#if SENSAN_TEMPLATE_CHART // older copy; SensitivitaetChartContent.cs (ISensitivities) is built
 	/// <summary>
 	/// Chart with one series per member of the template item "sensitivitaetsanalyse" of the
 	/// account's adapter template.
@@ -65,6 +66,7 @@ namespace norlebex.uprofil
 		}
 	}
 	
+#endif
 	[Help("S5.html")]
 	[Node("SENSAN","Sensitivitätsanalyse")]
 	public class ReportSensitivitaetsanalyseNode : FormNode, IJahresabschlussChild

@@ -4,8 +4,8 @@ namespace norlebex.uprofil
 	using System.Linq;
 
 	using Key	= Evdavik.Key<Evdavik.Documents.DocMbr>;
-	using FDoc	= Evdavik.Documents.FastDoc;
-	using Doc	= Evdavik.Aggr.RDoc;
+	//using FDoc	= Evdavik.Documents.FastDoc;
+	//using Doc	= Evdavik.Aggr.RDoc;
 	using IRDoc	= Evdavik.Documents.IReadonlyDoc;
 
 	using Evdavik;
@@ -20,8 +20,8 @@ namespace norlebex.uprofil
 
 	using teldarel.data;
 	using teldarel.MJPlanung;
-	using teldarel.RatingForecast;
-	using res = norlebex.uprofil.Resources.RenderResources;
+	//using teldarel.RatingForecast;
+	//using res = norlebex.uprofil.Resources.RenderResources;
 
 	/// <summary>
 	/// Renders a two-column table of label and value for the top key figures of one annual account.

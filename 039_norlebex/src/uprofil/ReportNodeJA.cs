@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Nodes;
-using Evdavik.Central;
+using static Evdavik.Central;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Commands;
 

@@ -6,7 +6,7 @@ using Evdavik.Render;
 using System.Windows.Forms;
 using Evdavik.Services;
 using Evdavik.Aggr;
-using Evdavik.Transferer;
+using static Evdavik.Transferer;
 using Evdavik.Elements.Table;
 using teldarel.data;
 

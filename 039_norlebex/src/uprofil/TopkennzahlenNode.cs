@@ -6,7 +6,7 @@ namespace norlebex.uprofil
 	using Evdavik;
 	using Evdavik.Aggr;
 	using Evdavik.BaseCtrl;
-	using Evdavik.Central;
+	using static Evdavik.Central;
 	using Evdavik.Nodes;
 	using Evdavik.Formatting;
 	using Evdavik.Render;

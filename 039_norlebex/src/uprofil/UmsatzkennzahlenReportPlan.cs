@@ -5,7 +5,7 @@ using Evdavik.Nodes;
 using Evdavik.Services;
 using Evdavik.Render;
 using Evdavik.Aggr;
-using Evdavik.Transferer;
+using static Evdavik.Transferer;
 using System.Windows.Forms;
 using Evdavik.Elements.Table;
 using teldarel.data;

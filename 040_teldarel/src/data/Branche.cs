@@ -4,9 +4,9 @@ using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using Elements;
+// using Elements; (namespace declared nowhere)
 using Evdavik;
-using Evdavik.FC;
+// using Evdavik.FC; (namespace declared nowhere)
 
 namespace teldarel.data
 {

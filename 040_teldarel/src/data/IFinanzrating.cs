@@ -17,6 +17,7 @@ namespace teldarel.data
     public enum RatingStyle
     {
         Default,
+        normal = Default,
         EKQ,
         GKR
     }

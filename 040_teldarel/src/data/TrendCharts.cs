@@ -19,7 +19,7 @@ namespace teldarel.data
 			return m_selection.Any(t => string.Equals(item, t.name, System.StringComparison.OrdinalIgnoreCase));
 		}
 
-		public void SetSelection(string[] selection)
+		public void SetSelection(params string[] selection)
 		{
 			// Replaces the selection with new definitions built by name, then raises
 			// SelectionChanged.

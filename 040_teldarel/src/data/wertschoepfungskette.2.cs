@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Xml.Serialization;
 using Evdavik;
+using Services = Evdavik.Services;
 
 namespace teldarel.data
 {

@@ -1,7 +1,7 @@
 using norlebex.uprofil;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using Evdavik;
-using Evdavik.Instruments;
+// (namespace declared nowhere) using Evdavik.Instruments;
 using Evdavik.Properties;
 using System;
 
@@ -11,7 +11,7 @@ namespace norlebex.KreditSpiegel.Config
     /// Base for credit position functions; each subclass only forwards to one KreditPositionen
     /// calculation, so the rest of the contract is shared here.
     /// </summary>
-    public abstract class KreditpositionenFunction : InitializedExternalFunction, Evdavik.Compiler.IComplexPropertyCreator
+    public abstract class KreditpositionenFunction : InitializedExternalFunction, Evdavik.Properties.IComplexPropertyCreator
     {
         public bool IsIndependent => false;
 
@@ -24,7 +24,7 @@ namespace norlebex.KreditSpiegel.Config
             return (InitializedExternalFunction)Activator.CreateInstance(GetType());
         }
 
-        public Evdavik.Compiler.IComplexPropertySource CreateProperty(object custom)
+        public Evdavik.Properties.IComplexPropertySource CreateProperty(object custom)
         {
             // Throws on every call, so callers must not rely on this path.
             throw new NotImplementedException();

@@ -19,7 +19,7 @@ namespace RemoteControlClient.SimResult
             xh.Load(filename);
             return XmlToObject((XmlElement)xh.SelectSingleNode("//Simulationsergebnisse"));
         }
-        public void _ReadHistogram(XmlNode xh, Summary v, double total)
+        public void _ReadHistogram(XmlNode xh, Evdavik.DropZone.Summary v, double total)
         {
             histogram histogram = new histogram();
             v.Histogram = histogram;

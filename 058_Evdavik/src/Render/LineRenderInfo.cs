@@ -59,6 +59,16 @@ namespace Evdavik.Render
             get
             {
                 var sizeF = new SizeF();
+                if ((m_flags & Flags.Vertical) != 0)
+                {
+                    // stacked: the widest item and the heights added up
+                    foreach (var ri in m_items)
+                    {
+                        sizeF.Width = Math.Max(sizeF.Width, ri.size.Width);
+                        sizeF.Height += ri.size.Height + ri.padding.Top + ri.padding.Bottom;
+                    }
+                    return sizeF;
+                }
                 for (int index = 0; index < m_items.Length; ++index)
                 {
                     var renderInfo = m_items[index];
@@ -83,6 +93,21 @@ namespace Evdavik.Render
         {
             float num = 0.0f;
             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias;
+            if ((m_flags & Flags.Vertical) != 0)
+            {
+                var dy = 0.0f;
+                foreach (var ri in m_items)
+                {
+                    g.TranslateTransform(0.0f, ri.padding.Top);
+                    ri.Draw(g, page, print);
+                    if (!print) ri.DrawSelection(g);
+                    var h = ri.size.Height + ri.padding.Bottom;
+                    g.TranslateTransform(0.0f, h);
+                    dy += ri.padding.Top + h;
+                }
+                g.TranslateTransform(0.0f, -dy);
+                return;
+            }
             var dx = 0.0f;
             for (int index = 0; index < m_items.Length; ++index)
             {
@@ -108,6 +133,15 @@ namespace Evdavik.Render
         /// </summary>
         protected RenderInfo ItemFromPosition(float x, float y)
         {
+            if ((m_flags & Flags.Vertical) != 0)
+            {
+                foreach (var renderInfo in items)
+                {
+                    if (y < renderInfo.size.Height) return renderInfo;
+                    y -= renderInfo.size.Height;
+                }
+                return null;
+            }
             foreach (var renderInfo in items)
             {
                 if (x < renderInfo.size.Width)
@@ -189,6 +223,10 @@ namespace Evdavik.Render
         {
             SameHeight = 1,
             SameWidth = 2,
+            // items one below the other instead of side by side
+            Vertical = 4,
+            // each item laid out over the full page width (no sharing of the width)
+            StretchRecordsHorizontal = 8,
         }
     }
 }

@@ -32,6 +32,9 @@ namespace Evdavik.Render
             m_items = new RenderCollection(items, rel ?? this);
         }
 
+        /// <summary>A paragraph of the given statements (052 reports).</summary>
+        public Paragraph(RenderInfo first, RenderInfo second, params RenderInfo[] more) : this(new[] { first, second }.Concat(more).ToArray(), null) { }
+
         public IPreRender pre { get => m_items.pre; set => m_items.pre = value; }
         public bool AlwaysRecreate { get; set; }
         public bool SectionBreakBefore { get; set; }
@@ -56,6 +59,9 @@ namespace Evdavik.Render
         public int Count => m_items.data.Count;
 
         public void Add(RenderInfo ri) => m_items.data.Add(ri);
+
+        /// <summary>Removes all statements (before a paragraph builds them anew).</summary>
+        public void ClearAll() => m_items.data.Clear();
 
         public RenderInfo[] Statements() => m_items.data.Where(x => x != null).ToArray();
 

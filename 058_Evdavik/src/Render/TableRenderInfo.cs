@@ -98,15 +98,21 @@ namespace Evdavik.Render
         public Evdavik.Elements.Chart.ChartDef chart;
         public Point MaxSize;
         public Point MinSize;
+        private readonly InnerFrame m_frame = new InnerFrame();
+        /// <summary>Room kept free around the chart.</summary>
+        public System.Drawing.Printing.Margins InnerPadding => m_frame.InnerPadding;
         /// <summary>Background gradient (left to right) and frame of charts on screen; set by the program.</summary>
         public static Color FromColor = Color.White, ToColor = Color.White, FrameColor = Color.Empty;
 
-        public override SizeF size => chart == null ? SizeF.Empty : chart.size;
+        public ChartRenderInfo() { }
+        public ChartRenderInfo(Evdavik.Elements.Chart.ChartDef chart) { this.chart = chart; }
+
+        public override SizeF size => chart == null ? SizeF.Empty : chart.size + new SizeF(m_frame.InnerPaddingWidth, m_frame.InnerPaddingHeight);
 
         public override void render(RenderLayoutArgs r)
         {
             if (chart == null) return;
-            float w = r.pagewidth, h = r.firstpageheight;
+            float w = r.pagewidth - m_frame.InnerPaddingWidth, h = r.firstpageheight - m_frame.InnerPaddingHeight;
             if (MaxSize.X > 0) w = Math.Min(w, MaxSize.X);
             if (MaxSize.Y > 0) h = Math.Min(h, MaxSize.Y);
             if (MinSize.X > 0) w = Math.Max(w, MinSize.X);
@@ -120,7 +126,9 @@ namespace Evdavik.Render
             if (!print && size.Width >= 1 && size.Height >= 1)
                 using (var b = new System.Drawing.Drawing2D.LinearGradientBrush(new RectangleF(PointF.Empty, size), FromColor, ToColor, 0f))
                     g.FillRectangle(b, new RectangleF(PointF.Empty, size));
+            g.TranslateTransform(InnerPadding.Left, InnerPadding.Top);
             chart.Draw(g);
+            g.TranslateTransform(-InnerPadding.Left, -InnerPadding.Top);
             if (!print && !FrameColor.IsEmpty)
                 using (var p = new Pen(FrameColor))
                     g.DrawRectangle(p, 0, 0, size.Width - 1, size.Height - 1);

@@ -313,6 +313,8 @@ namespace Evdavik.Properties
 
         /// <summary>Same as get_ItemObject, the name callers use.</summary>
         public T ItemObject<T>(String key) => get_ItemObject<T>(key);
+        /// <summary>Value of any type through its accessor (e.g. the _Poll_ object of a simulated year).</summary>
+        public T GetItemObject<T>(IPropertyAccessor<T> acc) => acc[this];
 
 
         /// <summary> Eigenschaft Indexer String Zugriff accessiert GetProperty und

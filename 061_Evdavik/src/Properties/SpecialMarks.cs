@@ -27,6 +27,16 @@ namespace Evdavik.Properties {
         set = Assign,
         Definition = Write,
         Scrutation = Read,
+        // 084: an effect claims (reads) a position, writes one, or takes it as action input
+        claim = Read,
+        writes = Write,
+        actioninput = Read,
+        // 052: a position read and changed (written or added to), or handed on between components
+        ReadWrite = Read | Write,
+        Read_Write = Read | Write,
+        Read_Add = Read | Add,
+        add = Add,
+        transfer = Read | Write,
         AddMul = Add | Mul,
         Predecessor = 32,
         IgnoreVorjahr = 64

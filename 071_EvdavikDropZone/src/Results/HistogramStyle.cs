@@ -8,6 +8,8 @@ namespace Evdavik.DropZone.Results
         unknown,
         equidistant,
         constant,
-        wild
+        wild,
+        // 012: the linear scale of equal cluster widths
+        Linear = equidistant
     }
 }

@@ -31,12 +31,29 @@ namespace Evdavik.Formatting {
   // ReSharper disable once InconsistentNaming
   public enum numberstyle {
     currency, 
+    val = currency, // 084 UWLine: a plain amount
     percent, 
     unitless,
     // unit-less number without scaling, as format specifier "raw"
     raw,
     // the labeller gives its own format (059 RFResultLabel)
-    Custom
+    Custom,
+    // plain text cells (037 FormEditJahresabschluss)
+    String,
+    // names used by 037: whole amounts, plain numbers
+    ganze = currency,
+    number = unitless,
+    // names used by the annual-statement controls (039)
+    normal = currency,
+    percentage = percent,
+    Percent = percent,
+    Prozent = percent,
+    percentoneoptionaldigit = percent,
+    numeric = unitless,
+    Number = unitless,
+    // 086 outcome catalogue: multiples (EV/EBIT) unitless; fix = only the format string given
+    multiple = unitless,
+    fix = 100,
   }
 
   /// <summary>

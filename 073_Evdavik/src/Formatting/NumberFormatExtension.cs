@@ -22,5 +22,13 @@ namespace Evdavik.Formatting {
     public static string text(this INumberFormat<double> nf) {
       return nf.Format(0.0, NumberFormatFlag.ExponentAndUnit | NumberFormatFlag.Unit);
     }
+
+    /// <summary>
+    /// The unit label shown next to input fields (exponent text and unit, e.g. "T€"); empty for
+    /// formats without a unit.
+    /// </summary>
+    public static string unit(this INumberFormat<double> nf) {
+      return nf is teldarel.common.currency c ? c.unit : string.Empty;
+    }
   }
 }

@@ -16,7 +16,13 @@ namespace Evdavik.Aggr
     /// a document (alternatives, context, components) and the simulator, and, as the
     /// IAlternativeFrame of the setup, creates the results and effects of every alternative period.
     /// </summary>
-    public abstract class SimulationFrame : IAlternativeFrame
+    /// <summary>A frame as the result loops see it (084 SplittedLoop asks it how a position's quantiles count).</summary>
+    public interface IResultFrame
+    {
+        bool ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member);
+    }
+
+    public abstract class SimulationFrame : IAlternativeFrame, IResultFrame
     {
         /// <summary>All registered frames (set up by the program after the modules are loaded).</summary>
         public static SimulationFrames Frames => Central.Instance.Get(SimulationFrames.Key);
@@ -80,6 +86,7 @@ namespace Evdavik.Aggr
         {
             return false;
         }
+        bool IResultFrame.ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member) => ReverseQuantilNiveau(template, member);
 
         /// <summary>The value an aborted loop stands for in a result.</summary>
         protected virtual double AbortedValue(SimPrepareTemplate template, IPosition member)

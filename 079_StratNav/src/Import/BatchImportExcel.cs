@@ -324,13 +324,13 @@ namespace StratNav.Import
 
         protected double Quantil(int year, string key, double niveau)
         {
-            Summary rv = Evdavik.Services._AggrServicesExtension.Findings(rdoc.doc).Result[key, year, 1];
+            Evdavik.DropZone.Summary rv = Evdavik.Services._AggrServicesExtension.Findings(rdoc.doc).Result[key, year, 1];
             return ((rv == null) ? double.NaN : rv.Quantilwert(niveau));
         }
 
         protected double Result(int year, string key)
         {
-            Summary rv = Evdavik.Services._AggrServicesExtension.Findings(rdoc.doc).Result[key, year, 1];
+            Evdavik.DropZone.Summary rv = Evdavik.Services._AggrServicesExtension.Findings(rdoc.doc).Result[key, year, 1];
             return (rv == null) ? double.NaN : rv.mw;
         }
 

@@ -8,12 +8,13 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using norlebex.Risiken;
-using Evdavik.CoDe.Commands;
+
 using Evdavik.Services;
 using Evdavik.Controls;
-using Evdavik.Basics.Base;
+
 using norlebex;
 using Evdavik.Collections;
+using RisikoInventar = norlebex.Risiken.RisikoInventar;
 
 namespace StratNav.Import
 {

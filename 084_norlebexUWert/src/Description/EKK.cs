@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Investigator;
-using Managers.UWert.Oberflaechen;
+// (namespace declared nowhere) using Managers.UWert.Oberflaechen;
 using Evdavik.TimeSeries;
 
 namespace norlebex.UWert.Description

@@ -11,6 +11,7 @@ using norlebex.Jitter;
 using Evdavik.DropZone;
 using Evdavik.Sim;
 using Xunit;
+using SimOptions = Evdavik.DropZone.SimOptions;
 
 namespace StratNav.Tests
 {

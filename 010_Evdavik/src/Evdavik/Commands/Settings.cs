@@ -83,6 +83,20 @@ namespace Evdavik.Commands
 		{
 			PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
 		}
+
+		/// <summary>A stored column width by name (037 Schadenhistorie); defaultValue when none is stored.</summary>
+		public int GetValue(string name, int defaultValue)
+		{
+			var cs = settings.Find(x => string.Equals(x.name, name, StringComparison.InvariantCultureIgnoreCase));
+			return cs != null && cs.width >= 0 ? cs.width : defaultValue;
+		}
+
+		public void SetValue(string name, int value)
+		{
+			var cs = settings.Find(x => string.Equals(x.name, name, StringComparison.InvariantCultureIgnoreCase));
+			if (cs == null) settings.Add(cs = new ColumnSettings { name = name });
+			cs.width = value;
+		}
 		/// <summary>
 		/// Replaces the list and notifies only if the names differ as a set, ignoring case, order
 		/// and duplicates: ["a","b"] then ["B","A"] changes nothing. Stored names are trimmed but

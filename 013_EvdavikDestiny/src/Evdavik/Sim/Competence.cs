@@ -96,9 +96,9 @@ namespace Evdavik.Sim
 		public int thread { get; set; }
 		public int period { get; set; }
 		public int alternative { get; set; }
-		public int Thread => thread;
+		public int Thread { get => thread; set => thread = value; }
 		public int Period => period;
-		public int Alternative => alternative;
+		public int Alternative { get => alternative; set => alternative = value; }
 
 		/// <summary>
 		/// Defaults to -1 in every dimension, matching all.

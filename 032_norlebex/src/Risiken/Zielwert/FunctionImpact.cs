@@ -83,12 +83,12 @@ namespace norlebex.Risiken.Zielwert
 			{
 				var vorjahr = (jahr as Jahresabschluss)?.Vorjahr;
 				DefaultAusgleich da = (DefaultAusgleich)m_ausgleich;
-				m_currentAusgleich = da.Bank.GetAusgleich(jahr.Template, vorjahr?.Template);
+				m_currentAusgleich = da.Bank.GetAusgleich((PropertyTemplate)jahr.Template, (PropertyTemplate)vorjahr?.Template);
 			}
 			else
 				m_currentAusgleich = m_ausgleich;
 			// Balancing uses the implicit interest rate of the current year.
-			m_currentAusgleich.fkzins = jahr[Positionen.impliziterZinssatz];
+			m_currentAusgleich.fkzins = jahr[Risiken.Positionen.impliziterZinssatz];
 		}
 		public void SetValue(double newvalue)
 		{

@@ -2,10 +2,10 @@ using Evdavik;
 using Evdavik.Sim;
 using Evdavik.Framework;
 using Evdavik.Framework.Simulation;
-using Evdavik.Framework.Tools;
-using Evdavik.Framework.Simulation.Results;
+//using Evdavik.Framework.Tools;
+//using Evdavik.Framework.Simulation.Results;
 using Evdavik.Documents;
-using Evdavik.Framework.Components;
+//using Evdavik.Framework.Components;
 
 namespace norlebex.Risiken.Zielwert
 {

@@ -2,8 +2,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System;
 using Evdavik.Algebra.Collections;
-using Evdavik.Aggr.ZielwertSuche;
+using static Evdavik.Aggr.ZielwertSuche;
 using Evdavik.Properties;
+using Evdavik.Collections;
 using teldarel.data;
 
 namespace norlebex.Risiken.Zielwert;
@@ -136,7 +137,7 @@ public abstract class RatingImpact
     {
         if (pos == null || fn == null) throw new InvalidOperationException();
         if (double.IsNaN(Max)) return null;
-        return Save(period, new FinderUnstetig(pos.MemberName, XVarFn.tx, currentPeriod.original[pos.MemberName], pos.AllowNegative ? -Max : 0, Max, m_factory, fn).Result);
+        return Save(period, new FinderUnstetig(pos.MemberName, currentPeriod.original[pos.MemberName], pos.AllowNegative ? -Max : 0, Max, m_factory, fn).Result);
     }
 
     /// <summary>

@@ -7,6 +7,7 @@ using Evdavik.Aggr;
 
 namespace norlebex.Risiken.Zielwert
 {
+    using ConditionOperator = CustomCondition.ConditionOperator;
     [DebuggerDisplay("Zielposition {Name} {verletzung} {Grenze}")]
     public class Zielposition : INotifyPropertyChanged, ICustomCondition
     {

@@ -7,10 +7,10 @@ namespace norlebex.Risiken.Zielwert
 
 	using Evdavik.Aggr;
 	using Evdavik.Algebra;
-	using Evdavik.Datatypes;
+	//using Evdavik.Datatypes;
 	using Evdavik.Documents;
-	using Evdavik.Documents.Elements;
-	using Evdavik.FilterData;
+	//using Evdavik.Documents.Elements;
+	//using Evdavik.FilterData;
 	using Evdavik.Properties;
 
 	using teldarel.data;

@@ -4,7 +4,7 @@ using System.Text;
 using System.Windows.Forms;
 using teldarel.data;
 using teldarel.MJPlanung;
-using teldarel.Summary;
+// using teldarel.Summary; (namespace declared nowhere)
 using Evdavik.Aggr;
 
 namespace teldarel.rating
@@ -136,7 +136,7 @@ namespace teldarel.rating
         public static string R15_To_Scale(float value)
         {
             // Classify may return null when no class matches, and in that case null is returned.
-            RatingScaleData sd = Scale.Classify(R15_To_P(value));
+            RatingClass sd = Scale.Classify(R15_To_P(value));
             return sd == null ? null : sd.rating;
         }
 

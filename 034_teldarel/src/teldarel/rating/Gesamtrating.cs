@@ -4,17 +4,17 @@ using System.Linq;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Render;
-using Evdavik.Summary;
-using Evdavik.Structure;
+// using Evdavik.Summary; (namespace declared nowhere)
+// using Evdavik.Structure; (namespace declared nowhere)
 using Evdavik.Aggr;
 using Evdavik.Services;
 using Evdavik.Elements.Table;
-using Elements.Chart;
+// using Elements.Chart; (namespace declared nowhere)
 using Evdavik.Documents;
 using teldarel.data;
 using norlebex.gesamtrating;
-using teldarel.MJPlanung.FinanzratingFunction;
-using norlebex.gesamtrating.Gesamtrating;
+using static teldarel.MJPlanung.FinanzratingFunction;
+using static norlebex.gesamtrating.Gesamtrating;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.BasicApp;
 using norlebex.gesamtrating.UniversalImpact;

@@ -3,7 +3,8 @@ using System.Windows.Forms;
 using norlebex.gesamtrating;
 using norlebex.Risiken;
 using teldarel.data;
-using teldarel.MJPlanung.FinanzratingFunction;
+using Risiko = teldarel.data.Risiko;
+using static teldarel.MJPlanung.FinanzratingFunction;
 using teldarel.rating;
 
 namespace teldarel.rating

@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 
 using Evdavik.Aggr;
-using Evdavik.Central;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Render;
 using Evdavik.Services;

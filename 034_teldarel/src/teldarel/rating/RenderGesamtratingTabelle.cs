@@ -1,5 +1,5 @@
 using System.Drawing;
-using Evdavik.Central;
+using Evdavik;
 using Evdavik.Render;
 using Evdavik.Services;
 

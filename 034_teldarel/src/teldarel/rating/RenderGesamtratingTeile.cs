@@ -1,10 +1,10 @@
 using System;
 using System.Drawing;
 using norlebex.gesamtrating;
-using Evdavik.Agents;
+// using Evdavik.Agents; (namespace declared nowhere)
 using Evdavik.Aggr;
 using Evdavik.BasicApp;
-using Evdavik.Central;
+using Evdavik;
 using Evdavik.Render;
 using Evdavik.Services;
 using teldarel.data;
@@ -147,7 +147,7 @@ namespace teldarel.rating
 			// 200 px of spanned width plus 300 px of spare space gives 100 px per column.
 			table.Render(r.g);
 
-			var wide = table.RealColumnSpanWidth(1, 5);
+			float wide = table.RealColumnSpanWidth(1, 5);
 
 			if (table.size.Width < r.pagewidth)
 				wide += r.pagewidth - table.size.Width;

@@ -6,19 +6,20 @@ using norlebex.EP;
 using norlebex.gesamtrating;
 
 using teldarel.data;
-using teldarel.data.EP;
+// using teldarel.data.EP; (namespace declared nowhere)
 using teldarel.data.erfolgspotentiale;
 using teldarel.data.erfolgspotentiale.definition;
 using teldarel.MJPlanung;
 
 using Evdavik.Aggr;
 using Evdavik.Algebra;
-using Evdavik.Aspects;
+// using Evdavik.Aspects; (namespace declared nowhere)
 using Evdavik.BasicApp;
-using Evdavik.Central;
+using Evdavik;
 using Evdavik.Documents;
-using Evdavik.Documents.DynamicMarkup;
+// using Evdavik.Documents.DynamicMarkup; (namespace declared nowhere)
 using Evdavik.Render;
+using Evdavik.Formatting;
 using Evdavik.Services;
 using norlebex.Risiken;
 using norlebex.uprofil;
@@ -142,7 +143,7 @@ namespace teldarel.rating
 				}
 			}
 
-			var rb = rd_sim.unt.doc.Get<teldarel.data.rating>(UP.Bank);
+			var rb = rd_sim.unt.doc.Get(UP.Bank);
 
 			foreach (var fb in BankExtension.bankenfragenkatalog.fragen)
 			{
@@ -165,7 +166,7 @@ namespace teldarel.rating
 				}
 			}
 
-			rb = rd_sim.unt.doc.Get<teldarel.data.rating>(UP.Branche);
+			rb = rd_sim.unt.doc.Get(UP.Branche);
 
 			foreach (var fb in BrancheExtension.branchenfragenkatalog.fragen)
 			{

@@ -4,9 +4,9 @@ using teldarel.MJPlanung;
 using norlebex.uprofil;
 
 using Evdavik.Aggr;
-using Evdavik.Attributes;
+// using Evdavik.Attributes; (namespace declared nowhere)
 using Evdavik.BasicApp;
-using Evdavik.Central;
+using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Formatting;
 using Evdavik.Infrastructure.Attributes;
@@ -61,8 +61,8 @@ namespace teldarel.rating
 		{
 			RDoc rdoc = new RDoc(Document);
 
-			var rating = Document.Get<MehrjahresFinanzrating>(UP.Finanzkennzahlen);
-			var planung = Document.Get<MehrjahresFinanzrating>(UP.FinanzkennzahlenPlanung);
+			var rating = Document.Get(UP.Finanzkennzahlen);
+			var planung = Document.Get(UP.FinanzkennzahlenPlanung);
 
 			// Both ratings are turned into probabilities so that the effect is bank liabilities
 			// times the PD difference; for example, 1,000,000 times (0.02 - 0.03) gives -10,000.

@@ -31,6 +31,19 @@ namespace teldarel.data
         Decklungslücke,
         ZukünftigÜberdeckung,
         AktuelleDeckungslücke,
-        leer
+        leer,
+        // names used by 060 RiskExport (h-imp): the same values; not assessed (no insurance measure, or the
+        // value excluded from the export) is the empty comparison (060 Match renders it with the Leer text)
+        NichtBeurteilt = leer,
+        Leer = leer,
+        ZukünftigeÜberdeckung = ZukünftigÜberdeckung,
+        Deckungslücke = Decklungslücke,
+        AChtSCHUTZ_VERSTAERKEN = Übereinstimmung,
+        BDECKUNG_VOLLSTAENDIG_NICHT_GEPRUEFT = RisikokostenPrüfen,
+        CUEBERDECKUNG_ABBAUEN = Überversicherung,
+        DUNTERDECKUNG_GESCHLOSSEN = Decklungslücke,
+        ENACHHALTIGE_UEBERDECKUNG_AKZEPTIERT = ZukünftigÜberdeckung,
+        FAKZEPTIERTE_UNTERDECKUNG = AktuelleDeckungslücke,
+        GNICHT_GEPRUEFT = leer
     }
 }

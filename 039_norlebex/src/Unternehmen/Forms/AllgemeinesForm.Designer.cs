@@ -147,7 +147,7 @@ public partial class Allgemeines
     this.Label1.Name = "Label1";
     this.Label1.Size = new System.Drawing.Size(45, 13);
     this.Label1.TabIndex = 28;
-    this.Label1.Text = global::teldarel.data.UP.Allgemeines.firma.Title();
+    this.Label1.Text = AllgemeinesTitles.Title("firma");
     //
     //tbFirma
     //
@@ -169,7 +169,7 @@ public partial class Allgemeines
     this.Label2.Name = "Label2";
     this.Label2.Size = new System.Drawing.Size(40, 13);
     this.Label2.TabIndex = 30;
-    this.Label2.Text = global::teldarel.data.UP.Allgemeines.strasse.Title();
+    this.Label2.Text = AllgemeinesTitles.Title("strasse");
     //
     //tbStrasse
     //
@@ -191,7 +191,7 @@ public partial class Allgemeines
     this.Label18.Name = "Label18";
     this.Label18.Size = new System.Drawing.Size(28, 13);
     this.Label18.TabIndex = 32;
-    this.Label18.Text = global::teldarel.data.UP.Allgemeines.plz.Title();
+    this.Label18.Text = AllgemeinesTitles.Title("plz");
     //
     //tbPLZ
     //
@@ -213,7 +213,7 @@ public partial class Allgemeines
     this.Label17.Name = "Label17";
     this.Label17.Size = new System.Drawing.Size(21, 13);
     this.Label17.TabIndex = 34;
-    this.Label17.Text = global::teldarel.data.UP.Allgemeines.ort.Title();
+    this.Label17.Text = AllgemeinesTitles.Title("ort");
     //
     //tbOrt
     //
@@ -243,7 +243,7 @@ public partial class Allgemeines
     this.Label13.Name = "Label13";
     this.Label13.Size = new System.Drawing.Size(47, 13);
     this.Label13.TabIndex = 52;
-    this.Label13.Text = global::teldarel.data.UP.Allgemeines.homepage.Title();
+    this.Label13.Text = AllgemeinesTitles.Title("homepage");
     //
     //tbHomepage
     //
@@ -265,7 +265,7 @@ public partial class Allgemeines
     this.Label12.Name = "Label12";
     this.Label12.Size = new System.Drawing.Size(31, 13);
     this.Label12.TabIndex = 50;
-    this.Label12.Text = global::teldarel.data.UP.Allgemeines.email.Title();
+    this.Label12.Text = AllgemeinesTitles.Title("email");
     //
     //tbEMail
     //
@@ -287,7 +287,7 @@ public partial class Allgemeines
     this.Label8.Name = "Label8";
     this.Label8.Size = new System.Drawing.Size(28, 13);
     this.Label8.TabIndex = 46;
-    this.Label8.Text = global::teldarel.data.UP.Allgemeines.tel.Title();
+    this.Label8.Text = AllgemeinesTitles.Title("tel");
     //
     //tbTelefon
     //
@@ -309,7 +309,7 @@ public partial class Allgemeines
     this.Label9.Name = "Label9";
     this.Label9.Size = new System.Drawing.Size(20, 13);
     this.Label9.TabIndex = 48;
-    this.Label9.Text = global::teldarel.data.UP.Allgemeines.fax.Title();
+    this.Label9.Text = AllgemeinesTitles.Title("fax");
     //
     //tbFax
     //
@@ -335,7 +335,7 @@ public partial class Allgemeines
     this.GroupBox9.Size = new System.Drawing.Size(552, 197);
     this.GroupBox9.TabIndex = 54;
     this.GroupBox9.TabStop = false;
-    this.GroupBox9.Text = global::teldarel.data.UP.Allgemeines.bemerkung.Title();
+    this.GroupBox9.Text = AllgemeinesTitles.Title("bemerkung");
     //
     //Bemerkung
     //
@@ -371,7 +371,7 @@ public partial class Allgemeines
     this.lbBranche.Name = "lbBranche";
     this.lbBranche.Size = new System.Drawing.Size(44, 13);
     this.lbBranche.TabIndex = 58;
-    this.lbBranche.Text = global::teldarel.data.UP.Allgemeines.branchenindex.Title();
+    this.lbBranche.Text = AllgemeinesTitles.Title("branchenindex");
     //
     //Label4
     //
@@ -380,7 +380,7 @@ public partial class Allgemeines
     this.Label4.Name = "Label4";
     this.Label4.Size = new System.Drawing.Size(51, 13);
     this.Label4.TabIndex = 37;
-    this.Label4.Text = global::teldarel.data.UP.Allgemeines.groesse.Title();
+    this.Label4.Text = AllgemeinesTitles.Title("groesse");
     //
     //Label3
     //
@@ -389,7 +389,7 @@ public partial class Allgemeines
     this.Label3.Name = "Label3";
     this.Label3.Size = new System.Drawing.Size(57, 13);
     this.Label3.TabIndex = 36;
-    this.Label3.Text = global::teldarel.data.UP.Allgemeines.aktiv.Title();
+    this.Label3.Text = AllgemeinesTitles.Title("aktiv");
     //
     //Groesse
     //
@@ -407,7 +407,7 @@ public partial class Allgemeines
     this.lblVerbandskategorie.Name = "lblVerbandskategorie";
     this.lblVerbandskategorie.Size = new System.Drawing.Size(391, 22);
     this.lblVerbandskategorie.TabIndex = 39;
-    this.lblVerbandskategorie.Text = global::teldarel.data.UP.Allgemeines.verbandskategorie.Title();
+    this.lblVerbandskategorie.Text = AllgemeinesTitles.Title("verbandskategorie");
     this.lblVerbandskategorie.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
     //
     //gbWaehrung
@@ -419,8 +419,8 @@ public partial class Allgemeines
     this.gbWaehrung.Size = new System.Drawing.Size(300, 181);
     this.gbWaehrung.TabIndex = 42;
     this.gbWaehrung.TabStop = false;
-    this.gbWaehrung.Text = global::teldarel.data.UP.Allgemeines.currency.Title();
-    this.gbWaehrung.TextAlign = System.Drawing.ContentAlignment.TopRight;
+    this.gbWaehrung.Text = AllgemeinesTitles.Title("currency");
+    //this.gbWaehrung.TextAlign = System.Drawing.ContentAlignment.TopRight;
     //
     //btnCurrencyDefault
     //
@@ -445,7 +445,7 @@ public partial class Allgemeines
     this.Label5.Name = "Label5";
     this.Label5.Size = new System.Drawing.Size(33, 13);
     this.Label5.TabIndex = 28;
-    this.Label5.Text = global::teldarel.data.UP.Allgemeines.currencyformat.Title();
+    this.Label5.Text = AllgemeinesTitles.Title("currencyformat");
     //
     //exponent
     //
@@ -475,7 +475,7 @@ public partial class Allgemeines
     this.Label11.Name = "Label11";
     this.Label11.Size = new System.Drawing.Size(50, 13);
     this.Label11.TabIndex = 24;
-    this.Label11.Text = global::teldarel.data.UP.Allgemeines.exponenttext.Title();
+    this.Label11.Text = AllgemeinesTitles.Title("exponenttext");
     //
     //tbExponentText
     //
@@ -544,7 +544,7 @@ public partial class Allgemeines
     this.lbLand.Name = "lbLand";
     this.lbLand.Size = new System.Drawing.Size(28, 13);
     this.lbLand.TabIndex = 60;
-    this.lbLand.Text = global::teldarel.data.UP.Allgemeines.land.Title();
+    this.lbLand.Text = AllgemeinesTitles.Title("land");
     //
     //tbLand
     //

@@ -40,12 +40,12 @@ namespace norlebex.uprofil.Forms
 
 			public t GetItem<t>(string key)
 			{
-				return m_prop.GetItemObject<t>(key);
+				return m_prop.get_ItemObject<t>(key);
 			}
 
 			public void SetItem<t>(string key, t value)
 			{
-				m_prop.SetItemObject<t>(key, value);
+				m_prop.set_ItemObject<t>(key, value);
 			}
 
 			public bool UsePrivateHandling(string key)
@@ -239,7 +239,7 @@ namespace norlebex.uprofil.Forms
 				t.add(ijc.CreateTransfer(container));
 		}
 
-		protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+		protected override bool ProcessCmdKey(ref System.Windows.Forms.Message msg, Keys keyData)
 		{
 			// Enter moves focus only when the base did not already handle the key.
 			if (!base.ProcessCmdKey(ref msg, keyData))

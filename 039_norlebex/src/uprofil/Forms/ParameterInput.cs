@@ -1,4 +1,4 @@
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using teldarel.MJPlanung;
 using Evdavik;
 using Evdavik.Controls;
@@ -16,7 +16,7 @@ namespace norlebex.uprofil.Forms
         /// configured order; the cast to JAConfigN and the indexer fail if either is missing.
         /// </summary>
         public ParameterInput()
-            :base(GlobalTemplates(Central.Instance).parametertemplate,"Parameter",((JAConfigN)Central.Instance.Catalog().JAConfig()).Input["Parameter"].InputSections.Select(x=>x.name).ToArray())
+            :base((Evdavik.Properties.PropertyTemplate)Central.Instance.GlobalTemplates().parametertemplate,"Parameter",((JAConfigN)Central.Instance.Catalog().JAConfig()).Input["Parameter"].InputSections.Select(x=>x.name).ToArray())
         {
         }
     }

@@ -1,10 +1,10 @@
-using teldarel.Controls;
-using teldarel.Planung;
+//using teldarel.Controls;
+//using teldarel.Planung;
 using Evdavik.Aggr;
 using Evdavik.Controls;
 using Evdavik.Fluctuation;
 using Evdavik.Properties;
-using Evdavik.Summary;
+//using Evdavik.Summary;
 
 namespace norlebex.uprofil.Forms
 {

@@ -8,6 +8,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
 using teldarel.data;
 using Evdavik.TransferItems;
+using Evdavik.Formatting;
 
 namespace norlebex.uprofil.Forms {
     /// <summary>
@@ -256,7 +257,7 @@ namespace norlebex.uprofil.Forms {
         }
         protected void OnForceModifyMember(IPlanControl sender, String jamember, Double newvalue) {
             // Writes straight into the data without refreshing the form.
-            Data.j(jamember, newvalue);
+            Data.j[jamember] = newvalue;
         }
 
 

@@ -142,7 +142,7 @@ namespace Summary.SimResults {
                     new EqualResult()
                     {
                         Group = nGroup,
-                        Member = group.Key.Name,
+                        Member = (ResultName)group.Key.Name,
                         Result = x
                     }));
                 nGroup++;

@@ -6,6 +6,7 @@ using norlebex.Jitter;
 using Evdavik.Aggr;
 using Evdavik.Properties;
 using Evdavik;
+using Services = Evdavik.Services;
 
 namespace teldarel.uprofil.data
 {

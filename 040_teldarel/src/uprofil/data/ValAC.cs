@@ -4,7 +4,7 @@ using System.Xml.Serialization;
 using Evdavik.Infrastructure.Attributes;
 using teldarel.data;
 using norlebex.Jitter;
-using Evdavik.Aggr.Plananpassungen;
+// using Evdavik.Aggr.Plananpassungen; (namespace declared nowhere)
 
 namespace teldarel.uprofil.data
 {

@@ -137,7 +137,7 @@ namespace Evdavik.Curve
 				}
 				List<PointF> grenze = new List<PointF>();
 				// Top reversed and then bottom gives one closed outline around the band.
-				grenze.AddRange(top.Reverse());
+				grenze.AddRange(Enumerable.Reverse(top));
 				grenze.AddRange(bottom);
 				e.Graphics.DrawLines(Pens.Green,grenze.ToArray());
 				e.Graphics.FillPolygon(new SolidBrush(Color.FromArgb(50, Color.Green)), grenze.ToArray());

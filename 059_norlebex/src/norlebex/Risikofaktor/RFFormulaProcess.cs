@@ -218,7 +218,7 @@ namespace norlebex.Risikofaktor
                 {
                     // Step one registers Z alone, which needs no external variables, so factors
                     // that refer to each other in a cycle can still be set up.
-                    ri.AddRegister(arg.RandomIndex[TargetVariable], new ProcessSample(arg, this), Destiny.Drawing.PerPeriod);
+                    ri.AddRegister(arg.RandomIndex[TargetVariable], new ProcessSample(arg, this, Evdavik.Destiny.AllocationType.PerPeriod), Destiny.Drawing.PerPeriod);
 
                     // in step two, we build up the depending bluntry (registering all other variables)
                     ri.CallBackWhenFinished(() => InitializeRandom2(arg, ri));
@@ -230,7 +230,7 @@ namespace norlebex.Risikofaktor
                 // past periods is reserved.
                 ri.RegisterNegPeriod(Parameters.Max(x => (-x.StartPeriod)));
 
-                arg.RandomIndex[TargetVariable] = ri.Register(TargetVariable, new ProcessSample(arg, this), Destiny.Drawing.PerPeriod);
+                arg.RandomIndex[TargetVariable] = ri.Register(TargetVariable, new ProcessSample(arg, this, Evdavik.Destiny.AllocationType.PerPeriod), Destiny.Drawing.PerPeriod);
                 ri.CallBackWhenFinished(() => InitializeRandom2(arg, ri));
             }
 

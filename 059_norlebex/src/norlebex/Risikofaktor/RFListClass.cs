@@ -121,7 +121,7 @@ namespace norlebex.Risikofaktor
 		}
 	}
 
-	public class RFDefinitions : _RFDefinitions
+	public class RFDefinitions : _RFDefinitions, ITSDefinitions
 	{
 		readonly List<ITSDef> m_orderedlist = null;
 		readonly Dictionary<string, ITSDef> m_dict = null;
@@ -180,7 +180,7 @@ namespace norlebex.Risikofaktor
 		}
 	}
 
-	public class RFSzenarioDefinitions : _RFDefinitions
+	public class RFSzenarioDefinitions : _RFDefinitions, ITSDefinitions
 	{
 		readonly List<ITSDef> m_orderedlist = null;
 		readonly Dictionary<string, ITSDef> m_dict = null;

@@ -1,12 +1,12 @@
-using Jitter.Dynamics.Setup;
-using teldarel.data.JAConfig;
+// using Jitter.Dynamics.Setup;  (namespace declared nowhere)
+using static teldarel.data.JAConfig;
 using Evdavik;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Navigators.Documents;
+// using Evdavik.Navigators.Documents;  (namespace declared nowhere)
 using Evdavik.Services;
 using Evdavik.TimeSeries;
 using Evdavik.TimeSeries.Data;
-using Evdavik.TimeSeries.ForecastPackage;
+// using Evdavik.TimeSeries.ForecastPackage;  (namespace declared nowhere)
 using System;
 using System.Linq;
 using System.Xml.Serialization;
@@ -17,7 +17,7 @@ namespace norlebex.Risikofaktor
 	{
 		public int RFJahre { get; set; } = 5;
 		[System.Obsolete("not per document, using static currentDocument")]
-		public string[] waehrungen { get => new RFDefinitions(NavBase.Program.CurrentDocumentInformation?.Document).currencies().Select(x => x.ID).ToArray(); }
+		public string[] waehrungen { get => new RFDefinitions((Evdavik.Documents.IReadonlyDoc)NavBase.Program.CurrentDocumentInformation?.Document).currencies().Select(x => x.ID).ToArray(); }
 		public string Planszenario { get; set; } = "Szenario 1";
 		public LiMiZinsertragJARelation LiMiZinsertrag { get; set; }
 		public int MixAlternatives { get; set; } = 5;
@@ -49,7 +49,7 @@ namespace norlebex.Risikofaktor
 
 		[XmlIgnore]
 		[Obsolete]
-		public static RFDefinitions CurrentDefinitions => new RFDefinitions(NavBase.Program.CurrentDocumentInformation?.Document);
+		public static RFDefinitions CurrentDefinitions => new RFDefinitions((Evdavik.Documents.IReadonlyDoc)NavBase.Program.CurrentDocumentInformation?.Document);
 
 		public static bool IsLoaded
 		{

@@ -1,15 +1,15 @@
 using Evdavik.Distribution;
-using Evdavik.Financial;
+// using Evdavik.Financial;  (namespace declared nowhere)
 using Evdavik.Fluctuation;
-using Evdavik.Money;
+// using Evdavik.Money;  (namespace declared nowhere)
 using Evdavik.Sim;
-using Evdavik.SimFoundation;
+// using Evdavik.SimFoundation;  (namespace declared nowhere)
 using Evdavik.TimeSeries;
 using Evdavik.TimeSeries.Data;
-using Evdavik.TimeSeries.Root;
-using Evdavik.Total;
+// using Evdavik.TimeSeries.Root;  (namespace declared nowhere)
+// using Evdavik.Total;  (namespace declared nowhere)
 using System;
-using Evdavik.TimeSeries.Engine;
+// using Evdavik.TimeSeries.Engine;  (namespace declared nowhere)
 using Evdavik;
 using Evdavik.Basics;
 

@@ -11,6 +11,7 @@ using Evdavik.Destiny;
 using Evdavik.Formatting;
 using Evdavik.Services;
 using Evdavik.TimeSeries;
+using teldarel.data;
 using Telerik.WinControls;
 using Telerik.WinControls.RadDiagramUILibrary.UI;
 using Telerik.WinControls.UI;

@@ -48,7 +48,7 @@ namespace norlebex.Risikofaktor
 
         public Int<Dispenser> Index { get; set; } = Int<Dispenser>.Invalid;
 
-        public RFVariable(ITSDef faktor, string member)
+        public RFVariable(ITSDef faktor, string member = null)
         {
             m_id = faktor.ID;
             m_member = member;
@@ -86,7 +86,7 @@ namespace norlebex.Risikofaktor
             }
         }
 
-        public RFVariable(string id, string label, string member)
+        public RFVariable(string id, string label, string member = null)
         {
             m_id = id;
             m_member = member;

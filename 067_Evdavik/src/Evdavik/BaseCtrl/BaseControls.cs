@@ -28,6 +28,20 @@ namespace Evdavik.BaseCtrl
 		}
 		public void DisableDemo() => DisableDemo(this);
 
+		private bool m_lockpaint;
+		/// <summary>True while the controls are rebuilt: layout is suspended; false lays out and repaints once (037 FormVersicherungen).</summary>
+		public bool LockPaint
+		{
+			get => m_lockpaint;
+			set
+			{
+				if (m_lockpaint == value) return;
+				m_lockpaint = value;
+				if (value) SuspendLayout();
+				else { ResumeLayout(true); Invalidate(true); }
+			}
+		}
+
 		public BaseControl()
 		{
 			SetStyle(ControlStyles.OptimizedDoubleBuffer | ControlStyles.ResizeRedraw | ControlStyles.AllPaintingInWmPaint, true);
@@ -135,6 +149,9 @@ namespace Evdavik.BaseCtrl
 			value = double.NaN;
 			return false;
 		}
+
+		/// <summary>null empties the box.</summary>
+		public void SetDoubleValue(double? value) => SetDoubleValue(value ?? double.NaN);
 
 		protected virtual string DefaultFormat => "#,##0.##########";
 		protected virtual string FormatValue(double value)
@@ -273,13 +290,20 @@ namespace Evdavik.BaseCtrl
 	/// <summary>A group of radio buttons, each standing for a value of T; check gets/sets the value of the checked one.</summary>
 	public class RadioCollection<T>
 	{
-		public delegate void ClickedEventHandler();
-		public event ClickedEventHandler clicked;
+		public delegate void clickedEventHandler();
+		public event clickedEventHandler clicked;
 		readonly Dictionary<RadioButton, T> m_values = new Dictionary<RadioButton, T>();
 		public List<RadioButton> Buttons { get; } = new List<RadioButton>();
+		readonly bool? m_autocheck;
+
+		public RadioCollection() { }
+		/// <summary>autocheck false: a click does not check a button by itself (037 MonitoringCycle, 033 MultiRadioControl).</summary>
+		public RadioCollection(bool autocheck) { m_autocheck = autocheck; }
+		public RadioCollection(int capacity, bool autocheck) : this(autocheck) { Buttons.Capacity = capacity; }
 
 		public void add(RadioButton button, T value)
 		{
+			if (m_autocheck.HasValue) button.AutoCheck = m_autocheck.Value;
 			Buttons.Add(button);
 			m_values[button] = value;
 			button.Click += (s, e) => clicked?.Invoke();
@@ -404,6 +428,22 @@ namespace Evdavik.BaseCtrl
 			{
 				Evdavik.Services._CentralServices.ErrorHandler(Evdavik.Central.Instance).ReportError(e);
 			}
+		}
+	}
+}
+
+namespace Evdavik.BaseCtrl
+{
+	public static class DoubleBoxNullableExtension
+	{
+		/// <summary>Nullable form of GetDoubleValue: an empty box (when AllowNull) gives null.</summary>
+		public static bool GetDoubleValue(this DoubleBox box, out double? value)
+		{
+			value = null;
+			if (box.AllowNull && string.IsNullOrWhiteSpace(box.Text)) return true;
+			if (!box.GetDoubleValue(out double v)) return false;
+			value = double.IsNaN(v) ? (double?)null : v;
+			return true;
 		}
 	}
 }

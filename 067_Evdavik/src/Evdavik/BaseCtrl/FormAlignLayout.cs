@@ -99,5 +99,8 @@ namespace Evdavik.BaseCtrl
 			Controls.Clear();
 			m_bottom = 0;
 		}
+
+		/// <summary>The line named name (lines are named by their member), null if none.</summary>
+		public Control FindControl(string name) => Controls[name];
 	}
 }

@@ -110,6 +110,22 @@ namespace Evdavik.Infrastructure.Attributes
 	}
 
 	/// <summary>
+	/// A string-array switch whose values are column names, picked from the named column list
+	/// (037 report nodes: AllowedColumns/PredefinedColumns).
+	/// </summary>
+	[AttributeUsage(AttributeTargets.Field | AttributeTargets.Property, AllowMultiple = false)]
+	public class EnumColumnAttribute : Attribute
+	{
+		public EnumColumnAttribute(string title, string enumClass)
+		{
+			Title = title;
+			EnumClass = enumClass;
+		}
+		public string Title { get; }
+		public string EnumClass { get; }
+	}
+
+	/// <summary>
 	/// Fixed list of values a switch may take.
 	/// </summary>
 	[AttributeUsage(AttributeTargets.Field | AttributeTargets.Property, AllowMultiple = false)]

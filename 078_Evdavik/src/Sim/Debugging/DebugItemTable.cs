@@ -260,6 +260,8 @@ namespace Evdavik.Sim.Debugging
 		}
 
 		public object[] InternalData => m_data;
+		/// <summary>Column of the item with that name, -1 when the table has none (084 SplittedLoop).</summary>
+		public int IndexOf(string name) => position.TryGetValue(name, out var i) ? i : -1;
 	}
 	#endregion
 

@@ -1,7 +1,6 @@
 using System;
 using Evdavik.Documents;
 using Evdavik.Framework.Infrastructure;
-using Evdavik.Framework.Node;
 using Evdavik.Services;
 using System.Linq;
 using System.Collections.Generic;
@@ -9,8 +8,6 @@ using Evdavik.Framework.Simulation;
 using System.Windows.Forms.ComponentModel;
 using Evdavik.Framework.Snapshot;
 using Evdavik.Sim;
-using Evdavik.Framework.Statistic;
-using Evdavik.Framework.Statistic.Snapshot;
 using SimBuisnessLayer;
 
 
@@ -38,8 +35,8 @@ namespace ControlsApp.WinFormsIntegration
                 RPL = Evdavik.Aggr.DefaultResultLabel.Create(doc),
                 UserSettings = doc.Get<Evdavik.Aggr.UserSettings>("Evdavik.US"),
                 Niveaus = Evdavik.Central.Instance.NiveausRequested(),
-                Plan = doc.PlanJahresabschluesse(),
-                Ist = doc.IstJahresabschluesse(),
+                Plan = ProviderSnapshots.Yearly(doc.PlanJahresabschluesse(), ja => ja.Stichtag),
+                Ist = ProviderSnapshots.Yearly(doc.IstJahresabschluesse(), ja => ja.Stichtag),
                 ErrorHandler = Evdavik.Central.Instance.Get(Evdavik.Sole.ErrorHandler),
                 Alternatives = findings?.Alternatives ?? new AlternativeDefinitions()
                 {

@@ -1,5 +1,4 @@
 using Evdavik.Framework.Infrastructure;
-using Evdavik.Framework.Node;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using System.Windows.Forms;

@@ -3,6 +3,7 @@ using System.Linq;
 using System.Collections.Generic;
 
 using Evdavik;
+using Services = Evdavik.Services;
 using Evdavik.ExcImport;
 
 using teldarel.data;

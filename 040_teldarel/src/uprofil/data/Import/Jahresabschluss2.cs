@@ -5,7 +5,7 @@ using System.Linq;
 
 using teldarel.data;
 using Evdavik.Properties;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 
 namespace teldarel.uprofil.data.Import
 {

@@ -1,19 +1,19 @@
 using norlebex.uprofil;
 using Evdavik;
 using Evdavik.BaseCtrl;
-using Evdavik.Central;
+// using Evdavik.Central;  (a type, not a namespace)
 using Evdavik.Destiny;
 using Evdavik.Services;
 using Evdavik.TimeSeries;
-using Evdavik.TimeSeries.Functions;
-using Evdavik.XmlServices;
+// using Evdavik.TimeSeries.Functions;  (namespace declared nowhere)
+// using Evdavik.XmlServices;  (namespace declared nowhere)
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Drawing;
 using System.Linq;
 using System.Xml.Linq;
-using TSMaths;
+// using TSMaths;  (namespace declared nowhere)
 
 namespace norlebex.Risikofaktor.Simplified
 {
@@ -116,11 +116,12 @@ namespace norlebex.Risikofaktor.Simplified
         {
             private readonly double a4;
             private readonly Evdavik.Int<Dispenser> w;
-            private readonly double[] Bez;
+            private readonly Evdavik.Int<Dispenser> Bez;
             public LocalParam(RFProcessArg arg) : base(arg)
             {
                 a4 = arg.param["a4"];
-                Bez = (arg.param.GetList("Bez", ParamType.PROCESS) as IList<double>).ToArray();
+                // the curve values InitializeParameter wrote into the "Bez" dispenser
+                Bez = arg.RandomIndex["Bez"];
                 w = arg.RandomIndex["w"];
             }
 
@@ -130,8 +131,8 @@ namespace norlebex.Risikofaktor.Simplified
                 // for the period before it.
                 double x = disp[disp.Period - 1, w] * a4 + disp[epsilon];
                 disp[w] = x;
-                // Bez is indexed by the period. The Bez list must cover every simulated period.
-                disp[Y] = Bez[disp.Period] + x;
+                // Bez holds the curve value of the current period.
+                disp[Y] = disp[Bez] + x;
             }
 
         }

@@ -1,0 +1,8 @@
+namespace teldarel.data
+{
+    /// <summary>Mix of an alternative: alternative n is bit n.</summary>
+    public static class MMix
+    {
+        public static Mix FromIndex(int alternative) => alternative >= 0 && alternative < 31 ? (Mix)(1 << alternative) : Mix.None;
+    }
+}

@@ -1,0 +1,134 @@
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik.TimeSeries;
+using norlebex.Jitter;
+
+namespace norlebex.Risikofaktor
+{
+	/// <summary>
+	/// Grid of the defined risk factors: one row per definition with id, label, group, bounds,
+	/// processes and the expected values of the simulated years.
+	/// </summary>
+	public class FormRFDefinition : UserControl
+	{
+		protected readonly DataGridView m_grid;
+		protected Faktoreninventar m_fi;
+
+		public FormRFDefinition()
+		{
+			m_grid = new DataGridView()
+			{
+				Dock = DockStyle.Fill, ReadOnly = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
+				SelectionMode = DataGridViewSelectionMode.FullRowSelect, MultiSelect = false, RowHeadersVisible = false,
+				AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
+			};
+			Controls.Add(m_grid);
+		}
+
+		protected virtual int Years => FormRFProcess.T;
+
+		public virtual void SetData(Faktoreninventar fi, IEnumerable<ITSDef> definitions)
+		{
+			m_fi = fi;
+			m_grid.Rows.Clear();
+			m_grid.Columns.Clear();
+			m_grid.Columns.Add("ID", "ID");
+			m_grid.Columns.Add("label", "Bezeichnung");
+			m_grid.Columns.Add("group", "Gruppe");
+			m_grid.Columns.Add("min", "Min");
+			m_grid.Columns.Add("max", "Max");
+			m_grid.Columns.Add("processes", "Prozesse");
+			for (int y = 0; y < Years; y++) m_grid.Columns.Add("EW" + y, (y + 1).ToString());
+			foreach (var d in definitions)
+			{
+				var rf = fi?.CurrentSzenario[d.ID];
+				var cells = new List<object>() { d.ID, d.label, d.group, d.MinValue, d.MaxValue, rf == null ? string.Empty : string.Join(", ", rf.ProcessIDs) };
+				for (int y = 0; y < Years; y++) cells.Add(rf?.Erwartungswert(y));
+				m_grid.Rows.Add(cells.ToArray());
+			}
+		}
+
+		public DataGridViewRow GetCurrentRow() => m_grid.CurrentRow;
+
+		public void SetCurrentRow(int index)
+		{
+			if (index >= 0 && index < m_grid.Rows.Count)
+				m_grid.CurrentCell = m_grid.Rows[index].Cells[0];
+		}
+	}
+
+	/// <summary>The definition grid with id, label and the expected values only.</summary>
+	public class FormRFDefinitionSimple : FormRFDefinition
+	{
+		public override void SetData(Faktoreninventar fi, IEnumerable<ITSDef> definitions)
+		{
+			base.SetData(fi, definitions);
+			foreach (var c in new[] { "group", "min", "max", "processes" }) m_grid.Columns[c].Visible = false;
+		}
+	}
+
+	/// <summary>Overview of the expected values of all risk factors over the simulated years.</summary>
+	public class FormRFOverview : FormRFDefinitionSimple
+	{
+	}
+
+	/// <summary>Lists the effects (Wirkungen) of the risk factors on the plan figures.</summary>
+	public class FormRFSchwankungWirkung : UserControl
+	{
+		private readonly DataGridView m_grid;
+		private Faktoreninventar m_fi;
+
+		public FormRFSchwankungWirkung()
+		{
+			m_grid = new DataGridView() { Dock = DockStyle.Fill, ReadOnly = true, AllowUserToAddRows = false, RowHeadersVisible = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells };
+			m_grid.Columns.Add("target", "Ziel");
+			m_grid.Columns.Add("rf", "Risikofaktor");
+			m_grid.Columns.Add("param", "Elastizität");
+			m_grid.Columns.Add("style", "Art");
+			m_grid.Columns.Add("disabled", "inaktiv");
+			Controls.Add(m_grid);
+		}
+
+		public Faktoreninventar FaktorenInventar
+		{
+			get { return m_fi; }
+			set
+			{
+				m_fi = value;
+				m_grid.Rows.Clear();
+				foreach (var w in (IEnumerable<RFWirkung>)m_fi?.Wirkungen ?? new RFWirkung[0])
+					foreach (var e in w.Elasticities)
+						m_grid.Rows.Add(w.Target?.Name, e.Risikofaktor, e.Param, e.ElastStyle, e.Disabled);
+			}
+		}
+	}
+
+	/// <summary>Editor of the user-defined risk factor definitions (id, label, group, bounds).</summary>
+	public class RFUserDefined : UserControl
+	{
+		private readonly DataGridView m_grid;
+		private BindingList<RFDef> m_udfaktoren;
+
+		public RFUserDefined()
+		{
+			m_grid = new DataGridView() { Dock = DockStyle.Fill, AutoGenerateColumns = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells };
+			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "ID", HeaderText = "ID" });
+			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "label", HeaderText = "Bezeichnung" });
+			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "group", HeaderText = "Gruppe" });
+			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "MinValue", HeaderText = "Min" });
+			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "MaxValue", HeaderText = "Max" });
+			Controls.Add(m_grid);
+		}
+
+		public Faktoreninventar Inventar { get; set; }
+
+		public BindingList<RFDef> udfaktoren
+		{
+			get { return m_udfaktoren; }
+			set { m_udfaktoren = value; m_grid.DataSource = value; }
+		}
+	}
+}

@@ -1,0 +1,205 @@
+// Valuation model types the 084 files use and nobody declared: parameters, growth parameters,
+// the per-alternative view of the simulation findings, the phase lengths, the payment base.
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Linq;
+using Evdavik;
+using Evdavik.Aggr;
+using Evdavik.Documents;
+using Evdavik.Properties;
+using Evdavik.Sim;
+using teldarel.data;
+
+namespace teldarel.data
+{
+    /// <summary>Read-only sequence of financial statements (actual or plan years).</summary>
+    public interface IJahresabschluesse : IEnumerable<Jahresabschluss>
+    {
+        Jahresabschluss erster();
+        Jahresabschluss letzter();
+        Jahresabschluss this[int index] { get; }
+        int Length { get; }
+        Jahresabschluss[] ToArray();
+    }
+}
+
+namespace Evdavik.Aggr
+{
+    /// <summary>Phase lengths of the valuation: plan years (phase 0), growth phase (1), stationary phase (2, one year).</summary>
+    public class Lengths
+    {
+        public readonly int phase0, phase1, phase2;
+        public Lengths(norlebex.UWert.UWDocument doc, int maxperiods = -1)
+        {
+            phase0 = doc.Planungen.Length;
+            phase1 = doc.Wachstum?.LaengePhase1 ?? 0;
+            phase2 = 1;
+            if (maxperiods > 0 && phase0 + phase1 + phase2 > maxperiods) phase1 = Math.Max(0, maxperiods - phase0 - phase2);
+        }
+        public Lengths(int phase0, int phase1, int phase2 = 1) { this.phase0 = phase0; this.phase1 = phase1; this.phase2 = phase2; }
+        public int BeginPhase2 => phase0 + phase1;
+        public int Total => BeginPhase2 + phase2;
+        static string Spanne(int from, int count) => count <= 0 ? string.Empty : count == 1 ? (from + 1).ToString() : string.Format("{0}-{1}", from + 1, from + count);
+        /// <summary>The years of each phase as text, e.g. "1-3".</summary>
+        public string SpannePhase0() => Spanne(0, phase0);
+        public string SpannePhase1() => Spanne(phase0, phase1);
+        public string SpannePhase2() => Spanne(BeginPhase2, phase2);
+    }
+
+    // WachstumsParameter: the business project holds it (037 PlanungsunsicherheitenModel.cs)
+}
+
+namespace norlebex.UWert
+{
+    /// <summary>Terminal value (exit) parameters: the valuation method of the exit year (as the risk profile's) plus the multiples.</summary>
+    [Serializable]
+    public class EndwertParameter : RisikoprofilMethode
+    {
+        public int Year { get; set; }
+        public double FaktorMin { get; set; }
+        public double FaktorPlan { get; set; }
+        public double FaktorMax { get; set; }
+        /// <summary>Exponent of the time weighting of the exit discount.</summary>
+        public double Zeitparameter { get; set; } = 1;
+    }
+
+    /// <summary>The valuation parameters of the document (doc member VC.UWPARAMETER), edited by the UWert option pages.</summary>
+    [Serializable]
+    public class UnternehmenswertParameter : INotifyPropertyChanged
+    {
+        public event PropertyChangedEventHandler PropertyChanged;
+        public void OnPropertyChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
+
+        // which surfaces the program offers
+        public static bool UseSAQ = true, UseRisikoprofil = true, UsePslSteuer = true, UseMultiplikator = true, UseEndwert = true;
+
+        public string id;
+        public DateTime stichtag = DateTime.Today;
+        public double rlz = 0.03;                     // risk-free rate
+        public double RenditeMarktportfolio = 0.08;
+        public double DevMR = 0.2;
+        public double Niveau = 0.95;
+        public RisikomassTyp Risikomass = RisikomassTyp.var;
+        public double Diversifikationsfaktor;
+        public string ergebnisbezug = "FreeCashflow";
+        public string risikobezug = "Gewinn";
+        public int Dauer = 1;
+        public bool blockweise;
+        public double KorrR0;
+        public bool KorrMehrjaehrig;
+        public PDAnpassen PDAnpassen = PDAnpassen.none;
+        public int FirstRiskPeriod;
+        public int representativePeriod = -1;
+        public bool DetailRechnung = true;
+        public double Steuersatz = 0.3, Steuersatz1 = 0.3, Steuersatz2 = 0.3, steuersatz0 = 1, steuersatz0b = 1;
+        public double fremdkapitalzins = 0.05;
+        public FKZinsTyp fremdkapitalzinstyp = FKZinsTyp.manuell;
+        public double fkkosten;
+        public bool FKKAnpassen;
+        public double eigenkapitalkosten = 0.08;
+        public EKZinsTyp eigenkapitalzinstyp = EKZinsTyp.manuell;
+        public EKKRData autonom = new EKKRData();
+        public EKKRData wertorientiert = new EKKRData();
+        public EKMRData beta = new EKMRData();
+        public WACCTyp WACCTyp = WACCTyp.marktorientiert;
+        public double ZinskorrekturWACC;
+        public double zieleigenkapitalquote = 0.3;
+        public double Boersenwert;
+        public bool usepensionskosten;
+        public double pensionskostensatz;
+        public double kaufpreis;
+        public double inflationsrate;
+        public double Nachfragewachstumsrate;
+        public double ZDGMax;
+        public double Sicherheitsabschlag, SAF1, SAF2, SAF3;
+        public double? nbvoverride, pensionsrueckstellungenoverride;
+        public string Anpassung, Zeitparameter;
+        public Verkaufstyp Verkauf = Verkaufstyp.None;
+        public int Verkaufsjahr;
+        public RisikoprofilMethode Risikoprofil = new RisikoprofilMethode();
+        public EndwertParameter Endwert = new EndwertParameter();
+        public PersoenlicheSteuer PersoenlicheSteuer = new PersoenlicheSteuer();
+        public MultiplikatorAnsatz Multiplikator = new MultiplikatorAnsatz();
+
+        /// <summary>Year whose results stand for the stationary phase; negative means the terminal period itself.</summary>
+        public int RealRepresentativePeriod(int tvperiod) => representativePeriod < 0 ? tvperiod : Math.Min(representativePeriod, tvperiod);
+        public bool HasVerkaufFiktiv() => Verkauf == Verkaufstyp.Fiktiv;
+        public bool IsVerkauft(int year) => Verkauf == Verkaufstyp.Real && year > Verkaufsjahr;
+        public bool IsVerkaufsjahr(int year) => Verkauf == Verkaufstyp.Real && year == Verkaufsjahr;
+        public bool HasPslSteuer() => UsePslSteuer && PersoenlicheSteuer != null && PersoenlicheSteuer.Enabled;
+
+        /// <summary>Cost-of-equity method chosen by eigenkapitalzinstyp.</summary>
+        public IEKK EKK()
+        {
+            switch (eigenkapitalzinstyp)
+            {
+                case EKZinsTyp.beta: return new EKMRBeta(this);
+                case EKZinsTyp.rating: return new ConstEKK(new EKMRBeta(this).EKKRating());
+                default: return new ConstEKK(eigenkapitalkosten);
+            }
+        }
+        /// <summary>Cost of equity for the given year's parameters.</summary>
+        public double EKKZ(IDocument doc, IEKKParameter p) => EKK().Eigenkapitalkosten(p);
+        /// <summary>Cost-of-debt method chosen by fremdkapitalzinstyp (manual rate or the cost rate).</summary>
+        public IFKK FKK() => new ConstFKK(fremdkapitalzinstyp == FKZinsTyp.Kosten && fkkosten != 0 ? fkkosten : fremdkapitalzins);
+
+        class ConstEKK : IEKK
+        {
+            readonly double k; public ConstEKK(double k) { this.k = k; }
+            public double Eigenkapitalkosten(IEKKParameter param) => k;
+            public EKKParameterRequested ParameterRequested() => EKKParameterRequested.none;
+        }
+        class ConstFKK : IFKK
+        {
+            readonly double k; public ConstFKK(double k) { this.k = k; }
+            public double Fremdkapitalkosten(IFKKParameter param) => k;
+            public EKKParameterRequested ParameterRequested() => EKKParameterRequested.none;
+        }
+    }
+
+
+    /// <summary>The simulation an alternative (measures mix) of the document stands for.</summary>
+    public static class MassnahmeSimulation
+    {
+        public static SimResultAlternative Create(UWDocument doc, int alternative) => doc.SimResultAlternative(alternative);
+    }
+
+    /// <summary>The simulation findings of one alternative (mix), with the phase lengths of the valuation.</summary>
+    public class SimResultAlternative
+    {
+        readonly Findings m_findings;
+        readonly Dictionary<string, CacheSimResult> m_cache = new Dictionary<string, CacheSimResult>();
+        public SimResultAlternative(Findings findings, int alternative, Lengths lengths)
+        {
+            m_findings = findings; Alternative = alternative; Lengths = lengths;
+        }
+        public int Alternative { get; }
+        public Lengths Lengths { get; }
+        public Findings Findings => m_findings;
+        public bool Simulated => m_findings != null && m_findings.MaxPeriods > 0;
+        public int MaxPeriods => m_findings?.MaxPeriods ?? 0;
+        public Result Result(string name, int year) => m_findings?.Result[name, year, Alternative];
+        /// <summary>A result computed once at the end of the simulation (last period).</summary>
+        public Result Result(string name) => Result(name, MaxPeriods - 1);
+        /// <summary>The result, or an empty one (mean 0) when it was not simulated.</summary>
+        public Result SafeResult(string name, int year) => Result(name, year) ?? new Result(new ResultName(name, year, Alternative));
+        public Evdavik.Sim.Likeliness Likeliness(string name, int year) => m_findings?.Likeliness[name, year, Alternative];
+        public double SafeLikeliness(string name, int year) => Likeliness(name, year)?.Probability ?? 0.0;
+        /// <summary>The results of a position for all simulated years (kept per name).</summary>
+        public CacheSimResult Cache(string name)
+        {
+            if (!m_cache.TryGetValue(name, out var r))
+                m_cache[name] = r = new CacheSimResult(Enumerable.Range(0, MaxPeriods).Select(y => SafeResult(name, y)).ToArray());
+            return r;
+        }
+        public class CacheSimResult
+        {
+            readonly Result[] m_r;
+            public CacheSimResult(Result[] r) { m_r = r; }
+            public Result this[int year] => m_r[year];
+            public int Length => m_r.Length;
+        }
+        public void Clear() => m_cache.Clear();
+    }
+}

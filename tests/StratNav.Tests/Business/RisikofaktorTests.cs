@@ -1,0 +1,146 @@
+using System.Linq;
+using Evdavik;
+using Evdavik.Aggr;
+using Evdavik.Destiny;
+using Evdavik.DropZone;
+using Evdavik.Properties;
+using Evdavik.Sim;
+using Evdavik.TimeSeries;
+using Evdavik.TimeSeries.Processes.EpsProcesses;
+using norlebex.Risikofaktor;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Risk factors (059): factors defined by processes and a formula are simulated and drive the plan.</summary>
+	public class RisikofaktorTests
+	{
+		const int Years = 3;
+
+		public RisikofaktorTests()
+		{
+			Central.Instance.Set(Evdavik.Sole.Translator, (ILocalizeString)new Evdavik.GlobalRes.DesignTimeStrings());
+			TSSetup._Definitions = () => new Evdavik.TimeSeries.Data.RFSysDefinitions(new ITSDef[] {
+				new RFDef { ID = "Zins", label = "Zins" }, new RFDef { ID = "Kurve", label = "Kurve" }, new RFDef { ID = "Zins2", label = "Zins2" }, new RFDef { ID = "Marge", label = "Marge" } });
+		}
+
+		/// <summary>A factor that starts at the value and moves as a random walk with the given deviation.</summary>
+		static RFProcessArg Faktor(string id, double start, double sigma, string formula = null)
+		{
+			var chain = new RFProcessChain(new RFRandomWalk(), new RFNormal());
+			chain.Add(new RFProcessDirect());
+			chain.Add(formula == null ? (RFProcess)new RFNoFormula() : new RFFormulaProcess());
+			chain.Add(new RFLimitUnlimited());
+			var param = new RFParameterSet();
+			chain.Validate(param);
+			param["sigma"] = sigma;
+			param["Y", -1, ParamType.Double] = start;
+			if (formula != null) param["Formula", ParamType.Formula] = formula;
+			return new RFProcessArg(id, param, chain, -4, Years);
+		}
+
+		/// <summary>A factor following a curve given by its four Bezier control points (year, value), without noise.</summary>
+		static RFProcessArg Kurve(string id, params (float year, float value)[] points)
+		{
+			var chain = new RFProcessChain(new norlebex.Risikofaktor.Simplified.SimplifiedGrafikProcess(), new RFNormal());
+			chain.Add(new RFProcessDirect());
+			chain.Add(new RFNoFormula());
+			chain.Add(new RFLimitUnlimited());
+			var param = new RFParameterSet();
+			chain.Validate(param);
+			param["sigma"] = 0.0;
+			param["a4"] = 0.0;
+			for (int i = 0; i < 4; i++)
+			{
+				param["BezX", i, ParamType.PROCESS] = (double)points[i].year;
+				param["BezY", i, ParamType.PROCESS] = (double)points[i].value;
+			}
+			return new RFProcessArg(id, param, chain, -4, Years);
+		}
+
+		/// <summary>Books the interest of the credit at the rate of factor "Marge" of the thread.</summary>
+		class ZinsEffect : Effect
+		{
+			readonly IThreadedFaktoreninventar m_rf;
+			public ZinsEffect(IThreadedFaktoreninventar rf) { m_rf = rf; Rank = 300; }
+			public override void Claim(EffectedPositions ep) => ep.Add("Zinsaufwand", op.Write);
+			public override IAction CreateStagedAction(ActionCreateParam param)
+				=> param.stage == StageID.regular ? new ZinsAction(m_rf, param.CreateCompetence()) : null;
+
+			class ZinsAction : IAction
+			{
+				readonly IThreadedFaktoreninventar m_rf;
+				public ZinsAction(IThreadedFaktoreninventar rf, ICompetence c) { m_rf = rf; Competence = c; }
+				public ICompetence Competence { get; }
+				public void Initialize(ActionParameter param) { }
+				public void Action(ActionParameter param) => param.simperiod["Zinsaufwand"] = param.simperiod["Kredit"] * m_rf[Competence.Thread]["Marge"][param.Period];
+			}
+		}
+
+		class ZinsComponent : SimComponent
+		{
+			readonly RFEffect m_rf;
+			public ZinsComponent(RFEffect rf) { m_rf = rf; }
+			public override void CreateComponent(SimSetup setup) { }
+			public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
+			{
+				ini.AddEffect(m_rf);
+				ini.AddEffect(new ZinsEffect(m_rf));
+				ini.AddResult(new AllResultsUncompiled(ini.Competence));
+			}
+		}
+
+		class ModelFrame : SimulationFrame
+		{
+			public override bool CreateResults(SimulationContext context, AlternativePeriod ini)
+			{
+				ini.ResultInitializer.AddResult(new ResultRequest("Zinsaufwand", ini) { Field = { Results = ResultType.StdAbw | ResultType.Quantile } });
+				return true;
+			}
+		}
+
+		static Result Zinsaufwand(RFEffect rf)
+		{
+			Central.Instance.Get(Randomizer.Key).Seed = "4711";
+			var t = new PropertyTemplate<PropertyProvider>("Plan");
+			t.AddValues(new PropertyValueTemplate[] { new PropertyDataTemplate<double>("Kredit"), new PropertyDataTemplate<double>("Zinsaufwand") });
+			t.Initialize();
+			var plan = t.CreateProvider(true);
+			plan["Kredit"] = 1000;
+
+			var setup = new SimSetup(2000, 1, Evdavik.DropZone.SimOptions.none, new RequestedNiveaus(new[] { 0.95 }), new ModelFrame());
+			setup.SetTemplate(t, t);
+			setup.PrevPeriods = new[] { plan };
+			setup.AddAlternative(1, new[] { plan });
+			setup.AddComponent(new ZinsComponent(rf) { name = "Zins" });
+			setup.CreateComponents();
+
+			var sim = new SimBase2(setup) { Problems = new Problems() };
+			sim.Start();
+			sim.run();
+			return sim.Ergebnisse.Result["Zinsaufwand"];
+		}
+
+		[Fact]
+		public void FactorDefinedByFormulaDrivesTheSimulation()
+		{
+			// "Zins" is a random walk from 5% with deviation 1%, "Kurve" a flat curve at 2%; "Marge" is the formula Zins + Kurve
+			var rf = new RFEffect(new[] { Faktor("Zins", 0.05, 0.01), Kurve("Kurve", (0, 0.02f), (1, 0.02f), (2, 0.02f), (3, 0.02f)), Faktor("Marge", 0, 0, "Zins+Kurve") }, null, Years);
+			var r = Zinsaufwand(rf);
+			// interest on 1000 at 7% on average; the spread comes from the random walk
+			Assert.InRange(r.mw, 69, 71);
+			Assert.InRange(r.mabw, 8, 12);
+		}
+	
+		[Fact]
+		public void CorrelatedFactorsMoveTogether()
+		{
+			var corr = new Evdavik.Matrix.SparseMatrix();
+			corr["Zins", "Zins2"] = 0.98;
+			RFProcessArg[] Faktoren() => new[] { Faktor("Zins", 0.05, 0.01), Faktor("Zins2", 0.05, 0.01), Faktor("Marge", 0, 0, "Zins-Zins2") };
+			// independent: the difference spreads by 1000 * 0.01 * sqrt(2) = 14; correlated by 0.98 only by 2.8
+			Assert.InRange(Zinsaufwand(new RFEffect(Faktoren(), null, Years)).mabw, 12, 16);
+			Assert.InRange(Zinsaufwand(new RFEffect(Faktoren(), corr, Years)).mabw, 2, 3.6);
+		}
+	}
+}
