@@ -240,7 +240,7 @@ namespace Telerik.WinControls.UI
 
     public class RadTrackBar : TrackBar, ISupportInitialize
     {
-        public RadTrackBar() { Ranges = new List<TrackBarRange> { new TrackBarRange(this) }; }
+        public RadTrackBar() { Ranges = new List<TrackBarRange> { new TrackBarRange(this) }; SetStyle(ControlStyles.SupportsTransparentBackColor, true); }
         /// <summary>Raised when the range end (the slider value) changes.</summary>
         public event EventHandler<RangeChangedEventArgs> RangeValueChanged;
         protected override void OnValueChanged(EventArgs e) { base.OnValueChanged(e); RangeValueChanged?.Invoke(this, new RangeChangedEventArgs(Ranges[0])); }
