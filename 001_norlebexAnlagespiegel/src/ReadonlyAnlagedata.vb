@@ -122,7 +122,7 @@ Public Class ComputedAnlageData
 	End Sub
 
 	Private m_competence As New Evdavik.Sim.Competence
-	Public ReadOnly Property Competence As Evdavik.Sim.ICompetence Implements Evdavik.Sim.ICompetenceProvider.Competence
+	Public ReadOnly Property Competence As Evdavik.Sim.ICompetence Implements Evdavik.Sim.IAction.Competence
 		Get
 			Return m_competence
 		End Get

@@ -1,13 +1,14 @@
 using System;
-using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
+using Datatable = teldarel.data.JAConfig.DataSection;
 using Evdavik.Tools;
 using Evdavik.Inventory;
 using Evdavik.Properties;
 using System.Windows.Forms;
-using ExcImport;
-using Destiny;
+using Evdavik.ExcImport;
+using Evdavik.Destiny;
 using Evdavik;
 using System.Linq;
 using teldarel.MJPlanung;

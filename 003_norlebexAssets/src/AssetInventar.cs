@@ -5,8 +5,8 @@ using Evdavik.Tools;
 using Evdavik.Properties;
 using System.Xml.Serialization;
 using Evdavik;
-using Evdavik.BaseData;
-using Evdavik.Projektion;
+using Evdavik.Documents;
+//using Evdavik.Projektion;
 
 namespace norlebex.Assets
 {

@@ -1,5 +1,5 @@
 using System.Windows.Forms;
-using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Controls;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Infrastructure;

@@ -6,17 +6,17 @@ using System.Windows.Forms;
 using Evdavik.Inventory;
 using System.ComponentModel;
 
-using Evdavik.Expression;
+//using Evdavik.Expression;
 using Evdavik.TimeSeries;
 using Evdavik.Properties;
-using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Algebra;
-using Destiny;
-using Evdavik.Drawing;
+using Evdavik.Destiny;
+//using Evdavik.Drawing;
 using Evdavik.Framework;
-using BaseData;
+using Evdavik.Documents;
 
-using norlebex.Assets.Families;
+//using norlebex.Assets.Families;
 
 namespace norlebex.Assets
 {
@@ -102,7 +102,7 @@ namespace norlebex.Assets
 		/// <summary>
 		/// Return Inventar of m_group
 		/// </summary>
-		protected Inventar Inventar => m_stock.Content.Get(m_group);
+		protected Inventar Inventar => m_stock.Content.GetInventar(m_group);
 
 		/// <summary>
 		/// Set FormData

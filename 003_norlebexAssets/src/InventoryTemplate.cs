@@ -20,8 +20,8 @@ namespace norlebex.Assets
             ce.classes.Add(gcl);
             ce.imports.Add("Evdavik.Properties");
             ce.imports.Add("Evdavik.Inventory");            
-            ce.referencedassemblies.Add(CodeEnvironment.LocalDll("Evdavik.Algebra.dll"));
-            ce.referencedassemblies.Add(CodeEnvironment.LocalDll("Inventory.dll"));
+            ce.referencedassemblies.Add(CodeEnvironment.LocalDll("Evdavik.dll"));
+            ce.referencedassemblies.Add(CodeEnvironment.LocalDll("Evdavik.Framework.dll"));
             return ce;
          }
       }
@@ -32,7 +32,7 @@ namespace norlebex.Assets
        public static PropertyTemplate Template {
          get {
             if (m_template == null) {
-               PropertyTemplate pt = new PropertyTemplate();
+               PropertyTemplate pt = new PropertyTemplate(null);
                // These names are the keys events use, as in ssGold["Marktwert"], so renaming one
                // requires the same change wherever it is read or written.
                pt.AddValue(new PropertyDataTemplate<double>("Marktwert"));               

@@ -3,7 +3,7 @@ using Evdavik.Framework;
 using Evdavik.Inventory;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Evdavik.SimBody;
+//using Evdavik.SimBody;
 using System.CodeDom.Compiler;
 using norlebex.Risikofaktor;
 using teldarel.data;

@@ -24,7 +24,7 @@ namespace norlebex.Assets
     private System.Windows.Forms.Button ImportButton;
     private Evdavik.Elements.Chart.BaseChartControl chartControl;
     private System.Windows.Forms.Label label1;
-    private Evdavik.BaseCtrl.DoubleBox NiveauBox;
+    private Evdavik.BaseCtrl.PercentBox NiveauBox;
     private System.Windows.Forms.CheckBox UseInSimulation;
     private System.Windows.Forms.Label label2;
     internal System.Windows.Forms.ErrorProvider errorProvider1;
@@ -38,7 +38,7 @@ namespace norlebex.Assets
       chartControl.Chart.YAxis.Titel.Text = string.Empty;
       chartControl.Chart.YAxis.topgap = 10;
       chartControl.Chart.YAxis.witharrow = false;
-      chartControl.Chart.YAxis.numberformat = "0%";
+      chartControl.Chart.YAxis.numberformat = teldarel.common.currency.percentnodigit;
     }
 
     public Finanzmarktrisiko FMR
@@ -179,7 +179,7 @@ namespace norlebex.Assets
       this.ImportButton = new System.Windows.Forms.Button();
       this.chartControl = new Evdavik.Elements.Chart.BaseChartControl();
       this.label1 = new System.Windows.Forms.Label();
-      this.NiveauBox = new Evdavik.BaseCtrl.DoubleBox();
+      this.NiveauBox = new Evdavik.BaseCtrl.PercentBox();
       this.UseInSimulation = new System.Windows.Forms.CheckBox();
       this.label2 = new System.Windows.Forms.Label();
       this.SuspendLayout();
@@ -210,8 +210,8 @@ namespace norlebex.Assets
       this.chartControl.TabIndex = 21;
       this.chartControl.Text = "baseChartControl1";
       this.chartControl.Titel = new Evdavik.Elements.Chart.TitelDef(((string)(null)), new System.Drawing.Font("Arial", 12F));
-      this.chartControl.XAxis = new Evdavik.Elements.Chart.XAxisDef(0F, 0F, 0F, 0F, 0F, true, false, false, false, true, true, false, "0.##", new Evdavik.Elements.Chart.TitelDef("X", new System.Drawing.Font("Arial", 12F)));
-      this.chartControl.YAxis = new Evdavik.Elements.Chart.YAxisDef(0F, 0F, 0F, 0F, 0F, true, false, false, false, true, true, false, "0.##", new Evdavik.Elements.Chart.TitelDef("Y", new System.Drawing.Font("Arial", 12F)));
+      this.chartControl.XAxis = new Evdavik.Elements.Chart.XAxisDef(0F, 0F, 0F, 0F, 0F, true, false, false, false, true, true, false, teldarel.common.currency.general, new Evdavik.Elements.Chart.TitelDef("X", new System.Drawing.Font("Arial", 12F)));
+      this.chartControl.YAxis = new Evdavik.Elements.Chart.YAxisDef(0F, 0F, 0F, 0F, 0F, true, false, false, false, true, true, false, teldarel.common.currency.general, new Evdavik.Elements.Chart.TitelDef("Y", new System.Drawing.Font("Arial", 12F)));
       // 
       // label1
       // 

@@ -4,7 +4,7 @@ using Evdavik.Styles;
 using Evdavik.Inventory;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Evdavik.SimBody;
+//using Evdavik.SimBody;
 using System;
 using System.CodeDom.Compiler;
 using System.Collections.Generic;

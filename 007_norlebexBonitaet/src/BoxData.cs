@@ -15,7 +15,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
 using Evdavik.Services;
 using Evdavik.Formatting;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using teldarel.MJPlanung;
 
 namespace norlebex.Bonitaet

@@ -16,7 +16,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
 using Evdavik.Services;
 using Evdavik.Formatting;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using System.Globalization;
 using teldarel.MJPlanung;
 

@@ -3,11 +3,12 @@ using System.Collections.Generic;
 using System.Linq;
 using norlebex.uprofil;
 using Evdavik.Render;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using norlebex.uprofil.data;
 using Evdavik.Elements.Table;
 using Evdavik.Properties;
 using Evdavik.Elements.Diagram;
+using Evdavik.Services;
 
 namespace norlebex.Bonitaet
 {

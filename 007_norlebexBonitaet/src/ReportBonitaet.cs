@@ -13,7 +13,7 @@ using Evdavik.Formatting;
 using Evdavik.Numerics;
 using norlebex.uprofil;
 using Evdavik.Services;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using teldarel.MJPlanung;
 using teldarel.risiken.ProbabilityOfDefault;
 

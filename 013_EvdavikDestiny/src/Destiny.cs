@@ -42,7 +42,9 @@ namespace Evdavik.Destiny
             // name the jitter effects (050) register under: drawn anew each period
             Permutation = PerPeriod,
             // names of the risk catalogue (037): one allocator for a single period; drawn once per loop
-            Unique = PerPeriodDistinct, Constant = PerLoop
+            Unique = PerPeriodDistinct, Constant = PerLoop,
+            // 088: one allocator measured for a single period
+            Measure = PerPeriodDistinct
         }
 
         [DebuggerDisplay("Drawing {type}")]

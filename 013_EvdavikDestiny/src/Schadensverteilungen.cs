@@ -37,6 +37,7 @@ namespace Evdavik.Destiny
     ModifyInputUniformDistribution = Modifying | InputUniform, ProviderModifyNormal = Modifying | InputNormal,
     UniformDistribution = OutputUniform, Sequential = 0x4000,
     Default = Drawing, // what RegisterA uses when no type is given (050 JitterEffect)
+    Override = Drawing, Sample = Drawing, // 088: a yearly allocator drawn in its period (replaces the one before), a scenario selection
     // sampling kinds the dispensers do not tell apart
     Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0,
     // short names of the risk catalogue (037): A drawing, P several losses per draw, Common locked draw

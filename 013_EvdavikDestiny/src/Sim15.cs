@@ -46,7 +46,8 @@ namespace Evdavik.Destiny
     /// Schadensverteilung reports SimpleDouble; the Poisson occurrence type reports Unknown.
     /// </summary>
     Unknown = 0, SimpleDouble = 0x1, Constant = 0x2, Loopwise = 0x4,
-    Adder = SimpleDouble // one double per draw (037 AbhaengigeSchaeden)
+    Adder = SimpleDouble, // one double per draw (037 AbhaengigeSchaeden)
+    OneSamplePerPeriod = Unknown // 088: a buffer object (per cluster values) drawn per period
   }
 
   public interface IDoubleSampler : ISampler

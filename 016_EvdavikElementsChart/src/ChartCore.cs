@@ -82,6 +82,13 @@ namespace Evdavik.Elements.Chart
 			set => Array.Resize(ref points, value);
 		}
 
+		/// <summary>Appends a point.</summary>
+		public void Add(double x, double y, string label)
+		{
+			Length = Length + 1;
+			points[Length - 1] = new DataPoint(label, y, x);
+		}
+
 		public PointF this[int index]
 		{
 			get => new PointF((float)points[index].xvalue, (float)points[index].yvalue);

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
-using Evdavik.Infrastructure.Logging;
 using Evdavik.Nodes;
 using Evdavik.Services;
 

@@ -67,7 +67,7 @@ namespace norlebex.Holding
                 var doc = docs[i];
                 // The groups are labelled with the same names as the simulation alternatives, so
                 // index i matches alternative i.
-                var grp = new BuendelManager.InstrumentGroup(m_names.NumberToName(i, FormatGrading.LongLabel));
+                var grp = new BuendelManager.InstrumentGroup(m_names.NumberToName(i, FormatGrading.Long));
                 // Each group lists all system-defined factors and then the user-defined factors of
                 // that subsidiary.
                 foreach (var item in TSSetup.Definitions.All)

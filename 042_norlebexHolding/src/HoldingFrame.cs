@@ -3,41 +3,43 @@ using norlebex.KreditSpiegel;
 using norlebex.Massnahmen;
 using norlebex.Risiken;
 using norlebex.Risikofaktor;
-using norlebex.uprofil.data;
+// (namespace declared nowhere) using norlebex.uprofil.data;
 using norlebex.UWert;
 using teldarel;
 using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik;
 using Evdavik.Aggr;
-using Evdavik.Aggr.CustomFormulas;
+// (namespace declared nowhere) using Evdavik.Aggr.CustomFormulas;
 using Evdavik.Algebra;
 using Evdavik.Algebra.Optimization;
 using Evdavik.Compiler;
-using Evdavik.Compiler.Evaluated;
+// (namespace declared nowhere) using Evdavik.Compiler.Evaluated;
 using Evdavik.Controls;
-using Evdavik.DropZone.Data;
+// (namespace declared nowhere) using Evdavik.DropZone.Data;
+using Evdavik.Services;
+using Evdavik.Documents;
 using Evdavik.Fluctuation;
 using Evdavik.Framework;
-using Evdavik.Framework.Configurer.Data;
+// (namespace declared nowhere) using Evdavik.Framework.Configurer.Data;
 using Evdavik.Framework.Simulation;
-using Evdavik.Generic;
+// (namespace declared nowhere) using Evdavik.Generic;
 using Evdavik.Infrastructure;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Evdavik.Sim.Effect;
-using Evdavik.Sim.Masks;
-using Evdavik.Sim.Reporter;
-using Evdavik.Sim.Reporter.Bins.Auto;
-using Evdavik.Sim.Reporter.ResultData;
-using Evdavik.Sim.Reporter.ResultData.History;
-using Evdavik.Sim.Results;
-using Evdavik.Sim.Roof;
-using Evdavik.TCS;
-using Evdavik.TCS.Cursive;
+using static Evdavik.Sim.Effect;
+// (namespace declared nowhere) using Evdavik.Sim.Masks;
+// (namespace declared nowhere) using Evdavik.Sim.Reporter;
+// (namespace declared nowhere) using Evdavik.Sim.Reporter.Bins.Auto;
+// (namespace declared nowhere) using Evdavik.Sim.Reporter.ResultData;
+// (namespace declared nowhere) using Evdavik.Sim.Reporter.ResultData.History;
+// (namespace declared nowhere) using Evdavik.Sim.Results;
+// (namespace declared nowhere) using Evdavik.Sim.Roof;
+// (namespace declared nowhere) using Evdavik.TCS;
+// (namespace declared nowhere) using Evdavik.TCS.Cursive;
 using Evdavik.Tools;
-using Evdavik.UI.ViewOptions;
+// (namespace declared nowhere) using Evdavik.UI.ViewOptions;
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -408,7 +410,7 @@ namespace norlebex.Holding
 
 		protected bool CreateHoldingResults(Evdavik.Sim.SimulationContext context, AlternativePeriod ini)
 		{
-			return InnerCreateResults(context, ini);
+			return base.CreateResults(context, ini);
 		}
 
 		public override SimSetup CreateSetup(IDocument doc, SimSettings opt)

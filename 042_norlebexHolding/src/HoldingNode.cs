@@ -81,7 +81,7 @@ namespace norlebex.Holding
             var uwex = from e in DocTemplate.Extensions where e is UWert.UWExtension select e;
             // Removes the naming specification of the UWert extension so that this naming is used
             // in its place.
-            uwex.FirstOrDefault()?.RemoveSpecification(AlternativeNamingDefault.AlternativeNamingMember);
+            uwex.FirstOrDefault()?.RemoveSpecification((string)AlternativeNamingDefault.AlternativeNamingMember);
         }
     }
 

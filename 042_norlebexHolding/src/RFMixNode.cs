@@ -1,14 +1,14 @@
 using norlebex.Jitter;
 using norlebex.Risikofaktor;
 using Evdavik.Aggr;
-using Evdavik.Annotations;
+// (namespace declared nowhere) using Evdavik.Annotations;
 using Evdavik.Documents;
-using Evdavik.Dynamics.Mix;
+// (namespace declared nowhere) using Evdavik.Dynamics.Mix;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Matrix;
 using Evdavik.Nodes;
 using Evdavik.Properties;
-using Evdavik.Scenarios.Mix;
+// (namespace declared nowhere) using Evdavik.Scenarios.Mix;
 using Evdavik.Services;
 using Evdavik.Sim;
 using Evdavik.TimeSeries;
@@ -77,7 +77,7 @@ namespace norlebex.Holding
                     var group = Group(list, rf.label);
                     var mgm = new RFMixGroupMember
                     {
-                        label = m_names.NumberToName(r)
+                        label = m_names.NumberToName(r, Evdavik.Formatting.FormatGrading.Standard)
                     };
                     var target = new RFRef
                     {
@@ -105,7 +105,7 @@ namespace norlebex.Holding
                     // udpfaktoren verbinden
                     var mgm = new RFMixGroupMember
                     {
-                        label = m_names.NumberToName(r),
+                        label = m_names.NumberToName(r, Evdavik.Formatting.FormatGrading.Standard),
                         userdefined = true,
                         target = target
                     };
@@ -138,7 +138,7 @@ namespace norlebex.Holding
             }
             // Names, ids and sources share index order, with the holding last as id 0.
             m_form.SetData(list.ToArray(),
-                Enumerable.Range(0, sources.Count).Select(x => m_names.NumberToName(x)).ToArray(),
+                Enumerable.Range(0, sources.Count).Select(x => m_names.NumberToName(x, Evdavik.Formatting.FormatGrading.Standard)).ToArray(),
                 m_holding.Content.affiliates.Select(x => x.id).Concat(new int[] { 0 }).ToArray(),
                 m_holding.Content.Risikofaktoren
                 );

@@ -1,9 +1,9 @@
 using norlebex.Risikofaktor;
-using Evdavik.Algebra.Extensions;
+// (namespace declared nowhere) using Evdavik.Algebra.Extensions;
 using Evdavik.Conversion;
 using Evdavik.Destiny;
 using Evdavik.Documents;
-using Evdavik.Drops;
+// (namespace declared nowhere) using Evdavik.Drops;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Properties;

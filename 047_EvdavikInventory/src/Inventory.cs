@@ -218,6 +218,8 @@ namespace Evdavik.Inventory
 	/// <summary>An article that belongs to a group of the article classification.</summary>
 	public abstract class GroupedArticle : Article
 	{
+		/// <summary>Name of the classification group (inventory) the article belongs to.</summary>
+		public string Group { get; set; }
 	}
 
 	/// <summary>A named list of articles; its trajectories are the articles' previews.</summary>
@@ -301,6 +303,22 @@ namespace Evdavik.Inventory
 		{
 			if (Name == name) return this;
 			return Groups.Select(g => g.FindGroup(name)).FirstOrDefault(g => g != null);
+		}
+
+		[XmlAttribute] public string label;
+		[XmlIgnore] public string name => Name;
+		/// <summary>The subgroups; null for a leaf group.</summary>
+		[XmlIgnore] public ArticleGroup[] childs => Groups != null && Groups.Length > 0 ? Groups : null;
+		/// <summary>Leaf groups (inventories) of this tree, depth first.</summary>
+		[XmlIgnore] public ArticleGroup[] Leaves => childs == null ? new[] { this } : childs.SelectMany(g => g.Leaves).ToArray();
+		/// <summary>Number of leaf groups of this tree.</summary>
+		[XmlIgnore] public int Length => Leaves.Length;
+
+		/// <summary>This tree reduced to the leaf groups that map a column to target (flat: they become the childs); null if none.</summary>
+		public ArticleGroup GetTreeThatMapsTo(string target)
+		{
+			var leaves = Leaves.Where(g => g.__maps.Any(m => m.target == target)).ToArray();
+			return leaves.Length == 0 ? null : new ArticleGroup { Name = Name, label = label, Groups = leaves };
 		}
 
 		[XmlIgnore]

@@ -1,4 +1,4 @@
-using Destiny.options;
+using Evdavik.Destiny.options;
 using norlebex.Risikofaktor;
 using Evdavik.BaseData;
 using Evdavik.DropZone;
@@ -9,8 +9,9 @@ using System.ComponentModel;
 using System.Data;
 using System.Drawing;
 using System.Linq;
+using norlebex.Wind;
 using System.Windows.Forms;
-using Destiny.controls;
+using Evdavik.Destiny.controls;
 
 namespace norlebex.Investition
 {
@@ -45,10 +46,10 @@ namespace norlebex.Investition
         /// </summary>
         static readonly ScopeData[] slist = new ScopeData[]
         {
-            new ScopeData(norlebex.Investition.Scope.undefined, string.Empty),
-            new ScopeData (norlebex.Investition.Scope.park, "alle Teilprojekte im Projekt"),
-            new ScopeData(norlebex.Investition.Scope.szenario,"alle Teilprojekte im Szenario"),
-            new ScopeData(norlebex.Investition.Scope.cluster, "pro Teilprojekt")
+            new ScopeData(norlebex.Wind.Scope.undefined, string.Empty),
+            new ScopeData (norlebex.Wind.Scope.park, "alle Teilprojekte im Projekt"),
+            new ScopeData(norlebex.Wind.Scope.szenario,"alle Teilprojekte im Szenario"),
+            new ScopeData(norlebex.Wind.Scope.cluster, "pro Teilprojekt")
         };
 
         /// <summary>

@@ -2,6 +2,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.BaseData;
 using Evdavik.BasicApp;
 using norlebex.Risikofaktor;
+using norlebex.Wind;
 
 namespace norlebex.Investition {
     [OptionsPage("InvestitionKosten", "Investition-Kostenstruktur")]
@@ -13,7 +14,7 @@ namespace norlebex.Investition {
         public override System.Windows.Forms.UserControl CreatePage(IFormOptions form, IDocument doc) {
             // The member stored under this key is cast to Windpark, so any other type there throws
             // InvalidCastException when the page opens.
-            return new KostenDefPage(form, (Windpark)doc["norlebex.Investition"], doc.Get(RF.RFI));
+            return new KostenDefPage(form, (Windpark)doc["NORLEBEX.Investition"], doc.Get(RF.RFI));
         }
     }
 }

@@ -2,6 +2,7 @@ using System;
 using Evdavik.Properties;
 using Evdavik.BaseData;
 using Evdavik.Infrastructure.Attributes;
+using norlebex.Wind;
 
 namespace norlebex.Investition {
     [ExtensionAttribute("Investition", "Investition")]

@@ -22,6 +22,8 @@ namespace Evdavik.Algebra.Optimization
     public enum order {
         Initial = 0,
         Iterative = 1,
-        Final = 2
+        Final = 2,
+        // 042 HoldingCurator: a step whose place among the iterative ones does not matter
+        UnimportantForBlockAccess = Iterative
     }
 }

@@ -927,7 +927,7 @@ namespace Evdavik.DropZone
         {
         }
 
-        public Quantil(double niveau, double value, double cvar, double? timeadj)
+        public Quantil(double niveau, double value, double cvar, double? timeadj = null)
         {
             // Rounding to 15 decimals removes float noise from the level before it is stored and
             // compared.

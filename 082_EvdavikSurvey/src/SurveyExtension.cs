@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 using Evdavik.Controls;
 using Evdavik.Documents;
-using Evdavik.Documents.Data;
+//using Evdavik.Documents.Data;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
 using Evdavik.TGV;

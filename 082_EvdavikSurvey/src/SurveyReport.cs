@@ -6,8 +6,8 @@ using Evdavik.Render;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Elements.Table;
-using norlebex.uprofil.data;
-using teldarel.data;
+//using norlebex.uprofil.data;
+//using teldarel.data;
 
 namespace Evdavik.Survey
 {

@@ -6,6 +6,7 @@ using Evdavik.BaseData;
 
 using norlebex.Risiken;
 using norlebex.Risikofaktor;
+using norlebex.Investition;
 
 namespace norlebex.Wind
 {

@@ -15,6 +15,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.BaseData;
 using Evdavik.Render;
 using Evdavik.Aggr.Charts;
+using Evdavik.Elements.Chart;
 
 using Evdavik.Aggr;
 
@@ -327,6 +328,21 @@ namespace norlebex.Wind
             m_perPayment = perPayment;
         }
 
+        /// <summary>
+        /// Costs of the year: the sum over the payment kinds, times the price risk factor of this
+        /// year (rfRelYear 0) or of the year before (-1); without a price factor the sum itself.
+        /// </summary>
+        public double Compute(RandomParameter rp)
+        {
+            double summe = 0;
+            for (int i = 0; i < m_perPayment.Length; i++)
+                summe += m_perPayment[i].Compute(rp);
+            if (!m_rfIndex.IsValid)
+                return summe;
+            double preis = (m_rfRelYear < 0 && rp.Period > 0) ? rp.PeriodicPolls[rp.Period - 1][m_rfIndex] : rp.RandomSample[m_rfIndex];
+            return summe * preis;
+        }
+
         public override string ToString()
         {
             return string.Format("RF-Index={0}, RF-Year={1}", m_rfIndex, m_rfRelYear);
@@ -492,6 +508,29 @@ namespace norlebex.Wind
         void IRenderDocument.SetDocument(IDocument doc)
         {
             SetData(new RDoc(doc));
+        }
+
+        /// <summary>
+        /// The simulated rates of the park: mean and the 5%/95% quantiles of the internal rate, the
+        /// present value and the Baldwin rate (empty without a simulation).
+        /// </summary>
+        public override void RenderTable(RenderLayoutArgs r)
+        {
+            table = new Evdavik.Elements.Table.TableDef();
+            var row = table.AddRow(new Evdavik.Elements.Table.TableRow());
+            row.isheader = true;
+            foreach (var h in new[] { "", "Erwartungswert", "5%-Quantil", "95%-Quantil" }) row.AddCell(h, false);
+            Findings f = unt?.Get(SimResult.Findings);
+            if (f == null) return;
+            foreach (var name in new[] { "InternerZins", "Barwert", "BaldwinZins" })
+            {
+                Result res = f.Result[new ResultName(name, 0, 0)];
+                if (res == null) continue;
+                string fmt = "{0:" + Evdavik.Aggr.Charts.RenderVerteilung.NumberFormat(name) + "}";
+                row = table.AddRow(new Evdavik.Elements.Table.TableRow());
+                row.AddCell(name, false);
+                foreach (var v in new[] { res.mw, res.Quantilwert(0.05), res.Quantilwert(0.95) }) row.AddCell(string.Format(fmt, v), false);
+            }
         }
     }
 
@@ -703,6 +742,9 @@ namespace norlebex.Wind
             return SummeRV;
         }
 
+        // the level of a sum or product of independent draws is not one level of its parts
+        public override double Draw(double niveau) => Draw();
+
         public override void DrawSample(IDispensation sample)
         {
             sample[Index] = Draw();
@@ -772,6 +814,9 @@ namespace norlebex.Wind
 
             return SummeRV;
         }
+
+        // the level of a sum or product of independent draws is not one level of its parts
+        public override double Draw(double niveau) => Draw();
 
         public override void DrawSample(IDispensation sample)
         {
@@ -876,6 +921,10 @@ namespace norlebex.Wind
 
             return 1000;
         }
+
+        // cluster distributions draw per cluster into their buffer (DrawSample), not one number
+        public override double Draw() => throw new NotSupportedException();
+        public override double Draw(double niveau) => throw new NotSupportedException();
 
         /// <summary>
         /// Count -1 marks a buffer that has not been filled since its last reset. DrawSample sets

@@ -44,8 +44,8 @@ public partial class WKette1 : BaseControl
         ILocalizeString langinfo = _CentralServices.Translator(Evdavik.Central.Instance);
 
         // eine Zeile je Aktivität plus Summenzeile, 8 Spalten
-        var matrix = new Evdavik.Elements.Table.FullTableMatrix(data.Length + 1, typeof(string), typeof(int), typeof(int), typeof(int),
-            typeof(string), typeof(string), typeof(float), typeof(float));
+        var matrix = new Evdavik.Elements.Table.FullTableMatrix(data.Length + 1, new[] { typeof(string), typeof(int), typeof(int), typeof(int),
+            typeof(string), typeof(string), typeof(float), typeof(float) });
 
         // Überschriften
         matrix.Column[0].name = langinfo["VC.Wertschöpfungsaktivitaet"];
@@ -219,7 +219,7 @@ public partial class WKette1 : BaseControl
         if (!GeneralOptions.CurrentInstance.confirmdelete || MessageBox.Show(_CentralServices.Translator(Evdavik.Central.Instance)["VC.AktivitätWirklichLöschen"], Program.AppName, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) == DialogResult.Yes)
         {
             GetData(ref data);
-            data.Delete(ref line);
+            data.Delete(line);
             SetData(data, cur);
         }
     }

@@ -35,6 +35,7 @@ namespace teldarel.data
             public Lookup(T[] items, Func<T, string> key) { this.items = items; this.key = key; }
             public T this[string name] { get { var k = key; return items?.FirstOrDefault(i => string.Equals(k(i), name, StringComparison.OrdinalIgnoreCase)); } }
             public bool ContainsKey(string name) { return this[name] != null; }
+            public bool TryGetValue(string name, out T value) { value = this[name]; return value != null; }
         }
 
         /// <summary>One line of a statement report (GuV, Bilanz, ...): content1 names the position; Childs are the lines below it.</summary>

@@ -23,6 +23,21 @@ namespace teldarel.data
 
         public ProviderTemplate isttemplate, plantemplate, simtemplate, parametertemplate;
         public ProviderTemplate istreadonlytemplate, planreadonlytemplate;
+
+        /// <summary>
+        /// A further template by name (e.g. 042's "Holdingist"): the Ist lines plus the lines of the
+        /// configuration's data section of that name (built once).
+        /// </summary>
+        public ProviderTemplate this[string name]
+        {
+            get
+            {
+                if (!m_named.TryGetValue(name, out var t))
+                    m_named[name] = t = Evdavik.Aggr.TemplateLoader.Template<Jahresabschluss>(name, teldarel.MJPlanung.JAConfig.Instance, "Basis", "Ist", name);
+                return t;
+            }
+        }
+        readonly Dictionary<string, ProviderTemplate> m_named = new Dictionary<string, ProviderTemplate>(StringComparer.OrdinalIgnoreCase);
     }
 }
 
@@ -66,6 +81,8 @@ namespace Evdavik.Aggr
             };
             g.istreadonlytemplate = new ReadonlyTemplate(g.isttemplate);
             g.planreadonlytemplate = new ReadonlyTemplate(g.plantemplate);
+            g.istreadonlytemplate.Initialize();
+            g.planreadonlytemplate.Initialize();
             return g;
         }
 

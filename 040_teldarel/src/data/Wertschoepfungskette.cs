@@ -31,6 +31,9 @@ namespace teldarel.data
 			m_list.RemoveAt(index);
 		}
 
+		/// <summary>Inserts an empty stage at index.</summary>
+		public void InsertAt(int index) { m_list.Insert(index, new Wertschoepfungsstufe()); }
+
 		private int Find(Wertschoepfungsstufe j)
 		{
 			return m_list.IndexOf(j);

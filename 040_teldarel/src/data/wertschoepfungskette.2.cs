@@ -20,6 +20,10 @@ namespace teldarel.data
         /// Die Kompetenz, die für die relevante Aktion erforderlich ist.
         /// </summary>
         public string kompetenz;
+        /// <summary>Erfolgsfaktor, auf den die Aktivität einwirkt (1..4, -1 keiner), Mitarbeiter und Kosten der Aktivität (SYLETEC WKette1).</summary>
+        public int einfluss = -1;
+        public float MitarbeiterZahl;
+        public float Kosten;
 
         /// <summary>
         /// Rows are relevance low/medium/high and columns are rating very good to very bad. For

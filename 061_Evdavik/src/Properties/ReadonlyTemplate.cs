@@ -49,7 +49,15 @@ namespace Evdavik.Properties
 
       public PropertyProvider CreateReadonlyCopy(PropertyProvider source)
       {
-         return source.CreateCopy(this);
+         // source.CreateCopy(this) would hand a read-only wrapper straight back here (endless
+         // recursion); the copy is made value by value as in ProviderTemplate.CreateCopy.
+         var target = base.CreateProvider(false);
+         foreach (PropertyValueTemplate t in GetTemplates())
+         {
+            var s = source.Template.GetTemplate(t.Name);
+            if (s != null) t.set_Value(target, s.get_Value(source));
+         }
+         return target;
       }
 
       public bool IsReadonly => true;

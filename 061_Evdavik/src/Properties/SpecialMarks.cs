@@ -13,6 +13,10 @@ namespace Evdavik.Properties {
         Assign = 4+Write,
         Add = 8 + Write,
         Mul = Write + 16,
+        /// <summary>Alias of Add.</summary>
+        ADD = Add,
+        /// <summary>Read and written back (read-modify-write).</summary>
+        Update = Read + Write,
         /// <summary>
         /// NotRequired lies far from the other bits, so it can be combined with any access mode.
         /// </summary>
@@ -39,7 +43,8 @@ namespace Evdavik.Properties {
         transfer = Read | Write,
         AddMul = Add | Mul,
         Predecessor = 32,
-        IgnoreVorjahr = 64
+        IgnoreVorjahr = 64,
+        rw = Read | Write // 088: a position an effect reads and writes
     }
 
     public enum MarkStyle {

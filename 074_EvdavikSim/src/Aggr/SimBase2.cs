@@ -1,3 +1,4 @@
+using System.Linq;
 using Evdavik.Compiler;
 using Evdavik.Properties;
 using Evdavik.Sim;
@@ -28,9 +29,25 @@ namespace Evdavik.Aggr
         /// Prepares the simulated period class: the simulation template plus everything the
         /// effects registered as code generators.
         /// </summary>
+        /// <summary>
+        /// Set by a frame (in its BeforeCompile handler) that compiles its own generated period
+        /// class instead of SimPeriod (042 HoldingCurator); its first class gets the simulation
+        /// template and the effects' code generators.
+        /// </summary>
+        public Evdavik.Algebra.Optimization.CodeCurator Curator { get; set; }
+
         protected override void OnBeforeCompile(Effect.Initializer ini)
         {
             base.OnBeforeCompile(ini);
+            if (Curator != null && Curator.Compile)
+            {
+                var first = Curator.classes[0];
+                if (first.template == null) first.template = m_SimTemplate;
+                first.AddGenerator(first.template.GetTemplates().Where(x => x != null && !AccessorAttributes.Ignore(x)));
+                first.AddGenerator(ini.CodeGenerators);
+                m_preparecompile.Add(new PrepareCompiledTemplate(Curator.CreateEnv(Curator.defaultnamespace, Curator.classes), Curator.SimulationCompilerOptions()));
+                return;
+            }
             var env = new CodeEnvironment(SimBodyNamespace);
             var gc = new GeneratedClass("SimPeriod", typeof(PropertyProvider)) { template = m_SimTemplate };
             // the cache collects its items before the members are written

@@ -25,6 +25,8 @@ namespace Evdavik.Aggr
 
             /// <summary>Index of the alternative the mix was built for.</summary>
             public readonly int index;
+            /// <summary>The index as seen from outside the bundle (mix flag / alternative; 042 HoldingFrame).</summary>
+            public int ExternalIndex => index;
             public List<object> Instrumente { get; } = new List<object>();
             public List<MixMember> Member { get; } = new List<MixMember>();
             public int Length => Member.Count;

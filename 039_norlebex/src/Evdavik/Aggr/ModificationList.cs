@@ -58,7 +58,7 @@ namespace Evdavik.Aggr
         /// <summary>Applies the list to consecutive plan years (index 0, 1, ...), sharing one context.</summary>
         public void Apply(IEnumerable<PropertyProvider> years)
         {
-            var context = new ModificationContext();
+            var context = NewContext();
             var period = 0;
             foreach (var y in years) Apply(y, context, period++);
         }
@@ -71,6 +71,16 @@ namespace Evdavik.Aggr
         }
 
         public bool IsEmpty() => m_list.All(e => e.Modification == null || e.Modification.IsEmpty());
+
+        /// <summary>Mix the following Apply calls on whole sequences put into their context (ML.Mix; 042 sets one per instrument bundle).</summary>
+        public void SetMix(int index) => m_mix = (teldarel.data.Mix)(1 << index);
+        teldarel.data.Mix? m_mix;
+        ModificationContext NewContext()
+        {
+            var c = new ModificationContext();
+            if (m_mix.HasValue) c.Set(norlebex.Massnahmen.ML.Mix, m_mix.Value);
+            return c;
+        }
 
         public override string ToString() => Name;
     }

@@ -39,6 +39,21 @@ namespace Evdavik.Aggr.Charts
 			row.points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
 		}
 
+		/// <summary>heading of the chart (088 ZinsCockpit)</summary>
+		public string title;
+		/// <summary>marker lines (quantile, mean, plan value) given with the result (088 ZinsCockpit)</summary>
+		public BarChartLines lines;
+
+		/// <summary>Fills the chart with the histogram of one result and keeps its marker lines (088 ZinsCockpit).</summary>
+		public void SetData(Result res, object currency, BarChartLines lines)
+		{
+			chart.ClearRows();
+			this.lines = lines;
+			var h = res?.Histogram;
+			if (h?.cluster == null) return;
+			chart[0].points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
+		}
+
 		void IRenderDocument.SetDocument(IDocument doc)
 		{
 			// the findings of the last simulation are the document member holding a Findings object

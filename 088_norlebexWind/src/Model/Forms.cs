@@ -1,0 +1,102 @@
+using System;
+using System.ComponentModel;
+using System.Windows.Forms;
+
+namespace norlebex.Wind
+{
+	/// <summary>
+	/// Edit page shared by the park, scenario and cluster forms: a property grid for the item and,
+	/// where the item has children, a list of them with "Neu"/"Löschen"; double click on a child
+	/// raises the form's click event (the nodes select the child node).
+	/// </summary>
+	public class WindItemForm : UserControl
+	{
+		protected readonly PropertyGrid grid = new PropertyGrid { Dock = DockStyle.Fill, ToolbarVisible = false };
+		protected readonly ListBox list = new ListBox { Dock = DockStyle.Fill };
+		protected readonly Button neu = new Button { Text = "Neu", Dock = DockStyle.Top };
+		protected readonly Button loeschen = new Button { Text = "Löschen", Dock = DockStyle.Top };
+		readonly Panel kinder = new Panel { Dock = DockStyle.Right, Width = 220 };
+		/// <summary>The cost values of the item for the cost positions of its scope.</summary>
+		protected readonly KostenControl kosten = new KostenControl { Dock = DockStyle.Bottom, Height = 180 };
+
+		public WindItemForm(bool withChildren)
+		{
+			Controls.Add(grid);
+			Controls.Add(kosten);
+			if (withChildren)
+			{
+				kinder.Controls.Add(list);
+				kinder.Controls.Add(loeschen);
+				kinder.Controls.Add(neu);
+				Controls.Add(kinder);
+				list.DoubleClick += (s, e) => { if (list.SelectedItem != null) OnChildClicked(list.SelectedItem); };
+			}
+		}
+
+		protected virtual void OnChildClicked(object child) { }
+
+		protected void ShowChildren<T>(BindingList<T> children)
+		{
+			list.DataSource = null;
+			list.DataSource = children;
+		}
+	}
+
+	public class FormPark : WindItemForm
+	{
+		public delegate void SzenarioClickedHandler(Szenario szenario);
+		public event SzenarioClickedHandler SzenarioClicked;
+		Windpark m_park;
+
+		public FormPark() : base(true)
+		{
+			neu.Click += (s, e) => m_park.Szenarien.Add(new Szenario { wkt = 1, name = "Szenario " + (m_park.Szenarien.Count + 1) });
+			loeschen.Click += (s, e) => { if (list.SelectedItem is Szenario sz) m_park.Szenarien.Remove(sz); };
+		}
+
+		public void SetData(Windpark park)
+		{
+			m_park = park;
+			grid.SelectedObject = park;
+			kosten.SetData(park.kostenstruktur, park.__Costs, Scope.park);
+			ShowChildren(park.Szenarien);
+		}
+
+		protected override void OnChildClicked(object child) => SzenarioClicked?.Invoke((Szenario)child);
+	}
+
+	public class FormSzenario : WindItemForm
+	{
+		public delegate void ClusterClickedHandler(Cluster cl);
+		public event ClusterClickedHandler ClusterClicked;
+		Szenario m_szenario;
+
+		public FormSzenario() : base(true)
+		{
+			neu.Click += (s, e) => m_szenario.cluster.Add(new Cluster
+				{ name = "Cluster " + (m_szenario.cluster.Count + 1), Inbetriebnahme = DateTime.Today.AddYears(3), Betriebsdauer = 30 });
+			loeschen.Click += (s, e) => { if (list.SelectedItem is Cluster cl) m_szenario.cluster.Remove(cl); };
+		}
+
+		public void SetData(Windpark park, Szenario szenario)
+		{
+			m_szenario = szenario;
+			grid.SelectedObject = szenario;
+			kosten.SetData(park.kostenstruktur, szenario.__Costs, Scope.szenario);
+			ShowChildren(szenario.cluster);
+		}
+
+		protected override void OnChildClicked(object child) => ClusterClicked?.Invoke((Cluster)child);
+	}
+
+	public class FormCluster : WindItemForm
+	{
+		public FormCluster() : base(false) { }
+
+		public void SetData(Windpark park, Cluster cluster)
+		{
+			grid.SelectedObject = cluster;
+			kosten.SetData(park.kostenstruktur, cluster.__Costs, Scope.cluster);
+		}
+	}
+}

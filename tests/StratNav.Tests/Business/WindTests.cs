@@ -1,0 +1,111 @@
+using System.Collections.Generic;
+using System.Linq;
+using Evdavik;
+using Evdavik.Documents;
+using Evdavik.Framework.Katalog;
+using norlebex.IZ;
+using norlebex.Wind;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>088 wind park (with 049 Investition): park, scenarios and clusters in the tree; internal rate.</summary>
+	public class WindTests
+	{
+		class Katalog : IKatalog
+		{
+			public Windpark Park;
+			public T Get<T>(string name) where T : class => name == "NORLEBEX.Kosten" ? Park as T : null;
+			public T Get<T>(Key<Cat, T> key) where T : class => Get<T>(key.Name);
+			public bool ContainsElement(string key) => key == "NORLEBEX.Kosten" && Park != null;
+			public void AddRange(IEnumerable<IKatalogElement> elements) { }
+			public void Add(IKatalogElement element) { }
+			public void Clear() { }
+			public IKatalogElement this[IDType<Cat> key] => null;
+			public IEnumerable<IKatalogElement> Elements => new IKatalogElement[0];
+		}
+
+		static IDocument Document(Windpark vorlage, Extension ext)
+		{
+			System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(NavBase.Program).TypeHandle);
+			Central.Instance.Set(Sole.Catalog, (IReadOnlyCatalog)new Katalog { Park = vorlage });
+			var t = new DocTemplate();
+			t.RegisterExtension(ext);
+			return new XMLBasedDocument(t);
+		}
+
+		[Fact]
+		public void ParkNodeShowsTheScenariosAndClustersEntered()
+		{
+			var doc = Document(null, new norlebex.Wind.WindExtension());
+			var node = new ParkNode { Document = doc };
+			var park = (Windpark)doc["NORLEBEX.Wind"];
+			Assert.Equal(new[] { "material", "wartung", "reinigung" }, park.kostenstruktur.positionen.Select(k => k.id));
+
+			var sz = (SzenarioNode)node.Nodes[0];
+			Assert.Equal("Szenario 1", sz.Text);
+			Assert.Equal("Cluster 1", sz.Nodes[0].Text);
+
+			// a scenario and a cluster entered in the forms appear in the tree
+			park.Szenarien.Add(new Szenario { name = "Szenario 2", wkt = 0.5 });
+			park.Szenarien[1].cluster.Add(new Cluster { name = "Nord", NumberOfDevices = 4 });
+			Assert.Equal(2, node.Nodes.Count);
+			Assert.Equal("Nord", ((ClusterNode)node.Nodes[1].Nodes[0]).Cluster.name);
+		}
+
+		[Fact]
+		public void ClusterFormTakesTheCostsOfTheClusterScope()
+		{
+			var doc = Document(null, new norlebex.Wind.WindExtension());
+			var node = new ParkNode { Document = doc };
+			var cn = (ClusterNode)node.Nodes[0].Nodes[0];
+			cn.control();
+			cn.ToForm();
+			// the three default cost positions are cluster-wide: each gets an entry of the cluster
+			Assert.Equal(new[] { "material", "wartung", "reinigung" }, cn.Cluster.__Costs.Select(k => k.id));
+		}
+
+		[Fact]
+		public void NewParkCopiesTheCostStructureOfTheCatalogueTemplate()
+		{
+			var vorlage = new Windpark();
+			vorlage.kostenstruktur.Add(new KostenDef { id = "pacht", label = "Pacht", scope = Scope.park });
+			var park = (Windpark)Document(vorlage, new norlebex.Wind.WindExtension())["NORLEBEX.Wind"];
+			Assert.Equal("pacht", park.kostenstruktur.positionen.Single().id);
+			Assert.NotSame(vorlage.kostenstruktur.positionen[0], park.kostenstruktur.positionen[0]);
+		}
+
+		[Fact]
+		public void ParkIsSavedWithItsScenariosAndClusters()
+		{
+			var park = (Windpark)Document(null, new norlebex.Wind.WindExtension())["NORLEBEX.Wind"];
+			park.Szenarien[0].cluster[0].NumberOfDevices = 7;
+			var xs = new System.Xml.Serialization.XmlSerializer(typeof(Windpark));
+			var sw = new System.IO.StringWriter();
+			xs.Serialize(sw, park);
+			var back = (Windpark)xs.Deserialize(new System.IO.StringReader(sw.ToString()));
+			Assert.Equal(7, back.Szenarien.Single().cluster.Single().NumberOfDevices);
+			Assert.Equal(Scope.cluster, back.kostenstruktur.positionen[1].scope);
+		}
+
+		[Fact]
+		public void InvestitionStartsWithOneSubProject()
+		{
+			var park = (Windpark)Document(null, new norlebex.Investition.WindExtension())["NORLEBEX.Investition"];
+			Assert.Equal("Teilprojekt 1", park.Szenarien.Single().cluster.Single().name);
+		}
+
+		[Fact]
+		public void InternalRateMakesThePresentValueZero()
+		{
+			// 100 invested at the start, 60 back at the end of each of two years: 13.07 %
+			double[] fcf = { 60, 60 }, inv = new double[8];
+			inv[0] = 100;
+			double iz = InternerZinsfuss.ComputeQuartal(fcf, inv, -0.999999, 0.5);
+			Assert.Equal(0.1307, iz, 4);
+			Assert.Equal(0, InternerZinsfuss.Barwert(fcf, inv, iz, 0.25), 6);
+			// at 5 % discounting the project is worth 11.56
+			Assert.Equal(11.56, InternerZinsfuss.Barwert(fcf, inv, 0.05, 0.25), 2);
+		}
+	}
+}
