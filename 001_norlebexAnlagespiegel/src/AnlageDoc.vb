@@ -21,11 +21,6 @@ Public Class AnlageDoc
 		End Get
 	End Property
 
-	Public ReadOnly Property leasinginventar As LeasingInventar
-		Get
-			Return Leasinginventar.Wrap(m_doc).Content
-		End Get
-	End Property
 
 	Public ReadOnly Property Planungen As Jahresabschluesse
 		Get

@@ -44,7 +44,7 @@ Public Class FormKredite
         FormKredite.SetDataRI(r, Me.m_ki)
     End Sub
 
-    Public Sub Render() Implements Evdavik.Render.IRendering.Render
+    Public Sub Render()
         Me.m_form.render()
     End Sub
 

@@ -1,3 +1,4 @@
+global using DataCircle = norlebex.BeteiligungsControlling.DataCircle;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using Evdavik;
@@ -24,9 +25,9 @@ namespace norlebex.GFAnalyse
 
 		public GFExtension()
 		{
-			AddSpecification(new MemberSpecification(SGF, typeof(Geschaeftsfelder), "Geschaeftsfelder"));
-			AddSpecification(new MemberSpecification(EP, typeof(Erfolgspotential), "Erfolgspotential") { Merger = new DefaultOverwriteMerger(EP, "Erfolgspotentiale", SGF) });
-			AddSpecification(new MemberSpecification(Branchenrating, typeof(BranchenRating), "BranchenRating"));
+			AddSpecification(new MemberSpecification(SGF.Name, typeof(Geschaeftsfelder), "Geschaeftsfelder"));
+			AddSpecification(new MemberSpecification(EP.Name, typeof(Erfolgspotential), "Erfolgspotential") { Merger = new DefaultOverwriteMerger(EP, "Erfolgspotentiale", SGF.Name) });
+			AddSpecification(new MemberSpecification(Branchenrating.Name, typeof(BranchenRating), "BranchenRating"));
 		}
 
 		public override void CheckFinalConfig()
@@ -102,3 +103,20 @@ namespace teldarel.data.management { }
 namespace teldarel.data.value { }
 namespace teldarel.data.collection { }
 namespace Evdavik.Documents { static class DocumentServices { } }
+namespace norlebex.GFAnalyse
+{
+	/// <summary>One questionnaire group of the industry attractiveness: shows and keeps its answers in the document's BranchenRating.</summary>
+	public class BranchenNode : Evdavik.Nodes.FormNode
+	{
+		readonly BranchenGruppe m_gruppe;
+		forms.BranchenFragen form;
+		public BranchenNode(BranchenGruppe gruppe) { m_gruppe = gruppe; Text = gruppe.Name; }
+		public override System.Windows.Forms.Control control()
+		{
+			if (form == null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form = new forms.BranchenFragen(b, m_gruppe); }
+			return form;
+		}
+		public override void ToForm() { base.ToForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.SetData(ref b); } }
+		public override void FromForm() { base.FromForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.GetData(ref b); } }
+	}
+}

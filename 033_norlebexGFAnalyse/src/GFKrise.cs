@@ -31,10 +31,10 @@ namespace norlebex.GFAnalyse
     {
       MemberSpecification ms;
 
-      ms = new MemberSpecification(Krise, typeof(Erfolgspotential), "fvgkrise");
+      ms = new MemberSpecification(Krise.Name, typeof(Erfolgspotential), "fvgkrise");
       ms.Version="2";
       // Merges crisis answers by overwriting, keyed per business field.
-      ms.Merger=new DefaultOverwriteMerger(Krise, "Krisenfragen", GFExtension.SGF);
+      ms.Merger=new DefaultOverwriteMerger(Krise, "Krisenfragen", GFExtension.SGF.Name);
       AddSpecification(ms);
     }
 

@@ -66,7 +66,7 @@ namespace norlebex.GFAnalyse
         protected readonly List<pointdata> data;
         public RFVMatrixChart(bool printing)
         {
-            var translat = Translator(Central.Instance);
+            var translat = Central.Instance.Translator();
             data = new List<pointdata>();
             if (printing)
                 titel.Text = translat["VC.FV"];
@@ -80,8 +80,8 @@ namespace norlebex.GFAnalyse
             XAxis.numberformat = teldarel.common.currency.percentnodigit;
             YAxis.numberformat = teldarel.common.currency.percentnodigit;
             // The fixed scale of −5%..20% on X and −10%..30% on Y uses 10% steps.
-            SetXScale(-0.05, 0.20, 0.10);
-            SetYScale(-0.10, 0.30, 0.10);
+            SetXScale(-0.05f, 0.20f, 0.10f);
+            SetYScale(-0.10f, 0.30f, 0.10f);
         }
 
         /// <summary>

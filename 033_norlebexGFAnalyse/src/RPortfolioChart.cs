@@ -46,7 +46,7 @@ namespace norlebex.GFAnalyse
 
         public RPortfolioChart(bool printing)
         {
-            var translat = Translator(Central.Instance);
+            var translat = Central.Instance.Translator();
             data = new List<pointdata>();
             if (printing)
                 titel.Text = translat["VC.Marktportfolioanalyse"];
@@ -138,7 +138,7 @@ namespace norlebex.GFAnalyse
 
         public override void ScaleXAxis()
         {
-            var translat = Translator(Central.Instance);
+            var translat = Central.Instance.Translator();
             if (!XAxis.fixedscale)
             {
                 XAxis.ticklabels.Clear();
@@ -157,7 +157,7 @@ namespace norlebex.GFAnalyse
 
         public override void ScaleYAxis()
         {
-            var translat = Translator(Central.Instance);
+            var translat = Central.Instance.Translator();
             if (!YAxis.fixedscale)
             {
                 YAxis.ticklabels.Clear();

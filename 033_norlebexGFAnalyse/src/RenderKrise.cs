@@ -39,7 +39,7 @@ namespace norlebex.GFAnalyse
         public override void RenderTable(RenderLayoutArgs r)
         {
             table = new TableDef() { align = System.Drawing.ContentAlignment.TopLeft };
-            var translat = Translator(Central.Instance);
+            var translat = Central.Instance.Translator();
             if (r.printing)
             {
                 var titlerow = table.AddRow();
@@ -79,7 +79,7 @@ namespace norlebex.GFAnalyse
         {
             // Adding 1 shifts the success-potential score onto the range of the other two values.
             values[0] = 1.0f + ep.score(katalog.Erfolgspotentiale, doc.Get<Geschaeftsfelder>(GFExtension.SGF));
-            values[1] = j.Properties["finanzrating"];
+            values[1] = (float)j["finanzrating"];
             var fragenkatalog = katalog.Krisenfragen;
             ampel = fragenkatalog.ampel;
             // Rescales the crisis-question score to a span of 4 by dividing by the catalogue's

@@ -106,7 +106,7 @@ namespace norlebex.GFAnalyse
 			chart.YAxis.Titel.Text = "";
 			// Keep in step with the -2.0 shift in ReportStatusQuoNode.SetData and with the tick
 			// labels below.
-			chart.SetYScale(-2.0, 2.0, 0.0);
+			chart.SetYScale(-2.0f, 2.0f, 0.0f);
 			chart.YAxis.ticklabels.Add(-2.0, its["VC.negativ"]);
 			chart.YAxis.ticklabels.Add(0.0, its["VC.Durchschnitt"]);
 			chart.YAxis.ticklabels.Add(2.0, its["VC.positiv"]);

@@ -74,7 +74,7 @@ namespace norlebex.GFAnalyse.Forms
 
         public void OnCultureChanged()
         {
-            var lookup = Services._CentralServices.Translator(Central.Instance);
+            var lookup = Evdavik.Services._CentralServices.Translator(Central.Instance);
             // Clearing the items also drops the selected weight.
             gewicht.Items.Clear();
             gewicht.Items.AddRange(new object[]
@@ -118,7 +118,7 @@ namespace norlebex.GFAnalyse.Forms
             {
                 MRC.Options = new[]
                 {
-                    Services._CentralServices.Translator(Central.Instance)["VC.Unternehmen"]
+                    Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.Unternehmen"]
                 };
                 return;
             }
@@ -139,7 +139,7 @@ namespace norlebex.GFAnalyse.Forms
             AutoScaleMode = AutoScaleMode.Font;
             this.GroupBox1 = new System.Windows.Forms.GroupBox();
             this.FrageText = new System.Windows.Forms.Label();
-            this.MRC = new norlebex.GFAnalyse.Forms.MultiRadioControl();
+            this.MRC = new norlebex.GFAnalyse.MultiRadioControl();
             this.gewicht = new System.Windows.Forms.ComboBox();
             this.Frage = new System.Windows.Forms.Label();
             this.Titel = new System.Windows.Forms.Label();

@@ -147,7 +147,7 @@ namespace norlebex.GFAnalyse.forms
         public void SetData(Geschaeftsfelder data, INumberConvertible<double> currency)
         {
             var translator = global::Evdavik.Services._CentralServices.Translator(global::Evdavik.Central.Instance);
-            FullTableMatrix m = new FullTableMatrix(data.Length, typeof(string), typeof(float), typeof(float), typeof(float), typeof(float), typeof(float), typeof(float));
+            FullTableMatrix m = new FullTableMatrix(data.Length, new[] { typeof(string), typeof(float), typeof(float), typeof(float), typeof(float), typeof(float), typeof(float) });
             m.Column[0].name = translator["VC.Geschaeftsfeld"];
             m.Column[0].width = 200;
             m.Column[1].name = translator["VC.Wachstumsrate"];

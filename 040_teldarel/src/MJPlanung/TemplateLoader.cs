@@ -81,8 +81,6 @@ namespace Evdavik.Aggr
             };
             g.istreadonlytemplate = new ReadonlyTemplate(g.isttemplate);
             g.planreadonlytemplate = new ReadonlyTemplate(g.plantemplate);
-            g.istreadonlytemplate.Initialize();
-            g.planreadonlytemplate.Initialize();
             return g;
         }
 

@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 
 using Evdavik.Algebra;
 using Evdavik.Compiler;
@@ -59,6 +60,10 @@ namespace Evdavik.Properties
          }
          return target;
       }
+
+      PropertyStorageTemplate m_pst;
+      // Storage for the copied (data) values, as in PropertyTemplate.
+      public override PropertyStorageTemplate GetStorageTemplate() => m_pst ?? (m_pst = new PropertyStorageTemplate(GetTemplates().OfType<IStorableProperty>()));
 
       public bool IsReadonly => true;
    }

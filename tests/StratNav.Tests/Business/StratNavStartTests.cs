@@ -1,3 +1,6 @@
+// Needs the program: compiled only with -p:DefineConstants=WITH_STRATNAV (or the define in the test csproj)
+// together with <ProjectReference Include="../../079_StratNav/src/StratNav.csproj" />.
+#if WITH_STRATNAV
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -125,3 +128,4 @@ namespace StratNav.Tests
 		class TestSettings : System.Configuration.ApplicationSettingsBase { }
 	}
 }
+#endif
