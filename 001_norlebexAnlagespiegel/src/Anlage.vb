@@ -239,6 +239,12 @@ Public Class AnlageIntervalle
 		End While
 	End Sub
 
+	Public Function Clone() As AnlageIntervalle
+		Dim c = DirectCast(MemberwiseClone(), AnlageIntervalle)
+		c.m_intervalle = New List(Of Interval)(m_intervalle)
+		Return c
+	End Function
+
 	Public ReadOnly Property Bilanzintervalle As Interval()
 		Get
 			Return m_intervalle.ToArray()

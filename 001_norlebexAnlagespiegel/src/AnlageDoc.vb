@@ -135,7 +135,7 @@ Public Class EffectAnlagespiegel
 		End Property
 
 		Public Sub Action(param As ActionParameter) Implements IAction.Action
-			Dim year = m_competence.Period
+			Dim year = DirectCast(m_competence, ICompetence).period
 			If m_cads Is Nothing OrElse year = 0 Then m_cads = m_effect.m_abhaengig.Select(Function(a) New ComputedAnlageData(a)).ToArray()
 			Dim p = param.simperiod
 			Dim vorjahr = TryCast(p, teldarel.data.Jahresabschluss)
@@ -203,7 +203,7 @@ Public Class EffectLeasing
 		End Property
 
 		Public Sub Action(param As ActionParameter) Implements IAction.Action
-			Dim year = m_competence.Period
+			Dim year = DirectCast(m_competence, ICompetence).period
 			If year >= 0 AndAlso year < m_effect.m_raten.Length Then param.simperiod("sonstigerAufwandLeasing") += m_effect.m_raten(year)
 		End Sub
 

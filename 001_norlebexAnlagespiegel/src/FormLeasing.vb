@@ -269,7 +269,7 @@ Public Class FormLeasing
 	End Sub
 
 	Public Sub OnCultureChanged() Implements Evdavik.ICultureChanged.OnCultureChanged
-		With Evdavik.Services.Translator(Evdavik.Central.Instance)
+		With Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)
 			Label1.Text = .Item("VC.Bezeichnung")
 			Label2.Text = .Item("VC.LeasingAnteil")
 			Label3.Text = .Item("VC.LeasingBeginn")

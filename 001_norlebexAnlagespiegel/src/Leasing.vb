@@ -132,3 +132,11 @@ Public Class LeasingInventar
 	Public leasing As New List(Of NormalLeasing)
 
 End Class
+
+Public Module RisikofaktorExtension
+	''' <summary>Expected value of a risk factor in a year (its value there).</summary>
+	<System.Runtime.CompilerServices.Extension()>
+	Public Function Erwartungswert(rf As Evdavik.TimeSeries.IRisikofaktor, year As Integer) As Double
+		Return rf(year)
+	End Function
+End Module

@@ -56,6 +56,7 @@ namespace norlebex.Assets
                co.flags = CompilerFlags.KeepCopyFrom;
                CodeEnvironment ce = gc;
                ce.classes.First().template = pt;
+               ce.classes.First().AddSection(new MemberCodeSection());
                ce.classes.First().AddSection(new CopyFromCodeSection());
                m_template = PrepareCompiledTemplate.SingleTemplate(ce, co);
             }

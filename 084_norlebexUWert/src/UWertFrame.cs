@@ -119,6 +119,20 @@ namespace norlebex.UWert
             // loop step replaces it with a successor.
             return ((JASuccessorManager)itd.JAManager).ExtendedSequence(years);
         }
+        /// <summary>
+        /// One alternative: the plan years followed by the growth years to the terminal value (the
+        /// horizon as in <see cref="UWertFrameSingle"/>); NPS simulates the plan years only, NES one year.
+        /// </summary>
+        public override void CreateAlternativen(IDocument doc, int years, SimSetup setup)
+        {
+            UWDocument d = new UWDocument(doc);
+            var template = setup.PrepareTemplate.TemporaryTemplate;
+            var sample = new JASequenceAlternativeManager("SimCopy", d.Planungen, 0, template);
+            int adv = NES || NPS ? 0 : Math.Max(d.Wachstum.LaengePhase1 + Math.Max(d.UWParameter.Dauer, d.Wachstum.LaengePhase1), 5);
+            int periods = NES ? 1 : d.Planungen.Length + adv;
+            var seq = adv == 0 ? sample.Sequence.Take(periods) : CreateSequence(d.Wachstum, d.UWParameter, sample, template, periods, adv);
+            JASequenceExtension.AddAlternative(setup, periods, new JANewSequence(setup.PrevPeriods, seq).Sequence2);
+        }
         /// <summary>Konstruktoraufruf der Komponenten.</summary>
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
         {
@@ -207,6 +221,9 @@ namespace norlebex.UWert
         {
             RDoc doc2 = new RDoc(doc);
             SimSetup setup = base.CreateSetup(opt);
+            // the simulated statements use the simulation template of the JA configuration
+            var sim = Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).simtemplate;
+            setup.SetTemplate(sim, sim);
             // Periods are checked before the prior-period sequence is built from the document.
             CheckPeriods(doc);
             setup.PrevPeriods = new JAROSequenceAlternativeManager("simulation", doc2.Jahresabschluesse, Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).istreadonlytemplate).Sequence.AsArray1();

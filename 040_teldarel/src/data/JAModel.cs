@@ -15,6 +15,7 @@ namespace teldarel.data
         public static readonly DocMbr<Jahresabschluesse> PLANJAHRESABSCHLUESSE = "TELDAREL.PlanJAe";
         public static readonly DocMbr<PlanParameter> PLANPARAMETER = "TELDAREL.PlanParameter";
         public static readonly DocMbr<JAParameter> JAPARAMETER = "TELDAREL.JAParameter";
+        public static readonly DocMbr<IJAManager> MANAGER = teldarel.uprofil.data.JAManager.MemberName;
     }
 
     /// <summary>An amount with its standard deviation (e.g. a foreign-currency balance).</summary>

@@ -18,10 +18,15 @@ namespace norlebex.Divers
 		public Interval(DateTime anfang, int years, int months, int days, bool inclusive)
 			: this(anfang, anfang.AddYears(years).AddMonths(months).AddDays(days), inclusive) { }
 
-		public DateTime anfang { get; }
-		public DateTime ende { get; }
+		public DateTime anfang { get; private set; }
+		public DateTime ende { get; private set; }
 
 		public bool IsEmpty => ende < anfang;
+
+		public Interval Clone() => new Interval(anfang, ende, true);
+
+		/// <summary>Moves the period by whole years (001 FormNormalLeasing).</summary>
+		public void AddYears(int years) { anfang = anfang.AddYears(years); ende = ende.AddYears(years); }
 
 		public bool Contains(DateTime at) => at >= anfang && at <= ende;
 

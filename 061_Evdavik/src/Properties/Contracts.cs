@@ -208,6 +208,8 @@ namespace Evdavik.Properties
         bool CanFastCopy(Type source);
         void CopyFrom(PropertyProvider source);
         void CopyDoubleFrom(PropertyProvider source);
+        /// <summary>Registers the copier used for sources of that template (the generated CopyFrom region implements it).</summary>
+        void InitializeCopy(ProviderTemplate Template, bool bSave);
     }
 
     /// <summary>Generated summation of the summable members of providers.</summary>

@@ -308,7 +308,6 @@ namespace Evdavik.BaseCtrl
 			m_values[button] = value;
 			button.Click += (s, e) => clicked?.Invoke();
 		}
-		public void Add(RadioButton button, T value) => add(button, value);
 		public void Clear()
 		{
 			Buttons.Clear();
@@ -445,5 +444,14 @@ namespace Evdavik.BaseCtrl
 			value = double.IsNaN(v) ? (double?)null : v;
 			return true;
 		}
+	}
+}
+
+namespace Evdavik.BaseCtrl
+{
+	/// <summary>Add as an extension (not a member) so VB, which ignores case, sees only RadioCollection.add.</summary>
+	public static class RadioCollectionExtension
+	{
+		public static void Add<T>(this RadioCollection<T> c, System.Windows.Forms.RadioButton button, T value) => c.add(button, value);
 	}
 }
