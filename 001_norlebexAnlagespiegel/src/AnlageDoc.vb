@@ -88,7 +88,7 @@ Public Class EffectAnlagespiegel
 
 	Public Overrides Function CreateStagedAction(param As ActionCreateParam) As IAction
 		If param.stage <> StageID.regular Then Return Nothing
-		Return New AnlageAction(Me, param.CreateCompetence())
+		Return New AnlageAction(Me, param.CreateCompetence(), param.period)
 	End Function
 
 	''' <summary>Writes the figures of one plan year into the simulated period.</summary>
@@ -123,9 +123,12 @@ Public Class EffectAnlagespiegel
 		Private ReadOnly m_competence As Competence
 		Private m_cads As ComputedAnlageData()
 
-		Public Sub New(e As EffectAnlagespiegel, c As Competence)
+		Private ReadOnly m_period As Integer
+
+		Public Sub New(e As EffectAnlagespiegel, c As Competence, period As Integer)
 			m_effect = e
 			m_competence = c
+			m_period = period
 		End Sub
 
 		Public ReadOnly Property Competence As ICompetence Implements IAction.Competence
@@ -135,7 +138,7 @@ Public Class EffectAnlagespiegel
 		End Property
 
 		Public Sub Action(param As ActionParameter) Implements IAction.Action
-			Dim year = DirectCast(m_competence, ICompetence).period
+			Dim year = m_period
 			If m_cads Is Nothing OrElse year = 0 Then m_cads = m_effect.m_abhaengig.Select(Function(a) New ComputedAnlageData(a)).ToArray()
 			Dim p = param.simperiod
 			Dim vorjahr = TryCast(p, teldarel.data.Jahresabschluss)
@@ -182,7 +185,7 @@ Public Class EffectLeasing
 
 	Public Overrides Function CreateStagedAction(param As ActionCreateParam) As IAction
 		If param.stage <> StageID.regular Then Return Nothing
-		Return New LeasingAction(Me, param.CreateCompetence())
+		Return New LeasingAction(Me, param.CreateCompetence(), param.period)
 	End Function
 
 	Private Class LeasingAction
@@ -191,9 +194,12 @@ Public Class EffectLeasing
 		Private ReadOnly m_effect As EffectLeasing
 		Private ReadOnly m_competence As Competence
 
-		Public Sub New(e As EffectLeasing, c As Competence)
+		Private ReadOnly m_period As Integer
+
+		Public Sub New(e As EffectLeasing, c As Competence, period As Integer)
 			m_effect = e
 			m_competence = c
+			m_period = period
 		End Sub
 
 		Public ReadOnly Property Competence As ICompetence Implements IAction.Competence
@@ -203,7 +209,7 @@ Public Class EffectLeasing
 		End Property
 
 		Public Sub Action(param As ActionParameter) Implements IAction.Action
-			Dim year = DirectCast(m_competence, ICompetence).period
+			Dim year = m_period
 			If year >= 0 AndAlso year < m_effect.m_raten.Length Then param.simperiod("sonstigerAufwandLeasing") += m_effect.m_raten(year)
 		End Sub
 

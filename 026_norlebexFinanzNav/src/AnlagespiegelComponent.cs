@@ -9,6 +9,7 @@ using System;
 using Evdavik.Aggr;
 // (namespace declared nowhere) using Evdavik.Data;
 using Evdavik.Sim;
+using Evdavik.Documents;
 // (namespace declared nowhere) using Evdavik.Docs;
 using Evdavik.Properties;
 using norlebex.Massnahmen;

@@ -6,7 +6,6 @@ using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 
-using Caption = Evdavik.Central._shared_functions;
 
 namespace norlebex.StraPos
 {

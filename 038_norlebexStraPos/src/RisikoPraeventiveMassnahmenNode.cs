@@ -9,9 +9,9 @@ using Evdavik.BaseCtrl;
 using Evdavik.Controls;
 using Evdavik.Documents;
 using Evdavik.Nodes;
+using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
 using Evdavik.TransferItems;
-using Caption = Evdavik.Central._shared_functions;
 
 #endregion
 

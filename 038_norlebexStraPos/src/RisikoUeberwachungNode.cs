@@ -9,8 +9,8 @@ using Evdavik.Controls;
 using Evdavik.Documents;
 using Evdavik.TransferItems;
 using Evdavik.Nodes;
+using Evdavik.Infrastructure.Attributes;
 using norlebex.StraPos.forms;
-using Caption = Evdavik.Central._shared_functions;
 
 namespace norlebex.StraPos
 {

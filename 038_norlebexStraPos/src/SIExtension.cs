@@ -5,6 +5,7 @@ using Evdavik.Infrastructure.Attributes;
 namespace norlebex.StraPos
 {
 	[ExtensionAttribute("BSC", "Strategische Positionierung (BSC)")]
+	[ConfigFile(Katalog.Default, "Strategien", typeof(Strategien))]
 	public class SIExtension : Extension
 	{
 		public SIExtension()

@@ -9,7 +9,6 @@ using Evdavik.Services;
 using System.Windows.Forms;
 using System.Collections.Generic;
 using System.Collections;
-using Caption = Evdavik.Central._shared_functions;
 
 namespace norlebex.StraPos
 {

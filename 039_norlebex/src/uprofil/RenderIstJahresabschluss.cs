@@ -6,6 +6,7 @@ namespace norlebex.uprofil
 	/// </summary>
 	public class RenderIstJahresabschluss : RenderJahresabschluss
 	{
+		public RenderIstJahresabschluss() : this(true, true) { }
 		public RenderIstJahresabschluss(bool ShowGuV, bool ShowBilanz) : base(ShowGuV, ShowBilanz) { }
 
 		/// <summary>With the given report lines instead of the configured GuV/balance sheet (026 rating tables).</summary>

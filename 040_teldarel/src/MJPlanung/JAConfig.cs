@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml;
@@ -39,6 +39,7 @@ namespace teldarel.data
         }
 
         /// <summary>One line of a statement report (GuV, Bilanz, ...): content1 names the position; Childs are the lines below it.</summary>
+        [XmlType("JAReportLine")]
         public class ReportLine : Evdavik.Boxes.ReportLine
         {
             public ReportLine() { }
@@ -68,6 +69,7 @@ namespace teldarel.data
         }
 
         /// <summary>A named report: its top-level lines.</summary>
+        [XmlType("JATableReportInfo")]
         public class TableReportInfo : Evdavik.Boxes.ReportInfo
         {
             readonly List<ReportLine> m_lines = new List<ReportLine>();
@@ -239,6 +241,7 @@ namespace teldarel.data
 namespace teldarel.MJPlanung
 {
     /// <summary>The annual-statement configuration as catalogue element "JAConfig".</summary>
+    [XmlRoot("JAConfig"), XmlType("MJPlanungJAConfig")]
     public class JAConfig : teldarel.data.JAConfig
     {
         public static readonly Key<Cat, JAConfig> katalogkey = new Key<Cat, JAConfig>("JAConfig");
@@ -257,7 +260,7 @@ namespace teldarel.MJPlanung
         }
     }
 
-    [XmlRoot("JAConfig")]
+    [XmlRoot("JAConfig"), XmlType("JAConfigN")]
     public class JAConfigN : JAConfig { }
 }
 

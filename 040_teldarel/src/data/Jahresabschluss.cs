@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -22,7 +22,7 @@ namespace teldarel.data
     public class Jahresabschluss : PropertyProvider
     {
         [XmlIgnore] public Jahresabschluss Vorjahr { get; set; }
-        [XmlIgnore] public IJAManager JAManager { get; protected set; }
+        [XmlIgnore] public IJAManager JAManager { get; set; }
         DateTime m_enddate = new DateTime(DateTime.Now.Year - 1, 12, 31);
         /// <summary>Closing date; a change raises Rename.</summary>
         [XmlAttribute] public DateTime enddate { get { return m_enddate; } set { if (m_enddate == value) return; m_enddate = value; Rename?.Invoke(this); } }
@@ -69,6 +69,9 @@ namespace teldarel.data
             JAManager = manager;
             Vorjahr = bIsFirstYear ? null : vorjahr;
         }
+
+        /// <summary>Moves the balance sheet date by the given number of years (a copy becomes the next plan year).</summary>
+        public void AddYears(int years) { enddate = enddate.AddYears(years); }
 
         public override string ToString() { return bezeichnung; }
     }

@@ -49,16 +49,13 @@ namespace Evdavik.Aggr
                 return;
             }
             var env = new CodeEnvironment(SimBodyNamespace);
-            // the periods are of the template's provider type (frames cast them, e.g. to Jahresabschluss)
-            var gc = new GeneratedClass("SimPeriod", m_SimTemplate.ProviderType ?? typeof(PropertyProvider)) { template = m_SimTemplate };
+            var gc = new GeneratedClass("SimPeriod", typeof(PropertyProvider)) { template = m_SimTemplate };
             // the cache collects its items before the members are written
             gc.AddSection(new CacheCodeSection());
             gc.AddSection(new MemberCodeSection());
             gc.AddSection(new AccessorCode());
             gc.AddGenerator(ini.CodeGenerators);
             env.classes.Add(gc);
-            if (!string.IsNullOrEmpty(m_SimTemplate.ProviderType?.Assembly.Location))
-                env.referencedassemblies.Add(m_SimTemplate.ProviderType.Assembly.Location);
             env.imports.Add("Evdavik.Properties");
             env.imports.Add("Evdavik.Sim");
             m_preparecompile.Add(new PrepareCompiledTemplate(env, new CompilerOptions { sourcename = "SimBody" }));

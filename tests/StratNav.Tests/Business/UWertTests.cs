@@ -1,12 +1,78 @@
 using System;
+using System.Linq;
+using Evdavik;
+using Evdavik.Aggr;
+using Evdavik.Documents;
+using Evdavik.GlobalRes;
+using Evdavik.Intern;
+using Evdavik.Services;
 using norlebex.UWert;
+using teldarel.data;
 using Xunit;
 
 namespace StratNav.Tests
 {
-    /// <summary>084 norlebex.UWert: discounting and the risk measures of the company valuation.</summary>
+    class UWertTestSettings : System.Configuration.ApplicationSettingsBase { }
+
+    /// <summary>084 norlebex.UWert: the company-value simulation frame, discounting and the risk measures of the valuation.</summary>
     public class UWertTests
     {
+        static JAConfig.JAData D(string name, string formula = null) => new JAConfig.JAData { name = name, formula = formula };
+
+        /// <summary>A small document: one actual and one plan year, the valuation's default parameters.</summary>
+        static IDocument Dokument()
+        {
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(NavBase.Program).TypeHandle);
+            var central = Central.Instance;
+            if (central.Settings() == null)
+            {
+                // the program's settings: the "Results" the simulation reports
+                central.SetInformation(new StandaloneServiceInformation<ISettingsRegister>(My.SettingsRegister, () => new My()));
+                var qm = new Evdavik.Sim.QuantilManager();
+                qm.AddDefinition(new Evdavik.Sim.QuantilDefinition("EBIT", true, true, false, false, false, false));
+                var r = central.Get<ISettingsRegister>(My.SettingsRegister);
+                r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, qm));
+                r.SetSettings(central, new UWertTestSettings(), "LocalFileSettingsProvider");
+            }
+            const string positionen = "umsatz materialaufwand EBIT=umsatz-materialaufwand ErgebnisVorSteuer=EBIT steuersatz EuESteuern=ErgebnisVorSteuer*steuersatz "
+                + "eigenkapital liquideMittel verbindlichkeitenBanken zinsaufwendungen ImpliziterZinssatz bilanzgewinn nettobankverbindlichkeiten pensionsrueckstellungen";
+            var cfg = new teldarel.MJPlanung.JAConfigN
+            {
+                DatenList = new[] { new JAConfig.DataSection { name = "Basis", data = positionen.Split(' ').Select(n => n.Contains("=") ? D(n.Split('=')[0], n.Split('=')[1]) : D(n)).ToArray() } },
+            };
+            GlobalTemplates.Templates = TemplateLoader.Build(cfg);
+            var t = new DocTemplate();
+            t.RegisterExtension(new teldarel.uprofil.data.JAExtension());
+            t.RegisterExtension(new teldarel.uprofil.data.ACExtension());
+            t.RegisterExtension(new norlebex.Risiken.RisikoExtension());
+            t.RegisterExtension(new UWExtension());
+            var doc = new XMLBasedDocument(t);
+            var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE);
+            var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 1000; ja["materialaufwand"] = 600; ja.enddate = new DateTime(2025, 12, 31); ist.Add(ja);
+            var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE);
+            var p = plan.CreateJahresabschluss(); p["umsatz"] = 1100; p["materialaufwand"] = 650; p.enddate = new DateTime(2026, 12, 31); plan.Add(p);
+            return doc;
+        }
+
+        static Evdavik.Sim.SimSetup Setup(IDocument doc) =>
+            new UWertFrame().CreateSetup(doc, new Evdavik.Framework.Simulation.SimSettings(100, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.95 })));
+
+        [Fact]
+        public void FrameSimulatesThePlanYearsAndTheGrowthYearsToTheTerminalValue()
+        {
+            var doc = Dokument();
+            var setup = Setup(doc);
+            // one alternative: 1 plan year + phase 1 (5 years) + max(duration 1, phase 1) growth years
+            Assert.Equal(1, setup.MaxAlternatives);
+            Assert.Equal(11, setup.MaxPeriods);
+            Assert.True(setup.Component.Contains("UW") && setup.Component.Contains("Endwert") && setup.Component.Contains("Normalizer"));
+            Assert.False(setup.Component.Contains("Kredite"));
+            // "Nur Planjahre simulieren": the plan years only
+            UWertFrame.NPS = true;
+            try { Assert.Equal(1, Setup(doc).MaxPeriods); }
+            finally { UWertFrame.NPS = false; }
+        }
+
         [Fact]
         public void ConstantDiscountCompoundsOverTheYears()
         {

@@ -1,0 +1,84 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Xml.Serialization;
+using Evdavik;
+using Evdavik.Services;
+
+namespace norlebex.StraPos
+{
+	/// <summary>A dimension as the strategy catalogue defines it (XML element "strategiedimension").</summary>
+	public class KatalogDimension
+	{
+		/// <summary>Identifier; its prefix names the strategy group (Strategien.Gruppe).</summary>
+		public string nr { get; set; }
+		[XmlElement("titel")] public string _titel { get; set; }
+		/// <summary>Optional dimension: chosen on the option page instead of being taken over.</summary>
+		public bool opt { get; set; }
+		/// <summary>Texts of the low and the high pole of the scale.</summary>
+		public string PolNiedrig { get; set; }
+		public string PolHoch { get; set; }
+	}
+
+	/// <summary>One measured value of a KPI.</summary>
+	public class Messwert
+	{
+		public DateTime DatumDt { get; set; }
+		public float WertSg { get; set; } = float.NaN;
+		public string anmerkung { get; set; }
+	}
+
+	/// <summary>A preventive measure of a strategy dimension: its description and status and the quota changes it brings to the plan (summed over the active measures).</summary>
+	public class Massnahme
+	{
+		public string _bezeichnung = string.Empty;
+		[XmlIgnore] public string bezeichnung { get => _bezeichnung; set => _bezeichnung = value ?? string.Empty; }
+		public bool active = true;
+		public double umsatzquote, materialkostenquote, personalkostenquote, sonstigekostenquote, capitalemployedquote, eigenkapitalaenderung;
+		public double Einfuehrungskosten, Angefallenekosten;
+		public string zielsetzung, wechselwirkungen, Freigegeben_durch, Durchfuehrung_Durch, ausschoepfung_inhaltlich, ausschoepfung_zeitlich;
+		public DateTime Freigegeben_am, Durchfuehrung_Begin, Durchfuehrung_Ende;
+		public int Art, Status;
+
+		static readonly string[] ArtTexte = { "VC.Vermeiden", "VC.Vermindern", "VC.Ueberwaelzen", "VC.Versichern", "VC.Tragen" };
+		static readonly string[] StatusTexte = { "VC.Geplant", "VC.Freigegeben", "VC.InDurchfuehrung", "VC.Abgeschlossen" };
+		static string Text(string[] keys, int i) => i >= 0 && i < keys.Length ? Central.Instance.Translator()[keys[i]] : string.Empty;
+		public string arttext() => Text(ArtTexte, Art);
+		public string statustext() => Text(StatusTexte, Status);
+		public static string statustext(int status) => Text(StatusTexte, status);
+	}
+
+	/// <summary>The measures of a dimension.</summary>
+	public class Massnahmen
+	{
+		[XmlElement("massnahme")] public List<Massnahme> list { get; set; } = new List<Massnahme>();
+		[XmlIgnore] public int count => list.Count;
+		public Massnahme this[int i] { get => list[i]; set => list[i] = value; }
+		public void Add(Massnahme m) => list.Add(m);
+		public void RemoveAt(int i) => list.RemoveAt(i);
+	}
+
+	/// <summary>The strategy catalogues of the configuration.</summary>
+	public static class Katalog
+	{
+		public const string Default = "NORLEBEX.Strategien";
+		public static Strategien Strategien(string key) => Central.Instance.Catalog().Get<Strategien>(string.IsNullOrEmpty(key) ? Default : key);
+	}
+}
+namespace Evdavik.Utilities { }
+namespace Evdavik.Services { public static partial class _CommonServices { } }
+namespace norlebex.StraPos
+{
+	/// <summary>The risks attached to a strategy dimension.</summary>
+	public class Risikoinventar
+	{
+		[XmlElement("risiko")] public List<Risiko> list { get; set; } = new List<Risiko>();
+
+		/// <summary>Factor (1..2) on the dimension's steering need: 1 plus the mean traffic light of the risks (light of Delta over the yellow threshold as in the strategy map, 0 green .. 2 red, halved).</summary>
+		public double Steuerungsbedarf(StrategieDimension d)
+		{
+			if (list.Count == 0) return 1;
+			return 1 + list.Sum(r => Math.Max(0, d.Ampel(r.Delta + d.SchwelleGelb))) / (2.0 * list.Count);
+		}
+	}
+}

@@ -1,0 +1,41 @@
+Imports norlebex.Anlagespiegel
+
+Public Class AnlagespiegelTests
+
+	Private Shared Function NeueAnlage(typ As Anlage.Abschreibungstyp, ai As AnlageIntervalle) As Anlage
+		Return New Anlage() With {.bezeichnung = "Pumpe", .bilanzposition = "technischeAnlagen", .anfang = ai.Bilanzintervalle(0).anfang,
+			.AHKAnfang = 1000, .BWAnfang = 1000, .Abschreibung = typ, .afaPercent = 0.1}
+	End Function
+
+	<Fact>
+	Public Sub LineareAbschreibungVonAHKProJahr()
+		Dim ai As New AnlageIntervalle(Nothing, 3)
+		Dim a = NeueAnlage(Anlage.Abschreibungstyp.AHKAnfang, ai)
+		Dim jahr3 = ai.CalculateUpTo(New AnlageIndex() With {.index = 2}, a, Nothing)
+		Assert.Equal(100, jahr3.Abschreibung, 6)
+		Assert.Equal(700, jahr3.BWEnde, 6)
+		Assert.Equal(1000, jahr3.AHKEnde, 6)
+	End Sub
+
+	<Fact>
+	Public Sub DegressiveAbschreibungVomBuchwert()
+		Dim ai As New AnlageIntervalle(Nothing, 3)
+		Dim a = NeueAnlage(Anlage.Abschreibungstyp.BWAnfang, ai)
+		Dim jahr3 = ai.CalculateUpTo(New AnlageIndex() With {.index = 2}, a, Nothing)
+		Assert.Equal(81, jahr3.Abschreibung, 6)
+		Assert.Equal(729, jahr3.BWEnde, 6)
+	End Sub
+
+	<Fact>
+	Public Sub InvestitionsregelErsetztAfa()
+		Dim ai As New AnlageIntervalle(Nothing, 2)
+		Dim a = NeueAnlage(Anlage.Abschreibungstyp.AHKAnfang, ai)
+		a.investitionsregel = True
+		a.InvestitionAfa = 1
+		Dim jahr2 = ai.CalculateUpTo(New AnlageIndex() With {.index = 1}, a, Nothing)
+		Assert.Equal(100, jahr2.Investition, 6)
+		Assert.Equal(1000, jahr2.BWEnde, 6)
+		Assert.Equal(1200, jahr2.AHKEnde, 6)
+	End Sub
+
+End Class
