@@ -120,3 +120,33 @@ namespace norlebex.GFAnalyse
 		public override void FromForm() { base.FromForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.GetData(ref b); } }
 	}
 }
+namespace norlebex.GFAnalyse
+{
+	/// <summary>Input of the strategic business fields (form SGF1).</summary>
+	[Node("SGF", "Geschäftsfelder")]
+	public class SGFNode : Evdavik.Nodes.FormNode
+	{
+		forms.SGF1 form;
+		public override System.Windows.Forms.Control control() => form ?? (form = new forms.SGF1());
+		public override void ToForm() { base.ToForm(); form?.SetData(m_document.Get(GFExtension.SGF), m_document.Currency()); }
+		public override void FromForm() { base.FromForm(); form?.GetData(m_document.Get(GFExtension.SGF)); }
+	}
+
+	/// <summary>Success-potential questionnaire: one EPFrage per catalogue question on the Perspektive page.</summary>
+	[Node("GFErfolgspotentiale", "Erfolgspotentiale")]
+	public class ErfolgspotentialNode : Evdavik.Nodes.FormNode
+	{
+		Forms.Perspektive form;
+		public override System.Windows.Forms.Control control()
+		{
+			if (form == null)
+			{
+				form = new Forms.Perspektive();
+				foreach (var f in katalog.Erfolgspotentiale.Fragen) form.Controls.Add(new Forms.EPFrage(f, false));
+			}
+			return form;
+		}
+		public override void ToForm() { base.ToForm(); form?.SetData(m_document.Get(GFExtension.SGF), m_document.Get(GFExtension.EP)); }
+		public override void FromForm() { base.FromForm(); form?.GetData(m_document.Get(GFExtension.SGF), m_document.Get(GFExtension.EP)); }
+	}
+}

@@ -19,7 +19,7 @@ namespace norlebex.StraPos
 		private readonly int weight;
 
 		public ArrowCell(int frompoint, int topoint, int weight, string text = "")
-			: base(text, rowspan: false)
+			: base(text, false)
 		{
 			this.frompoint = frompoint;
 			this.topoint = topoint;

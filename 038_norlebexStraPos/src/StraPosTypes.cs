@@ -16,8 +16,9 @@ namespace norlebex.StraPos
 		/// <summary>Optional dimension: chosen on the option page instead of being taken over.</summary>
 		public bool opt { get; set; }
 		/// <summary>Texts of the low and the high pole of the scale.</summary>
-		public string PolNiedrig { get; set; }
-		public string PolHoch { get; set; }
+		public string pol1, pol2;
+		[XmlIgnore] public string PolNiedrig => pol1;
+		[XmlIgnore] public string PolHoch => pol2;
 	}
 
 	/// <summary>One measured value of a KPI.</summary>
@@ -35,7 +36,7 @@ namespace norlebex.StraPos
 		[XmlIgnore] public string bezeichnung { get => _bezeichnung; set => _bezeichnung = value ?? string.Empty; }
 		public bool active = true;
 		public double umsatzquote, materialkostenquote, personalkostenquote, sonstigekostenquote, capitalemployedquote, eigenkapitalaenderung;
-		public double Einfuehrungskosten, Angefallenekosten;
+		public float Einfuehrungskosten, Angefallenekosten;
 		public string zielsetzung, wechselwirkungen, Freigegeben_durch, Durchfuehrung_Durch, ausschoepfung_inhaltlich, ausschoepfung_zeitlich;
 		public DateTime Freigegeben_am, Durchfuehrung_Begin, Durchfuehrung_Ende;
 		public int Art, Status;
@@ -62,6 +63,8 @@ namespace norlebex.StraPos
 	public static class Katalog
 	{
 		public const string Default = "NORLEBEX.Strategien";
+		/// <summary>The strategy catalogue file the strategy form opens for reading.</summary>
+		public static string showfile => System.IO.Path.Combine(System.IO.Path.GetDirectoryName(typeof(Katalog).Assembly.Location), "config", Default + ".xml");
 		public static Strategien Strategien(string key) => Central.Instance.Catalog().Get<Strategien>(string.IsNullOrEmpty(key) ? Default : key);
 	}
 }
@@ -80,5 +83,30 @@ namespace norlebex.StraPos
 			if (list.Count == 0) return 1;
 			return 1 + list.Sum(r => Math.Max(0, d.Ampel(r.Delta + d.SchwelleGelb))) / (2.0 * list.Count);
 		}
+	}
+}
+namespace Evdavik.TransferItems
+{
+	/// <summary>Moves a value between a radio button group and a data member.</summary>
+	public class TransferRadio<T> : TransferItem
+	{
+		readonly Evdavik.BaseCtrl.RadioCollection<T> radios;
+		public TransferRadio(System.Windows.Forms.Control formitem, Evdavik.BaseCtrl.RadioCollection<T> radios, object container, string dataitem) : base(formitem, container, dataitem) { this.radios = radios; }
+		public override void DataToForm() => radios.check = (T)data;
+		public override void FormToData() { if (!m_readonly && !Disabled && !Equals(data, radios.check)) data = radios.check; }
+	}
+
+	/// <summary>Moves a float member to a text box and back; an empty box stands for NaN (not set).</summary>
+	public class TransferSingle : TransferItem
+	{
+		public TransferSingle(System.Windows.Forms.Control formitem, object container, string dataitem) : base(formitem, container, dataitem) { }
+		public override void DataToForm() { var v = System.Convert.ToSingle(data); formitem.Text = float.IsNaN(v) ? string.Empty : v.ToString(); }
+		public override void FormToData()
+		{
+			if (m_readonly || Disabled) return;
+			var t = formitem.Text.Trim();
+			data = t.Length == 0 || !float.TryParse(t, out var v) ? float.NaN : v;
+		}
+		public override bool validate(ref string comment) => formitem.Text.Trim().Length == 0 || float.TryParse(formitem.Text.Trim(), out _);
 	}
 }

@@ -20,6 +20,7 @@ using Evdavik.Services;
 using static Evdavik.Services._CommonServices;
 using static Evdavik.Services._AggrServicesExtension;
 using norlebex.StraPos.forms;
+using norlebex.Risiken.Forms;
 
 namespace norlebex.StraPos
 {
@@ -307,9 +308,10 @@ namespace norlebex.StraPos
 						string format = dlgc.XAxis.majortick >= 20 ? "M\\/yy" : "d.M";
 						// The do-while always labels the base date, then continues while the next
 						// tick stays within the axis maximum.
+						TimeSpan ts;
 						do
 						{
-							TimeSpan ts = zd.Subtract(basisdate);
+							ts = zd.Subtract(basisdate);
 							dlgc.XAxis.ticklabels.Add(ts.Days, zd.ToString(format));
 							zd = zd.AddDays(dlgc.XAxis.majortick);
 							ts = zd.Subtract(basisdate);

@@ -33,9 +33,10 @@ Public Class AnlagespiegelTests
 		a.investitionsregel = True
 		a.InvestitionAfa = 1
 		Dim jahr2 = ai.CalculateUpTo(New AnlageIndex() With {.index = 1}, a, Nothing)
-		Assert.Equal(100, jahr2.Investition, 6)
+		' year 1: AfA 100 reinvested (AHK 1100); year 2: AfA 10% of 1100 = 110, reinvested
+		Assert.Equal(110, jahr2.Investition, 6)
 		Assert.Equal(1000, jahr2.BWEnde, 6)
-		Assert.Equal(1200, jahr2.AHKEnde, 6)
+		Assert.Equal(1210, jahr2.AHKEnde, 6)
 	End Sub
 
 End Class

@@ -26,7 +26,7 @@ public class StrategieGruppe : Evdavik.BaseCtrl.BaseControl
 	{
 		this.Comment = new System.Windows.Forms.TextBox();
 		this.LabelComment = new System.Windows.Forms.Label();
-		this.Panel1 = new norlebex.StraPos.forms.DimensionPanel();
+		this.Panel1 = new norlebex.StraPos.DimensionPanel();
 		this.SuspendLayout();
 		// 
 		// Comment
