@@ -14,6 +14,8 @@ namespace norlebex.GFAnalyse
 		static readonly Font font = new Font("Arial", 9);
 
 		public FullAmpelCell(AmpelLight light, string text) { this.light = light; this.text = text; }
+		/// <summary>Light as a number: -1 none, 0 green, 1 yellow, 2 red (038 StrategieDimension.Ampel).</summary>
+		public FullAmpelCell(int light, string text) : this((AmpelLight)light, text) { }
 
 		public override Size Render(Graphics g, TableColumnWidth width)
 		{

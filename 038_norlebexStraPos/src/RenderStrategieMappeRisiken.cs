@@ -7,6 +7,7 @@ using Evdavik.Render;
 using Evdavik.Elements.Table;
 using System.Drawing;
 using norlebex.StraPos;
+using FullAmpelCell = norlebex.GFAnalyse.FullAmpelCell;
 
 namespace norlebex.StraPos
 {

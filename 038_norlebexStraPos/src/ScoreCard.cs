@@ -116,7 +116,7 @@ namespace norlebex.StraPos
 	public class ScoreCardLine : LineRenderInfo
 	{
 		public ScoreCardLine(RenderInfo[] r)
-			: base(r, Evdavik.Render.LineRenderInfo.Flags.ApplyMax)
+			: base(r, Evdavik.Render.LineRenderInfo.Flags.SameHeight)
 		{
 			Landscape = true;
 		}

@@ -110,3 +110,26 @@ namespace Evdavik.TransferItems
 		public override bool validate(ref string comment) => formitem.Text.Trim().Length == 0 || float.TryParse(formitem.Text.Trim(), out _);
 	}
 }
+namespace norlebex.StraPos
+{
+	/// <summary>A horizontal scale from min to max with two markers: the target (hollow) and the actual value (filled).</summary>
+	public class DoubleScaleCell : Evdavik.Elements.Table.TableCell
+	{
+		readonly System.Drawing.Color color; readonly float soll, ist, min, max;
+		public DoubleScaleCell(System.Drawing.Color color, float soll, float ist, float min, float max) { this.color = color; this.soll = soll; this.ist = ist; this.min = min; this.max = max; }
+		public override System.Drawing.Size Render(System.Drawing.Graphics g, Evdavik.Elements.Table.TableColumnWidth width)
+		{
+			size = new System.Drawing.Size(Math.Max(120, width.realwidth), 20);
+			width.realwidth = Math.Max(width.realwidth, size.Width);
+			return size;
+		}
+		public override void Draw(System.Drawing.Graphics g, System.Drawing.Point pos)
+		{
+			if (brush != null) g.FillRectangle(brush, pos.X, pos.Y, size.Width, size.Height);
+			float left = pos.X + 8, w = size.Width - 16, y = pos.Y + size.Height / 2f;
+			Func<float, float> x = v => left + w * (Math.Min(max, Math.Max(min, v)) - min) / (max - min);
+			using (var p = new System.Drawing.Pen(color)) { g.DrawLine(p, left, y, left + w, y); for (float v = min; v <= max; v++) g.DrawLine(p, x(v), y - 3, x(v), y + 3); g.DrawEllipse(p, x(soll) - 5, y - 5, 10, 10); }
+			using (var b = new System.Drawing.SolidBrush(color)) g.FillEllipse(b, x(ist) - 3, y - 3, 6, 6);
+		}
+	}
+}

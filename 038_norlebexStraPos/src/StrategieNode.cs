@@ -20,7 +20,7 @@ using Evdavik.Services;
 using static Evdavik.Services._CommonServices;
 using static Evdavik.Services._AggrServicesExtension;
 using norlebex.StraPos.forms;
-using norlebex.Risiken.Forms;
+using MesswerteChart = norlebex.Risiken.Forms.MesswerteChart;
 
 namespace norlebex.StraPos
 {
@@ -260,8 +260,8 @@ namespace norlebex.StraPos
 						XAxis = (XAxisDef)ctrl.XAxis,
 						YAxis = ctrl.YAxis,
 						titel = ctrl.Titel,
-						yellow = str.SchwelleGelb,
-						red = str.SchwelleRot
+						YellowGreen = str.SchwelleGelb,
+						RedYellow = str.SchwelleRot
 					};
 
 					// setzt die Werte neu. Soll ändern, daß bereits Punkte aus dem Dialog stammen.

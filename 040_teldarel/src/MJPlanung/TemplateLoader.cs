@@ -75,8 +75,8 @@ namespace Evdavik.Aggr
             var g = new GlobalTemplates
             {
                 isttemplate = Template<Jahresabschluss>("Ist", cfg, "Basis", "Ist"),
-                plantemplate = Template<Jahresabschluss>("Plan", cfg, "Basis", "Plan"),
-                simtemplate = Template<Jahresabschluss>("Sim", cfg, "Basis", "Plan", "Sim"),
+                plantemplate = Template<Jahresabschluss>("Plan", cfg, "Basis", "Ist", "Plan"),
+                simtemplate = Template<Jahresabschluss>("Sim", cfg, "Basis", "Ist", "Plan", "Sim"),
                 parametertemplate = Template<JAParameter>("Parameter", cfg, "Parameter"),
             };
             g.istreadonlytemplate = new ReadonlyTemplate(g.isttemplate);

@@ -62,6 +62,8 @@ namespace teldarel.data
 
         /// <summary>Value of the position in the year before; 0 for the first year.</summary>
         public double VorjahrValue(string key) { return Vorjahr == null ? 0 : Vorjahr[key]; }
+        /// <summary>No entered figure: every double data member is 0 (026 IKImport dates empty plan slots).</summary>
+        public bool IsEmpty() { return Template == null || !Template.GetTemplates().OfType<PropertyDataTemplate<double>>().Any(t => this[t.Name] != 0); }
 
         /// <summary>Links the statement to its series and to the previous statement.</summary>
         public virtual void SetJAManager(IJAManager manager, Jahresabschluss vorjahr, bool bIsFirstYear)
