@@ -1,4 +1,4 @@
-using System.ComponentModel;
+﻿using System.ComponentModel;
 using Evdavik.Nodes;
 using Evdavik.Aggr;
 using Evdavik.BasicApp;
@@ -38,8 +38,8 @@ namespace StratNav
 		protected override void OnLoad(System.EventArgs e)
 		{
 			base.OnLoad(e);
-			if (m_args != null && m_args.Length > 0 && System.IO.File.Exists(m_args[0]))
-				Central.Instance.Get(NavBase.Program.DocumentHandlerKey).DoFileOpen(m_args[0], false, null);
+			// the file named on the command line, else the startup choice (last file, template or a new document)
+			Central.Instance.Get(NavBase.Program.DocumentHandlerKey).ProcessCommandline(System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Where(m_args, System.IO.File.Exists)));
 		}
 
 		protected virtual bool navigationright => GeneralOptions.CurrentInstance.navigationright;

@@ -38,6 +38,8 @@ namespace StratNav.Tests
 			System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(NavBase.Program).TypeHandle);
 			var k = new Katalog();
 			k.Items["NORLEBEX.Erfolgspotentiale"] = Config<Erfolgspotentiale>("NORLEBEX.Erfolgspotentiale");
+			k.Items["NORLEBEX.Krise"] = Config<Krisenfragen>("NORLEBEX.Krise");
+			k.Items["NORLEBEX.Branchenattraktivitaet"] = Config<BranchenAttraktivitaet>("NORLEBEX.Branchenattraktivitaet");
 			Central.Instance.Set(Sole.Catalog, (IReadOnlyCatalog)k);
 		}
 
