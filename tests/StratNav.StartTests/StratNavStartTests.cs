@@ -1,6 +1,3 @@
-// Needs the program: compiled only with -p:DefineConstants=WITH_STRATNAV (or the define in the test csproj)
-// together with <ProjectReference Include="../../079_StratNav/src/StratNav.csproj" />.
-#if WITH_STRATNAV
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -128,4 +125,3 @@ namespace StratNav.Tests
 		class TestSettings : System.Configuration.ApplicationSettingsBase { }
 	}
 }
-#endif
