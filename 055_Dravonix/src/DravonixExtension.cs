@@ -18,8 +18,8 @@ using Evdavik.Algebra;
 using teldarel.MJPlanung;
 using norlebex.Risiken;
 using norlebex.Risikofaktor;
-using Destiny;
-using Destiny.IO;
+// (namespace declared nowhere) using Destiny;
+// (namespace declared nowhere) using Destiny.IO;
 using teldarel.data;
 using norlebex.Assets;
 using NavBase;
@@ -75,7 +75,7 @@ namespace Dravonix
             {
                 if (((ProviderTemplate)template).GetTemplate("RWReputation") != null)
                 {
-                    JAConfig cfg = JAConfig.Instance;
+                    teldarel.MJPlanung.JAConfig cfg = teldarel.MJPlanung.JAConfig.Instance;
                     PropertyInitializedFunctionTemplate initializefunction = new PropertyInitializedFunctionTemplate("ReputationsIndexSimuliert", new ReputationsFunction());
                     ((JAConfigN)cfg).Daten["Basis"]["ReputationsIndexSimuliert"].ToTemplate(initializefunction);
                     template.OverwriteValue(initializefunction);

@@ -130,7 +130,7 @@ namespace Dravonix
     {
       base.Claim(ep);
       // Declares that this effect adds to the Geldmarktzins position.
-      ep.Add("Geldmarktzins", op.adds);
+      ep.Add("Geldmarktzins", op.Add);
     }
 
   }

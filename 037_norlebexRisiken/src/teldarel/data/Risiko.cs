@@ -31,6 +31,10 @@ namespace teldarel.data
         /// <summary>Monitoring cycle in months; 0 means none.</summary>
         public int zyklus;
         public bool DoNotUse;
+        /// <summary>Dravonix import (055): process/risk ids, responsible department, occurrence probability, measure.</summary>
+        public string DravonixProcessID, DravonixProcess, DravonixID, DravonixAbteilung;
+        public double SimultanWkt;
+        public DravonixMassnahme DravonixMassnahme;
         public bool Predefined;
         public SzenarioHandling Handling = SzenarioHandling.Aktiv;
         /// <summary>Acts on the extraordinary result (the risk position) rather than on WirkungAuf.</summary>
@@ -135,6 +139,8 @@ namespace teldarel.data
     {
         private string m_beschreibung;
         private double m_haeufigkeit;
+        /// <summary>haeufigkeit is taken as given (Dravonix import), occurrence is governed by the risk's SimultanWkt.</summary>
+        public bool hfgDirect;
         [field: NonSerialized] public event PropertyChangedEventHandler PropertyChanged;
         public Evdavik.Distribution.Cabinet Damage = new Evdavik.Distribution.Cabinet();
 
@@ -303,5 +309,14 @@ namespace norlebex.Risiken
         public ImpactType type = ImpactType.add;
         public RisikoWirkung() { }
         public RisikoWirkung(string position, double weight, ImpactType type) { this.position = position; this.weight = weight; this.type = type; }
+    }
+
+    /// <summary>Measure of a Dravonix risk (055 import): costs and the deltas added to the risk's own values.</summary>
+    public class DravonixMassnahme
+    {
+        public string id, bezeichnung;
+        public bool enabled = true;
+        public double praeventiveKosten, reaktiveKosten;
+        public double DeltaEintritt, DeltaFinanzMin, DeltaFinanzPlan, DeltaFinanzMax, DeltaReputation, DeltaC1, DeltaC2, DeltaC3;
     }
 }

@@ -118,6 +118,8 @@ namespace teldarel.data
         /// <summary>Appends the risk at the end; a risk already in the inventory is moved there (sourceDeleted).</summary>
         public void add(ref Risiko risk, ref bool sourceDeleted) => InsertBefore(risk, null, ref sourceDeleted);
 
+        public void Clear() { m_risiken.Clear(); RiskBulkOperation?.Invoke(); }
+
         public void AddRange(IEnumerable<Risiko> risks)
         {
             foreach (var r in risks.ToList()) { var x = r; add(ref x); }
