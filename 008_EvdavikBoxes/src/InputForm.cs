@@ -302,6 +302,10 @@ namespace Evdavik.Boxes {
 		[XmlElement("InputBox")]
 		public InputBox[] boxes;
 
+		public InputForm()
+		{
+		}
+
 		public InputForm(InputLine[] lines)
 		{
 			this.lines = lines;

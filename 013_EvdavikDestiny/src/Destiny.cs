@@ -88,6 +88,8 @@ namespace Evdavik.Destiny
             public static readonly Drawing Manual = new Drawing(DrawingType.Manual);
             public static readonly Drawing PerLoop = new Drawing(DrawingType.PerLoop);
             public static readonly Drawing PerPeriod = new Drawing(DrawingType.PerPeriod);
+            /// <summary>043: drawn once per Monte Carlo loop.</summary>
+            public static readonly Drawing Monte = new Drawing(DrawingType.PerLoop);
 
             public static implicit operator Drawing(DrawingType dt) => new Drawing(dt);
         }

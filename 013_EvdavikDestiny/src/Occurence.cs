@@ -191,7 +191,7 @@ namespace Evdavik.Destiny
 			set { m_Generator = value; }
 		}
 
-		public static IDistribution Create(IDistribution s, double lkl, double DefaultValue)
+		public static IDistribution Create(IDistribution s, double lkl, double DefaultValue = 0)
 		{
 			if (lkl <= 0) return new Constant(DefaultValue);
 			if (lkl >= 1) return s;

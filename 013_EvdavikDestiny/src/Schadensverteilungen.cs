@@ -41,7 +41,8 @@ namespace Evdavik.Destiny
     // sampling kinds the dispensers do not tell apart
     Sampling = 0, PerPeriod = 0, SameOnY = 0, SampleCycle = 0, ForEach = 0, HyperPrior = 0,
     // short names of the risk catalogue (037): A drawing, P several losses per draw, Common locked draw
-    None = 0, A = Drawing, P = MultipleNumbers, Common = DrawLocked
+    None = 0, A = Drawing, P = MultipleNumbers, Common = DrawLocked,
+    Alternatives = 0 // 043: one draw per alternative
   }
 
   /// <summary>

@@ -18,6 +18,8 @@ namespace Evdavik.Elements.Chart
 		public float width => size.Width;
 		public float height => size.Height;
 		public PointF Location { get; set; }
+		/// <summary>The area's rectangle in chart coordinates (Location and size).</summary>
+		public RectangleF Bounds => new RectangleF(Location, size);
 		public Margins Overlap = new Margins(0, 0, 0, 0);
 		public Margins Padding = new Margins(0, 0, 0, 0);
 

@@ -49,7 +49,7 @@ Public Class RenderVerteilung
 		chart.YAxis.Titel.Text = Central.Instance.Get(Of ILocalizeString)(Sole.Translator)("VerteilungYAchse")
 		chart.YAxis.ShowGrid = True
 		' The Y axis shows each rating's share of all answers, e.g. 0.25 prints as 25%.
-		chart.YAxis.numberformat = "0%"
+		chart.YAxis.numberformat = teldarel.common.currency.percentnodigit
 		chart.XAxis.Titel.Text = ""
 		' Range 1 to 7 with step 1 gives one bin per scale step, matching the seven tick
 		' labels below.

@@ -44,6 +44,20 @@ Public Class GesamtRisikoInputNode
     End Sub
 End Class
 
+''' <summary>Display of the four figures (UmsatzDisplay) beside the input.</summary>
+<NodeAttribute("GesamtRisikoAnzeige", "Gesamtrisiko Kennzahlen")>
+Public Class GesamtRisikoDisplayNode
+    Inherits FormNode
+    Private ReadOnly m_form As New UmsatzDisplay()
+    Public Overrides Function control() As Control
+        Return m_form
+    End Function
+    Public Overrides Sub ToForm()
+        m_form.setcurrency(GesamtRisikoExtension.Currency(m_document).text)
+        m_form.SetValue(CType(m_document(GesamtRisikoExtension.GR), GRData))
+    End Sub
+End Class
+
 ''' <summary>Report: the overall-risk chart with its advice, the figures (UmsatzDisplay's) and the L/M risks.</summary>
 <NodeAttribute("GesamtRisiko", "Gesamtrisiko")>
 Public Class GesamtRisikoNode

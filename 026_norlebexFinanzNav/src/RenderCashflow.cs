@@ -81,7 +81,7 @@ namespace norlebex.FinanzNav
             TableCell c;
             TableRow r = table.AddRow();
             r.keeptogether = kl.keeptogether;
-            if (kl.style != "")
+            if (!string.IsNullOrEmpty(kl.style))
             {
                 TableItem ti = global::Evdavik.Elements.Table.StyleCollection.Get[kl.style];
                 if (ti != null)

@@ -93,6 +93,9 @@ namespace norlebex.Risiken
 
             //Simulationsumgebung wird aufgebaut    
             SimSetup setup = base.CreateSetup(opt);
+            // the simulated statements use the simulation template of the JA configuration
+            var sim = Central.Instance.GlobalTemplates().simtemplate;
+            setup.SetTemplate(sim, sim);
             // Runs before PrevPeriods is built, so the period-order notice appears even though
             // setup goes on.
             CheckPeriods(doc);

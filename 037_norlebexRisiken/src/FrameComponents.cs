@@ -8,6 +8,7 @@ using Evdavik.Properties;
 using Evdavik.Sim;
 using Evdavik.Documents;
 using Evdavik.DropZone;
+using Evdavik.Aggr;
 
 namespace norlebex.Risiken
 {
@@ -36,12 +37,17 @@ namespace norlebex.Risiken
 
     /// <summary>
     /// Plan fluctuations of the frame: makes sure every alternative period applies the
-    /// fluctuation set "PU" (adds the impact effect when no earlier component did).
+    /// fluctuation set "PU" (adds the impact effect when no earlier component did), draws the
+    /// planning uncertainties of the document (correlated when MitKorrelation) and realizes them
+    /// on the plan positions with the variable shares.
     /// </summary>
     public class PlanschwankungenComponent : SimComponent
     {
         protected readonly bool m_mitkorrelation;
         protected FluctuationSet m_set;
+        protected FluctuationImpactEffect m_impact;
+        protected SchwankungsEffect m_effect;
+        protected SchwankungsRealisierungMitVarAnteilen m_var;
         public PlanschwankungenComponent(bool MitKorrelation) { m_mitkorrelation = MitKorrelation; }
 
         public override void CreateComponent(SimSetup setup)
@@ -52,8 +58,18 @@ namespace norlebex.Risiken
 
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
         {
-            if (ini.FindEffect<FluctuationImpactEffect>() == null)
-                ini.AddEffect(new FluctuationImpactEffect(m_set));
+            var impact = ini.FindEffect<FluctuationImpactEffect>();
+            if (impact == null)
+                ini.AddEffect(impact = m_impact ?? (m_impact = new FluctuationImpactEffect(m_set)));
+            if (m_effect == null)
+            {
+                var doc = setup.Context.Get<IDocument>(Evdavik.Aggr.Ctx.Document);
+                var pp = doc.Get(teldarel.data.JA.PLANPARAMETER);
+                m_effect = new SchwankungsEffect(m_set, new SchwankungenDocument(doc), m_mitkorrelation ? pp.Korrelation : null, string.Empty, impact);
+                m_var = new SchwankungsRealisierungMitVarAnteilen(m_set, impact, new UserVarAnteile(pp));
+            }
+            ini.AddEffect(m_effect);
+            ini.AddEffect(m_var);
         }
     }
 

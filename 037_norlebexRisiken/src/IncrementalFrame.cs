@@ -37,6 +37,8 @@ namespace norlebex.Risiken
 
             /////////////////// Setup
             var result = base.CreateSetup(opt);
+            var sim = _GlobalTemplates.GlobalTemplates(Central.Instance).simtemplate;
+            result.SetTemplate(sim, sim);
 
             // Prior periods come from the annual financial statements under the "simulation"
             // sequence; the flag read from the global templates is passed through unchanged.

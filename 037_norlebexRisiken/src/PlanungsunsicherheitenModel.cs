@@ -142,7 +142,7 @@ namespace Evdavik.Aggr
     /// View of a document for the uncertainty editor: plan statements, currency, plan
     /// parameters and the uncertainties stored in them.
     /// </summary>
-    public class SchwankungenDocument
+    public partial class SchwankungenDocument
     {
         public IDocument Document { get; }
         public SchwankungenDocument(IDocument doc) { Document = doc; }
@@ -199,6 +199,8 @@ namespace Evdavik.Aggr
     {
         /// <summary>Per-year uncertainties are kept in the plan parameters, so the year choice needs that member.</summary>
         public static DocMbr<PlanParameter> JPU => JA.PLANPARAMETER;
+        /// <summary>Triangular plan adjustments by fluctuation (restructuring plan adjustment, 076).</summary>
+        public static DocMbr<SaniAnpassungen> DREIECK = "VC.DREIECK";
     }
 
     /// <summary>Growth rates of the years after the plan (phase 1, then phase 2).</summary>

@@ -128,7 +128,22 @@ namespace teldarel.data
     [Serializable]
     public class VarAnteile
     {
+        [System.Xml.Serialization.XmlIgnore]
         public Dictionary<string, double> Werte = new Dictionary<string, double>(StringComparer.OrdinalIgnoreCase);
+
+        /// <summary>Stored form of the shares (XmlSerializer cannot write the dictionary; the plan parameters could not be saved).</summary>
+        [System.Xml.Serialization.XmlElement("Anteil")]
+        public Anteil[] Anteile
+        {
+            get => Werte.Select(x => new Anteil { name = x.Key, wert = x.Value }).ToArray();
+            set { Werte.Clear(); foreach (var a in value ?? new Anteil[0]) Werte[a.name] = a.wert; }
+        }
+
+        public class Anteil
+        {
+            [System.Xml.Serialization.XmlAttribute] public string name;
+            [System.Xml.Serialization.XmlAttribute] public double wert;
+        }
 
         /// <summary>The share of a position; 0 when none is set.</summary>
         public double this[StringID<VarAnteil> name]

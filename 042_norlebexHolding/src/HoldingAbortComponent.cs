@@ -251,7 +251,7 @@ namespace norlebex.Holding
             {
                 if (item.Writeable)
                     cp.writer.WriteLine(line, ItemName(item));
-                else
+                else if (cp.GroupLock != null) // the Locked_ fields exist only with a group lock
                     cp.writer.WriteLine(locked_line, AccessorAttributes.Synonym(item, t).Name, cp.cga.CodeCalling.Convention(AccessorAttributes.Synonym(item, t)));
             }
             cp.writer.Indent -= 1;
@@ -299,7 +299,7 @@ namespace norlebex.Holding
             cp.writer.WriteLine("{");
             cp.writer.Indent += 1;
             cp.writer.Indent += 1;
-            foreach (var item in list)
+            foreach (var item in list.Where(x => x.Writeable || cp.GroupLock != null))
             {
                 cp.writer.WriteLine("this.{0} = 0.0;", ItemName(item));
             }

@@ -7,6 +7,7 @@ using Evdavik.Algebra.Optimization;
 using Evdavik.Services;
 using teldarel.data;
 using Evdavik.Aggr;
+using norlebex.Risikofaktor;
 
 namespace norlebex.Holding
 {

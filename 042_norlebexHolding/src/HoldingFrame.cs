@@ -223,7 +223,7 @@ namespace norlebex.Holding
 			// alternatives get the same length.
 			dauer=maxplan+vYears;
 
-			PropertyTemplate ists=(PropertyTemplate)Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).istreadonlytemplate;
+			ProviderTemplate ists=Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).istreadonlytemplate;
 
 			for (int i=0; i<affil; i++)
 			{
@@ -292,6 +292,9 @@ namespace norlebex.Holding
 			// sums the subsidiaries and collects results.
 			if (ini.Alternative<affil)
 			{
+				// the fluctuation impact effect the plan fluctuations add to (as in UWertFrame)
+				setup.Component["Fluctuation"].CreateEffects(setup, ini);
+
 				// Plan periods get the AC and risk factor effects. Forecast periods start as a
 				// copy of the previous year.
 				if (ini.Period<ini.Parent.OrgPeriods)
@@ -418,6 +421,9 @@ namespace norlebex.Holding
 			RDoc rdoc=new RDoc(doc);
 
 			SimSetup setup=base.CreateSetup(opt);
+			// the simulated statements use the simulation template of the JA configuration
+			var sim=Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).simtemplate;
+			setup.SetTemplate(sim, sim);
 			CheckPeriods(doc);
 
 			setup.PrevPeriods=null;

@@ -10,7 +10,7 @@ namespace norlebex.Immo
 		UnitMonth=3, UnitYear=4,
 		BaseRent=5, TotalRent=6
 	}
-	public enum RentScale { QM=0, Unit=1 }
+	public enum RentScale { QM=0, Unit=1, Quadratmeter=QM, WohnRaum=QM }
 
 	/// <summary>
 	/// Order fixes the numeric values; unknown=0, and monthly and later follow the earlier members.

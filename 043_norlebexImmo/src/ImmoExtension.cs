@@ -32,8 +32,8 @@ namespace norlebex.Immo
       AddSpecification(new CachedComputedMemberSpecification<IAlternativeLabel, AlternativeNamingImmo>(AlternativeNamingDefault.AlternativeNamingMember));
 
       // Werte für die UWert-Berechnung
-      this.AddSpecification(new MemberSpecification(VC.UWPARAMETER, nameof(UWParameter)));
-      this.AddSpecification(new MemberSpecification(VC.WACHSTUM, nameof(Wachstum)));
+      this.AddSpecification(new MemberSpecification(VC.UWPARAMETER, "UWParameter"));
+      this.AddSpecification(new MemberSpecification(VC.WACHSTUM, "Wachstum"));
 
 
       // The cash setting is defined only when it has no value yet, so an existing value is kept.

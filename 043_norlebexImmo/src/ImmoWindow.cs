@@ -46,7 +46,7 @@ namespace norlebex.Immo {
 			base.OnLoad(e);
 			// At design time, no tools, panes or canvas are built.
 			if(DesignMode) return;
-			zoom = new Evdavik.Graph.ZoomAgent();
+			zoom = new Evdavik.Commands.ZoomAgent();
 			// The command agent and template are captured here, so Commands and ShapeTemplate must
 			// be set before load. Later assignments do not reach the tool manager.
 			m_tools = new ToolManager(cmd, m_template);
@@ -255,7 +255,7 @@ namespace norlebex.Immo {
 		/// </summary>
 		private NumberFormatter NumberFormatter {
 			get {
-				NumberFormatter n = new NumberFormatter(new NumberFormats());
+				NumberFormatter n = new NumberFormatter(new teldarel.common.NumberFormats());
 				n.NumberFormats.Add(new currency() { name = "currency", text = "€" });
 				n.NumberFormats.Add(new currency() { name = "percent", text = "%", exponent = -2 });
 				n.NumberFormats.Add(new currency() { name = "area", text = "m²", exponent = -2 });

@@ -18,7 +18,7 @@ namespace norlebex.Immo
 
     public IntervalList(Func<T, int> LengthFunction,
       int TimeCapacity, int TimeGranularity,
-      int TimeOffset)
+      int TimeOffset = 0)
     {
       Granularity = TimeGranularity;
       // A negative offset is clamped to 0, so the first interval never starts before time 0.

@@ -174,7 +174,7 @@ namespace norlebex.Immo
                     {
                         var likeliness = sim.Likeliness[acparam.AbortCondition, start, 0];
                         if (likeliness != null)
-                            row.AddCell(percent.format(likeliness.probability));
+                            row.AddCell(percent.format(likeliness.Probability));
                     }
                 }
 

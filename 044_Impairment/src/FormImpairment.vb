@@ -89,9 +89,9 @@ Public Class FormImpairment
            End Get
            Set(ByVal value As Impairment)
 
-               ' This is assigned before the boxes are filled, so each change event raised by the
-               ' Set calls below passes the guard in gw_TextChanged and recomputes.
-               m_impairment = value
+               ' Assigned only after the boxes are filled: a recompute between the Set calls below
+               ' would read the boxes not yet filled back into the model (NaN).
+               m_impairment = Nothing
                If isdemoversion Then
                    vk.Enabled = False
                    np.Enabled = False
@@ -104,6 +104,7 @@ Public Class FormImpairment
                immVM.SetDoubleValue(value.immVM)
                NachSteuer.Checked = value.nachsteuer
                VorSteuer.Checked = Not value.nachsteuer
+               m_impairment = value
                UpdateResult()
            End Set
        End Property

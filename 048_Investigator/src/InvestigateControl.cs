@@ -60,7 +60,8 @@ namespace Investigator
 
         public FlowLayoutDocument MillToFlowLayout(IMath m)
         {
-            return new XmlDocFlowParser().Parse(m.Formula(DescriptionType.htmlinner, new NamedMathParameters(), m_supplies));
+            // the symbolic short form (084's mills answer Symbolic|Short or math, none html)
+            return new XmlDocFlowParser().Parse(m.Formula(DescriptionType.Symbolic | DescriptionType.Short | DescriptionType.math, new NamedMathParameters(), m_supplies));
         }
 
         public FlowLayoutDocument MillToFlowLayout(IDescription d)

@@ -24,13 +24,14 @@ namespace Investigator
         public IEnumerable<Requirement> Outputs { get { return outputs.Values; } }
         public IEnumerable<Requirement> Inputs { get { return inputs.Values; } }
         
+        /// <summary>A value by name (084's mills): the scheme's requirement, created (double) when the scheme has none yet.</summary>
         public void AddInput(string parameter)
         {
-            inputs.Add(parameter, scheme[parameter] as Requirement);
+            AddInput(new Requirement(parameter));
         }
         public void AddOutput(string parameter)
         {
-            outputs.Add(parameter, scheme[parameter] as Requirement);
+            AddOutput(new Requirement(parameter));
         }
 
         /// <summary>

@@ -19,7 +19,10 @@ namespace norlebex.KreditSpiegel
       none = 0,
       mitsanierung = 1,
       hausbankonly = 2,
-      instrumenteanwenden = 4
+      instrumenteanwenden = 4,
+      // names 077 (restructuring) uses: Sanierung = with restructuring; noRisiko sets no flag (the loan value is always the one of the simulated defaults)
+      Sanierung = mitsanierung,
+      noRisiko = none
     }
 
     readonly Bewertungsparam bw;

@@ -22,5 +22,9 @@ namespace norlebex.KreditSpiegel
 namespace norlebex.KreditSpiegel
 {
 	/// <summary>The order in which the credits are served (document member KS.KreditePriorities).</summary>
-	public class KreditPriorities : System.Collections.Generic.List<KreditPriority> { }
+	public class KreditPriorities : System.Collections.Generic.List<KreditPriority>
+	{
+		/// <summary>The ranks themselves (the name 043 CreditStock reads them by).</summary>
+		public System.Collections.Generic.List<KreditPriority> priorities => this;
+	}
 }

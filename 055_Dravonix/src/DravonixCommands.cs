@@ -34,73 +34,8 @@ namespace Dravonix
                 // in the loop leaves the old risks in place.
                 Risikoinventar r = (Risikoinventar) Program.CurrentDocument.Get<Risikoinventar>(RI.Risikoinventar);
                 var rrr = new System.Collections.Generic.List<Risiko>();
-                Risiko risk;
                 foreach (var x in imp.source)
-                {
-                    risk = new Risiko();
-                    risk.Handling = Risiko.SzenarioHandling.Aktiv;
-                    risk.DravonixProcessID = x.ProzessID;
-                    risk.DravonixProcess = x.ProzessName;
-                    risk.DravonixID = x.RiskID;
-                    risk.DoNotUse = x.DoNotUse;
-                    risk.titel = x.RisikoName;
-                    risk.DravonixAbteilung = x.Abteilung;
-                    risk.SimultanWkt = x.EintrWahrscheinlkeit;
-
-                    // Damage slot 0 holds the financial damage. Frequency 1 is set directly, so
-                    // occurrence is governed by SimultanWkt.
-                    risk.schaeden[0].haeufigkeit = 1;
-                    risk.schaeden[0].hfgDirect = true;
-
-                    // A "G" in the type column gives a uniform distribution between Min and Max. A
-                    // blank gives a triangle that also uses the planned value as its mode.
-                    if (x.Gleichverteilt)
-                    {
-                        risk.schaeden[0].Damage.Picked = "uniform";
-                        IllustrateUniform il = (IllustrateUniform)risk.schaeden[0].Damage.PickedIllustration;
-                        il.Min = x.FinanzSchadenMin;
-                        il.Max = x.FinanzSchadenMax;
-                        il.interval = true;
-                    }
-                    else
-                    {
-                        risk.schaeden[0].Damage.Picked = "dreieck";
-                        IllustrateDreieck id = (IllustrateDreieck)risk.schaeden[0].Damage.PickedIllustration;
-                        id.Min = x.FinanzSchadenMin;
-                        id.Mod = x.FinanzSchadenRel;
-                        id.Max = x.FinanzSchadenMax;
-                    }
-
-                    // Damage slot 1 holds the reputation index as a triangle from 1 up to
-                    // RepIndex, with the mode at the maximum. For RepIndex 3 this is Min 1, Mod 3,
-                    // Max 3.
-                    risk.schaeden[1].haeufigkeit = 1;
-                    risk.schaeden[1].hfgDirect = true;
-                    risk.schaeden[1].Damage.Picked = "dreieck";
-                    IllustrateDreieck id2 = (IllustrateDreieck)risk.schaeden[1].Damage.PickedIllustration;
-                    id2.Min = 1;
-                    id2.Mod = x.RepIndex;
-                    id2.Max = x.RepIndex;
-                    DravonixMassnahme om = new DravonixMassnahme();
-                    risk.DravonixMassnahme = om;
-                    om.id = x.MassnahmenID;
-                    om.bezeichnung = x.MassnahmeName;
-                    om.praeventiveKosten = x.PraeKosten;
-                    om.reaktiveKosten = x.ReaKosten;
-                    // The measure stores deltas that are added to the risk's own values, in the
-                    // same way isValid checks the sums.
-                    om.DeltaEintritt = x.MassEintrWahrscheinlkeit;
-                    om.DeltaFinanzMin = x.MassFinanzSchadenMin;
-                    om.DeltaFinanzPlan = x.MassFinanzSchadenRel;
-                    om.DeltaFinanzMax = x.MassFinanzSchadenMax;
-                    om.DeltaReputation = x.MassRepIndex;
-                    om.DeltaC1 = x.MassRepC1;
-                    om.DeltaC2 = x.MassRepC2;
-                    om.DeltaC3 = x.MassRepC3;
-
-                    rrr.Add(risk);
-
-                }
+                    rrr.Add(ToRisiko(x));
                 // Clear before AddRange makes the import a full replacement, not a merge.
                 r.Clear();
                 r.AddRange(rrr.ToArray());
@@ -111,5 +46,73 @@ namespace Dravonix
 
 		}
 
+
+		/// <summary>The risk of one imported row (financial damage in slot 0, reputation index in slot 1, the measure).</summary>
+		internal static Risiko ToRisiko(ImportRow x)
+		{
+            Risiko risk;
+            risk = new Risiko();
+            risk.Handling = Risiko.SzenarioHandling.Aktiv;
+            risk.DravonixProcessID = x.ProzessID;
+            risk.DravonixProcess = x.ProzessName;
+            risk.DravonixID = x.RiskID;
+            risk.DoNotUse = x.DoNotUse;
+            risk.titel = x.RisikoName;
+            risk.DravonixAbteilung = x.Abteilung;
+            risk.SimultanWkt = x.EintrWahrscheinlkeit;
+
+            // Damage slot 0 holds the financial damage. Frequency 1 is set directly, so
+            // occurrence is governed by SimultanWkt.
+            risk.schaeden[0].haeufigkeit = 1;
+            risk.schaeden[0].hfgDirect = true;
+
+            // A "G" in the type column gives a uniform distribution between Min and Max. A
+            // blank gives a triangle that also uses the planned value as its mode.
+            if (x.Gleichverteilt)
+            {
+                risk.schaeden[0].Damage.Picked = "uniform";
+                IllustrateUniform il = (IllustrateUniform)risk.schaeden[0].Damage.PickedIllustration;
+                il.Min = x.FinanzSchadenMin;
+                il.Max = x.FinanzSchadenMax;
+                il.interval = true;
+            }
+            else
+            {
+                risk.schaeden[0].Damage.Picked = "dreieck";
+                IllustrateDreieck id = (IllustrateDreieck)risk.schaeden[0].Damage.PickedIllustration;
+                id.Min = x.FinanzSchadenMin;
+                id.Mod = x.FinanzSchadenRel;
+                id.Max = x.FinanzSchadenMax;
+            }
+
+            // Damage slot 1 holds the reputation index as a triangle from 1 up to
+            // RepIndex, with the mode at the maximum. For RepIndex 3 this is Min 1, Mod 3,
+            // Max 3.
+            risk.schaeden[1].haeufigkeit = 1;
+            risk.schaeden[1].hfgDirect = true;
+            risk.schaeden[1].Damage.Picked = "dreieck";
+            IllustrateDreieck id2 = (IllustrateDreieck)risk.schaeden[1].Damage.PickedIllustration;
+            id2.Min = 1;
+            id2.Mod = x.RepIndex;
+            id2.Max = x.RepIndex;
+            DravonixMassnahme om = new DravonixMassnahme();
+            risk.DravonixMassnahme = om;
+            om.id = x.MassnahmenID;
+            om.bezeichnung = x.MassnahmeName;
+            om.praeventiveKosten = x.PraeKosten;
+            om.reaktiveKosten = x.ReaKosten;
+            // The measure stores deltas that are added to the risk's own values, in the
+            // same way isValid checks the sums.
+            om.DeltaEintritt = x.MassEintrWahrscheinlkeit;
+            om.DeltaFinanzMin = x.MassFinanzSchadenMin;
+            om.DeltaFinanzPlan = x.MassFinanzSchadenRel;
+            om.DeltaFinanzMax = x.MassFinanzSchadenMax;
+            om.DeltaReputation = x.MassRepIndex;
+            om.DeltaC1 = x.MassRepC1;
+            om.DeltaC2 = x.MassRepC2;
+            om.DeltaC3 = x.MassRepC3;
+
+            return risk;
+		}
 	}
 }

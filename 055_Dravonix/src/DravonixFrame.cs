@@ -41,8 +41,11 @@ namespace Dravonix
 		public override SimBase2 CreateSimulator(IDocument doc, SimSettings opt)
 		{
 			RDoc re = new RDoc(doc);
-			((RisikoOptions)SimOptions.CurrentInstance).NumThreads = 0;
+			SimOptions.CurrentInstance.NumThreads = 0;
 			var setup = CreateSetup(opt);
+			// the simulated periods follow the Sim template (with the catalogue's "__AO__" fields); the plan uncertainties feed "Fluctuation"
+			setup.SetTemplate(GlobalTemplates.Templates.simtemplate, GlobalTemplates.Templates.simtemplate);
+			setup.Context.Set(Ftx.Planungsunsicherheiten, EinjahresFrame.CreateSchwankungsSet("PU"));
 			CheckPeriods(doc);
 
             setup.PrevPeriods = new JAROSequenceAlternativeManager("simulation", re.Jahresabschluesse.ItemArray, GlobalTemplates.Templates.istreadonlytemplate)
@@ -83,7 +86,7 @@ namespace Dravonix
 
             JASequenceAlternativeManager jaman = new JASequenceAlternativeManager("SimCopy",
                     ((IReadonlyDoc)doc).Get<Jahresabschluesse>(JA.PLANJAHRESABSCHLUESSE).ItemArray,
-                    setup.MaxPeriods, null);
+                    0, null);
             JANewSequence jaman2 = new JANewSequence(setup.PrevPeriods, jaman.Sequence);
             JASequenceExtension.AddAlternative(setup, years, jaman2.Sequence2);
         }
@@ -226,7 +229,7 @@ namespace Dravonix
         protected override bool ReverseQuantilNiveau(SimPrepareTemplate template, Evdavik.Properties.IPosition member)
         {
             // Department result fields keep the normal quantile direction.
-            if (member.name.StartsWith("__AO__")) return false;
+            if (member.Name.StartsWith("__AO__")) return false;
             return base.ReverseQuantilNiveau(template, member);
         }
     }

@@ -33,7 +33,7 @@ namespace Dravonix
       ));
     }
 
-    protected double OnPlanGeldmarktzins(PropertyProvider j)
+    protected static double OnPlanGeldmarktzins(PropertyProvider j)
     {
       // Assumes j is a Jahresabschluss whose manager holds the document; any other provider fails
       // here.
@@ -46,7 +46,7 @@ namespace Dravonix
       // index; e.g. triangle mean 0.5 plus EUR12M expectation 2.0 gives 2.5.
       double zinswert =   
         RFI.CurrentSzenario["EUR12M"]
-                           .Erwartungswert(PJAS.IndexOf(j as Jahresabschluss));
+                           .Erwartungswert(PJAS.IndexByDate(j));
       return Geldmarktzins.EW + zinswert;  
     }
   }

@@ -89,8 +89,7 @@ namespace Evdavik.DropZone
 
 			public CPuller(IValueTarget<bool> target)
 			{
-				// A target that is itself a full buffered item is rejected. Only a list holding
-				// exactly one such element is accepted.
+				// A full buffered item is taken as it is; a list must hold exactly one such element.
 				ConditionItemFullBuffered item = target as ConditionItemFullBuffered;
 				if (item == null)
 				{
@@ -119,7 +118,8 @@ namespace Evdavik.DropZone
 				}
 				else
 				{
-					throw new InvalidOperationException("no FullBufferedItems for abortcondition");
+					// the target is the full buffered item itself (077 DropZoneExtension.ConditionItem hands it so)
+					m_item = item;
 				}
 			}
 

@@ -44,9 +44,9 @@ namespace Evdavik.DropZone
         ValNZ = HistogramSkipZeros,
         singleprecision = HalfPrec,
         // names 084 (valuation) uses: plan values per scenario are their mean; the split-year risk
-        // measure is filled only by its own target; summary = mean and quantiles, allvalues = every loop
+        // amount (SplittedLoop drops it into the slot, read as Summary.conditionalmw); summary = mean and quantiles, allvalues = every loop
         Planungen = Mittelwert,
-        Splitted = CustomTargetOnly,
+        Splitted = Mittelwert,
         summary = Quantile,
         allvalues = Full,
         // risk-profile observation (084 RisikoprofilResult): quantiles and histogram of a number,
@@ -56,6 +56,10 @@ namespace Evdavik.DropZone
         Alternative = Mittelwert,
         Capacity = Full,
         Repository = Mittelwert,
-        Numeric = Mittelwert
+        Numeric = Mittelwert,
+        // 043: mean and quantiles of a credit result
+        Quantil = Quantile,
+        // 077 (EBITDA of the restructuring frame): mean, deviation and quantiles
+        Extend = StdAbw | Quantile
     }
 }

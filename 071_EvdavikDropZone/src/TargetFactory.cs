@@ -72,6 +72,10 @@ namespace Evdavik.DropZone
             if (f.customTarget?.Count > 0)
             {
                 if (f.customTarget.Count == 1) return f.customTarget[0];
+                // targets of other results (077: "<condition>2", "PD2" next to the condition's own
+                // item) are chained pairwise (first, (second, ...)), as TargetList wants one name
+                else if (f.customTarget.Any(t => !t.ResultName.Equals(f.customTarget[0].ResultName)))
+                    return f.customTarget.Take(f.customTarget.Count - 1).Reverse().Aggregate(f.customTarget[f.customTarget.Count - 1], (rest, t) => new TargetList2<bool>(new[] { t, rest }));
                 else return TargetList<bool>.Create(f.customTarget.ToArray());
             }
             else if (f.AbortedValue)

@@ -1,4 +1,4 @@
-Imports teldarel.uprofil
+Imports norlebex.uprofil
 Imports teldarel.common
 Imports System.ComponentModel
 Imports Evdavik.BaseCtrl
@@ -38,7 +38,7 @@ Partial Public Class AnpassungLine
 
 #Region "IJAControl Member"
 
-    Public Property Label() As String Implements teldarel.uprofil.IJAControl.Label
+    Public Property Label() As String Implements norlebex.uprofil.IJAControl.Label
         Get
             Return Me.LabelControl.Text
         End Get
@@ -47,31 +47,31 @@ Partial Public Class AnpassungLine
         End Set
     End Property
 
-    Public ReadOnly Property ErrorControl() As System.Windows.Forms.Control Implements teldarel.uprofil.IJAControl.ErrorControl
+    Public ReadOnly Property ErrorControl() As System.Windows.Forms.Control Implements norlebex.uprofil.IJAControl.ErrorControl
         Get
             Return InputControl
         End Get
     End Property
 
     Protected m_currency As teldarel.common.currency
-    Public Property Currency() As teldarel.common.currency Implements teldarel.uprofil.IJAControl.Currency
+    Public Property Currency() As Evdavik.Formatting.INumberConvertible(Of Double) Implements norlebex.uprofil.IJAControl.Currency
         Get
             Return m_currency
         End Get
-        Set(ByVal Value As teldarel.common.currency)
+        Set(ByVal Value As Evdavik.Formatting.INumberConvertible(Of Double))
             m_currency = Value
             ' percent is read only here, so set it before Currency, or the unit label keeps the
             ' currency unit.
             If m_percent Then
                 Me.CurrencyControl.Text = "%"
             Else
-                Me.CurrencyControl.Text = Value.unit
+                Me.CurrencyControl.Text = m_currency.unit
             End If
         End Set
     End Property
 
     Protected m_member As String
-    Public Property JAMember() As String Implements teldarel.uprofil.IJAControl.JAMember
+    Public Property JAMember() As String Implements norlebex.uprofil.IJAControl.JAMember
         Get
             Return Me.m_member
         End Get
@@ -81,7 +81,7 @@ Partial Public Class AnpassungLine
     End Property
 
     Protected m_allownegative As Boolean
-    Public Property allownegative() As Boolean Implements teldarel.uprofil.IJAControl.allownegative
+    Public Property allownegative() As Boolean
         Get
             Return m_allownegative
         End Get
@@ -91,7 +91,7 @@ Partial Public Class AnpassungLine
     End Property
 
     Protected m_percent As Boolean
-    Public Property percent() As Boolean Implements teldarel.uprofil.IJAControl.percent
+    Public Property percent() As Boolean
         Get
             Return m_percent
         End Get
@@ -100,7 +100,7 @@ Partial Public Class AnpassungLine
         End Set
     End Property
 
-    Public Function ToControl() As System.Windows.Forms.Control Implements teldarel.uprofil.IJAControl.ToControl
+    Public Function ToControl() As System.Windows.Forms.Control Implements norlebex.uprofil.IJAControl.ToControl
         Return Me
     End Function
 
@@ -160,13 +160,13 @@ Partial Public Class AnpassungLine
 #Region "Create Transferitems"
     Public Function CreateTransfer( _
          ByVal container As Object _
-         ) As Evdavik.TransferItems.TransferItem Implements teldarel.uprofil.IJAControl.CreateTransfer
+         ) As Evdavik.TransferItems.TransferItem Implements norlebex.uprofil.IJAControl.CreateTransfer
         ' A row without a member yields no transfer item, so nothing of it is read or written.
         If m_member Is Nothing Then Return Nothing
         If m_percent Then
-            Return New TransferReadonlyPercent(InputControl, container, m_member, "0.#", m_allownegative)
+            Return New TransferReadonlyPercent(InputControl, container, m_member, Nothing, m_allownegative)
         End If
-        Return New TransferReadOnlyDouble(InputControl, container, m_member, "")
+        Return New TransferReadOnlyDouble(InputControl, container, m_member, Nothing)
     End Function
 
 #End Region
@@ -177,7 +177,7 @@ Partial Public Class AnpassungLine
     ''' Columns are 0 label, 1 value+unit, 2 note+firm value+unit, 3-5 min/normal/max, 6 expected
     ''' value and 7 risk. Every row reports its minimums before SetFormAlign places them.
     ''' </summary>
-    Public Sub GetFormAlign(ByVal pfl As BaseCtrl.FormAlignLayout)
+    Public Sub GetFormAlign(ByVal pfl As FormAlignLayout) Implements IFormAlign.GetFormAlign
         ' The +1 keeps a rounded measured width from clipping the text.
         pfl(0).InnerMinimum(CInt(pfl.g.MeasureString(LabelControl.Text, LabelControl.Font).Width) + 1)
         ' CurrencyControl is resized to its text here, and column 1's minimum depends on that
@@ -193,7 +193,7 @@ Partial Public Class AnpassungLine
 
     End Sub
 
-    Public Sub SetFormAlign(ByVal pfl As BaseCtrl.FormAlignLayout)
+    Public Sub SetFormAlign(ByVal pfl As FormAlignLayout) Implements IFormAlign.SetFormAlign
         LabelControl.Left = pfl(0).InnerLeft
         LabelControl.Width = pfl(0).InnerWidth
 
@@ -257,7 +257,7 @@ Partial Public Class AnpassungLine
         End If
     End Sub
 
-    Public Property AttList() As Evdavik.Attachments.AttList Implements teldarel.uprofil.IJAControl.AttList
+    Public Property AttList() As Evdavik.Attachments.AttList
         Get
             Return m_att
         End Get

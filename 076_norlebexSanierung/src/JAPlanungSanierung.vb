@@ -1,4 +1,4 @@
-Imports teldarel.uprofil
+Imports norlebex.uprofil
 Imports Evdavik
 Imports Evdavik.Render
 Imports Evdavik.Infrastructure.Attributes

@@ -97,7 +97,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(item) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, DropZone.likeliness).probability))
+                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, Global.Evdavik.DropZone.likeliness).probability))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -111,7 +111,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(item) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, DropZone.likeliness).probability))
+                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, Global.Evdavik.DropZone.likeliness).probability))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -124,7 +124,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(item) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, DropZone.likeliness).probability))
+                c = r1.AddCell(String.Format("{0:0.0%}", CType(item, Global.Evdavik.DropZone.likeliness).probability))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -163,7 +163,7 @@ Public Class RenderRisikoKennzahlen
                 If years(i) > 0 Then
                     ekresult = finding.Result("Eigenkapital", years(i) - 1, alt(i))
                     If ekresult IsNot Nothing Then
-                        ek = CType(ekresult, DropZone.Summary).mw
+                        ek = CType(ekresult, Global.Evdavik.DropZone.Summary).mw
                     End If
                 Else
                     ek = data.vorjahr("eigenkapital")
@@ -208,7 +208,7 @@ Public Class RenderRisikoKennzahlen
             ' WACC is stored as a Likeliness entry, so its probability field holds the rate that
             ' is shown as a percentage.
             If finding.Likeliness("WACC", years(i), alt(i)) IsNot Nothing Then
-                wacc = CType(finding.Likeliness("WACC", years(i), alt(i)), DropZone.likeliness).probability
+                wacc = CType(finding.Likeliness("WACC", years(i), alt(i)), Global.Evdavik.DropZone.likeliness).probability
                 c = r1.AddCell(String.Format("{0:0.0%}", (wacc)))
                 c.align = ContentAlignment.MiddleRight
             Else
@@ -222,7 +222,7 @@ Public Class RenderRisikoKennzahlen
         ' Company value has one figure per alternative, not per year. It fills the first column of
         ' each pair and the second stays empty, so the row keeps five cells.
         If finding.Result("UnternehmenswertOhneSanierung") IsNot Nothing Then
-            c = r1.AddCell(data.currency.format((CType(finding.Result("UnternehmenswertOhneSanierung"), DropZone.Summary).mw)))
+            c = r1.AddCell(data.currency.format((CType(finding.Result("UnternehmenswertOhneSanierung"), Global.Evdavik.DropZone.Summary).mw)))
             c.align = ContentAlignment.MiddleRight
         Else
             r1.AddCell()
@@ -230,7 +230,7 @@ Public Class RenderRisikoKennzahlen
         r1.AddCell()
 
         If finding.Result("UnternehmenswertMitSanierung") IsNot Nothing Then
-            c = r1.AddCell(data.currency.format((CType(finding.Result("UnternehmenswertMitSanierung"), DropZone.Summary).mw)))
+            c = r1.AddCell(data.currency.format((CType(finding.Result("UnternehmenswertMitSanierung"), Global.Evdavik.DropZone.Summary).mw)))
             c.align = ContentAlignment.MiddleRight
         Else
             r1.AddCell()
@@ -247,7 +247,7 @@ Public Class RenderRisikoKennzahlen
                 c = r1.AddCell("")
             Else
                 ' Rating shows the quantile at the requested level, not the mean.
-                c = r1.AddCell(CType(resultat, DropZone.Summary).Quantilwert(niveau).ToString("0.00"))
+                c = r1.AddCell(CType(resultat, Global.Evdavik.DropZone.Summary).Quantilwert(niveau).ToString("0.00"))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -282,7 +282,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(result) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(String.Format("{0:0.0%}", CType(result, DropZone.Summary).mw()))
+                c = r1.AddCell(String.Format("{0:0.0%}", CType(result, Global.Evdavik.DropZone.Summary).mw))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -295,7 +295,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(result) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(data.currency.format(CType(result, DropZone.Summary).mw))
+                c = r1.AddCell(data.currency.format(CType(result, Global.Evdavik.DropZone.Summary).mw))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -308,7 +308,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(result) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(data.currency.format(CType(result, DropZone.Summary).mw))
+                c = r1.AddCell(data.currency.format(CType(result, Global.Evdavik.DropZone.Summary).mw))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -321,7 +321,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(result) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(data.currency.format(CType(result, DropZone.Summary).mw))
+                c = r1.AddCell(data.currency.format(CType(result, Global.Evdavik.DropZone.Summary).mw))
             End If
             c.align = ContentAlignment.MiddleRight
         Next
@@ -334,7 +334,7 @@ Public Class RenderRisikoKennzahlen
             If IsNothing(result) Then
                 c = r1.AddCell("")
             Else
-                c = r1.AddCell(data.currency.format(CType(result, DropZone.Summary).mw))
+                c = r1.AddCell(data.currency.format(CType(result, Global.Evdavik.DropZone.Summary).mw))
             End If
             c.align = ContentAlignment.MiddleRight
         Next

@@ -134,11 +134,11 @@ Public Class SaniDocument
 
     Protected m_sanidata As SaniData
 
-    Protected m_doc As Evdavik.BaseData.IDocument
+    Protected m_doc As Evdavik.Documents.IDocument
     Protected m_pl As Jahresabschluss
     Protected m_vorjahr As Jahresabschluss
 
-    Public Sub New(ByVal doc As Evdavik.BaseData.IDocument)
+    Public Sub New(ByVal doc As Evdavik.Documents.IDocument)
         ' A Nothing doc throws here. Restructuring data is read once at construction, while
         ' other properties query the document on each access.
         m_sanidata = doc.Get(Of SaniData)(Sani.Data)
@@ -151,7 +151,7 @@ Public Class SaniDocument
         End Get
     End Property
 
-    Public ReadOnly Property doc() As Evdavik.BaseData.IDocument
+    Public ReadOnly Property doc() As Evdavik.Documents.IDocument
         Get
             Return m_doc
         End Get
@@ -178,7 +178,7 @@ Public Class SaniDocument
 
     Public ReadOnly Property currency() As currency
         Get
-            Return m_doc.Get(Of currency)(Allg.CURRENCY)
+            Return m_doc.Get(Allg.CURRENCYChangable)
         End Get
     End Property
 
@@ -231,7 +231,7 @@ Public Class SaniDocument
         If item Is Nothing Then
             Return Double.NaN
         Else
-            Return -Math.Min(0, CType(item, Summary).Quantilwert(niveau))
+            Return -Math.Min(0, CType(item, Global.Evdavik.DropZone.Summary).Quantilwert(niveau))
         End If
     End Function
 

@@ -1,13 +1,13 @@
 Imports Evdavik.DropZone
-Imports teldarel.uprofil.forms
-Imports teldarel.uprofil
+Imports norlebex.uprofil.forms
+Imports norlebex.uprofil
 Imports teldarel.data
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports Evdavik.TransferItems
 Imports Evdavik.Aggr
 Imports Evdavik.Properties
-Imports Evdavik.BaseData
+Imports Evdavik.Documents
 Imports Evdavik.Fluctuation
 Imports Evdavik.Nodes
 Imports Evdavik.Infrastructure.Attributes
@@ -15,13 +15,13 @@ Imports Evdavik.Infrastructure.Attributes
 #Region "Property definitions"
 <Evdavik.Infrastructure.Attributes.ExtensionAttribute("Sanierung", "Sanierung")>
 Public Class SaniExtension
-    Inherits Evdavik.BaseData.Extension
+    Inherits Evdavik.Documents.Extension
     Public Sub New()
         MyBase.AddSpecification(Sani.Data.DefaultSpecification("Sanierung"))
         m_DisplayName = "Sanierungs- und Beteiligungsfähigkeit"
     End Sub
 
-    Public Overrides Sub AfterLoadData(ByVal de As Evdavik.BaseData.DocExtension)
+    Public Overrides Sub AfterLoadData(ByVal de As Evdavik.Documents.DocExtension)
         MyBase.AfterLoadData(de)
         ' Move previous anpassungen into dreieck.
         Dim sc As SaniData = de.document.Get(Sani.Data)
@@ -36,19 +36,19 @@ Public Class SaniExtension
                     ' store under that member.
                     Select Case CStr(an.member.Name).ToLower
                         Case "forderungenlul"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.debitoren)
+                            an.member = norlebex.Jitter.Schwankung.debitoren
                         Case "sonstigeraufwand"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.sonstiges)
+                            an.member = norlebex.Jitter.Schwankung.sonstiges
                         Case "vorratsvermoegen"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.vorraete)
+                            an.member = norlebex.Jitter.Schwankung.vorraete
                         Case "materialaufwand"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.material)
+                            an.member = norlebex.Jitter.Schwankung.material
                         Case "verbindlichkeitenlul"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.kreditoren)
+                            an.member = norlebex.Jitter.Schwankung.kreditoren
                         Case "umsatz"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.menge)
+                            an.member = norlebex.Jitter.Schwankung.menge
                         Case "personalaufwand"
-                            an.member = StringID(Of norlebex.Jitter.Fluct).Create(Schwankung.personal)
+                            an.member = norlebex.Jitter.Schwankung.personal
                     End Select
                     ' The store is keyed by member. If two old entries map to the same
                     ' fluctuation, the later one overwrites the earlier.
@@ -64,7 +64,7 @@ End Class
 Namespace forms
 
     Public Class SaniPlananpassung
-        Inherits teldarel.uprofil.forms.Input
+        Inherits norlebex.uprofil.forms.Input
 
         Public Event ForceUpdate()
 
@@ -132,7 +132,7 @@ Namespace forms
         Public Overrides Sub CreateTransferers(ByVal t As Evdavik.Transferer, ByVal container As Object)
             ' The incoming container must be a PropertyProvider, or DirectCast throws. All boxes
             ' then share the wrapped container.
-            container = New teldarel.uprofil.forms.Input.PropertyTransfer(DirectCast(container, PropertyProvider))
+            container = New norlebex.uprofil.forms.Input.PropertyTransfer(DirectCast(container, PropertyProvider))
             For Each box As Evdavik.BaseCtrl.GenericJABox In m_boxes
                 CreateTransferersC(box, t, container)
             Next box
@@ -141,11 +141,11 @@ Namespace forms
         Protected Sub CreateTransferersC(ByVal ja As Evdavik.BaseCtrl.GenericJABox, ByVal t As Evdavik.Transferer, ByVal container As Object)
             For Each c As Control In ja.Controls
                 ' The two checks are independent. A control that is both kinds adds two transfers.
-                If TypeOf c Is teldarel.uprofil.IJAControl Then
-                    t.add(DirectCast(c, teldarel.uprofil.IJAControl).CreateTransfer(container))
+                If TypeOf c Is norlebex.uprofil.IJAControl Then
+                    t.add(DirectCast(c, norlebex.uprofil.IJAControl).CreateTransfer(container))
                 End If
-                If TypeOf c Is teldarel.uprofil.PlanSteuerControl Then
-                    t.add(DirectCast(c, teldarel.uprofil.PlanSteuerControl).CreateExtraTransfer(container))
+                If TypeOf c Is norlebex.uprofil.PlanSteuerControl Then
+                    t.add(DirectCast(c, norlebex.uprofil.PlanSteuerControl).CreateExtraTransfer(container))
                 End If
             Next c
         End Sub
@@ -192,7 +192,7 @@ Namespace forms
                 End If
                 box.AddLine(line, line.ToControl.Height)
             Else
-                Dim p As PropertyTemplate = DirectCast(m_jt, ProviderTemplate).GetTemplate(member)
+                Dim p As PropertyValueTemplate = DirectCast(m_jt, ProviderTemplate).GetTemplate(member)
                 Dim line As New SimpleLine
                 line.Label = GetLabel(member, "{0}")
                 If bold Then
@@ -245,12 +245,12 @@ End Namespace
 Public Class JahresabschlussNode
     Inherits Evdavik.Nodes.FormNode
     Protected form As norlebex.Sanierung.forms.SaniPlananpassung
-    Protected anpassungen As Evdavik.BaseData.FastWrap(Of SaniAnpassungen)
-    Protected planungen As Evdavik.BaseData.FastWrap(Of Jahresabschluesse)
-    Protected pp As Evdavik.BaseData.FastWrap(Of PlanParameter)
-    Protected currency As Evdavik.BaseData.FastWrap(Of teldarel.common.currency)
-    Protected sanidata As Evdavik.BaseData.FastWrap(Of SaniData)
-    Protected detMassnahmen As Evdavik.BaseData.FastWrap(Of Evdavik.Properties.PropertyProvider)
+    Protected anpassungen As Evdavik.Documents.FastWrap(Of SaniAnpassungen)
+    Protected planungen As Evdavik.Documents.FastWrap(Of Jahresabschluesse)
+    Protected pp As Evdavik.Documents.FastWrap(Of PlanParameter)
+    Protected currency As Evdavik.Documents.FastWrap(Of teldarel.common.currency)
+    Protected sanidata As Evdavik.Documents.FastWrap(Of SaniData)
+    Protected detMassnahmen As Evdavik.Documents.FastWrap(Of Evdavik.Properties.PropertyProvider)
 
     Protected Overrides Sub OnSetDocument()
         MyBase.OnSetDocument()
@@ -265,7 +265,7 @@ Public Class JahresabschlussNode
 
         planungen = teldarel.data.JA.PLANJAHRESABSCHLUESSE.Wrap(m_document)
         pp = teldarel.data.JA.PLANPARAMETER.Wrap(m_document)
-        currency = Evdavik.Aggr.Allg.CURRENCY.Wrap(m_document)
+        currency = Evdavik.Aggr.Allg.CURRENCYChangable.Wrap(m_document)
         sanidata = norlebex.Sanierung.Sani.Data.Wrap(m_document)
         detMassnahmen = norlebex.Massnahmen.MN.MASSNAHMENSUMME.Wrap(m_document)
     End Sub
@@ -382,14 +382,14 @@ Public Class SaniParameterNode
             CreateForm()
             m_transfer = New Evdavik.Transferer(form)
             m_transfer.AutoUpdate = True
-            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.Beratung, data.sp, "Beratung", "", False, Nothing, Nothing))
-            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.Sonstiges, data.sp, "Sonstiges", "", False, Nothing, Nothing))
-            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.EKZInvestor, data.sp, "EKZInvestor", "", False, Nothing, Nothing))
-            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.ZuflussGesellschafter, data.sp, "ZuflussGesellschafter", "", False, Nothing, Nothing))
-            m_transfer.add(New Evdavik.TransferItems.TransferPercent(form.AnteilAmUnternehmen, data.sp, "AnteilAmUnternehmen", "0.#", False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.Beratung, data.sp, "Beratung", Nothing, False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.Sonstiges, data.sp, "Sonstiges", Nothing, False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.EKZInvestor, data.sp, "EKZInvestor", Nothing, False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferDouble(form.ZuflussGesellschafter, data.sp, "ZuflussGesellschafter", Nothing, False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferPercent(form.AnteilAmUnternehmen, data.sp, "AnteilAmUnternehmen", Nothing, False, Nothing, Nothing))
             m_transfer.add(New Evdavik.TransferItems.TransferCheckbox(form.IndikatorExpectedLoss, data.sp, "IndikatorExpectedLoss"))
             ' The property name SaniSteuersatz differs from the control name Steuersatz.
-            m_transfer.add(New Evdavik.TransferItems.TransferPercent(form.Steuersatz, data.sp, "SaniSteuersatz", "0.#", False, Nothing, Nothing))
+            m_transfer.add(New Evdavik.TransferItems.TransferPercent(form.Steuersatz, data.sp, "SaniSteuersatz", Nothing, False, Nothing, Nothing))
             ' The two radio buttons are bound together to one Boolean property.
             m_transfer.add(New Evdavik.TransferItems.TransferRadio(Of Boolean)(form.RadioButton1, form.EternityFinanzrating, data.sp, "EternityFinanzrating"))
         End If

@@ -4,7 +4,7 @@ Imports Evdavik.BaseCtrl
 
 Partial Public Class SimpleLine
     Inherits System.Windows.Forms.UserControl
-    Implements teldarel.uprofil.IJAControl
+    Implements norlebex.uprofil.IJAControl
 
     Public Sub New()
         MyBase.New()
@@ -17,15 +17,15 @@ Partial Public Class SimpleLine
         Me.BackColor = Color.Transparent
     End Sub
 
-    Public Function CreateTransfer(ByVal container As Object) As TransferItem
+    Public Function CreateTransfer(ByVal container As Object) As TransferItem Implements norlebex.uprofil.IJAControl.CreateTransfer
         ' Without a member name the row binds nothing and the caller receives Nothing.
         If m_member Is Nothing Then
             Return Nothing
         Else
             If m_percent Then
-                Return New TransferReadonlyPercent(Me.InputControl, container, m_member, "0.#", m_allownegative)
+                Return New TransferReadonlyPercent(Me.InputControl, container, m_member, Nothing, m_allownegative)
             Else
-                Return New TransferReadOnlyDouble(Me.InputControl, container, m_member, "")
+                Return New TransferReadOnlyDouble(Me.InputControl, container, m_member, Nothing)
             End If
         End If
     End Function
@@ -35,7 +35,7 @@ Partial Public Class SimpleLine
     Protected m_allownegative As Boolean
     Protected m_percent As Boolean
 
-    Public Sub GetFormAlign(ByVal pfl As FormAlignLayout)
+    Public Sub GetFormAlign(ByVal pfl As FormAlignLayout) Implements IFormAlign.GetFormAlign
         pfl(0).InnerMinimum(Me.LabelControl.Text)
         ' This width is measured here and reused by SetFormAlign, so GetFormAlign must run first.
         Me.CurrencyControl.Width = pfl.g.MeasureString(Me.CurrencyControl.Text, Me.CurrencyControl.Font).Width + 1
@@ -44,7 +44,7 @@ Partial Public Class SimpleLine
         pfl(1).InnerMinimum(Me.InputControl.Width + 4 + Me.CurrencyControl.Width + 10)
     End Sub
 
-    Public Sub SetFormAlign(ByVal pfl As FormAlignLayout)
+    Public Sub SetFormAlign(ByVal pfl As FormAlignLayout) Implements IFormAlign.SetFormAlign
         Me.LabelControl.Left = pfl(0).InnerLeft
         Me.LabelControl.Width = pfl(0).InnerWidth
         Me.InputControl.Left = pfl(1).InnerLeft
@@ -61,7 +61,7 @@ Partial Public Class SimpleLine
         Me.Erwartungswert.Text = Currency.format(jahr(Me.m_member))
     End Sub
 
-    Public Property Label() As String Implements teldarel.uprofil.IJAControl.Label
+    Public Property Label() As String Implements norlebex.uprofil.IJAControl.Label
         Get
             Return Me.LabelControl.Text
         End Get
@@ -69,27 +69,27 @@ Partial Public Class SimpleLine
             Me.LabelControl.Text = Value
         End Set
     End Property
-    Public ReadOnly Property ErrorControl() As System.Windows.Forms.Control Implements teldarel.uprofil.IJAControl.ErrorControl
+    Public ReadOnly Property ErrorControl() As System.Windows.Forms.Control Implements norlebex.uprofil.IJAControl.ErrorControl
         Get
             Return Me.InputControl
         End Get
     End Property
-    Public Property Currency() As teldarel.common.currency Implements teldarel.uprofil.IJAControl.Currency
+    Public Property Currency() As Evdavik.Formatting.INumberConvertible(Of Double) Implements norlebex.uprofil.IJAControl.Currency
         Get
             Return Me.m_currency
         End Get
-        Set(ByVal Value As teldarel.common.currency)
+        Set(ByVal Value As Evdavik.Formatting.INumberConvertible(Of Double))
             Me.m_currency = Value
             ' The percent flag is read only here, so set percent before Currency or the unit text
             ' stays.
             If m_percent Then
                 Me.CurrencyControl.Text = "%"
             Else
-                Me.CurrencyControl.Text = Value.unit
+                Me.CurrencyControl.Text = m_currency.unit
             End If
         End Set
     End Property
-    Public Property JAMember() As String Implements teldarel.uprofil.IJAControl.JAMember
+    Public Property JAMember() As String Implements norlebex.uprofil.IJAControl.JAMember
         Get
             Return Me.m_member
         End Get
@@ -114,7 +114,7 @@ Partial Public Class SimpleLine
             m_percent = value
         End Set
     End Property
-    Public Function ToControl() As System.Windows.Forms.Control Implements teldarel.uprofil.IJAControl.ToControl
+    Public Function ToControl() As System.Windows.Forms.Control Implements norlebex.uprofil.IJAControl.ToControl
         Return Me
     End Function
 End Class

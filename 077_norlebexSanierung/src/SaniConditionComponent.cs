@@ -13,7 +13,7 @@ namespace norlebex.Sanierung
         #region SimComponent Members
         public override void CreateComponent(SimSetup setup)
         {
-            ACParam ac=setup.Context.Get<Evdavik.BaseData.IDocument>(Evdavik.Aggr.Ctx.Document).Get<Evdavik.Aggr.ACParam>(Evdavik.Aggr.SimResult.AC);
+            ACParam ac=setup.Context.Get<Evdavik.Documents.IDocument>(Evdavik.Aggr.Ctx.Document).Get<Evdavik.Aggr.ACParam>(Evdavik.Aggr.SimResult.AC);
             bool check = ac.IsAbortEmpty;
         }
         /// <summary>
@@ -48,7 +48,7 @@ namespace norlebex.Sanierung
         {
             // The null-conditional only covers a missing document. If ac is null, AddCondition
             // dereferences it and fails.
-            ACParam ac=setup.Context.Get<Evdavik.BaseData.IDocument>(Evdavik.Aggr.Ctx.Document)?.Get<Evdavik.Aggr.ACParam>(Evdavik.Aggr.SimResult.AC);
+            ACParam ac=setup.Context.Get<Evdavik.Documents.IDocument>(Evdavik.Aggr.Ctx.Document)?.Get<Evdavik.Aggr.ACParam>(Evdavik.Aggr.SimResult.AC);
             IValueSource<bool> abortCondition = null;
 
             norlebex.KreditSpiegel.IlliquiditaetDispo illiquiditaet =

@@ -2,13 +2,14 @@ using System;
 using Evdavik;
 using Evdavik.Properties;
 using Evdavik.Sim;
-using Evdavik.Sim.Dump;
-using Evdavik.Sim.Solver;
-using SimFoundation;
+// (namespace declared nowhere) using Evdavik.Sim.Dump;
+// (namespace declared nowhere) using Evdavik.Sim.Solver;
+// (namespace declared nowhere) using SimFoundation;
 using teldarel.data;
-using Evdavik.Analyze.Vertical.Mapping;
-using teldarel.unterbewertung;
-using Evdavik.Risiken;
+// (namespace declared nowhere) using Evdavik.Analyze.Vertical.Mapping;
+using norlebex.Sanierung.Kredite;
+// (namespace declared nowhere) using teldarel.unterbewertung;
+// (namespace declared nowhere) using Evdavik.Risiken;
 
 namespace norlebex.Sanierung
 {

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.CodeDom.Compiler;
 using Evdavik.Framework;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Sim;
 using Evdavik.DropZone;
 using Evdavik.Destiny;
@@ -30,7 +31,7 @@ namespace norlebex.Sanierung
         {
             // For example, 37 hits out of 1000 loops give 0.037. Both operands are integers, so
             // the cast is needed to avoid integer division truncating to zero.
-            param.results.CreateLikeliness(ResultName).probability = (double)sccc.combos[m_i, m_j] / sccc.m_total;
+            param.results.CreateLikeliness(ResultName).Probability = (double)sccc.combos[m_i, m_j] / sccc.m_total;
         }
 
         public IResultName ResultName
@@ -91,7 +92,7 @@ namespace norlebex.Sanierung
 
         Evdavik.Sim.ICompetence IAction.Competence
         {
-            get { return Competence.Any; }
+            get { return Evdavik.Sim.Competence.Any; }
         }
 
         #endregion

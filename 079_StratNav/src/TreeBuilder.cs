@@ -30,7 +30,7 @@ namespace StratNav
 			
 			var nodeCreator = new BetterNodeCreator(doc);
 
-			Func<Object, Evdavik.Nodes.FormNode> FNC = x => Evdavik.Nodes.FormNode.CreateNode(nodeCreator, (Evdavik.AppComposition.Markup.AppNode)x, Evdavik.Nodes.FormNode.CreationMode.InstantiateTemplate);
+			Func<Object, Evdavik.Nodes.FormNode> FNC = x => Evdavik.Nodes.FormNode.CreateNode(nodeCreator, (Evdavik.AppComposition.Markup.AppNode)x, Evdavik.Nodes.FormNode.CreationMode.SkipTemplate);
 
 			System.Collections.Generic.List<Task<Evdavik.Nodes.FormNode>> tasks = new System.Collections.Generic.List<Task<Evdavik.Nodes.FormNode>>();
 			// start them all

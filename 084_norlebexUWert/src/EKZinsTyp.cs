@@ -5,6 +5,8 @@ namespace norlebex.UWert
 	/// </summary>
 	public enum EKZinsTyp
     {
-		manuell, autonom, wertorientiert, beta, rating
+		manuell, Eigenkapitalkosten = manuell, autonom, wertorientiert, beta, rating,
+		// 077 (restructuring second run): the rate is applied to the risk amount by WACCRisikoadjustiert itself
+		risikoadjustierteVorsteuerKapitalrendite = manuell
 	}
 }

@@ -14,13 +14,14 @@ namespace norlebex.UWert
     /// </summary>
     public enum UWMethod { Risikozuschlag, SAQ, Exitpreis }
     public enum UWertAlternative { OhneMassnahmen, MitMassnahmen }
-    public enum WACCTyp { marktorientiert, marktbasiert = marktorientiert, bilanzsumme, risikoadjustiert, zielkapitalstruktur }
+    public enum WACCTyp { marktorientiert, marktbasiert = marktorientiert, zumarktwerten = marktorientiert, bilanzsumme, zubuchwerten = bilanzsumme, risikoadjustiert, risikoadjust = risikoadjustiert, zielkapitalstruktur, zielkapstruk = zielkapitalstruktur }
     public enum RRXType { WACC, PD, SigmaEBIT }
     public enum RRYType { ROCE, implizenteRendite }
     public enum RisikomassTyp { none, F = none, var, cvar, dvar, dcvar, stdabw }
-    public enum PDAnpassen { none, finanzrating, Finanzrating = finanzrating, finanzratingmw, FinanzratingMittelwert = finanzratingmw, abortcondition, Clausula = abortcondition }
-    public enum FKZinsTyp { manuell, Zinsen, Kosten }
-    public enum Verkaufstyp { None, Fiktiv, Real }
+    public enum PDAnpassen { none, ohne = none, finanzrating, Finanzrating = finanzrating, fr = finanzrating, finanzratingmw, FinanzratingMittelwert = finanzratingmw, frmw = finanzratingmw, abortcondition, Clausula = abortcondition, ausfall = abortcondition }
+    public enum FKZinsTyp { manuell, None = manuell, Zinsen, Fremdkapitalzins = Zinsen, Kosten, Fremdkapitalkosten = Kosten,
+        /* 077: cost of debt from default and recovery instead of the interest rate */ varianteOhneZins = Kosten }
+    public enum Verkaufstyp { None, VollVerkauf = None, Fiktiv, HalberVerkauf = Fiktiv, Real, isStockDividend = Real }
 
     public interface IEKKParameter
     {

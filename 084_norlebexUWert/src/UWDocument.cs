@@ -189,7 +189,7 @@ namespace norlebex.UWert{
 			public string comment;
 			public int year;
 			public int alt;
-			public WACCInfoStruct (Jahresabschluss j, int year, int alt) {
+			public WACCInfoStruct (Jahresabschluss j, int year = 0, int alt = 0) {
 				this.j = j;
 				this.year = year;
 				this.alt = alt;

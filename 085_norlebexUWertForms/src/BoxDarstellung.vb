@@ -50,7 +50,7 @@ Public Class BoxDarstellung
     ''' <remarks></remarks>
     Public Sub OnCultureChanged() Implements ICultureChanged.OnCultureChanged
 
-        Dim t = Services.Translator(Central.Instance)
+        Dim t = Services._CentralServices.Translator(Central.Instance)
 
         ' Only this label is translated; the "%" label keeps its designer text.
         Me.Label28.Text = t("VC.DurchschnittlicheNachfrageWachstumsrate")

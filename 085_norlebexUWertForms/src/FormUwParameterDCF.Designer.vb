@@ -1,4 +1,4 @@
-Imports uw = UWert
+Imports uw = norlebex.UWert
 
 Partial Class FormUwParameterDCF
     Inherits Evdavik.BaseCtrl.BaseControl

@@ -1,4 +1,4 @@
-Imports uw = UWert
+Imports uw = norlebex.UWert
 Imports bew = norlebex.uprofil.controls
 Imports data = teldarel.data
 Imports fmt = Evdavik.Formatting

@@ -1,4 +1,5 @@
 Option Strict On
+Namespace Global.norlebex.UWert
 Public Interface IEKKBox
     Event EKKChanged()
 
@@ -21,3 +22,4 @@ End Enum
     zinsen = 2
     kosten = 4
 End Enum
+End Namespace

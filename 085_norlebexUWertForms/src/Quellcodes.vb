@@ -256,13 +256,13 @@ Public Class UwertMixErgebnisse
 		Dim culture As ILocalizeString = _CentralServices.Translator(Evdavik.Central.Instance)
 		Dim lastrow As TableRow = Nothing
 		For Each alt As Integer In SelectedAlternatives.Selected
-			Dim uw As New Unternehmenswertmodell(m_uwdoc, alt, New norlebex.UWert.Lengths(m_uwdoc, -1))
+			Dim uw As New Unternehmenswertmodell(m_uwdoc, alt, New Lengths(m_uwdoc, -1))
 			lastrow = table.AddRow()
 			lastrow.AddCell(culture("VC.WACC"), False).align = ContentAlignment.MiddleLeft
 			If Not SingleMix Then lastrow.AddCell(MixName(alt), False).align = ContentAlignment.MiddleLeft
 			For n As Integer = 0 To NumJahre - 1
 				' WACC is printed with one decimal, unlike the amount rows, which use none.
-				lastrow.AddCell(teldarel.common.numberformat.format(uw.WACC(n), 1, m_currency, -1, False), False)
+				lastrow.AddCell(teldarel.common.numberformat.format(uw.WACC(n), numberstyle._1, m_currency, -1, False), False)
 			Next
 		Next
 		If Not lastrow Is Nothing Then lastrow.BottomFrame = New Pen(Drawing.Color.DarkBlue, 1.5F)
@@ -279,7 +279,7 @@ Public Class UwertMixErgebnisse
 			lastrow.AddCell(culture("VC.MehrperiodigerRisikopreis"), False).align = ContentAlignment.MiddleLeft
 			If Not SingleMix Then lastrow.AddCell(MixName(alt), False).align = ContentAlignment.MiddleLeft
 			For n As Integer = 0 To NumJahre - 1
-				lastrow.AddCell(teldarel.common.numberformat.format(uw.Risikopreis(n), 1, m_currency, -1, False), False)
+				lastrow.AddCell(teldarel.common.numberformat.format(uw.Risikopreis(n), numberstyle._1, m_currency, -1, False), False)
 			Next
 		Next
 		If Not lastrow Is Nothing Then lastrow.BottomFrame = New Pen(Drawing.Color.DarkBlue, 1.5F)

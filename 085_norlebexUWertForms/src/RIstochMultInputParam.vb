@@ -25,7 +25,7 @@ Public Class RIstochMultInputParam
 
 	Protected Overridable ReadOnly Property Title As String
 		Get
-			Return Central.Translator("VC.BewertungsmodellStochastischerMultiplikator")
+			Return Central.Instance.Translator()("VC.BewertungsmodellStochastischerMultiplikator")
 		End Get
 	End Property
 	
@@ -47,7 +47,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Header)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			With .AddCell(Central.Translator("VC.Inputparameter"))
+			With .AddCell(Central.Instance.Translator()("VC.Inputparameter"))
 				' Four columns: the label plus the Min, Warsch and Max columns of the multiplier
 				' distribution.
 				.colspan = 4
@@ -63,7 +63,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.BeachtetePosition"))
+			.AddCell(Central.Instance.Translator()("VC.BeachtetePosition"))
 			' CType throws InvalidCastException when the Endwert method is not a
 			' RisikoprofilMethode.
 			.AddCell(CType(m_uw,RisikoprofilMethode).Position).colspan =3
@@ -77,7 +77,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.BeachtetesJahr"))
+			.AddCell(Central.Instance.Translator()("VC.BeachtetesJahr"))
 			' A Year of 5 prints "t=5".
 			.AddCell(String.Format("t={0}",m_uw.Year)).colspan =3
 		End With
@@ -90,10 +90,10 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.VerteilungMultiplikator"))
-			.AddCell(Central.Translator("VC.Min")).brush = System.Drawing.Brushes.Gray
-			.AddCell(Central.Translator("VC.Warsch")).brush = System.Drawing.Brushes.Gray
-			.AddCell(Central.Translator("VC.Max")).brush = System.Drawing.Brushes.Gray
+			.AddCell(Central.Instance.Translator()("VC.VerteilungMultiplikator"))
+			.AddCell(Central.Instance.Translator()("VC.Min")).brush = System.Drawing.Brushes.Gray
+			.AddCell(Central.Instance.Translator()("VC.Warsch")).brush = System.Drawing.Brushes.Gray
+			.AddCell(Central.Instance.Translator()("VC.Max")).brush = System.Drawing.Brushes.Gray
 		End With
 
 		
@@ -119,7 +119,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Erwartungswerte"))
+			.AddCell(Central.Instance.Translator()("VC.Erwartungswerte"))
 			.AddCell(m_uw.Anpassung.ToString).colspan=3
 		End With
 
@@ -131,7 +131,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Zeitparameter"))
+			.AddCell(Central.Instance.Translator()("VC.Zeitparameter"))
 			.AddCell(m_uw.Zeitparameter.ToString).colspan =3
 		End With
 
@@ -143,7 +143,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Markrisikoprämie(einperiodig)"))
+			.AddCell(Central.Instance.Translator()("VC.Markrisikoprämie(einperiodig)"))
             ' The market risk premium is market return minus rlz, shown with one decimal as a
             ' percentage: 0.08 - 0.02 = 0.06 gives "6.0 %", with separators following the current
             ' culture.
@@ -158,7 +158,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.KonfidenzNiveau"))
+			.AddCell(Central.Instance.Translator()("VC.KonfidenzNiveau"))
 			.AddCell(m_doc.UWParameter.Niveau.ToString).colspan =3
 		End With
 
@@ -170,7 +170,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Diversifikationsfaktor"))
+			.AddCell(Central.Instance.Translator()("VC.Diversifikationsfaktor"))
 			.AddCell(m_doc.UWParameter.Diversifikationsfaktor.ToString).colspan =3
 		End With
 
@@ -182,7 +182,7 @@ Public Class RIstochMultInputParam
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Eigenkapital(t=-1)"))
+			.AddCell(Central.Instance.Translator()("VC.Eigenkapital(t=-1)"))
 			' Reads "eigenkapital" from the last actual annual statement. The cast fails if
 			' letzter is not a PropertyProvider, and ToString throws if the entry is Nothing.
 			.AddCell(CType(m_doc.doc.IstJahresabschluesse.letzter,Evdavik.Properties.PropertyProvider)("eigenkapital").ToString).colspan =3

@@ -24,7 +24,7 @@ Public Class RIstochMultSimErg
 	
 	Protected Overridable ReadOnly Property Title As String
 		Get
-			Return Central.Translator("VC.SimulationsergebnisseErwartungswerte")
+			Return Central.Instance.Translator()("VC.SimulationsergebnisseErwartungswerte")
 		End Get
 	End Property
 	
@@ -46,7 +46,7 @@ Public Class RIstochMultSimErg
 			.CopyProperties(TableStyles.Header)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			With .AddCell(Central.Translator("VC.SimulationsergebnisseErwartungswerte"))
+			With .AddCell(Central.Instance.Translator()("VC.SimulationsergebnisseErwartungswerte"))
 				.colspan = 2
 				.bold = True
 			End With
@@ -64,7 +64,7 @@ Public Class RIstochMultSimErg
 			.endheader = True
 			' The translated text is a format string, and {0} receives m_uw.Year. A translation
 			' with an index above {0} throws FormatException, and one without {0} drops the year.
-			.AddCell(String.Format(Central.Translator("VC.FormatBeachtetePositionJahrT"),m_uw.Year))
+			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatBeachtetePositionJahrT"),m_uw.Year))
 			.AddCell(String.Empty)
 		End With
 
@@ -76,7 +76,7 @@ Public Class RIstochMultSimErg
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Multiplikator"))
+			.AddCell(Central.Instance.Translator()("VC.Multiplikator"))
 			.AddCell(String.Empty)
 		End With
 
@@ -88,7 +88,7 @@ Public Class RIstochMultSimErg
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(String.Format(Central.Translator("VC.FormatNBVJahrT"),m_uw.Year))
+			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatNBVJahrT"),m_uw.Year))
 			.AddCell(String.Empty)
 		End With
 
@@ -100,7 +100,7 @@ Public Class RIstochMultSimErg
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(String.Format(Central.Translator("VC.FormatUnsichererExitPreis"),m_uw.Year))
+			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatUnsichererExitPreis"),m_uw.Year))
 			.AddCell(String.Empty)
 		End With
 

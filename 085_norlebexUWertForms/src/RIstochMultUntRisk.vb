@@ -24,7 +24,7 @@ Public Class RIstochMultUntRisk
 	
 	Protected Overridable ReadOnly Property Title As String
 		Get
-			Return Central.Translator("VC.BewertungsmodellStochastischerMultiplikator")
+			Return Central.Instance.Translator()("VC.BewertungsmodellStochastischerMultiplikator")
 		End Get
 	End Property
 	
@@ -46,7 +46,7 @@ Public Class RIstochMultUntRisk
 			.CopyProperties(TableStyles.Header)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			With .AddCell(Central.Translator("VC.RiskoInDemUnternehmen"))
+			With .AddCell(Central.Instance.Translator()("VC.RiskoInDemUnternehmen"))
 				' Spans the label and value columns of every following row.
 				.colspan = 2
 				.bold = True
@@ -62,7 +62,7 @@ Public Class RIstochMultUntRisk
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Verkaufspreisrisiko"))
+			.AddCell(Central.Instance.Translator()("VC.Verkaufspreisrisiko"))
 			.AddCell(String.Empty)
 		End With
 
@@ -74,7 +74,7 @@ Public Class RIstochMultUntRisk
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.Eigenkapitalbedarf"))
+			.AddCell(Central.Instance.Translator()("VC.Eigenkapitalbedarf"))
 			.AddCell(String.Empty)
 		End With
 

@@ -25,7 +25,7 @@ Public Class RIstochMultWertBerechnung
 	
 	Protected Overridable ReadOnly Property Title As String
 		Get
-			Return Central.Translator("VC.WertberechnungFürT=0")
+			Return Central.Instance.Translator()("VC.WertberechnungFürT=0")
 		End Get
 	End Property
 	
@@ -47,7 +47,7 @@ Public Class RIstochMultWertBerechnung
 			.CopyProperties(TableStyles.Header)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			With .AddCell(Central.Translator("VC.WertberechnungFürT=0"))
+			With .AddCell(Central.Instance.Translator()("VC.WertberechnungFürT=0"))
 				' Four columns: the label column plus Formel, Berechnung and Ergebnis from the
 				' next row.
 				.colspan = 4
@@ -64,9 +64,9 @@ Public Class RIstochMultWertBerechnung
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(String.Empty)
-			.AddCell(Central.Translator("VC.Formel")).bold = True
-			.AddCell(Central.Translator("VC.Berechnung")).bold = True
-			.AddCell(Central.Translator("VC.Ergebnis")).bold = True
+			.AddCell(Central.Instance.Translator()("VC.Formel")).bold = True
+			.AddCell(Central.Instance.Translator()("VC.Berechnung")).bold = True
+			.AddCell(Central.Instance.Translator()("VC.Ergebnis")).bold = True
 		End With
 
 		With table.AddRow()
@@ -80,7 +80,7 @@ Public Class RIstochMultWertBerechnung
 			' The row brush shades the whole section row, which sets it apart from the Regular
 			' detail rows below.
 			.brush = System.Drawing.Brushes.LightGray
-			With .AddCell(Central.Translator("VC.ExitPreis"))
+			With .AddCell(Central.Instance.Translator()("VC.ExitPreis"))
 				.bold = True
 			End With
 			' Every row adds exactly four cells to match the four-column header. Keep that count
@@ -98,7 +98,7 @@ Public Class RIstochMultWertBerechnung
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.WertExitPreisT=0"))
+			.AddCell(Central.Instance.Translator()("VC.WertExitPreisT=0"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
@@ -113,7 +113,7 @@ Public Class RIstochMultWertBerechnung
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.brush = System.Drawing.Brushes.LightGray
-			With .AddCell(Central.Translator("VC.Ausschuettungen"))
+			With .AddCell(Central.Instance.Translator()("VC.Ausschuettungen"))
 				.bold = True
 			End With
 			.AddCell(String.Empty)
@@ -129,7 +129,7 @@ Public Class RIstochMultWertBerechnung
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.WertUnsichererAusschüttungen"))
+			.AddCell(Central.Instance.Translator()("VC.WertUnsichererAusschüttungen"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
@@ -143,7 +143,7 @@ Public Class RIstochMultWertBerechnung
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.WertSichererAusschüttungen"))
+			.AddCell(Central.Instance.Translator()("VC.WertSichererAusschüttungen"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
@@ -158,7 +158,7 @@ Public Class RIstochMultWertBerechnung
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.brush = System.Drawing.Brushes.LightGray
-			With .AddCell(Central.Translator("VC.Eigenkapitalausstattung"))
+			With .AddCell(Central.Instance.Translator()("VC.Eigenkapitalausstattung"))
 				.bold = True
 			End With
 			.AddCell(String.Empty)
@@ -174,7 +174,7 @@ Public Class RIstochMultWertBerechnung
 			.CopyProperties(TableStyles.Regular)
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
-			.AddCell(Central.Translator("VC.WertRisikogerechteAusstattung"))
+			.AddCell(Central.Instance.Translator()("VC.WertRisikogerechteAusstattung"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
@@ -189,7 +189,7 @@ Public Class RIstochMultWertBerechnung
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.brush = System.Drawing.Brushes.LightGray
-			With .AddCell(Central.Translator("VC.Unternehmenswert"))
+			With .AddCell(Central.Instance.Translator()("VC.Unternehmenswert"))
 				.bold = True
 			End With
 			.AddCell(String.Empty)

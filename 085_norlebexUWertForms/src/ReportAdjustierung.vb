@@ -18,6 +18,7 @@ Public Class ReportAdjustierung
     Private fi As FastWrap(Of Faktoreninventar)
     Private planungen As FastWrap(Of teldarel.data.Jahresabschluesse)
     Private pp As FastWrap(Of teldarel.data.PlanParameter)
+    Private Shared ReadOnly KAdjustierung As New Evdavik.Key(Of ModificationContext, KorrelatedGrowth)("K-Adjustierung")
 
     Public Overrides Sub OnDocumentChanged()
         MyBase.OnDocumentChanged()
@@ -34,11 +35,11 @@ Public Class ReportAdjustierung
         Dim correlator As KorrelatedGrowth
         ' The correlator is created once per modification context and reused for every later
         ' period under the key "K-Adjustierung".
-        If context("K-Adjustierung") Is Nothing Then
+        If context.Get(KAdjustierung) Is Nothing Then
             correlator = KorrelatedGrowth.Create(pp.Content)
-            context("K-Adjustierung") = correlator
+            context.Set(KAdjustierung, correlator)
         Else
-            correlator = CType(context("K-Adjustierung"), KorrelatedGrowth)
+            correlator = context.Get(KAdjustierung)
         End If
 
         Dim growths(RFSetup.Configuration.waehrungen.Length - 1) As Double

@@ -85,12 +85,12 @@ Public Class WachstumChartContent
         For i As Integer = 0 To udoc.Jahresabschluesse.Length - 1
             r = New DataPoint
             r.yvalue = 0
-            r.label = (udoc.Jahresabschluesse(i).Stichtag.Year Mod 100).ToString("00")
+            r.label = (udoc.Jahresabschluesse(i).enddate.Year Mod 100).ToString("00")
             datapoints.Add(r)
         Next
         ' Labels continue from the first plan date and advance by one year per point across
         ' both loops.
-        Dim year As Integer = udoc.Planungen(0).Stichtag.Year
+        Dim year As Integer = udoc.Planungen(0).enddate.Year
         For i As Integer = 0 To uw.ms.Lengths.phase0 - 1
             r = New DataPoint
             ' Every phase-0 point gets the same rate: revenue of the first plan year over its
@@ -210,7 +210,7 @@ Public Class SAQMixChartContent
 
         Dim datapoints As New List(Of DataPoint)
         Dim r As DataPoint
-        Dim year As Integer = udoc.Planungen(0).Stichtag.Year
+        Dim year As Integer = udoc.Planungen(0).enddate.Year
         Dim ueq As New UWSEQ(udoc, uw.ms)
         For period As Integer = 0 To uw.ms.Lengths.phase0 + uw.ms.Lengths.phase1 + uw.ms.Lengths.phase2 - 1
             r = New DataPoint
@@ -239,7 +239,7 @@ Public Class SAQChartContentLineMitStreuung
 
         Dim datapoints As New List(Of DataPoint)
         Dim r As DataPoint
-        Dim year As Integer = udoc.Planungen(0).Stichtag.Year
+        Dim year As Integer = udoc.Planungen(0).enddate.Year
         Dim ueq As New UWSEQ(udoc, uw.ms)
         For period As Integer = 0 To uw.ms.Lengths.phase0 + uw.ms.Lengths.phase1 + uw.ms.Lengths.phase2 - 1
             r = New DataPoint

@@ -42,14 +42,14 @@ Public Class ReportPEBewertung
 				.align = ContentAlignment.MiddleCenter
 				.AddCell(String.Empty)
 				.endheader = True
-				.AddCell(Central.Translator("VC.Statisch(Heute)"))
-				.AddCell(Central.Translator("VC.Simulation(Zukunft)"))
+				.AddCell(Central.Instance.Translator()("VC.Statisch(Heute)"))
+				.AddCell(Central.Instance.Translator()("VC.Simulation(Zukunft)"))
 			End With
 
 			'-- Kopfbewertung --'
 			Dim stat As UWMultiplikatorStatisch
 			With table.AddRow()
-				.AddCell(Central.Translator("VC.Bewertung")).bold=true
+				.AddCell(Central.Instance.Translator()("VC.Bewertung")).bold=true
 				stat = New UWMultiplikatorStatisch(m_doc,0)
 				Dim kbwert = stat.Unternehmenswert
 				.AddCell(kbwert.ToString("N2"))
@@ -58,7 +58,7 @@ Public Class ReportPEBewertung
 
 			'-- Finanzierung des Kaufpreises --'
 			With table.AddRow()
-				.AddCell(Central.Translator("VC.FinanzierungDesKaufpreises")).bold=true
+				.AddCell(Central.Instance.Translator()("VC.FinanzierungDesKaufpreises")).bold=true
 				Dim msg As String = String.Empty
 				Dim pef = stat.PEFinanzierungStatisch(msg)
 				' NaN means the financing could not be computed. The message goes in red in its
@@ -74,7 +74,7 @@ Public Class ReportPEBewertung
 
 			'-- Ausfallwahrscheinlichkeit (Rating) --'
 			With table.AddRow()
-				.AddCell(Central.Translator("VC.Ausfallwahrscheinlichkeit(Rating)")).bold = True
+				.AddCell(Central.Instance.Translator()("VC.Ausfallwahrscheinlichkeit(Rating)")).bold = True
 				.AddCell(teldarel.common.currency.percentonedigit.Format( stat.PERatingStatisch(m_uwparameter.Content)))
 			End With
 
@@ -90,7 +90,7 @@ Public Class ReportPEBewertung
 	
 		Protected Overridable ReadOnly Property Title As String
 			Get
-				Return Central.Translator("VC.PEBewertung")
+				Return Central.Instance.Translator()("VC.PEBewertung")
 			End Get
 		End Property
 	

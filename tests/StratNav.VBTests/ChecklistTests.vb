@@ -97,4 +97,18 @@ Public Class ChecklistTests
         Assert.Equal(7.0, cats(1).Score(cur))
         Assert.Equal(5.0, norlebex.CLImmo.katalog.CUR.Score(cur))
     End Sub
+
+    <Fact>
+    Public Sub CLImmoHistogramShowsTheShareOfEachAnswer()
+        LoadCatalogue(GetType(norlebex.CLImmo.CLImmoExtension), "NORLEBEX.CLIMMO.xml")
+        Dim d = Doc(New norlebex.CLImmo.CLImmoExtension(), "NORLEBEX.CLIMMO", "LA1", 2, "LA2", 2, "OB1", 7, "VM1", 6)
+        Dim report As New norlebex.CLImmo.HistogrammeReport() With {.Document = d}
+        Using bmp As New Bitmap(800, 600), g = Graphics.FromImage(bmp)
+            report.RenderDisplay(g, New SizeF(600, 400))
+            report.Statements()(0).Draw(g, 0, False)
+        End Using
+        Dim chart = DirectCast(report.Statements()(0), norlebex.CLImmo.RenderVerteilung).chart
+        ' the share of each answer: 2 of 4 answers are "riskant" (2)
+        Assert.Equal({"2=0.5", "6=0.25", "7=0.25"}, chart.Row(0).points.Select(Function(x) x.xvalue & "=" & x.yvalue.ToString(Globalization.CultureInfo.InvariantCulture)))
+    End Sub
 End Class

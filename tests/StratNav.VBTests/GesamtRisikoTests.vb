@@ -73,4 +73,13 @@ Public Class GesamtRisikoTests
         Assert.Equal(2500.0, data.umsatz)
         Assert.Equal(1000.0, data.fixkosten)
     End Sub
+    <Fact>
+    Public Sub DisplayNodeShowsTheFiguresOfTheDocument()
+        Dim doc = Dokument()
+        doc(GesamtRisikoExtension.GR) = New GRData With {.umsatz = 1000, .fremdkapital = 300}
+        Dim node As New GesamtRisikoDisplayNode With {.Document = doc}
+        node.ToForm()
+        Assert.Equal(1000.0.ToString("N"), node.control().Controls.Find("Umsatz", True)(0).Text)
+        Assert.Equal(300.0.ToString("N"), node.control().Controls.Find("Fremdkapital", True)(0).Text)
+    End Sub
 End Class

@@ -59,4 +59,31 @@ Public Class ImpairmentTests
         Assert.Equal("", ba.ErrorProvider.GetError(ba))
         Assert.Equal(0.3, f.Data.abschlag, 6)
     End Sub
+
+    <Fact>
+    Public Sub NodeShowsTheTestForTheLastStatementAndKeepsTheInputs()
+        Dim position As New teldarel.data.JAConfig.JAData With {.name = "eigenkapital"}
+        teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(New teldarel.MJPlanung.JAConfigN With {
+            .DatenList = {New teldarel.data.JAConfig.DataSection With {.name = "Basis", .data = {position}}}})
+        Dim t As New Evdavik.Documents.DocTemplate()
+        t.RegisterExtension(New teldarel.uprofil.data.JAExtension())
+        t.RegisterExtension(New norlebex.Unternehmen.AllgExtension())
+        t.RegisterExtension(New ImpairmentExtension())
+        Dim doc As New Evdavik.Documents.XMLBasedDocument(t)
+        Dim ist = CType(doc(teldarel.data.JA.ISTJAHRESABSCHLUESSE.Name), teldarel.data.Jahresabschluesse)
+        Dim ja = ist.CreateJahresabschluss()
+        ja.enddate = New Date(2024, 12, 31)
+        ja("eigenkapital") = 1000
+        ist.Add(ja)
+        CType(doc(ImpairmentExtension.Member), Impairment.Impairment).bilanzwertansatz = 1500
+        Dim node As New ImpairmentNode With {.Document = doc}
+        node.ToForm()
+        Dim f = CType(node.control(), FormImpairment)
+        ' no company value: the recoverable amount is the equity 1000, the impairment 500
+        Assert.Equal(f.currency.Format(500.0), Box(f, "Impairment").Text)
+        Assert.StartsWith("2024", Box(f, "Result").Text)
+        Box(f, "np").Text = "1200"
+        node.FromForm()
+        Assert.Equal(1200.0, CType(doc(ImpairmentExtension.Member), Impairment.Impairment).nettopreis)
+    End Sub
 End Class

@@ -233,7 +233,7 @@ Namespace Global.NavBase
 				Dim loader = New AppBuilder.Facility.YModuleLoader()
 				Dim modlist As List(Of AssName) = New List(Of AssName)()
 				For Each module_ As AppModule In modules
-					modlist.Add(New AssName(module_.assemblyname))
+					modlist.Add(New AssName(New System.Reflection.AssemblyName(module_.assemblyname)))
 				Next
 				' Assemblies that are already loaded are listed as well, and dynamic ones are
 				' skipped. Modules are looked up in the directory of the executable.

@@ -77,7 +77,7 @@ namespace norlebex.uprofil
 				// gets its own JAID, which becomes part of NodeUniqueID.
 				m_internalnodecount++;
 
-				foreach (var c in n.FindChild<IJahresabschlussChild>())
+				foreach (var c in n.FindChild<IJahresabschlussChild>(true))
 				{
 					c.Jahresabschluss = ja;
 					c.JAID            = Convert.ToString(m_internalnodecount);

@@ -200,7 +200,7 @@ namespace norlebex.uprofil
 				{
 					// The label format puts the year on the first line and the version name on the
 					// second.
-					n.Items[j].Year.set_ItemObject("bezeichnungformat", "{0:d}\r\n" + m_versions[i].ID.Name);
+					((teldarel.data.Jahresabschluss)n.Items[j].Year).bezeichnungformat = "{0:d}\r\n" + m_versions[i].ID.Name;
 
 					// From the second version on, each year is compared with the original plan's
 					// item at the same index. This assumes every version has as many items as the

@@ -126,7 +126,14 @@ namespace teldarel.data
             {
                 if (!string.IsNullOrEmpty(label)) template.SetAttribute(new Evdavik.Algebra.Attributes.AttrID<Prop, string>("label"), label);
                 if (attributes != null)
-                    foreach (var a in attributes) template.SetAttribute(new Evdavik.Algebra.Attributes.AttrID<Prop, string>(a.Name), a.Value);
+                    foreach (var a in attributes)
+                    {
+                        // flags (e.g. Add="true": the position takes additions, read as bool by the compiler) are booleans, everything else text
+                        if (bool.TryParse(a.Value, out bool flag))
+                            template.SetAttribute(new Evdavik.Algebra.Attributes.AttrID<Prop, bool>(a.Name), flag);
+                        else
+                            template.SetAttribute(new Evdavik.Algebra.Attributes.AttrID<Prop, string>(a.Name), a.Value);
+                    }
             }
         }
 

@@ -26,14 +26,14 @@ namespace teldarel.data
 
         /// <summary>
         /// A further template by name (e.g. 042's "Holdingist"): the Ist lines plus the lines of the
-        /// configuration's data section of that name (built once).
+        /// configuration's data section of that name (built once); its statements can be summed (Konzernabschluss).
         /// </summary>
         public ProviderTemplate this[string name]
         {
             get
             {
                 if (!m_named.TryGetValue(name, out var t))
-                    m_named[name] = t = Evdavik.Aggr.TemplateLoader.Template<Jahresabschluss>(name, teldarel.MJPlanung.JAConfig.Instance, "Basis", "Ist", name);
+                    m_named[name] = t = Evdavik.Aggr.TemplateLoader.Template<Konzernabschluss>(name, teldarel.MJPlanung.JAConfig.Instance, "Basis", "Ist", name);
                 return t;
             }
         }
@@ -101,6 +101,10 @@ namespace Evdavik.Aggr
             }
             var t = new PropertyTemplate<T>(name);
             t.AddValues(values.Values);
+            // the statement's label and closing date are read by name as members too (report headers, 032, 037, 047)
+            t.AddValues(new[] { "bezeichnung", "enddate", "stichtag" }.Where(n => !values.ContainsKey(n)).Select(n => typeof(T).GetProperty(n)).Where(p => p != null).Select(p => new PropertyReadonlyPropertyTemplate(p)));
+            // the extensions' additions and overwrites for this template ("Plan", "Sim", ...: 055, 003, 026, 049, 077)
+            Evdavik.Central.Instance.Get(TemplateModifierSet.DefaultInstance).Apply(name, t);
             t.Initialize();
             return t;
         }

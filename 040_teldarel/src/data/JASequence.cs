@@ -160,7 +160,12 @@ namespace teldarel.data
             return r;
         }
 
-        /// <summary>The previous statement followed by the given number of successors.</summary>
-        public JASequence ExtendedSequence(int years) => new JASequence(new[] { m_prev }.Concat(Create(years)));
+        /// <summary>The last <paramref name="years"/> statements of the chain ending with the (last) successor (the plan years followed by the advanced years: 042/084 frames, 085).</summary>
+        public JASequence ExtendedSequence(int years)
+        {
+            var r = new List<Jahresabschluss>();
+            for (var j = Successors.Last(); j != null && r.Count < years; j = j.Vorjahr) r.Insert(0, j);
+            return new JASequence(r);
+        }
     }
 }

@@ -82,7 +82,8 @@ namespace teldarel.data
     /// The statements of one document (actual or plan), oldest first; each statement knows its
     /// previous year.
     /// </summary>
-    public class Jahresabschluesse : IJAManager, IEnumerable<Jahresabschluss>
+    [XmlRoot("Jahresabschluesse")]
+    public class Jahresabschluesse : IJAManager, IEnumerable<Jahresabschluss>, IJahresabschluesse
     {
         protected readonly List<Jahresabschluss> m_list = new List<Jahresabschluss>();
 
@@ -163,6 +164,9 @@ namespace teldarel.data
 
         public Jahresabschluss letzter() { return m_list.Count == 0 ? null : m_list[m_list.Count - 1]; }
         public Jahresabschluss erster() { return m_list.Count == 0 ? null : m_list[0]; }
+        public Jahresabschluss[] ToArray() { return m_list.ToArray(); }
+        /// <summary>Position of the year with the same closing date as the given period (a Jahresabschluss); -1 if none.</summary>
+        public int IndexByDate(Evdavik.Properties.PropertyProvider year) { var ja = year as Jahresabschluss; return ja == null ? -1 : m_list.FindIndex(x => x.enddate == ja.enddate); }
 
         /// <summary>Sorts by closing date and links each statement to its predecessor.</summary>
         protected void Relink()

@@ -15,6 +15,8 @@ namespace teldarel.data
             env.imports.Add("Evdavik.Properties");
             env.imports.Add("Evdavik.Sim");
             env.imports.Add("teldarel.data");
+            // the generated statements derive from the statement classes of teldarel.data
+            env.referencedassemblies.Add(typeof(Jahresabschluss).Assembly.Location);
             env.classes.AddRange(classes);
             return env;
         }

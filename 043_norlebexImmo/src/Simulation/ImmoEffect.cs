@@ -47,7 +47,7 @@ namespace norlebex.Immo.Simulation
          {
             if (ini.alt == 0)
             {
-               m_starttime = ini.Alternative.orgperiods[0].get_ItemObject<DateTime>("startdate");
+               m_starttime = ((teldarel.data.Jahresabschluss)ini.Alternative.orgperiods[0]).startdate;
             }
          }
       }

@@ -15,7 +15,7 @@ namespace norlebex.Immo.Simulation
   using Evdavik.Sim;
 
   [Frame("ImmoFrame", "Immobilien Simulation")]
-  public class ImmoFrame : AggregationFrame
+  public partial class ImmoFrame : AggregationFrame
   {
     public override SimBase2 CreateSimulator(IDocument doc, Evdavik.Framework.Simulation.SimSettings opt)
     {

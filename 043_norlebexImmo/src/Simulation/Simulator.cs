@@ -98,7 +98,7 @@ namespace norlebex.Immo.Simulation
 		}
 	}
 
-	public class ImmoBase	: SimBase2
+	public partial class ImmoBase	: SimBase2
 	{
 		public ImmoBase(SimSetup setup) 
 			: base(setup)
@@ -160,7 +160,7 @@ namespace norlebex.Immo.Simulation
 			var threadnr = param.thread;
 			switch (param.stage)
 			{
-				case StageID.regular: return new BankruptAction(m_Ausfall, threadnr, param.period, param.alternative, StageID.aborted, m_credits);
+				case var s when s == StageID.regular: return new BankruptAction(m_Ausfall, threadnr, param.period, param.alternative, StageID.aborted, m_credits);
 				default: return null;
 			}
 		}

@@ -27,6 +27,9 @@ namespace Evdavik.Render
 
         public Paragraph(RenderInfo ri, IRendering rel = null) : this(new[] { ri }, rel) { }
 
+        /// <summary>A paragraph of the given statements (085 ReportMarakonMatrixNode passes an IEnumerable).</summary>
+        public Paragraph(IEnumerable<RenderInfo> items, IRendering rel) : this(items.ToArray(), rel) { }
+
         public Paragraph(RenderInfo[] items, IRendering rel)
         {
             m_items = new RenderCollection(items, rel ?? this);
@@ -112,7 +115,8 @@ namespace Evdavik.Render
         public Paragraph CreateParagraph(ParagraphCreationArguments args)
         {
             var ctor = m_type.GetConstructor(new[] { typeof(ParagraphCreationArguments) });
-            var o = ctor != null ? ctor.Invoke(new object[] { args }) : Activator.CreateInstance(m_type, true);
+            var dctor = m_type.GetConstructor(new[] { typeof(IDocument), typeof(int) }); // reports of a document and mix (086 valuation reports): mix 0
+            var o = ctor != null ? ctor.Invoke(new object[] { args }) : dctor != null ? dctor.Invoke(new object[] { args?.Document, 0 }) : Activator.CreateInstance(m_type, true);
             var p = o as Paragraph ?? new Paragraph((RenderInfo)o);
             p.Document = args?.Document;
             return p;

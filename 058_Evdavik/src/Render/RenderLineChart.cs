@@ -22,11 +22,18 @@ namespace Evdavik.Render
             if (format != null) chart.YAxis.numberformat = format;
         }
 
+        /// <summary>The row SetData adds (a line; 085 RenderLineChartWachstum draws steps).</summary>
+        public virtual ChartRow CreateRow() => new LineChartRow();
+
         /// <summary>Sets the points (label and y value) of row n, adding empty rows up to it.</summary>
         public void SetData(DataPoint[] points, int row)
         {
             while (chart.RowCount <= row)
-                chart.AddRow(new LineChartRow { pen = colors[chart.RowCount % colors.Length] });
+            {
+                var r = CreateRow();
+                if (r is LineChartRow l) l.pen = colors[chart.RowCount % colors.Length];
+                chart.AddRow(r);
+            }
             // Points stand at x = 0, 1, 2, ... under their labels.
             chart.XAxis.ticklabels.Clear();
             for (int i = 0; i < points.Length; i++)

@@ -240,6 +240,9 @@ namespace Evdavik.Properties
                continue;
             if (pi.GetIndexParameters().Length != 0)
                continue;
+            // names count case-insensitively: of two properties differing only in case (Jahresabschluss Stichtag/stichtag) the first one stands
+            if (m_properties.ContainsKey(pi.Name))
+               continue;
             string strElementName = ((XmlElementAttribute)pi.GetCustomAttributes(typeof(XmlElementAttribute), true).FirstOrDefault())?.ElementName;
 
             PropertyValueTemplate pvt = null;

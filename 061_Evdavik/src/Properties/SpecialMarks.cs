@@ -44,7 +44,9 @@ namespace Evdavik.Properties {
         AddMul = Add | Mul,
         Predecessor = 32,
         IgnoreVorjahr = 64,
-        rw = Read | Write // 088: a position an effect reads and writes
+        rw = Read | Write, // 088: a position an effect reads and writes
+        // 043: SET assigns, Writeable is any write, SafeAdd adds
+        SET = Assign, Writeable = Write, SafeAdd = Add
     }
 
     public enum MarkStyle {

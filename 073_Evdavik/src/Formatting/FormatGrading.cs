@@ -24,6 +24,8 @@ namespace Evdavik.Formatting {
     // names used by 037: Exact = full precision, Middle/None = the standard form
     Exact = Full, Middle = Standard, None = Standard,
     // names used by 012: Long = the full name (periods), Label = the plain position label, abbreviate = the short form
-    Long = Full, Label = Standard, abbreviate = Brief
+    Long = Full, Label = Standard, abbreviate = Brief,
+    // 085: period labels on chart axes (WACC chart)
+    schlumberger = Plot
   }
 }

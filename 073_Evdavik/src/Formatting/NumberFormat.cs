@@ -40,6 +40,10 @@ namespace Evdavik.Formatting {
     Custom,
     // plain text cells (037 FormEditJahresabschluss)
     String,
+    // names by number used by 085 (RenderKennzahlen rows; format(v, 1, ...) prints a rate): 0 amount, 1 percent, 2 plain number
+    _0 = currency,
+    _1 = percent,
+    _2 = unitless,
     // names used by 037: whole amounts, plain numbers
     ganze = currency,
     number = unitless,

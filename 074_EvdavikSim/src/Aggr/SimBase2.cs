@@ -49,11 +49,21 @@ namespace Evdavik.Aggr
                 return;
             }
             var env = new CodeEnvironment(SimBodyNamespace);
-            var gc = new GeneratedClass("SimPeriod", typeof(PropertyProvider)) { template = m_SimTemplate };
+            // the period class is of the simulation template's provider type (e.g. a Jahresabschluss, which the frames' OrgPeriodsToSimPeriods copy as such)
+            var basetype = m_SimTemplate.ProviderType ?? typeof(PropertyProvider);
+            if (basetype != typeof(PropertyProvider) && !string.IsNullOrEmpty(basetype.Assembly.Location))
+                env.referencedassemblies.Add(basetype.Assembly.Location);
+            var gc = new GeneratedClass("SimPeriod", basetype) { template = m_SimTemplate };
             // the cache collects its items before the members are written
             gc.AddSection(new CacheCodeSection());
             gc.AddSection(new MemberCodeSection());
             gc.AddSection(new AccessorCode());
+            // formulas of the simulation template may read the previous year ("x[-1]") of period classes that know it (Vorjahr)
+            if (basetype.GetProperty("Vorjahr") != null)
+            {
+                gc.AddSection(new VorjahresCode());
+                gc.PrevPeriod = new PrevPeriod(true);
+            }
             gc.AddGenerator(ini.CodeGenerators);
             env.classes.Add(gc);
             env.imports.Add("Evdavik.Properties");

@@ -88,6 +88,15 @@ namespace Evdavik.Aggr
         }
         bool IResultFrame.ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member) => ReverseQuantilNiveau(template, member);
 
+        /// <summary>A result request for one position with this frame's quantile direction and aborted value (077 SanierungsFrame).</summary>
+        protected ResultRequest CreateRequest(SimPrepareTemplate template, IPosition member, AlternativePeriod ini)
+        {
+            var rr = new ResultRequest(member.Name, ini);
+            rr.Field.ReverseNiveau = ReverseQuantilNiveau(template, member);
+            rr.Field.AbortedValue = AbortedValue(template, member);
+            return rr;
+        }
+
         /// <summary>The value an aborted loop stands for in a result.</summary>
         protected virtual double AbortedValue(SimPrepareTemplate template, IPosition member)
         {

@@ -3,13 +3,14 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using norlebex.KreditSpiegel;
-using norlebex.KreditSpiegel.Renders;
-using norlebex.Sanierung.Massnahmen;
+// (namespace declared nowhere) using norlebex.KreditSpiegel.Renders;
+// (namespace declared nowhere) using norlebex.Sanierung.Massnahmen;
 using Evdavik.Aggr;
-using Evdavik.Aggr._Browsable;
+// (namespace declared nowhere) using Evdavik.Aggr._Browsable;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.DropZone;
-using Evdavik.Element;
+// (namespace declared nowhere) using Evdavik.Element;
 using Evdavik.Infrastructure;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
@@ -17,7 +18,7 @@ using Evdavik.Sim;
 using teldarel.common;
 using teldarel.data;
 using teldarel.MJPlanung;
-using norlebex.Sanierung.Util;
+// (namespace declared nowhere) using norlebex.Sanierung.Util;
 
 
 namespace norlebex.Sanierung.Kredite
@@ -87,7 +88,7 @@ namespace norlebex.Sanierung.Kredite
                     }
 
                     // Loans with no instrument that qualifies produce no group.
-                    if (grouped.Members.Count != 0)
+                    if (grouped.members.Length != 0)
                     {
                         yield return grouped;
                     }
@@ -100,7 +101,7 @@ namespace norlebex.Sanierung.Kredite
                 doc.Get<Kreditinventar>(SK.SaniKredite).kredite.Select(k => new InstrumentGroupMember(k, k.bezeichnung, false)));
             
 
-            if (sanigrouped.Members.Count != 0)
+            if (sanigrouped.members.Length != 0)
             {
                 yield return sanigrouped;
             }

@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Render;
+// (namespace declared nowhere) using Render;
 using Evdavik.BaseCtrl;
 
 namespace norlebex.Sanierung.Kredite
@@ -46,10 +46,10 @@ namespace norlebex.Sanierung.Kredite
         /// </summary>
         public void GetData(SaniData fi)
         {
-            DoubleBox1.GetPercentValue(ref fi.Zinsstruktur.EUR1Y);
-            DoubleBox3.GetPercentValue(ref fi.Zinsstruktur.EUR3Y);
-            DoubleBox5.GetPercentValue(ref fi.Zinsstruktur.EUR5Y);
-            DoubleBox10.GetPercentValue(ref fi.Zinsstruktur.EUR10Y);
+            DoubleBox1.GetPercentValue(out fi.Zinsstruktur.EUR1Y);
+            DoubleBox3.GetPercentValue(out fi.Zinsstruktur.EUR3Y);
+            DoubleBox5.GetPercentValue(out fi.Zinsstruktur.EUR5Y);
+            DoubleBox10.GetPercentValue(out fi.Zinsstruktur.EUR10Y);
         }
 
         protected override void Dispose(bool disposing)

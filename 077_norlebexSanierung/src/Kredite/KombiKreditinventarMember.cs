@@ -1,4 +1,5 @@
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
 using teldarel.data;

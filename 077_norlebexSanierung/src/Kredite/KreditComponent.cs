@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Sim;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;

@@ -1,5 +1,6 @@
 using System;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using norlebex.UWert;
 
 namespace norlebex.Sanierung.Kredite

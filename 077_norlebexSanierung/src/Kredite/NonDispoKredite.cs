@@ -3,14 +3,15 @@ using System.Linq;
 using System.Diagnostics.CodeAnalysis;
 using System.Windows.Forms;
 using teldarel.data;
-using teldarel.data.JAConfig;
+using static teldarel.data.JAConfig;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Properties;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.Controls;
-using norlebex.Sanierung.Data;
+// (namespace declared nowhere) using norlebex.Sanierung.Data;
 
 
 namespace norlebex.Sanierung.Kredite
@@ -35,7 +36,7 @@ namespace norlebex.Sanierung.Kredite
 		/// <param name="cd">Der Ursprung der Inanspruchnahmewerte</param>
 		/// <param name="dtable">Dazugehöriger Konfigurationsdatensatz</param>
 		/// <returns>Properties zum ersetzen im Template</returns>
-		public static System.Collections.Generic.IEnumerable<ITemplateModifier> InitNonDispoBankverbindlichkeiten( IDocumentInformation cd, Datatable dtable)
+		public static System.Collections.Generic.IEnumerable<ITemplateModifier> InitNonDispoBankverbindlichkeiten( IDocumentInformation cd, DataSection dtable)
 		{
 			// Each of the three template properties is replaced only when its configuration sets
 			// content to "extern"; otherwise nothing is yielded for it.

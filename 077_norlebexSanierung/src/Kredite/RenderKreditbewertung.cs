@@ -6,6 +6,7 @@ using teldarel.data;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Controls;
 using Evdavik.DropZone;
 using Evdavik.Elements.Table;
@@ -17,6 +18,8 @@ using norlebex.Risikofaktor;
 
 namespace norlebex.Sanierung.Kredite
 {
+	using Summary = Evdavik.DropZone.Summary; // a global namespace Summary (040) hides the type
+	using likeliness = Evdavik.Sim.Likeliness;
 	/// <summary>
 	/// Renders one row per loan with values with and without restructuring, plus a house-bank total
 	/// row.
@@ -198,7 +201,7 @@ namespace norlebex.Sanierung.Kredite
 
 			table.align = ContentAlignment.MiddleRight;
 
-			currency = doc.Get(Allg.CURRENCY);
+			currency = doc.Get(Allg.CURRENCYChangable);
 			ZinsParam zp = new ZinsParam( doc.Get<Faktoreninventar>(RF.RFI), doc.Get<Jahresabschluesse>(JA.PLANJAHRESABSCHLUESSE));
 
 			TableRow	tr = table.AddRow();
@@ -243,7 +246,7 @@ namespace norlebex.Sanierung.Kredite
 			if (sim.Likeliness[acp.AbortCondition, 0, 1] == null)
 				ausfall = double.NaN;
 			else
-				ausfall = (sim.Likeliness[acp.AbortCondition, 0, 1] as likeliness).probability;
+				ausfall = (sim.Likeliness[acp.AbortCondition, 0, 1] as likeliness).Probability;
 
 			diskont = sd.Zinsstruktur.DiskontFaktor();
 			neuerausfallmitsanierung = Bewertung.NeuerAusfall( doc, 1);

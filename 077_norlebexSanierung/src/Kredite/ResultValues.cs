@@ -5,6 +5,7 @@ using teldarel.data;
 using Evdavik.Algebra;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Properties;
 namespace norlebex.Sanierung.Kredite
@@ -72,7 +73,7 @@ namespace norlebex.Sanierung.Kredite
     /// Projektspezifische Sonderbehandlungen bei Modifikation vom Planjahresabschluss.
     /// 
     /// </summary>
-    public class EKModifikationMember : Evdavik.BaseData.IComputedMember<IPeriodModification>
+    public class EKModifikationMember : Evdavik.Documents.IComputedMember<IPeriodModification>
     {
 
 

@@ -1,18 +1,20 @@
-using norlebex.Destiny.Evdavik.Expressions;
+// (namespace declared nowhere) using norlebex.Destiny.Evdavik.Expressions;
 using norlebex.Risikofaktor;
 using norlebex.UWert;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.DropZone;
-using Evdavik.FluctSpaces.Aggr;
+// (namespace declared nowhere) using Evdavik.FluctSpaces.Aggr;
 using Evdavik.Matrix;
 using Evdavik.Sim;
-using Evdavik.Sim.Data;
-using Evdavik.Sim.Effect;
+// (namespace declared nowhere) using Evdavik.Sim.Data;
+using static Evdavik.Sim.Effect;
 using System;
 
 namespace norlebex.Sanierung.Kredite
 {
+	using Likeliness = Evdavik.Sim.Likeliness;
 	/// <summary>
 	/// Second Monte-Carlo pass over both alternatives, index 0 without restructuring and 1 with it,
 	/// producing default, refinancing, firm value and overdraft findings.
@@ -104,12 +106,12 @@ namespace norlebex.Sanierung.Kredite
 						{
 							// Period 0 takes the default probability of the abort condition
 							// itself; later periods read PD2 instead.
-							myps[p].BedingterAusfall = findings.Likeliness[SecondRun.m_abortcondition, p, al].probability;
+							myps[p].BedingterAusfall = findings.Likeliness[SecondRun.m_abortcondition, p, al].Probability;
 						}
 					}
 					else
 					{
-						myps[p].BedingterAusfall = findings.Likeliness["PD2", p, al].probability;
+						myps[p].BedingterAusfall = findings.Likeliness["PD2", p, al].Probability;
 					}
 					if (p == 0)
 					{
@@ -147,11 +149,11 @@ namespace norlebex.Sanierung.Kredite
 
 			for (int al = 0; al < 2; al++)
 			{
-				var dispos = ((KreditSpiegel.DispoZinsaufwand)m_alt[al][0].Normalizer.ComputeZinsaufwand).Dispos;
+				var dispos = ((KreditSpiegel.DispoZinsaufwand)((Normalizer)m_alt[al][0].Normalizer).ComputeZinsaufwand).Dispos;
 				foreach (var kdisp in dispos)
 				{
-					var ddispo = new KreditSpiegel.DispowertAbsolute(kdisp.id, findings.MaxPeriods, kdisp.Nominal, kdisp.Aushaftung,
-						kdisp.recovery, DiskontParam, SecondRun.m_rlz);
+					var ddispo = new KreditSpiegel.DispowertAbsolute(kdisp.id, findings.MaxPeriods, kdisp.Limit, kdisp.Aushaftung,
+						kdisp.RecoveryRate, DiskontParam, SecondRun.m_rlz);
 					for (int p = 0; p < findings.MaxPeriods; ++p)
 					{
 						// Each overdraft line needs fully buffered per-loop values for utilisation

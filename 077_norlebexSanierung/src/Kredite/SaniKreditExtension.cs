@@ -1,12 +1,15 @@
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Fluctuation;
 using Evdavik.Framework.Simulation;
-using Evdavik.GlobalRes;
+// (namespace declared nowhere) using Evdavik.GlobalRes;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Properties;
-using Evdavik.UI;
+// (namespace declared nowhere) using Evdavik.UI;
+using Evdavik.AppComposition.Markup;
+using Evdavik.AppComposition.Modules;
 using System;
 using System.Linq;
 

@@ -2,11 +2,12 @@ using norlebex.Divers;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
 using Evdavik.Aggr;
-using Evdavik.Algebra.Generic;
+// (namespace declared nowhere) using Evdavik.Algebra.Generic;
 using Evdavik.BaseData;
-using Evdavik.Filter;
+using Evdavik.Documents;
+// (namespace declared nowhere) using Evdavik.Filter;
 using Evdavik.Sim;
-using Evdavik.Sim.Effect;
+using static Evdavik.Sim.Effect;
 using System;
 
 namespace norlebex.Sanierung.Kredite

@@ -3,42 +3,45 @@ using System.Collections.Generic;
 using System.Drawing;
 using Evdavik;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Render;
 using norlebex.Sanierung;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
-using norlebex.Sanierung.Massnahmen;
+// (namespace declared nowhere) using norlebex.Sanierung.Massnahmen;
 using Evdavik.Aggr;
-using Evdavik.Aggr._Browsable;
-using norlebex.Sanierung.Support;
+// (namespace declared nowhere) using Evdavik.Aggr._Browsable;
+// (namespace declared nowhere) using norlebex.Sanierung.Support;
 using norlebex.KreditSpiegel;
 using Evdavik.Elements.Table;
 using Evdavik.Infrastructure;
-using Evdavik.Aggr.InstrumentenBuendel;
+using static Evdavik.Aggr.InstrumentenBuendel;
 using Evdavik.Sim;
 using norlebex.Risikofaktor;
-using Evdavik.BaseData.Bearers;
+// (namespace declared nowhere) using Evdavik.BaseData.Bearers;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using Evdavik.DropZone;
-using norlebex.KreditSpiegel.Renders;
+// (namespace declared nowhere) using norlebex.KreditSpiegel.Renders;
 using System.Linq;
 using Evdavik.Algebra;
-using Evdavik.Element;
-using norlebex.KreditSpiegel.Risiken;
+// (namespace declared nowhere) using Evdavik.Element;
+// (namespace declared nowhere) using norlebex.KreditSpiegel.Risiken;
 using teldarel.MJPlanung;
-using teldarel.GDI;
+// (namespace declared nowhere) using teldarel.GDI;
 using teldarel.common;
 using teldarel.data;
-using UWert;
-using norlebex.Sanierung.Util;
-using norlebex.Risiken.Renders;
-using norlebex.Risiken.Engine;
-using norlebex.Risiken.Elements;
-using norlebex.Sanierung.Renditen;
+// (namespace declared nowhere) using UWert;
+// (namespace declared nowhere) using norlebex.Sanierung.Util;
+// (namespace declared nowhere) using norlebex.Risiken.Renders;
+// (namespace declared nowhere) using norlebex.Risiken.Engine;
+// (namespace declared nowhere) using norlebex.Risiken.Elements;
+// (namespace declared nowhere) using norlebex.Sanierung.Renditen;
 
 namespace norlebex.Sanierung.Kredite
 {
+	using Likeliness = Evdavik.Sim.Likeliness;
+	using likeliness = Evdavik.Sim.Likeliness;
 	/// <summary>
 	/// Table showing the transfer price of the house bank loans: their present value before
 	/// restructuring plus the mean change in the bank's value. SetData must be called before
@@ -47,11 +50,11 @@ namespace norlebex.Sanierung.Kredite
 	public class RenderTransferpreis : TableRenderInfo
 	{
 		private norlebex.KreditSpiegel.Bewertungskredite bkredite;
-		private Evdavik.BaseData.IDocument doc;
+		private Evdavik.Documents.IDocument doc;
 
 		private string title;
 
-		public RenderTransferpreis(Evdavik.BaseData.IDocument doc)
+		public RenderTransferpreis(Evdavik.Documents.IDocument doc)
 			: base()
 		{
 			this.doc = doc;
@@ -186,7 +189,7 @@ namespace norlebex.Sanierung.Kredite
 		/// </summary>
 		/// <param name="ri"></param>
 
-		public override void setdata(Paragraph ri)
+		public override void SetData(Paragraph ri)
 		{
 			var tr = Central.Instance.Get<ILocalizeString>(Sole.Translator);
 			((RenderKreditbewertung)ri[0]).SetData(new Bewertungskredite(ki.Content, false), tr["VC.Kreditspiegel"], true);
@@ -270,7 +273,7 @@ namespace norlebex.Sanierung.Kredite
 				{
 					foreach (Likeliness ri in sim.Likeliness)
 					{
-						ll.Add(string.Format("{0}={1:0.##%}", ri.Name, ri.probability));
+						ll.Add(string.Format("{0}={1:0.##%}", ri.Name, ri.Probability));
 					}
 				}
 				r1.AddCell(string.Join("\r\n", ll.ToArray()), false).colspan = 4;
@@ -281,7 +284,7 @@ namespace norlebex.Sanierung.Kredite
 			// The abort condition's probability is read at the last period, so it covers the whole
 			// simulation horizon. If no entry exists, the cell stays empty.
 			if (sim.Likeliness[acp.AbortCondition, sim.MaxPeriods - 1, 1] != null)
-			{ abbruchwk = string.Format("{0:0.0%}", ((likeliness)sim.Likeliness[acp.AbortCondition, sim.MaxPeriods - 1, 1]).probability); }
+			{ abbruchwk = string.Format("{0:0.0%}", ((likeliness)sim.Likeliness[acp.AbortCondition, sim.MaxPeriods - 1, 1]).Probability); }
 			else
 			{ abbruchwk = string.Empty; }
 			TableRow row = table.AddRow();
@@ -320,7 +323,7 @@ namespace norlebex.Sanierung.Kredite
 			}
 			else
 			{
-				TableCell c1 = row.AddCell(string.Format("{0:0.0%}", ((likeliness)sim.Likeliness["VerbesserungInvestor"]).probability), false);
+				TableCell c1 = row.AddCell(string.Format("{0:0.0%}", ((likeliness)sim.Likeliness["VerbesserungInvestor"]).Probability), false);
 				c1.align = ContentAlignment.MiddleRight;
 			}
 
@@ -355,7 +358,7 @@ namespace norlebex.Sanierung.Kredite
 			}
 			else
 			{
-				TableCell c2 = row.AddCell(string.Format("{0:0.0%}", ((likeliness)sim.Likeliness["VerbesserungAlteigentuemer"]).probability), false);
+				TableCell c2 = row.AddCell(string.Format("{0:0.0%}", ((likeliness)sim.Likeliness["VerbesserungAlteigentuemer"]).Probability), false);
 				c2.align = ContentAlignment.MiddleRight;
 			}
 
@@ -424,7 +427,7 @@ namespace norlebex.Sanierung.Kredite
 			return data.Sim != null;
 		}
 
-		public override void setdata(Paragraph ri)
+		public override void SetData(Paragraph ri)
 		{
 			((RenderRenditen)ri[0]).SetData(data);
 			((RenderRisikoKennzahlen)ri[1]).SetData(data);

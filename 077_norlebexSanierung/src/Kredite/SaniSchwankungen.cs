@@ -1,7 +1,7 @@
 using Evdavik.Aggr;
 using Evdavik.Fluctuation;
 using Evdavik.Matrix;
-using Evdavik.Sim.Effect;
+using static Evdavik.Sim.Effect;
 
 namespace norlebex.Sanierung.Kredite
 {

@@ -1,7 +1,7 @@
 using Evdavik.Aggr;
 using Evdavik.Fluctuation;
 using Evdavik.Sim;
-using Evdavik.Sim.Effect;
+using static Evdavik.Sim.Effect;
 using System;
 
 namespace norlebex.Sanierung.Kredite
@@ -13,6 +13,7 @@ namespace norlebex.Sanierung.Kredite
 		protected FluctuationSet m_set;
 
 		protected SchwankungsRealisierungMitVarAnteilen m_var;
+		protected FluctuationImpactEffect m_impact;
 		//------------------------------------------------------------
 
 		public override void CreateComponent(SimSetup setup)
@@ -21,6 +22,8 @@ namespace norlebex.Sanierung.Kredite
 			// The fluctuation set SaniSchwankung must exist in the context, otherwise setup fails.
 			m_set = setup.Context["SaniSchwankung"] as FluctuationSet
 				?? throw new InvalidOperationException("Schwankungsset SaniSchwankung undefined");
+			// the impact effect of this set (the FluctuationComponent only makes the one of PU)
+			m_impact = new FluctuationImpactEffect(m_set);
 		}
 
 		//------------------------------------------------------------
@@ -30,6 +33,7 @@ namespace norlebex.Sanierung.Kredite
 		public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
 		{
 			IRDoc rdoc = setup.Context.Get<IRDoc>(Ctx.RDoc);
+			ini.AddEffect(m_impact);
 
 			// The realisation and effect are built once and the same instances are added for every
 			// alternative and period.
@@ -38,7 +42,7 @@ namespace norlebex.Sanierung.Kredite
 				FluctuationImpactEffect cimp = ini.FindEffect<FluctuationImpactEffect>(x => x.SetName == "SaniSchwankung")
 					?? throw new InvalidProgramException();
 				m_var = new SchwankungsRealisierungMitVarAnteilen(m_set, cimp,
-					new UserVarAnteile(rdoc.planparameter));
+					new UserVarAnteile(Evdavik.Services._AggrServicesExtension.PlanParameter(rdoc.doc)));
 			}
 
 			if (pr == null)

@@ -1,5 +1,6 @@
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 
 namespace norlebex.Sanierung.Kredite
 {

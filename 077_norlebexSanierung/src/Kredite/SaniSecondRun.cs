@@ -1,6 +1,7 @@
 using norlebex.UWert;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Sim;
 
 namespace norlebex.Sanierung.Kredite

@@ -1,25 +1,27 @@
 using Evdavik;
-using Evdavik.Drawing;
+// (namespace declared nowhere) using Evdavik.Drawing;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Sim;
 using Evdavik.Framework;
 using Evdavik.Framework.Simulation;
 using System.Collections.Generic;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
-using Evdavik.Erhebung;
+// (namespace declared nowhere) using Evdavik.Erhebung;
 using norlebex.Risiken;
 using norlebex.UWert;
 using Evdavik.Properties;
-using Evdavik.MProperties;
+// (namespace declared nowhere) using Evdavik.MProperties;
 using Evdavik.Controls;
+using Evdavik.Infrastructure.Attributes;
 using System;
 using norlebex.Risikofaktor;
 using teldarel.data;
 using System.Linq;
-using Evdavik.Sim.Dump;
-using Evdavik.Sim.CompositeValues;
+// (namespace declared nowhere) using Evdavik.Sim.Dump;
+// (namespace declared nowhere) using Evdavik.Sim.CompositeValues;
 using norlebex.KreditSpiegel;
 namespace norlebex.Sanierung.Kredite
 {
@@ -73,7 +75,7 @@ namespace norlebex.Sanierung.Kredite
             IPeriodModification restkosten = doc.Get<norlebex.Massnahmen.MassnahmenModificationRestkosten>(norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN);
 			IPeriodModification ekupdate = doc.Get<IPeriodModification>(norlebex.UWert.VC.EKMODIFIKATION);
 
-            ModificationList modlist = new ModificationList(Central.Instance.Get<ILocalizeString>(Sole.Translator)["SichereMassnahmen"]);
+            ModificationList modlist = new ModificationList(Central.Instance.Get<ILocalizeString>(Evdavik.Sole.Translator)["SichereMassnahmen"]);
 			if (massnahme != null)
 				modlist.Add(massnahme);
 			if (restkosten != null)
@@ -174,18 +176,18 @@ namespace norlebex.Sanierung.Kredite
             SimPrepareTemplate pretemp = context.Get<SimSetup>(Ctx.Setup).PrepareTemplate;
             foreach (KnownPosition<double> sname in snames)
             {
-                ResultRequest req = new ResultRequest(sname.name, ini);
+                ResultRequest req = new ResultRequest(sname.Name, ini);
                 req.Field.ReverseNiveau = ReverseQuantilNiveau(pretemp, sname);
                 ini.ResultInitializer.AddResult(req);
             }
 
             // The PD2 result reads its values from FinanzratingPD, has no quantiles and leaves
             // aborted runs out, so they do not count toward the default probability.
-            ResultRequest fpdreq = new ResultRequest(Positionen.FinanzratingPD2.name, ini);
+            ResultRequest fpdreq = new ResultRequest(Positionen.FinanzratingPD2.Name, ini);
             fpdreq.Field.MitQuantilen = false;
             fpdreq.Field.ReverseNiveau = ReverseQuantilNiveau(pretemp, Positionen.FinanzratingPD2);
             fpdreq.Field.ExcludeAborted = true;
-            fpdreq.Source = new PropertyValueSource(Positionen.FinanzratingPD.name);
+            fpdreq.Source = new PropertyValueSource(Positionen.FinanzratingPD.Name);
             ini.ResultInitializer.AddResult(fpdreq);
 
             foreach (KnownPosition<double> p in WACCParameters)
@@ -197,7 +199,7 @@ namespace norlebex.Sanierung.Kredite
             UWDocument uwdoc = new UWDocument(context.Get<IDocument>(Ctx.Document));
             // The risk reference position is chosen in the valuation parameters and requested
             // alongside the WACC inputs.
-            ResultRequest req1 = CreateRequest(pretemp, (uwdoc.UWParameter.risikobezug as GenericPosition), ini);
+            ResultRequest req1 = CreateRequest(pretemp, ((GenericPosition)uwdoc.UWParameter.risikobezug), ini);
             ini.ResultInitializer.AddResult(req1);
 
             ResultRequest ebitdareq = new ResultRequest("EBITDA", ini);
@@ -214,6 +216,9 @@ namespace norlebex.Sanierung.Kredite
 		{
 			RDoc irdoc = new RDoc(doc);
             SimSetup setup = CreateSetup(opt);
+            // the simulated statements use the simulation template of the JA configuration (as 037/084 frames)
+            var sim = GlobalTemplates.Templates.simtemplate;
+            setup.SetTemplate(sim, sim);
 
 			// Periods are checked before any context or alternative is set up.
 			CheckPeriods(doc);
@@ -223,8 +228,8 @@ namespace norlebex.Sanierung.Kredite
 			setup.Context.Set<IRDoc>(Ctx.RDoc, irdoc);
 			setup.Context.Set<IDocument>(Ctx.Document, doc);
 			setup.Context.Set<KreditDoc>(KS.KreditDoc, new KreditDoc(doc));
-			setup.Context.Set<FluctuationSet>(Ftx.Planungsunsicherheiten, CreateSchwankungsSet("PU"));
-			setup.Context["SaniSchwankung"] = CreateSchwankungsSet("SaniSchwankung");
+			setup.Context.Set<FluctuationSet>(Ftx.Planungsunsicherheiten, EinjahresFrame.CreateSchwankungsSet("PU"));
+			setup.Context["SaniSchwankung"] = EinjahresFrame.CreateSchwankungsSet("SaniSchwankung");
 
 			// At least two years are simulated even with a single plan, matching the generated
 			// successor year in CreateAlternativen.
@@ -237,7 +242,7 @@ namespace norlebex.Sanierung.Kredite
 			setup.AddComponent(new OneForAllComponent(new Evdavik.Sim.EffectSelfMultiply()) { name = "SelfMultiply" });
 			setup.AddComponent(new ACComponent { name = "AC" });
 			setup.AddComponent(new SecondRunComponent { name = "SecondRun" });
-			setup.AddComponent(new SachanlagenComponentBA { name = "SABA" });
+			setup.AddComponent(new OneForAllComponent(new EffectSachanlagen()) { name = "SABA" });
 			setup.AddComponent(new SaniNormalizerComponent { name = "Normalizer" });
 			setup.AddComponent(new SaniConditionComponent { name = "Conditions" });
 			setup.AddComponent(new AbortComponent { name = "Abort" });

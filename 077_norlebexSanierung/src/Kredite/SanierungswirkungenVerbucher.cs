@@ -1,6 +1,7 @@
 using norlebex.KreditSpiegel;
-using norlebex.KreditSpiegel.Kreditphasen;
+using static norlebex.KreditSpiegel.Kreditphasen;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using teldarel.data;
 using Evdavik.Properties;
 using Evdavik.Aggr;
@@ -115,7 +116,7 @@ namespace norlebex.Sanierung.Kredite
             {
                 var likeliness = sim.Likeliness["PD2", sim.MaxPeriods - 1, alternative];
                 if (likeliness != null)
-                    return likeliness.probability;
+                    return likeliness.Probability;
                 return double.NaN;
             }
         }
@@ -169,7 +170,7 @@ namespace norlebex.Sanierung.Kredite
                             var l=m_sim.Likeliness[String.Format("V{0}W{1}", (i + 1), (j + 1))];
                             if (l == null)
                                 return Double.NaN;   
-                            result += l.probability;
+                            result += l.Probability;
                         }
                     }
                 }

@@ -4,9 +4,10 @@ using norlebex.UWert;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Framework.Simulation;
 using Evdavik.Sim;
-using Evdavik.Sim.Effect;
+using static Evdavik.Sim.Effect;
 using System.Linq;
 
 namespace norlebex.Sanierung.Kredite
@@ -33,7 +34,7 @@ namespace norlebex.Sanierung.Kredite
 
 			// Forces the cockpit level and risk-adjusted pre-tax equity rate before the WACC is
 			// built from these parameters.
-			pUW.Niveau = Central.Instance.Get<INiveausRequested>(Sole.NiveausRequested)["cockpit"];
+			pUW.Niveau = Central.Instance.Get<INiveausRequested>(Evdavik.Framework.Simulation.Sole.NiveausRequested)["cockpit"];
 			pUW.eigenkapitalzinstyp = EKZinsTyp.risikoadjustierteVorsteuerKapitalrendite;
 
 			WACC wacc = new WACCRisikoadjustiert(pUW);

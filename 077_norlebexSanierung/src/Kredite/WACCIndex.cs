@@ -1,5 +1,6 @@
 using norlebex.UWert;
 using Evdavik.BaseData;
+using Evdavik.Documents;
 using Evdavik.Infrastructure;
 using Evdavik.DropZone;
 using Evdavik.Sim;
@@ -8,6 +9,7 @@ using System.Collections.Generic;
 
 namespace norlebex.Sanierung.Kredite
 {
+	using Summary = Evdavik.DropZone.Summary; // a global namespace Summary (040) hides the type
     /// <summary>
     /// Holds one year's and one alternative's valuation inputs, and chains the discount factor
     /// across years.

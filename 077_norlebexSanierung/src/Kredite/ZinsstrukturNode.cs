@@ -1,9 +1,10 @@
 namespace norlebex.Sanierung.Kredite
 {
     using Evdavik.BaseData;
+    using Evdavik.Documents;
     using Evdavik.Infrastructure.Attributes;
     using Evdavik.Nodes;
-    using Evdavik.Properties.DocManager;
+    // (namespace declared nowhere) using Evdavik.Properties.DocManager;
     using System.Windows.Forms;
 
     [Node("RFZinsstruktur", "Zinsstrukturkurve")]

@@ -172,7 +172,9 @@ namespace Evdavik.Sim
             LinkLate = PerAlternativeBeforeCompile, Claim = PerAlternativeBeforeCompile, CalculateName = PerAlternativeBeforeCompile,
             SetVariableValue = PerAlternativeBeforeCompile, LastAlternative = PerAlternativeBeforeCompile,
             PostInit = PerAlternative, Final = PerAlternative, Staged = PerAlternative, output = PerAlternative,
-            Conditions = PerAlternative, AllInitialized = PerAlternative, CleanUp = PerAlternative,
+            Conditions = PerAlternative, AllInitialized = PerAlternative,
+            // a clean-up pass after the run (077 SaniSchwankungen refuses it); SimBase1 runs none
+            CleanUp = 5,
         };
     }
 }

@@ -294,6 +294,7 @@ namespace Evdavik.Sim
     /// </summary>
     [Serializable ]
     [DebuggerDisplay("Likeliness {Name} {probability}")]
+    [System.Xml.Serialization.XmlType("Probability")]
     public class Likeliness:DropZone.Likeliness
     {
         public Likeliness()

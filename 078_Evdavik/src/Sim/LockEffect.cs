@@ -71,13 +71,14 @@ namespace Evdavik.Sim
 
         void IAction.Action(ActionParameter param)
         {
-            m_locker.Lock(param.simperiod);
+            m_locker?.Lock(param.simperiod);
         }
 
         void IAction.Initialize(ActionParameter param)
         {
             var cbt = param.SimTemplate as ClassBasedTemplate;
-            if (cbt != null)
+            // a LockEffect without LockName (055 DravonixFrame) names no group: nothing to lock
+            if (cbt != null && m_name != null)
             {
                 m_locker = cbt.CreateGroupLock(m_name);
                 if (m_locker == null)

@@ -11,18 +11,7 @@ using Evdavik.Properties;
 using Evdavik.Sim;
 using teldarel.data;
 
-namespace teldarel.data
-{
-    /// <summary>Read-only sequence of financial statements (actual or plan years).</summary>
-    public interface IJahresabschluesse : IEnumerable<Jahresabschluss>
-    {
-        Jahresabschluss erster();
-        Jahresabschluss letzter();
-        Jahresabschluss this[int index] { get; }
-        int Length { get; }
-        Jahresabschluss[] ToArray();
-    }
-}
+// teldarel.data.IJahresabschluesse: in the business project (040 data/IJahresabschluesse.cs), implemented by Jahresabschluesse
 
 namespace Evdavik.Aggr
 {
@@ -62,6 +51,17 @@ namespace norlebex.UWert
         public double FaktorMax { get; set; }
         /// <summary>Exponent of the time weighting of the exit discount.</summary>
         public double Zeitparameter { get; set; } = 1;
+        /// <summary>Adjustment of the expected values (shown by the stochastic-multiple report).</summary>
+        public double Anpassung { get; set; }
+    }
+
+    /// <summary>Cost-of-debt parameters of the cost method: the recovery rate of the lenders.</summary>
+    [Serializable]
+    public class FKKostenParameter
+    {
+        public double RecoveryRate;
+        /// <summary>Rate at which lenders break even: (1 + rlz) = (1 - pd (1 - RecoveryRate)) (1 + k).</summary>
+        public double Fremdkapitalkosten(double rlz, double pd) => (1 + rlz) / (1 - pd * (1 - RecoveryRate)) - 1;
     }
 
     /// <summary>The valuation parameters of the document (doc member VC.UWPARAMETER), edited by the UWert option pages.</summary>
@@ -95,7 +95,9 @@ namespace norlebex.UWert
         public double Steuersatz = 0.3, Steuersatz1 = 0.3, Steuersatz2 = 0.3, steuersatz0 = 1, steuersatz0b = 1;
         public double fremdkapitalzins = 0.05;
         public FKZinsTyp fremdkapitalzinstyp = FKZinsTyp.manuell;
-        public double fkkosten;
+        public FKKostenParameter fkkosten = new FKKostenParameter();
+        public RRXType xtype;
+        public RRYType ytype;
         public bool FKKAnpassen;
         public double eigenkapitalkosten = 0.08;
         public EKZinsTyp eigenkapitalzinstyp = EKZinsTyp.manuell;
@@ -139,10 +141,29 @@ namespace norlebex.UWert
                 default: return new ConstEKK(eigenkapitalkosten);
             }
         }
+        /// <summary>Axis captions of the risk-return profile (the choices of 085 BoxRisikoRendite).</summary>
+        public string XAxisName => new[] { "WACC", "PD", "Sigma-EBIT" }[(int)xtype];
+        public string YAxisName => new[] { "ROCE (95%)", "implizite Rendite" }[(int)ytype];
+        /// <summary>Risk of the company (x of the risk-return profile): WACC of the period, default probability (1 - Niveau) or coefficient of variation of the simulated EBIT; NaN when unknown.</summary>
+        public float XValue(UWDocument doc, int period, int alternative)
+        {
+            if (xtype == RRXType.WACC) return (float)new Unternehmenswertmodell(doc, alternative, new Lengths(doc)).WACC(period);
+            if (xtype == RRXType.PD) return (float)(1 - Niveau);
+            var r = doc.SimResultAlternative(alternative)?.Result(Positionen.EBIT, period);
+            return r == null || r.mw == 0 ? float.NaN : (float)(r.mabw / Math.Abs(r.mw));
+        }
+        /// <summary>Return of the company (y): ROCE at the confidence level or the mean return on equity after tax of the first year; NaN when not simulated.</summary>
+        public float YValue(UWDocument doc, int alternative)
+        {
+            var sra = doc.SimResultAlternative(alternative);
+            if (ytype == RRYType.ROCE) { var q = sra?.Result(Positionen.GKR_ROCE, 0); return q == null ? float.NaN : (float)q.Quantilwert(1 - Niveau); }
+            var r = sra?.Result(Positionen.EigenkapitalrenditeNachSteuern, 0);
+            return r == null ? float.NaN : (float)r.mw;
+        }
         /// <summary>Cost of equity for the given year's parameters.</summary>
         public double EKKZ(IDocument doc, IEKKParameter p) => EKK().Eigenkapitalkosten(p);
         /// <summary>Cost-of-debt method chosen by fremdkapitalzinstyp (manual rate or the cost rate).</summary>
-        public IFKK FKK() => new ConstFKK(fremdkapitalzinstyp == FKZinsTyp.Kosten && fkkosten != 0 ? fkkosten : fremdkapitalzins);
+        public IFKK FKK() => new ConstFKK(fremdkapitalzinstyp == FKZinsTyp.Kosten ? fkkosten.Fremdkapitalkosten(rlz, 1 - Niveau) : fremdkapitalzins);
 
         class ConstEKK : IEKK
         {
@@ -190,14 +211,15 @@ namespace norlebex.UWert
         public CacheSimResult Cache(string name)
         {
             if (!m_cache.TryGetValue(name, out var r))
-                m_cache[name] = r = new CacheSimResult(Enumerable.Range(0, MaxPeriods).Select(y => SafeResult(name, y)).ToArray());
+                m_cache[name] = r = new CacheSimResult(Enumerable.Range(0, MaxPeriods).Select(y => Result(name, y)).ToArray());
             return r;
         }
         public class CacheSimResult
         {
             readonly Result[] m_r;
             public CacheSimResult(Result[] r) { m_r = r; }
-            public Result this[int year] => m_r[year];
+            /// <summary>null for a year that was not simulated (Risikomengen extrapolates the years after the simulation).</summary>
+            public Result this[int year] => year >= 0 && year < m_r.Length ? m_r[year] : null;
             public int Length => m_r.Length;
         }
         public void Clear() => m_cache.Clear();

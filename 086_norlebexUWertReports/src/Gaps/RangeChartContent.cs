@@ -14,7 +14,7 @@ namespace norlebex.UWert.Reports
         {
             var chart = new Chart { Width = 600, Height = 300 };
             chart.ChartAreas.Add(new ChartArea("main"));
-            chart.Titles.Add(title);
+            chart.Titles.Add(new Title(title)); // Mono has no TitleCollection.Add(string)
             var range = new Series("range") { ChartType = SeriesChartType.Range, YValuesPerPoint = 2 };
             var mean = new Series("mean") { ChartType = SeriesChartType.Line, BorderWidth = 2 };
             chart.Series.Add(range);

@@ -6,18 +6,7 @@ using System.Xml.Serialization;
 using Evdavik;
 using Evdavik.Destiny;
 
-namespace Evdavik.Sim.Forms
-{
-	/// <summary>Shows a grid column as percent (KostenControl's probability column).</summary>
-	public class PercentFormatter
-	{
-		public PercentFormatter(DataGridView dgv, DataGridViewColumn column)
-		{
-			column.DefaultCellStyle.Format = "0.##%";
-		}
-	}
-}
-
+// Evdavik.Sim.Forms.PercentFormatter is built in the framework (074_EvdavikSim/src/Forms/PercentFormatter.cs).
 namespace norlebex.Wind
 {
 	/// <summary>An entered value set (cost or efficiency) that refers to a definition by id.</summary>

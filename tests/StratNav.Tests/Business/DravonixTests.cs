@@ -4,6 +4,9 @@ using Dravonix;
 using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Framework.Katalog;
+using Evdavik.GlobalRes;
+using Evdavik.Intern;
+using Evdavik.Services;
 using Xunit;
 
 namespace StratNav.Tests
@@ -89,6 +92,101 @@ namespace StratNav.Tests
 			var onlyAbt = new ReportKatalogRessortReport(r, ErgebnisType.Ressorts | ErgebnisType.Abteilungen);
 			Assert.IsType<ReportKatalogHA>(onlyAbt.Nodes[0]);
 			Assert.Empty(new ReportKatalogRessortReport(r, ErgebnisType.Ressorts).Nodes);
+		}
+
+		class DravonixTestSettings : System.Configuration.ApplicationSettingsBase { }
+
+		/// <summary>The asset members the frame's asset components read (their extensions are internal to 003).</summary>
+		class AssetMembers : Extension
+		{
+			public AssetMembers()
+			{
+				AddSpecification(new MemberSpecification("NORLEBEX.Inventar", typeof(norlebex.Assets.AssetStock), "InventoryStock") { AutoCreate = true });
+				AddSpecification(new MemberSpecification("NORLEBEX.FMRisiko", typeof(norlebex.Assets.Finanzmarktrisiko), "Finanzmarktrisiko") { AutoCreate = true });
+			}
+		}
+
+		static teldarel.data.JAConfig.JAData D(string name, string formula = null) => new teldarel.data.JAConfig.JAData { name = name, formula = formula };
+
+		/// <summary>A document with one actual and two plan years, the Dravonix and money-market-rate extensions and the imported risks.</summary>
+		static IDocument Dokument(params object[][] rows)
+		{
+			System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(NavBase.Program).TypeHandle);
+			var central = Central.Instance;
+			if (central.Settings() == null)
+			{
+				central.SetInformation(new Evdavik.Intern.StandaloneServiceInformation<ISettingsRegister>(Evdavik.GlobalRes.My.SettingsRegister, () => new Evdavik.GlobalRes.My()));
+				var r = central.Get<ISettingsRegister>(Evdavik.GlobalRes.My.SettingsRegister);
+				r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
+				r.SetSettings(central, new DravonixTestSettings(), "LocalFileSettingsProvider");
+			}
+			Catalogue();
+			// the distributions the import picks (the program registers them at start)
+			var reg = (Evdavik.Distribution.Distributions)central.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("dreieck") == null) reg.Register(new Evdavik.Distribution.Dreiecksverteilung());
+			if (reg.GetSafe("uniform") == null) reg.Register(new Evdavik.Distribution.Gleichverteilung());
+			var defs = new Evdavik.TimeSeries.Data.RFSysDefinitions(new Evdavik.TimeSeries.ITSDef[] { new Evdavik.TimeSeries.RFDef { ID = "EUR12M", label = "EUR12M" } });
+			Evdavik.TimeSeries.TSSetup.SysDefinitions = defs;
+			Evdavik.TimeSeries.TSSetup._Definitions = () => defs;
+			// the extensions add to the templates built after them
+			central.Set(Evdavik.Properties.TemplateModifierSet.DefaultInstance, (Evdavik.Properties.ITemplateModifierSet)new Evdavik.Properties.TemplateModifierSet());
+			const string positionen = "umsatz risikoposition KostenORIONIIMassnahmenPraev EBIT=umsatz-risikoposition-KostenORIONIIMassnahmenPraev Geldmarktzins "
+				+ "RWReputation ReputationsIndexPlan ReputationsIndexSimuliert RisikoFinanzmarktkrise WachstumBanknotenumlauf MittelzuflussEigenveranlagung "
+				+ "WachstumBanknotenumlauf_Min WachstumBanknotenumlauf_Mod WachstumBanknotenumlauf_Max Mittelzufluss_Min Mittelzufluss_Mod Mittelzufluss_Max";
+			var cfg = new teldarel.MJPlanung.JAConfigN
+			{
+				DatenList = new[] { new teldarel.data.JAConfig.DataSection { name = "Basis", data = positionen.Split(' ').Select(n => n.Contains("=") ? D(n.Split('=')[0], n.Split('=')[1]) : D(n)).ToArray() } },
+			};
+			teldarel.MJPlanung.JAConfig.Instance = cfg;
+			var t = new DocTemplate();
+			t.RegisterExtension(new teldarel.uprofil.data.JAExtension());
+			t.RegisterExtension(new teldarel.uprofil.data.ACExtension());
+			t.RegisterExtension(new norlebex.Risiken.RisikoExtension());
+			t.RegisterExtension(new norlebex.Risikofaktor.RisikofaktorExtension());
+			t.RegisterExtension(new AssetMembers());
+			t.RegisterExtension(new GeldmarktzinsExtension());
+			t.RegisterExtension(new DravonixExtension());
+			t.LoadExtensions();
+			teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(cfg);
+			central.Set(Evdavik.Properties.TemplateModifierSet.DefaultInstance, (Evdavik.Properties.ITemplateModifierSet)new Evdavik.Properties.TemplateModifierSet());
+			var doc = new XMLBasedDocument(t);
+			DravonixExtension.m_doc = doc;
+			central.Set(Evdavik.Documents.Only.CurrentDocumentInformation, (IDocumentInformation)new Evdavik.BasicApp.CurrentDocument { Document = doc });
+			// the factor EUR12M follows the program's default process (a random walk with normal noise)
+			if (Evdavik.TimeSeries.RFProcess.GetProcess("RandomWalk") == null) Evdavik.TimeSeries.RFProcess.Register(new Evdavik.TimeSeries.RFRandomWalk());
+			if (Evdavik.TimeSeries.RFProcess.GetEpsProcess("Normal") == null) Evdavik.TimeSeries.RFProcess.RegisterEps(new Evdavik.TimeSeries.Processes.EpsProcesses.RFNormal());
+			if (Evdavik.TimeSeries.RFProcess.GetXProcess("Direct") == null) Evdavik.TimeSeries.RFProcess.RegisterX(new Evdavik.TimeSeries.RFProcessDirect());
+			Evdavik.TimeSeries.TSSetup.DefaultProcesses = new[] { "RandomWalk", "Normal", "Direct" };
+			var ist = doc.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE);
+			var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 10000; ja.enddate = new System.DateTime(2025, 12, 31); ist.Add(ja);
+			var plan = doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE);
+			for (int y = 2026; y <= 2027; y++)
+			{
+				var p = plan.CreateJahresabschluss(); p["umsatz"] = 10000; p["ReputationsIndexPlan"] = 2; p.enddate = new System.DateTime(y, 12, 31); plan.Add(p);
+			}
+			var gmz = (GeldmarktzinsData)doc["NORLEBEX.GMZ"];
+			gmz.Min = 0.0; gmz.Mod = 0.01; gmz.Max = 0.02;
+			var imp = new DravonixImportExcel(Table(rows), "A6:AD" + (5 + rows.Length));
+			imp.Run();
+			doc.Get(norlebex.Risiken.RI.Risikoinventar).AddRange(imp.source.Select(DravonixCommands.ToRisiko));
+			return doc;
+		}
+
+		[Fact]
+		public void FrameSimulatesTheImportedRisksPerDepartment()
+		{
+			// losses of 100..400 (mode 200) with 20 % and 50 %, a third risk not used (DoNotUse); each with a measure of 500
+			var doc = Dokument(Row("A1", 0.2, "", 100, 200, 400), Row("A1", 0.5, "", 100, 200, 400), Row("A1", 0.5, "", 100, 200, 400));
+			doc.Get(norlebex.Risiken.RI.Risikoinventar).Risiken[2].DoNotUse = true;
+			var frame = new DravonixFrame();
+			var sim = frame.CreateSimulator(doc, new Evdavik.Framework.Simulation.SimSettings(2000, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.95 })));
+			sim.Problems = new Evdavik.DropZone.Problems();
+			sim.Start();
+			sim.run();
+			var r = sim.Ergebnisse.Result;
+			// department: the measures' costs (2 x 500) plus the expected losses 0.2 x 233 + 0.5 x 233
+			Assert.InRange(r["__AO__A1"].mw, 1000 + 0.7 * 233 * 0.85, 1000 + 0.7 * 233 * 1.15);
+			Assert.Equal(r["__AO__A1"].mw, r["__AO__"].mw, 6);
 		}
 	}
 }

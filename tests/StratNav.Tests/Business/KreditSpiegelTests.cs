@@ -1,5 +1,13 @@
 using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using ClosedXML.Excel;
+using Evdavik;
+using Evdavik.Documents;
+using Evdavik.ExcImport;
 using norlebex.Divers;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
@@ -133,5 +141,102 @@ namespace StratNav.Tests
             Assert.Equal(1000 * 0.10, future.Ergebnis(1, 1.20), 6);
             Assert.Equal(0, put.Ergebnis(0, 1.00), 6);                  // nothing hedged in period 0
         }
+
+        class Lines : IConsole, IErrorHandler
+        {
+            public void ReportError(Exception ex) => Prompts.Add(ex.ToString());
+            public readonly List<string> Prompts = new List<string>();
+            public void Log(string message, ConsoleCategory category) { }
+            public void Prompt(string message, ConsoleCategory category) => Prompts.Add(message);
+            public ConsoleResult Question(string message, ConsoleResult possibleResults, ConsoleCategory category) => ConsoleResult.Cancel;
+            public void Status(StatusMessage message) { }
+        }
+
+        /// <summary>No texts are shipped: the keys, and a valid file filter for the file dialog of SelectExcelTable.</summary>
+        class Texts : ILocalizeString
+        {
+            public string this[string key] => key == "FileFilter" ? "Excel|*.xlsx" : key;
+        }
+
+        /// <summary>A credit row of the import sheet (columns A..AM) with a fixed rate.</summary>
+        static object[] Zeile(string name, string art, string waehrung)
+        {
+            var z = new object[39];
+            for (int i = 0; i < z.Length; i++) z[i] = 0.0;
+            z[0] = name; z[1] = art; z[2] = true; z[3] = false; z[4] = "Firma"; z[5] = 100000.0; z[6] = waehrung;
+            z[7] = new DateTime(2020, 1, 1); z[8] = "30/360"; z[10] = "%"; z[12] = "%";
+            z[14] = new DateTime(2020, 1, 1); z[15] = new DateTime(2024, 12, 31); z[17] = ""; z[18] = "jährlich";
+            z[22] = z[25] = z[28] = z[31] = "Festzins"; z[29] = 0.05; z[30] = 1.0;
+            z[34] = z[35] = z[36] = false; z[37] = "jährlich"; z[38] = "Hausbank";
+            return z;
+        }
+
+        [Fact]
+        public void CreditsAreImportedFromAnExcelSheetIntoTheDocument()
+        {
+            RuntimeHelpersRun();
+            Evdavik.TimeSeries.TSSetup.SysDefinitions = new Evdavik.TimeSeries.Data.RFSysDefinitions(new Evdavik.TimeSeries.ITSDef[] {
+                new Evdavik.TimeSeries.RFDef { ID = "EUR", label = "EUR", group = "currency" } });
+            var t = new DocTemplate();
+            t.RegisterExtension(new KreditspiegelExtension());
+            var doc = new XMLBasedDocument(t);
+            Central.Instance.Set(Only.CurrentDocumentInformation, (IDocumentInformation)new Evdavik.BasicApp.CurrentDocument { Document = doc });
+            var console = new Lines();
+            Central.Instance.Set(Sole.Console, (IConsole)console);
+            Central.Instance.Set(Sole.ErrorHandler, (IErrorHandler)console);
+            Central.Instance.Set(Sole.Translator, (ILocalizeString)new Texts());
+
+            var file = Path.Combine(Path.GetTempPath(), "h-misc8-kredite.xlsx");
+            using (var wb = new XLWorkbook())
+            {
+                var ws = wb.AddWorksheet("Kredite");
+                var rows = new[] { Zeile("Darlehen A", "Annuität", "EUR"), Zeile("Darlehen B", "Annuität", "XYZ") };
+                for (int r = 0; r < rows.Length; r++)
+                    for (int c = 0; c < 39; c++) ws.Cell(3 + r, c + 1).Value = XLCellValue.FromObject(rows[r][c]);
+                wb.SaveAs(file);
+            }
+
+            // The command "ImportKredite" (RIKOCommands) runs ImportKredite.ImportExcel: the user leaves the file
+            // dialog (no Excel is open), opens the file in the table dialog, picks the sheet and keeps the range A3:AM7.
+            Exception failure = null;
+            var thread = new Thread(() =>
+            {
+                try
+                {
+                    var timer = new System.Windows.Forms.Timer { Interval = 200 };
+                    timer.Tick += (s, e) =>
+                    {
+                        foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToList())
+                            if (f is SelectExcelTable sel)
+                            {
+                                sel.OpenFile(file);
+                                var tree = (TreeView)sel.Controls.Find("TreeView1", true)[0];
+                                tree.SelectedNode = tree.Nodes[tree.Nodes.Count - 1].Nodes[0];
+                                ((Button)sel.Controls.Find("OK", true)[0]).PerformClick();
+                            }
+                            else f.Close();
+                    };
+                    timer.Start();
+                    ImportKredite.ImportExcel();
+                    timer.Stop();
+                }
+                catch (Exception ex) { failure = ex; }
+            });
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.Start();
+            Assert.True(thread.Join(60000), "import hangs");
+            Assert.Null(failure);
+
+            var k = doc.Get(KS.Kredite).kredite.Single();
+            Assert.Equal("Darlehen A", k.bezeichnung);
+            Assert.Equal(100000, k.nominal);
+            Assert.Equal("Hausbank", k.bank);
+            Assert.Equal(new DateTime(2024, 12, 31), k.Kreditphasen.ende);
+            Assert.Equal(5000, k.Kreditphasen.Zinsaufwand(Jahr(2020), null), 4);
+            // the row with an unknown currency is reported and left out
+            Assert.StartsWith("Fehler in G4, Zeile ignoriert", Assert.Single(console.Prompts));
+        }
+
+        static void RuntimeHelpersRun() => System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(NavBase.Program).TypeHandle);
     }
 }

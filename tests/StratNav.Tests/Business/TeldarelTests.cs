@@ -1,7 +1,13 @@
 using System;
+using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
+using Evdavik;
 using Evdavik.Aggr;
+using Evdavik.Documents;
+using Evdavik.Framework.Katalog;
+using Evdavik.Render;
 using Evdavik.ExcImport;
 using teldarel.data;
 using teldarel.rating;
@@ -178,6 +184,69 @@ namespace StratNav.Tests
 			Assert.Equal(2 * 0.4 + 1 * 0.2 + 3 * 0.3 + 4.5 * 0.1, z, 5);
 			// PoD = (Max(r, z) + r + z) / 3 on the R15 scale
 			Assert.Equal(BaseRatingData.R15_To_P((z + 2 + z) / 3), rd.PoD(), 5);
+		}
+
+		class Katalog : IKatalog
+		{
+			public T Get<T>(string name) where T : class => name == "TELDAREL.BKZ" ? new Branchenkennzahlen { groessen = new Branchengroesse[0] } as T : null;
+			public T Get<T>(Key<Cat, T> key) where T : class => Get<T>(key.Name);
+			public bool ContainsElement(string key) => key == "TELDAREL.BKZ";
+			public void AddRange(IEnumerable<IKatalogElement> elements) { }
+			public void Add(IKatalogElement element) { }
+			public void Clear() { }
+			public IKatalogElement this[IDType<Cat> key] => null;
+			public IEnumerable<IKatalogElement> Elements => new IKatalogElement[0];
+		}
+
+		/// <summary>A company-profile document (JA and Allg extensions) with the actual years 2024 and 2025;
+		/// the configuration adds the return on sales, the adjustment switch and a ratio report "Kennzahlen".</summary>
+		static IDocument Dokument()
+		{
+			var cfg = Config();
+			cfg.DatenList = cfg.DatenList.Concat(new[] { new JAConfig.DataSection { name = "Basis", data = new[] { D("Umsatzrendite", "ErgebnisVorSteuer/umsatz") } },
+				new JAConfig.DataSection { name = "Parameter", data = new[] { new JAConfig.JAData { name = "BereinigungIMM", attributes = new[] { Attribute("type", "bool") } } } } }).ToArray();
+			cfg.ReportList = cfg.ReportList.Concat(new[] { new JAConfig.TableReportInfo { name = "Kennzahlen", lines = new[] {
+				new JAConfig.ReportLine("", "Kennzahlen"), new JAConfig.ReportLine("", "nicht bereinigt"), new JAConfig.ReportLine("Umsatzrendite", "{0}") } } }).ToArray();
+			teldarel.MJPlanung.JAConfig.Instance = cfg;
+			GlobalTemplates.Templates = TemplateLoader.Build(cfg);
+			Evdavik.Central.Instance.Set(Evdavik.Sole.Catalog, (Evdavik.IReadOnlyCatalog)new Katalog());
+			var t = new DocTemplate();
+			t.RegisterExtension(new teldarel.uprofil.data.JAExtension());
+			t.RegisterExtension(new norlebex.Unternehmen.AllgExtension());
+			var doc = new XMLBasedDocument(t);
+			doc.Get(JA.JAPARAMETER).set_ItemObject("BereinigungIMM", true);
+			foreach (var (list, year, umsatz, material) in new[] { (JA.ISTJAHRESABSCHLUESSE, 2024, 1000, 600), (JA.ISTJAHRESABSCHLUESSE, 2025, 1200, 900) })
+			{
+				var ja = doc.Get(list).CreateJahresabschluss();
+				ja.enddate = new DateTime(year, 12, 31); ja["umsatz"] = umsatz; ja["materialaufwand"] = material;
+				doc.Get(list).Add(ja);
+			}
+			return doc;
+		}
+
+		static System.Xml.XmlAttribute Attribute(string name, string value)
+		{
+			var a = new System.Xml.XmlDocument().CreateAttribute(name);
+			a.Value = value;
+			return a;
+		}
+
+		[Fact]
+		public void RatioReportShowsTheActualYearsAndTheirGrowth()
+		{
+			var doc = Dokument();
+			var node = new norlebex.uprofil.KennzahlenNode { Definition = "Kennzahlen", jw = norlebex.uprofil.Jahresauswahl.Ist, Wbad = true };
+			var report = node.GetReport(new ParagraphCreationArguments(false, doc));
+			report.SetDocument(doc);
+			report.SetData();
+			var r = (norlebex.uprofil.RenderJahresabschluesse)report.Statements()[0];
+			using (var bmp = new Bitmap(10, 10))
+			using (var g = Graphics.FromImage(bmp))
+				r.RenderTable(new RenderLayoutArgs(g, 600, 800, 800, true));
+			string text = r.table.TextString('|');
+
+			// return on sales 40% and 25%: -37.5% in one year
+			Assert.Matches(@"Umsatzrendite\|.*\|.*\|-37[.,]5%", text);
 		}
 	}
 }

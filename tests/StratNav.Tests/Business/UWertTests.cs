@@ -26,16 +26,19 @@ namespace StratNav.Tests
             var central = Central.Instance;
             if (central.Settings() == null)
             {
-                // the program's settings: the "Results" the simulation reports
                 central.SetInformation(new StandaloneServiceInformation<ISettingsRegister>(My.SettingsRegister, () => new My()));
-                var qm = new Evdavik.Sim.QuantilManager();
-                qm.AddDefinition(new Evdavik.Sim.QuantilDefinition("EBIT", true, true, false, false, false, false));
                 var r = central.Get<ISettingsRegister>(My.SettingsRegister);
-                r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, qm));
+                r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
                 r.SetSettings(central, new UWertTestSettings(), "LocalFileSettingsProvider");
             }
+            // the program's settings: the "Results" the simulation reports (the valuation reads these)
+            var qm = central.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName);
+            foreach (var n in "EBIT Bilanzgewinn eigenkapital fremdkapital verzinslicheVerbindlichkeiten ImpliziterZinssatz nettobankverbindlichkeiten pensionsrueckstellungen eigenkapitalquote betriebsnotwendigesVermoegenCE".Split(' '))
+                if (!qm.List.Cast<Evdavik.Sim.QuantilDefinition>().Any(q => q.Name == n))
+                    qm.AddDefinition(new Evdavik.Sim.QuantilDefinition(n, true, true, false, false, false, false));
             const string positionen = "umsatz materialaufwand EBIT=umsatz-materialaufwand ErgebnisVorSteuer=EBIT steuersatz EuESteuern=ErgebnisVorSteuer*steuersatz "
-                + "eigenkapital liquideMittel verbindlichkeitenBanken zinsaufwendungen ImpliziterZinssatz bilanzgewinn nettobankverbindlichkeiten pensionsrueckstellungen";
+                + "Gewinn=EBIT EBITDA fremdkapital Jahresueberschuss eigenkapitalbilanziell verzinslicheVerbindlichkeiten verbindlichkeitenLuL sonstigeraufwand cashflow bilanzsumme FinanzratingPD "
+                + "FreeCashflow=ErgebnisVorSteuer-EuESteuern GKR_ROCE betriebsnotwendigesVermoegenCE eigenkapitalquote unsichereAusschuettung FesteAusschuettung Gewinnvortrag EigenkapitalrenditeNachSteuern eigenkapital liquideMittel verbindlichkeitenBanken verbindlichkeitenBankenGesamt zinsaufwendungen ImpliziterZinssatz bilanzgewinn nettobankverbindlichkeiten pensionsrueckstellungen";
             var cfg = new teldarel.MJPlanung.JAConfigN
             {
                 DatenList = new[] { new JAConfig.DataSection { name = "Basis", data = positionen.Split(' ').Select(n => n.Contains("=") ? D(n.Split('=')[0], n.Split('=')[1]) : D(n)).ToArray() } },
@@ -45,12 +48,14 @@ namespace StratNav.Tests
             t.RegisterExtension(new teldarel.uprofil.data.JAExtension());
             t.RegisterExtension(new teldarel.uprofil.data.ACExtension());
             t.RegisterExtension(new norlebex.Risiken.RisikoExtension());
+            t.RegisterExtension(new norlebex.Unternehmen.AllgExtension());
             t.RegisterExtension(new UWExtension());
             var doc = new XMLBasedDocument(t);
             var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE);
             var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 1000; ja["materialaufwand"] = 600; ja.enddate = new DateTime(2025, 12, 31); ist.Add(ja);
             var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE);
             var p = plan.CreateJahresabschluss(); p["umsatz"] = 1100; p["materialaufwand"] = 650; p.enddate = new DateTime(2026, 12, 31); plan.Add(p);
+            new UWDocument(doc).UWParameter.Boersenwert = 2000; // the market value of equity the default (market-oriented) WACC weighs with
             return doc;
         }
 
@@ -71,6 +76,97 @@ namespace StratNav.Tests
             UWertFrame.NPS = true;
             try { Assert.Equal(1, Setup(doc).MaxPeriods); }
             finally { UWertFrame.NPS = false; }
+        }
+
+        /// <summary>The document after a run of the UWert frame as the program starts it (RunSimulation).</summary>
+        static IDocument Simuliert()
+        {
+            var doc = Dokument();
+            var run = new RunSimulation(new UWertFrame(), doc, new Evdavik.Framework.Simulation.SimSettings(100, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.95 })));
+            run.Run();
+            Assert.Null(run.Error);
+            return doc;
+        }
+
+        [Fact]
+        public void SimulationLeavesItsFindingsInTheDocument()
+        {
+            var doc = Simuliert();
+            var f = new UWDocument(doc).Sim;
+            // the plan year and the growth years up to the terminal value, as the frame set them up
+            Assert.Equal(11, f.MaxPeriods);
+            // the payment base of the plan year: 1100 - 650, no tax rate planned, no risks
+            Assert.Equal(450, f.Result["FreeCashflow", 0, 0].mw, 6);
+            // growth years are taxed with the valuation's rates
+            Assert.True(f.Result["FreeCashflow", 1, 0].mw < f.Result["Gewinn", 1, 0].mw);
+        }
+
+        /// <summary>The catalogue's rating constants (TELDAREL.RConst): the reports classify the default probability with them.</summary>
+        class RConst : Evdavik.Framework.Katalog.IKatalog
+        {
+            static readonly RatingConstants c = new RatingConstants
+            {
+                constants = new[] { new RatingKennzahlen { kennzahlen = new RatingKennzahl[0] }, new RatingKennzahlen { kennzahlen = new RatingKennzahl[0] } },
+                RatingScales = new[] { new RatingScale { name = "S", PoDFein = new[] { new RatingClass { rating = "A", lowerthan = 0.01 }, new RatingClass { rating = "B", lowerthan = 1 } } } },
+            };
+            public T Get<T>(string name) where T : class => name == "TELDAREL.RConst" ? c as T : null;
+            public T Get<T>(Key<Cat, T> key) where T : class => Get<T>(key.Name);
+            public bool ContainsElement(string key) => key == "TELDAREL.RConst";
+            public void AddRange(System.Collections.Generic.IEnumerable<Evdavik.Framework.Katalog.IKatalogElement> elements) { }
+            public void Add(Evdavik.Framework.Katalog.IKatalogElement element) { }
+            public void Clear() { }
+            public Evdavik.Framework.Katalog.IKatalogElement this[IDType<Cat> key] => null;
+            public System.Collections.Generic.IEnumerable<Evdavik.Framework.Katalog.IKatalogElement> Elements => new Evdavik.Framework.Katalog.IKatalogElement[0];
+        }
+
+        [Fact]
+        public void ValuationReportsRenderFromAFinishedRun()
+        {
+            var doc = Simuliert();
+            if (Central.Instance.Get(Sole.Catalog)?.ContainsElement("TELDAREL.RConst") != true) Central.Instance.Set(Sole.Catalog, (IReadOnlyCatalog)new RConst());
+            // the program finds the four reports in the catalogue "Report" of norlebex.UWert.Reports
+            var reports = typeof(norlebex.UWert.Reports.BewertungsReport).Assembly.GetTypes()
+                .Where(t => t.GetCustomAttributes(typeof(Evdavik.Infrastructure.Attributes.ReportAttribute), false).Any()).Select(t => t.Name).OrderBy(n => n);
+            Assert.Equal(new[] { "BewertungsReportRisikoprofil", "BewertungsReportSAQ", "BewertungsReportVariationskoeffizient", "BewertungsReportWACC" }, reports);
+            // their result tables (the reports' MS chart needs Windows: Mono's DataVisualization is not implemented)
+            var uw = new UWDocument(doc);
+            var tables = new norlebex.UWert.Reports.OutcomeReportDefinition[]
+            {
+                new norlebex.UWert.Reports.OutcomeReport1WACC(uw, new norlebex.UWert.Reports.FormulasWACC(uw, 0)),
+                new norlebex.UWert.Reports.OutcomeReport1SAQ(uw, new norlebex.UWert.Reports.FormulasSAQ(uw, 0)),
+                new norlebex.UWert.Reports.OutcomeReportBewertungsparameter(uw, new norlebex.UWert.Reports.FormulasRisikoprofil(uw, 0)),
+                new norlebex.UWert.Reports.OutcomeReport1(uw, new norlebex.UWert.Reports.FormulasVariationskoeffizient(uw, 0)),
+            };
+            var text = new string[tables.Length];
+            using (var bmp = new System.Drawing.Bitmap(10, 10))
+            using (var g = System.Drawing.Graphics.FromImage(bmp))
+                for (int i = 0; i < tables.Length; i++)
+                {
+                    var r = new norlebex.UWert.Reports.RenderOutcomeParameter(tables[i]);
+                    r.SetData(uw, 0);
+                    r.RenderTable(new Evdavik.Render.RenderLayoutArgs(g, 600, 800, 800, true));
+                    text[i] = r.table.TextString('|');
+                }
+            foreach (var t in text) Assert.DoesNotContain("zum Bewertungsstichtag||¤NaN", t); // the company value
+            Assert.Contains("Mehrjahresrisikomenge||", text[0]);
+            Assert.DoesNotContain("gewichteter Kapitalkostensatz||NaN", text[0]);
+            Assert.DoesNotContain("Mehrjahresrisikomenge||¤NaN", text[0]);
+            Assert.Contains("Risikopreis zum Niveau 95%", text[1]);
+            Assert.Contains("Ergebnisposition||FreeCashflow", text[2]);
+            Assert.Contains("Variationskoeffizient||", text[3]);
+            Assert.DoesNotContain("Variationskoeffizient||NaN", text[3]);
+        }
+
+        [Fact]
+        public void InvestigateShowsTheCalculationGraphOfTheRiskPremium()
+        {
+            var node = new norlebex.UWert.Reports.InvestigateNode { Document = Simuliert() };
+            var view = (Investigator.InvestigateControl)node.control();
+            view.SetInput(view.di);
+            // the risk premium of mix 0 and the values it is computed from, linked by edges
+            Assert.Contains("WACC", view.Graph.NodeMap.Keys);
+            Assert.Contains("DivRisikomenge", view.Graph.NodeMap.Keys);
+            Assert.NotEmpty(view.Graph.Edges);
         }
 
         [Fact]

@@ -14,6 +14,10 @@ namespace norlebex.Jitter
         public static readonly StringID<Fluct> personal = StringID<Fluct>.Create("personal");
         public static readonly StringID<Fluct> sonstiges = StringID<Fluct>.Create("sonstiges");
         public static readonly StringID<Fluct> zins = StringID<Fluct>.Create("zins");
+        // receivables, inventories and payables (the old plan-adjustment lines of 076 map onto them)
+        public static readonly StringID<Fluct> debitoren = StringID<Fluct>.Create("debitoren");
+        public static readonly StringID<Fluct> vorraete = StringID<Fluct>.Create("vorraete");
+        public static readonly StringID<Fluct> kreditoren = StringID<Fluct>.Create("kreditoren");
     }
 
     /// <summary>Parameters of the intertemporal (AR(1)) process of one fluctuation: A1 is the weight of the previous year's deviation.</summary>

@@ -100,7 +100,7 @@ namespace Evdavik.Aggr
                 if (a_sa == null || !a_sa.Writeable) return;
                 PropertyProvider prev = GeneralThesaurierung.Previous(param);
                 if (prev == null) return;
-                param.simperiod[a_sa] = System.Math.Max(0.0, prev[a_sa] + Get(param, a_inv) - Get(param, a_afa));
+                param.simperiod[a_sa] = System.Math.Max(0.0, (param.Period > 0 ? prev[a_sa] : prev[a_sa.Name]) + Get(param, a_inv) - Get(param, a_afa));
             }
         }
     }

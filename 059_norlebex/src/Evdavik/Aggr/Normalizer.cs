@@ -246,7 +246,7 @@ namespace Evdavik.Aggr
 			{
 				if (a_bg == null || !a_bg.Writeable) return;
 				PropertyProvider prev = Previous(param);
-				double vorjahr = prev == null ? 0.0 : prev[a_bg];
+				double vorjahr = prev == null ? 0.0 : param.Period > 0 ? prev[a_bg] : prev[a_bg.Name]; // period 0: the last actual year is no compiled period, read by name
 				param.simperiod[a_bg] = vorjahr + Get(param, a_jue);
 			}
 		}

@@ -89,7 +89,8 @@ namespace Evdavik.Aggr
 			if (MemOptQuantil) o |= Evdavik.DropZone.SimOptions.MemOptQuantil;
 			if (HardDisk) o |= Evdavik.DropZone.SimOptions.HardDisk;
 			if (HalfPrec) o |= Evdavik.DropZone.SimOptions.HalfPrec;
-			return new SimSettings(loops, NumThreads, o, new RequestedNiveaus(Niveaus));
+			// 0 threads (forced by 055 DravonixFrame) stands for the default: one thread per processor
+			return new SimSettings(loops, NumThreads > 0 ? NumThreads : Environment.ProcessorCount, o, new RequestedNiveaus(Niveaus));
 		}
 	}
 

@@ -4,8 +4,8 @@ using Evdavik.Infrastructure.Attributes;
 namespace norlebex.Risikofaktor
 {
 	/// <summary>
-	/// The risk-factor module: documents with it carry the risk-factor inventory (RF.RFI), created
-	/// empty when a document lacks it.
+	/// The risk-factor module: documents with it carry the risk-factor inventory (RF.RFI) and the
+	/// factors' plan assumptions (RF.Plan), created empty when a document lacks them.
 	/// </summary>
 	[Extension("RF", "Risikofaktoren")]
 	public class RisikofaktorExtension : Extension
@@ -13,6 +13,8 @@ namespace norlebex.Risikofaktor
 		public RisikofaktorExtension()
 		{
 			AddSpecification(new MemberSpecification((string)RF.RFI, typeof(Faktoreninventar), "Faktoreninventar") { AutoCreate = true });
+			// the plan assumptions of the factors per plan year (RFPlanannahmenNode edits them, RFComponent reads them)
+			AddSpecification(new MemberSpecification((string)RF.Plan, typeof(Evdavik.Matrix.SparseMatrix), "RFPlanannahmen") { AutoCreate = true });
 			m_DisplayName = "Risikofaktoren";
 		}
 	}

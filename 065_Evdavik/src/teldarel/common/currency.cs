@@ -130,6 +130,8 @@ namespace teldarel.common
     {
       return _innerformat(value, nff);
     }
+    /// <summary>The value with unit (the name 043 ReportCredits formats by).</summary>
+    public string format(double value) => Format(value);
     public string Format(float value, NumberFormatFlag nff)
     {
       return _innerformat(value, nff);

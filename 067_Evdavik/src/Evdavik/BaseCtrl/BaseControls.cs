@@ -133,6 +133,14 @@ namespace Evdavik.BaseCtrl
 			set => SetDoubleValue(value);
 		}
 
+		/// <summary>The box value in percent (50) as a fraction (0.5); PercentBox and the percent fields of plain DoubleBoxes (076) use it.</summary>
+		public void SetPercentValue(double fraction) => SetDoubleValue(fraction * 100);
+		public bool GetPercentValue(out double fraction)
+		{
+			bool ok = GetDoubleValue(out double v);
+			fraction = v / 100;
+			return ok;
+		}
 		public virtual void SetDoubleValue(double value)
 		{
 			bool changed = !value.Equals(m_value);
@@ -225,13 +233,6 @@ namespace Evdavik.BaseCtrl
 		{
 			if (NumberFormat == null) text = text.Replace(CultureInfo.CurrentCulture.NumberFormat.PercentSymbol, "").Trim();
 			return base.ParseNumber(text, out value);
-		}
-		public void SetPercentValue(double fraction) => SetDoubleValue(fraction * 100);
-		public bool GetPercentValue(out double fraction)
-		{
-			bool ok = GetDoubleValue(out double v);
-			fraction = v / 100;
-			return ok;
 		}
 	}
 

@@ -19,7 +19,12 @@ namespace Evdavik.Aggr.Charts
 		protected string memberitem;
 		protected int alternative;
 		/// <summary>Chart title: the label of the position (set by CreateFormat).</summary>
-		protected string title;
+		protected string m_title;
+		public virtual string title => m_title;
+		/// <summary>Number format of the values: the position's (after CreateFormat).</summary>
+		public virtual INumberFormat<double> format => labels?.PositionFormatter(memberitem, FormatGrading.Full);
+		/// <summary>Caption of the y axis.</summary>
+		public virtual string yaxis => string.Empty;
 		/// <summary>Number format of the position (axis labels and tool tips).</summary>
 		protected string formatstyle = "N0";
 		protected IResultPositionLabel labels;
@@ -28,7 +33,7 @@ namespace Evdavik.Aggr.Charts
 		{
 			memberitem = member;
 			this.alternative = alternative;
-			title = member;
+			m_title = member;
 		}
 
 		/// <summary>Takes label and number format of the position from the document's culture.</summary>
@@ -36,13 +41,13 @@ namespace Evdavik.Aggr.Charts
 		{
 			labels = culture;
 			if (culture == null || string.IsNullOrEmpty(memberitem)) return;
-			title = culture.PositionLabel(memberitem, FormatGrading.Full) ?? memberitem;
+			m_title = culture.PositionLabel(memberitem, FormatGrading.Full) ?? memberitem;
 		}
 
 		public virtual RenderInfo CreateChart()
 		{
 			if (string.IsNullOrEmpty(memberitem)) return new EmptyRenderInfo();
-			return new RenderLineChart(title, string.Empty, labels?.PositionFormatter(memberitem, FormatGrading.Full), false);
+			return new RenderLineChart(title, yaxis, format, false);
 		}
 
 		public abstract Chart CreateMSChart(IReadonlyDoc doc);

@@ -1,0 +1,35 @@
+Imports Evdavik.Documents
+Imports Evdavik.Infrastructure.Attributes
+Imports Evdavik.Nodes
+Imports Evdavik.Services
+
+''' <summary>The inputs of the impairment test (document member "NORLEBEX.Impairment").</summary>
+<ExtensionAttribute("Impairment", "Impairment-Test")>
+Public Class ImpairmentExtension
+    Inherits Extension
+    Public Const Member As String = "NORLEBEX.Impairment"
+    Public Sub New()
+        AddSpecification(New MemberSpecification(Member, GetType(Impairment), "Impairment") With {.AutoCreate = True})
+        m_DisplayName = "NORLEBEX Impairment"
+    End Sub
+End Class
+
+''' <summary>Page of the impairment test (FormImpairment) for the last actual statement, whose equity is the balance-sheet equity.</summary>
+<NodeAttribute("Impairment", "Impairment-Test")>
+Public Class ImpairmentNode
+    Inherits FormNode
+    Private ReadOnly m_form As New FormImpairment()
+    Public Overrides Function control() As Control
+        Return m_form
+    End Function
+    Public Overrides Sub ToForm()
+        Dim ja = _AggrServicesExtension.IstJahresabschluesse(m_document).letzter()
+        m_form.currency = CType(_AggrServicesExtension.Currency(m_document), teldarel.common.currency)
+        m_form.Jahr = ja.jahrgang
+        m_form.Data = CType(m_document(ImpairmentExtension.Member), Impairment)
+        m_form.BilEigenkapital = ja("eigenkapital")
+    End Sub
+    Public Overrides Sub FromForm()
+        m_document(ImpairmentExtension.Member) = m_form.Data
+    End Sub
+End Class
