@@ -38,7 +38,19 @@ namespace norlebex.Massnahmen
 		public string MixMemberName => bezeichnung;
 
 		/// <summary>The measure's quotas and amounts as a property provider (fields by name; 084 Massnahmensumme).</summary>
-		public PropertyProvider ToParameterObject() => ProviderTemplate.CreateAdapter(this);
+		public PropertyProvider ToParameterObject()
+		{
+			// CreateAdapter wants a PropertyProvider type; the measure's number fields and properties are copied instead
+			var t = GetType();
+			var values = t.GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance).Where(f => f.FieldType == typeof(double)).Select(f => (f.Name, (double)f.GetValue(this)))
+				.Concat(t.GetProperties(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance).Where(x => x.PropertyType == typeof(double) && x.CanRead && x.GetIndexParameters().Length == 0).Select(x => (x.Name, (double)x.GetValue(this, null))))
+				.ToList();
+			var template = new PropertyTemplate((Type)null, values.Select(v => PropertyDataTemplate.Create(v.Item1, typeof(double))));
+			template.Initialize();
+			var p = new PropertyProvider { Template = template };
+			foreach (var v in values) p[v.Item1] = v.Item2;
+			return p;
+		}
 
 		/// <summary>True when the measure changes nothing.</summary>
 		[XmlIgnore]

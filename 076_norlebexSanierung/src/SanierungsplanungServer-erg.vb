@@ -18,6 +18,9 @@ Public Class SaniExtension
     Inherits Evdavik.Documents.Extension
     Public Sub New()
         MyBase.AddSpecification(Sani.Data.DefaultSpecification("Sanierung"))
+        ' The triangular plan adjustments and their expected value (plan adjustment node, report JASanierung)
+        MyBase.AddSpecification(Evdavik.Aggr.Basics.DREIECK.DefaultSpecification("Dreieck"))
+        MyBase.AddSpecification(New Evdavik.Documents.CachedComputedMemberSpecification(Of Evdavik.Aggr.IPeriodModification, Evdavik.Aggr.SaniAnpassungenErwartungswertMember)("VC.DREIECK.ERWARTUNGSWERT"))
         m_DisplayName = "Sanierungs- und Beteiligungsfähigkeit"
     End Sub
 

@@ -439,7 +439,7 @@ namespace StratNav
 					spec.Add(new Frame.Katalog.DefaultKatalogElementSpecification(Catalogs.Application.ID.Name, Catalogs.Application.ElementType) {PreventCascading = true});
 					spec.Add(Catalogs.MainMenu);
 					spec.Add(new StringttableElementSpecification());
-					spec.Add(teldarel.MJPlanung.JAConfig.katalogkey);
+					spec.Add(teldarel.MJPlanung.JAConfig.katalogkey.ID.Name, typeof(teldarel.MJPlanung.JAConfigN)); // the JA configuration is read as JAConfigN, the type its users cast it to
 
 					var stack = central.Settings().Get(ConfigStackSettings);
 					// Config file names are resolved relative to the folder of the executable.

@@ -179,7 +179,7 @@ namespace Evdavik.TimeSeries
         public static DefinitionsDelegate _Definitions { get; set; }
         public static ITSDefinitions SysDefinitions { get; set; }
 
-        public static string[] DefaultProcesses;
+        public static string[] DefaultProcesses = { "RandomWalk", "Normal", "Direct" }; // process chain of a newly created risk factor (Y, epsilon, X) unless the program sets another
 
         /// <summary>
         /// Registers one instance of every process class the module loader listed by its

@@ -46,13 +46,13 @@ namespace norlebex.UWert
                 m_target[i] = Risikomass.CreateValueTarget(new Evdavik.Sim.ResultName(Positionen.RMSplitted, 0, i), rm, innerloops, Niveau, frame.ReverseQuantilNiveau(preparetemplate, m_position));
 
             // For each alternative, the inner run executes the split year's regular actions only
-            // up to and including the last NormalizerAction. Last throws if an alternative has
-            // none in that period.
+            // up to and including the last NormalizerAction. An alternative without one (042's group
+            // alternative only sums the others) gets -1 and is left out of the inner run.
             m_actionlengths = new int[alt.Length];
             for (int alti = 0; alti < alt.Length; alti++)
             {
                 Evdavik.Sim.IAction[] actions = alt[alti].periods[SplitYear][Evdavik.Sim.StageID.regular].Actions;
-                Evdavik.Sim.IAction lastnormalizeraction = actions.Last(x => x is Evdavik.Aggr.NormalizerAction);
+                Evdavik.Sim.IAction lastnormalizeraction = actions.LastOrDefault(x => x is Evdavik.Aggr.NormalizerAction);
                 // Stores the index of that action, so the inner loop runs ai from 0 to this value
                 // inclusive.
                 m_actionlengths[alti] = Array.IndexOf(actions, lastnormalizeraction);
@@ -68,10 +68,10 @@ namespace norlebex.UWert
             m_index = new int[alt.Length];
             for (int i = 0; i < m_index.Length; i++)
             {
-                // Every alternative must have its RMSplitted result slot registered, otherwise
+                // Every alternative with a normalizer must have its RMSplitted result slot registered, otherwise
                 // initialization fails here rather than dropping to an invalid index later.
                 m_index[i] = ini.DropZone.FindResult(new Evdavik.Sim.ResultName(Positionen.RMSplitted, 0, i));
-                if (m_index[i] < 0) throw new IndexOutOfRangeException("cannot find Result RMSplitted");
+                if (m_index[i] < 0 && m_actionlengths[i] >= 0) throw new IndexOutOfRangeException("cannot find Result RMSplitted");
             }
 
             i_position = ini.SimTemplate.SafeAccessorOf<double>(m_position);
@@ -104,7 +104,7 @@ namespace norlebex.UWert
                         PeriodInit();
                         for (int alti = 0; alti < alt.Length; alti++)
                         {
-                            if (period < alt[alti].periods.Length)
+                            if (period < alt[alti].periods.Length && m_actionlengths[alti] >= 0)
                             {
                                 param.SetAlternative(alti, alt[alti]);
 
@@ -123,7 +123,7 @@ namespace norlebex.UWert
 
                     for (int alti = 0; alti < alt.Length; alti++)
                     {
-                        if (period < alt[alti].periods.Length)
+                        if (period < alt[alti].periods.Length && m_actionlengths[alti] >= 0)
                         {
                             // The result has to be produced into m_sim before it can be read back
                             // by name on the next line.

@@ -125,9 +125,9 @@ namespace StratNav.Tests
 			var reg = (Evdavik.Distribution.Distributions)central.Get(Evdavik.Distribution.Sole.Distributions);
 			if (reg.GetSafe("dreieck") == null) reg.Register(new Evdavik.Distribution.Dreiecksverteilung());
 			if (reg.GetSafe("uniform") == null) reg.Register(new Evdavik.Distribution.Gleichverteilung());
-			var defs = new Evdavik.TimeSeries.Data.RFSysDefinitions(new Evdavik.TimeSeries.ITSDef[] { new Evdavik.TimeSeries.RFDef { ID = "EUR12M", label = "EUR12M" } });
-			Evdavik.TimeSeries.TSSetup.SysDefinitions = defs;
-			Evdavik.TimeSeries.TSSetup._Definitions = () => defs;
+			// the program's risk factor definitions (RFConfiguration): the system factor EUR12M
+			Evdavik.TimeSeries.TSSetup.SysDefinitions = new Evdavik.TimeSeries.Data.RFSysDefinitions(new Evdavik.TimeSeries.ITSDef[] { new Evdavik.TimeSeries.RFDef { ID = "EUR12M", label = "EUR12M" } });
+			Evdavik.TimeSeries.TSSetup._Definitions = () => norlebex.Risikofaktor.RFSetup.CurrentDefinitions;
 			// the extensions add to the templates built after them
 			central.Set(Evdavik.Properties.TemplateModifierSet.DefaultInstance, (Evdavik.Properties.ITemplateModifierSet)new Evdavik.Properties.TemplateModifierSet());
 			const string positionen = "umsatz risikoposition KostenORIONIIMassnahmenPraev EBIT=umsatz-risikoposition-KostenORIONIIMassnahmenPraev Geldmarktzins "
@@ -148,6 +148,7 @@ namespace StratNav.Tests
 			t.RegisterExtension(new DravonixExtension());
 			t.LoadExtensions();
 			teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(cfg);
+			// building the templates locks the set: a fresh one for the extensions of later tests
 			central.Set(Evdavik.Properties.TemplateModifierSet.DefaultInstance, (Evdavik.Properties.ITemplateModifierSet)new Evdavik.Properties.TemplateModifierSet());
 			var doc = new XMLBasedDocument(t);
 			DravonixExtension.m_doc = doc;
@@ -187,6 +188,19 @@ namespace StratNav.Tests
 			// department: the measures' costs (2 x 500) plus the expected losses 0.2 x 233 + 0.5 x 233
 			Assert.InRange(r["__AO__A1"].mw, 1000 + 0.7 * 233 * 0.85, 1000 + 0.7 * 233 * 1.15);
 			Assert.Equal(r["__AO__A1"].mw, r["__AO__"].mw, 6);
+		}
+
+		[Fact]
+		public void MoneyMarketRateOfAPlanYearIsTheTriangleMeanPlusTheEUR12MExpectation()
+		{
+			var doc = Dokument(Row("A1", 0.2, "", 100, 200, 400));
+			// EUR12M stays at 2 % (a random walk without noise)
+			var eur12m = doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["EUR12M"];
+			eur12m.Chain.Validate(eur12m.Parameter);
+			eur12m.Parameter["sigma"] = 0.0;
+			eur12m.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 0.02;
+			// triangle 0 / 1 % / 2 %: mean 1 %, plus the factor's expectation of that plan year
+			Assert.Equal(0.03, doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE)[1]["Geldmarktzins"], 6);
 		}
 	}
 }

@@ -69,8 +69,6 @@ namespace StratNav.Tests
 			}
 			var holding = Unternehmen(0);
 			holding["VC.Holding"] = new XmlSerializer(typeof(HoldingData)).Deserialize(new StringReader(xml + "</HoldingData>"));
-			// without the valuation's split detail loop (it needs a normalizer in every alternative, the group has none)
-			new norlebex.UWert.UWDocument(holding).UWParameter.DetailRechnung = false;
 			Evdavik.Central.Instance.Get(Evdavik.Destiny.Randomizer.Key).Seed = "4711";
 			var run = new Evdavik.Aggr.RunSimulation(new HoldingFrame(), holding, new Evdavik.Framework.Simulation.SimSettings(200, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.05 })));
 			run.Run();
@@ -79,6 +77,8 @@ namespace StratNav.Tests
 			Assert.InRange(ebit[0].mabw, 70, 130);
 			Assert.Equal(0, ebit[1].mabw, 9);
 			Assert.Equal(ebit[0].mw + 0.5 * 200, ebit[2].mw, 6);
+			// the valuation's split-year risk (detail calculation on) is measured for the subsidiaries only
+			Assert.All(new[] { 0, 1 }, a => Assert.False(double.IsNaN(run.Ergebnisse.Result["RMSplitted", 0, a].mw)));
 		}
 	}
 }

@@ -205,7 +205,6 @@ namespace StratNav.Tests
 			if (Evdavik.TimeSeries.RFProcess.GetProcess("RandomWalk") == null) Evdavik.TimeSeries.RFProcess.Register(new Evdavik.TimeSeries.RFRandomWalk());
 			if (Evdavik.TimeSeries.RFProcess.GetEpsProcess("Normal") == null) Evdavik.TimeSeries.RFProcess.RegisterEps(new Evdavik.TimeSeries.Processes.EpsProcesses.RFNormal());
 			if (Evdavik.TimeSeries.RFProcess.GetXProcess("Direct") == null) Evdavik.TimeSeries.RFProcess.RegisterX(new Evdavik.TimeSeries.RFProcessDirect());
-			Evdavik.TimeSeries.TSSetup.DefaultProcesses = new[] { "RandomWalk", "Normal", "Direct" };
 			central.Set(Evdavik.Sole.Translator, (ILocalizeString)new Texts());
 			// a run ends in insolvency when the company is over-indebted
 			doc.Get(Evdavik.Aggr.SimResult.AC).AbortCondition = "Ueberschuldung";

@@ -60,7 +60,9 @@ namespace StratNav.Tests
                 + "EuESteuern=ErgebnisVorSteuer*steuersatz Jahresueberschuss=ErgebnisVorSteuer-EuESteuern Gewinn=Jahresueberschuss freecashflow=Jahresueberschuss+abschreibungen "
                 + "sachanlagen investitionen eigenkapital liquideMittel verbindlichkeitenBanken verbindlichkeitenBankenGesamt fremdkapital verzinslicheVerbindlichkeiten "
                 + "pensionsrueckstellungen nettobankverbindlichkeiten betriebsnotwendigesVermoegenCE eigenkapitalquote eigenkapitalquotewirtschaftlichbereinigt finanzrating "
-                + "Finanzrating FinanzratingPD ImpliziterZinssatz gezKapital bilanzgewinn aoaufwendungen aoertraege aoErgebnis verbindlichkeitenLuL bilanzsumme NonDispoVerbindlichkeitenExtern zinsaufwendungenDispo zinsaufwendungenNonDispo langfristigeBankverbindlichkeiten kurzfristigeBankverbindlichkeiten forderungenLuL sonstPassiva NBVMinderung";
+                + "Finanzrating FinanzratingPD ImpliziterZinssatz gezKapital bilanzgewinn aoaufwendungen aoertraege aoErgebnis verbindlichkeitenLuL bilanzsumme "
+                + "NonDispoVerbindlichkeitenExtern zinsaufwendungenDispo zinsaufwendungenNonDispo langfristigeBankverbindlichkeiten kurzfristigeBankverbindlichkeiten forderungenLuL sonstPassiva NBVMinderung "
+                + "Personalaufwand ImmobileSA mobileSA vorratsvermoegen restlicheAktiva BilanzsummeAktiv rueckstellungen restlichePassiva BilanzsummePassiv";
             var cfg = new teldarel.MJPlanung.JAConfigN
             {
                 DatenList = new[] { new JAConfig.DataSection { name = "Basis", data = positionen.Split(' ').Select(n => n.Contains("=") ? D(n.Split('=')[0], n.Split('=')[1]) : D(n)).ToArray() } },
@@ -173,14 +175,34 @@ namespace StratNav.Tests
         {
             var doc = Dokument();
             doc.Get(Sani.Data).SaniParameter.EKZInvestor = 300;
-            // the report "JASanierung": the plan statements and the versions with the measures
+            // the plan adjustment: sales between -30 % and the plan, expected -10 %
+            doc.Get(Basics.DREIECK)["umsatz"].minimum = -0.3;
+            // the report "JASanierung": the plan statements and the version with all measures
             var report = new JAPlanungSanierung { Document = doc };
             report.SetData(report);
-            var r = (Evdavik.Render.TableRenderInfo)report[0];
-            using (var bmp = new System.Drawing.Bitmap(10, 10))
-            using (var g = System.Drawing.Graphics.FromImage(bmp))
-                r.RenderTable(new Evdavik.Render.RenderLayoutArgs(g, 600, 800, 800, true));
-            System.IO.File.WriteAllText("/tmp/h-sani/plan.txt", r.table.TextString('|'));
+            var jahre = ((norlebex.uprofil.RenderIstJahresabschluss)report[0]).Jahresabschluesse();
+            // the actual year, the original plan (2 years), the plan with the measures: expected sales
+            // adjustment and the investor's equity
+            Assert.Equal(5, jahre.Length);
+            Assert.Equal(new double[] { 1000, 1000, 1000, 900, 900 }, jahre.Select(j => Math.Round(j["umsatz"], 6)));
+            Assert.Equal(new double[] { 100, 100, 400, 400 }, jahre.Skip(1).Select(j => Math.Round(j["gezKapital"], 6)));
         }
-    }
+
+        [Fact]
+        public void PlanAdjustmentNodeShowsTheAdjustmentsAndExpectedValues()
+        {
+            var doc = Dokument();
+            doc.Get(Basics.DREIECK)["menge"].minimum = -0.3;
+            // as the program on the current document (AllgExtension): the number format of the input forms
+            Evdavik.TransferItems.TransferDouble.DefaultFormatString = doc.Get(Allg.CURRENCYChangable).NoText();
+            // the node SANIANPASSUNG: one line per plan position, the adjustments of its fluctuation
+            var node = new JahresabschlussNode { Document = doc };
+            var form = (norlebex.Sanierung.forms.SaniPlananpassung)node.control();
+            node.ToForm();
+            var umsatz = form.m_boxes[0].Controls.OfType<AnpassungLine>().First(x => x.Name == "umsatz");
+            // the sales line: its adjustment (minimum -30 %) and the expected plan value with the measures
+            Assert.StartsWith("-30", umsatz.Controls.Find("Minimum", true)[0].Text);
+            Assert.Equal(doc.Get(Allg.CURRENCYChangable).Format(1000.0), umsatz.Controls.Find("Erwartungswert", true)[0].Text);
+        }
+}
 }

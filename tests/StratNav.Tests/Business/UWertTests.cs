@@ -27,12 +27,13 @@ namespace StratNav.Tests
             if (central.Settings() == null)
             {
                 central.SetInformation(new StandaloneServiceInformation<ISettingsRegister>(My.SettingsRegister, () => new My()));
-                var r = central.Get<ISettingsRegister>(My.SettingsRegister);
-                r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
-                r.SetSettings(central, new UWertTestSettings(), "LocalFileSettingsProvider");
+                My.SetSettings(central, new UWertTestSettings());
             }
             // the program's settings: the "Results" the simulation reports (the valuation reads these)
-            var qm = central.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName);
+            var name = Evdavik.Sim.QuantilManager.DefaultSettingsName;
+            if (central.Settings().Get<Evdavik.Sim.QuantilManager>(name) == null)
+                My.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(name.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
+            var qm = central.Settings().Get<Evdavik.Sim.QuantilManager>(name);
             foreach (var n in "EBIT Bilanzgewinn eigenkapital fremdkapital verzinslicheVerbindlichkeiten ImpliziterZinssatz nettobankverbindlichkeiten pensionsrueckstellungen eigenkapitalquote betriebsnotwendigesVermoegenCE".Split(' '))
                 if (!qm.List.Cast<Evdavik.Sim.QuantilDefinition>().Any(q => q.Name == n))
                     qm.AddDefinition(new Evdavik.Sim.QuantilDefinition(n, true, true, false, false, false, false));
@@ -147,14 +148,14 @@ namespace StratNav.Tests
                     r.RenderTable(new Evdavik.Render.RenderLayoutArgs(g, 600, 800, 800, true));
                     text[i] = r.table.TextString('|');
                 }
-            foreach (var t in text) Assert.DoesNotContain("zum Bewertungsstichtag||¤NaN", t); // the company value
-            Assert.Contains("Mehrjahresrisikomenge||", text[0]);
-            Assert.DoesNotContain("gewichteter Kapitalkostensatz||NaN", text[0]);
-            Assert.DoesNotContain("Mehrjahresrisikomenge||¤NaN", text[0]);
-            Assert.Contains("Risikopreis zum Niveau 95%", text[1]);
-            Assert.Contains("Ergebnisposition||FreeCashflow", text[2]);
-            Assert.Contains("Variationskoeffizient||", text[3]);
-            Assert.DoesNotContain("Variationskoeffizient||NaN", text[3]);
+            // a row of a table with its value: present and computed
+            string Wert(int table, string label) => text[table].Split('\n').Single(l => l.StartsWith(label)).Substring(label.Length);
+            foreach (var i in new[] { 0, 1, 3 }) Assert.DoesNotContain("NaN", Wert(i, "Fundamentaler Unternehmenswert mit Steuereffekten zum Bewertungsstichtag"));
+            Assert.DoesNotContain("NaN", Wert(0, "gewichteter Kapitalkostensatz"));
+            Assert.DoesNotContain("NaN", Wert(0, "Mehrjahresrisikomenge"));
+            Assert.DoesNotContain("NaN", Wert(1, "Risikopreis zum Niveau 95%"));
+            Assert.Equal("||FreeCashflow", Wert(2, "Ergebnisposition").Trim());
+            Assert.DoesNotContain("NaN", Wert(3, "Variationskoeffizient"));
         }
 
         [Fact]

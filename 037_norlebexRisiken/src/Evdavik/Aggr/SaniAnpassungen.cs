@@ -64,6 +64,44 @@ namespace Evdavik.Aggr
 
         protected void OnChanged(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
     }
+
+    /// <summary>
+    /// The expected value of the triangular adjustments as a plan modification (document member
+    /// "VC.DREIECK.ERWARTUNGSWERT"): every position a fluctuation acts on (Wirkungsdefinition of the
+    /// JA configuration) grows by its share of (minimum + mode + maximum) / 3; nothing while Disabled.
+    /// </summary>
+    public class SaniAnpassungenErwartungswert : IPeriodModification
+    {
+        readonly SaniAnpassungen m_a;
+        public SaniAnpassungenErwartungswert(SaniAnpassungen a) { m_a = a; }
+
+        public void Apply(PropertyProvider year, ModificationContext context)
+        {
+            if (IsEmpty()) return;
+            var wd = Evdavik.Services._AggrServicesExtension.JAConfig(Evdavik.Services._CentralServices.Catalog(Central.Instance))?.Wirkungsdefinition;
+            foreach (var an in m_a.anpassungen)
+            {
+                double e = (an.minimum + an.normal + an.maximum) / 3;
+                var def = wd?.schwankungen?.FirstOrDefault(x => string.Equals(x.NameText, an.MemberName, System.StringComparison.OrdinalIgnoreCase));
+                if (e == 0 || def?.wirkungen == null) continue;
+                foreach (var w in def.wirkungen)
+                {
+                    var acc = year.Template.AccessorOf<double>(w.Position);
+                    if (acc != null && acc.Writeable) year[acc] *= 1 + e * w.Faktor;
+                }
+            }
+        }
+
+        public bool IsEmpty() => m_a == null || m_a.Disabled || m_a.anpassungen.All(x => x.minimum + x.normal + x.maximum == 0);
+    }
+
+    /// <summary>Computes "VC.DREIECK.ERWARTUNGSWERT" from the document's adjustments (Basics.DREIECK).</summary>
+    public class SaniAnpassungenErwartungswertMember : Evdavik.Documents.IComputedMember<IPeriodModification>
+    {
+        Evdavik.Documents.FastWrap<SaniAnpassungen> m_a;
+        public void SetDocument(Evdavik.Documents.IDocument doc) => m_a = Basics.DREIECK.Wrap(doc);
+        public IPeriodModification Compute() => new SaniAnpassungenErwartungswert(m_a.Content);
+    }
 }
 
 namespace teldarel.data

@@ -28,6 +28,9 @@ namespace Evdavik.BaseCtrl
 			public int InnerRight => InnerLeft + InnerWidth;
 			public int AbsoluteRight { get; internal set; }
 			public void InnerMinimum(int width) => minimum = Math.Max(minimum, width);
+			internal Graphics g;
+			/// <summary>Room for a text in the default control font (076 SimpleLine passes its label).</summary>
+			public void InnerMinimum(string text) => InnerMinimum((int)Math.Ceiling(g.MeasureString(text ?? string.Empty, Control.DefaultFont).Width) + 1);
 		}
 
 		public readonly Graphics g;
@@ -41,7 +44,7 @@ namespace Evdavik.BaseCtrl
 		{
 			get
 			{
-				while (m_columns.Count <= i) m_columns.Add(new Column());
+				while (m_columns.Count <= i) m_columns.Add(new Column { g = g });
 				return m_columns[i];
 			}
 		}

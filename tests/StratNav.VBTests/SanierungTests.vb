@@ -1,0 +1,40 @@
+Imports Evdavik.Aggr
+Imports Evdavik.Documents
+Imports norlebex.Sanierung
+
+''' <summary>076 norlebex.Sanierung (VB): the restructuring data of a document.</summary>
+Public Class SanierungTests
+
+	''' <summary>
+	''' An older document keeps its plan adjustments in the restructuring data under the old line
+	''' names; loading it moves them into the adjustment store under the fluctuation names.
+	''' </summary>
+	<Fact>
+	Public Sub AlteAnpassungenWandernBeimLadenInDenDreieckSpeicher()
+		Dim t As New DocTemplate()
+		t.RegisterExtension(New SaniExtension())
+		Dim alt As New XMLBasedDocument(t)
+		Dim sd As SaniData = alt.Get(Sani.Data)
+		sd.SaniAnpassungen = New SaniAnpassungen()
+		sd.SaniAnpassungen.anpassungen.Add(New SaniAnpassung() With {.MemberName = "umsatz", .minimum = -0.2, .maximum = 0.1})
+		sd.SaniAnpassungen.anpassungen.Add(New SaniAnpassung() With {.MemberName = "ForderungenLuL", .normal = 0.05})
+		alt.XmlDocument = New System.Xml.XmlDocument()
+		alt.XmlDocument.AppendChild(alt.XmlDocument.CreateElement("Unternehmen"))
+		alt.SaveData()
+
+		Dim doc As New XMLBasedDocument(t)
+		Using s As New MemoryStream()
+			alt.XmlDocument.Save(s)
+			s.Position = 0
+			doc.Load(s, "alt")
+		End Using
+		doc.LoadData()
+
+		Dim dreieck As SaniAnpassungen = doc.Get(Basics.DREIECK)
+		Assert.Equal(-0.2, dreieck("menge").minimum, 9)
+		Assert.Equal(0.1, dreieck("menge").maximum, 9)
+		Assert.Equal(0.05, dreieck("debitoren").normal, 9)
+		Assert.Null(doc.Get(Sani.Data).SaniAnpassungen)
+	End Sub
+
+End Class
