@@ -10,7 +10,7 @@ Public Class CLibuaExtension
     Inherits Evdavik.Documents.Extension
 
     Public Sub New()
-        AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIBUA", "Checkliste Unterlagen"))
+        AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIBUA"))
     End Sub
 End Class
 

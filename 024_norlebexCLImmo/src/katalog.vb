@@ -25,6 +25,6 @@ Public Class CLImmoExtension
     Inherits Evdavik.Documents.Extension
 
     Public Sub New()
-        AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIMMO", "Checkliste Immobilienrisiken"))
+        AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIMMO"))
     End Sub
 End Class

@@ -295,8 +295,11 @@ namespace Evdavik.Inventory
 	public class ArticleGroup
 	{
 		[XmlAttribute] public string Name;
-		[XmlElement("Map")] public ArticleColumnMap[] __maps = new ArticleColumnMap[0];
-		[XmlElement("Group")] public ArticleGroup[] Groups = new ArticleGroup[0];
+		// XmlSerializer sets an array without elements in the file to null: kept empty instead
+		[XmlElement("Map")] public ArticleColumnMap[] __maps { get => m_maps; set => m_maps = value ?? new ArticleColumnMap[0]; }
+		[XmlElement("Group")] public ArticleGroup[] Groups { get => m_groups; set => m_groups = value ?? new ArticleGroup[0]; }
+		ArticleColumnMap[] m_maps = new ArticleColumnMap[0];
+		ArticleGroup[] m_groups = new ArticleGroup[0];
 
 		/// <summary>This group or the first subgroup (depth first) with that name; null if none.</summary>
 		public ArticleGroup FindGroup(string name)

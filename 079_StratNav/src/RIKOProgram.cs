@@ -585,6 +585,9 @@ namespace StratNav
 			documentHandler.AlwaysDirty = true;
 			central.Set(DocumentStreamerKey, streamer);
 			central.Set(NavBase.Program.DocumentHandlerKey, documentHandler);
+			// error reports (ReportError, 014 Remoting) carry the program's document and setup (RemoteError) and go to the configured address
+			Evdavik.Diagnostic.Remoting.Callback = new RemoteError();
+			Evdavik.Diagnostic.Remoting.ReportUrl = System.Configuration.ConfigurationManager.AppSettings["ErrorReportUrl"];
 
 			central.Set(Evdavik.Framework.Simulation.Sole.NiveausRequested, central.Settings().Get(Evdavik.Sim.NiveauContent.DefaultSettingsName));
 

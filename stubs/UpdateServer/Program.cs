@@ -3,7 +3,8 @@
 // (CheckForUpdateService) asks; the real server is not available. It compares the version the client
 // sends with the newest version it is set up with: when that is newer it answers with the newest
 // version, message, download url/size/date and changelog, otherwise only with a message. It also
-// serves the offered file (GET <url>download/<file>) that 014's DownloadForm fetches.
+// serves the offered file (GET <url>download/<file>) that 014's DownloadForm fetches, and takes the error
+// reports 014's Remoting.Send posts (POST <url>ErrorReport, kept in Reports).
 // Usage: mono UpdateServer.exe [url] [newestVersion] [downloadFile]  (defaults: App.config appSettings
 // UpdateServerUrl, NewestVersion, DownloadFile). The client's address is its CheckForUpdateUrl setting.
 using System;
@@ -27,6 +28,7 @@ namespace UpdateServer
         public string Url { get; }
         public Version Newest { get; }
         public string DownloadFile { get; }
+        public readonly System.Collections.Concurrent.ConcurrentQueue<string> Reports = new System.Collections.Concurrent.ConcurrentQueue<string>();
 
         public Server(string url, string newestVersion, string downloadFile)
         {
@@ -61,6 +63,12 @@ namespace UpdateServer
                 return;
             }
             if (ctx.Request.HttpMethod != "POST") { ctx.Response.StatusCode = 404; ctx.Response.Close(); return; }
+            if (path.EndsWith("/ErrorReport"))
+            {
+                using (var r = new StreamReader(ctx.Request.InputStream)) Reports.Enqueue(r.ReadToEnd());
+                Write(ctx.Response, "text/plain", Encoding.UTF8.GetBytes("OK"));
+                return;
+            }
             var call = XDocument.Load(ctx.Request.InputStream).Root.Element(Soap + "Body").Elements().First();
             var product = call.Elements().First(e => e.Name.LocalName == "product");
             var version = product.Elements().FirstOrDefault(e => e.Name.LocalName == "productversion");

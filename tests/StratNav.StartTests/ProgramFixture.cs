@@ -37,7 +37,7 @@ namespace StratNav.Tests
 		{
 			var asm = typeof(ProgramFixture).Assembly;
 			var dir = Path.GetDirectoryName(asm.Location);
-			var domain = AppDomain.CreateDomain("StratNav", null, new AppDomainSetup { ApplicationBase = dir, ConfigurationFile = asm.Location + ".config" });
+			var domain = AppDomain.CreateDomain("StratNav", null, new AppDomainSetup { ApplicationBase = dir, ConfigurationFile = Path.Combine(dir, "StratNav.exe.config") }); // the program's configuration
 			domain.ExecuteAssembly(asm.Location);
 			m_host = (ProgramHost)domain.CreateInstanceAndUnwrap(asm.FullName, typeof(ProgramHost).FullName);
 			m_host.Start();
@@ -83,6 +83,7 @@ namespace StratNav.Tests
 		}
 
 		public readonly Recorder Rec = new Recorder();
+		public List<Exception> StartErrors;
 		public RIKOProgram Program;
 		public MainWindow Window;
 		public string Dir, Dat;
@@ -102,7 +103,7 @@ namespace StratNav.Tests
 				timer.Start();
 				try { StartProgram(); }
 				catch (Exception ex) { failed = ex; ready.Set(); return; }
-				Window.Shown += (s, e) => ready.Set();
+				Window.Shown += (s, e) => { Application.DoEvents(); StartErrors = Rec.Errors.ToList(); ready.Set(); };
 				Application.Run(Window);
 			});
 			m_ui.SetApartmentState(ApartmentState.STA);
@@ -182,6 +183,9 @@ namespace StratNav.Tests
 			Window.NodeResolver = new Evdavik.Nodes.NodeResolver(Window.TreeView1, NavBase.Program.CurrentDocument);
 			Window.Load += Program.OnMainWindowLoad;
 			Program.InitMenu();
+			// Under Mono (Xvfb) the domain's appSettings read empty after a clipboard copy (EditCopy); the update
+			// service reads its address (CheckForUpdateUrl) once, so it is read here while they are intact.
+			Assert.NotNull(Evdavik.InternetUpdate.CheckForUpdateService.SURL);
 		}
 
 		/// <summary>The next modal forms that open are handed to these answers in turn; an answer returns false for a form it does not take.</summary>
@@ -225,10 +229,33 @@ namespace StratNav.Tests
 			var before = Rec.Errors.Count;
 			var handler = Central.Instance.Get(NavBase.Program.CommandsKey)[name].Handler;
 			Assert.NotNull(handler);
-			Ui(() => handler(null, EventArgs.Empty), seconds);
-			Ui(() => Application.DoEvents());
+			try
+			{
+				Ui(() => handler(null, EventArgs.Empty), seconds);
+				Ui(() => Application.DoEvents());
+			}
+			finally { Ui(() => m_answers.Clear()); } // answers a command did not take do not go to the next one
 			return Rec.Errors.Skip(before).ToList();
 		}
+
+		/// <summary>Selects the tree node with this text (so it is the current node and shows its page).</summary>
+		public void Select(string text) => Ui(() =>
+		{
+			var node = Nodes(Window.TreeView1.Nodes).First(n => n.Text == text);
+			Window.TreeView1.SelectedNode = node;
+			Application.DoEvents();
+			Assert.Same(node, Program.CurrentNode);
+		});
+
+		static IEnumerable<TreeNode> Nodes(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.Nodes)));
+
+		/// <summary>An answer that takes any form: notes its type and confirms it (its AcceptButton, else DialogResult OK).</summary>
+		public static Func<Form, bool> Ok(List<Form> seen) => f =>
+		{
+			seen.Add(f);
+			if (!Press(f)) f.DialogResult = DialogResult.OK;
+			return true;
+		};
 
 		/// <summary>Clicks the form's button with this text (ignoring '&amp;'), or its AcceptButton.</summary>
 		public static bool Press(Form f, string text = null)

@@ -28,7 +28,39 @@ namespace StratNav.Tests
 				var menus = P.Window.MainMenuStrip.Items.Cast<ToolStripItem>().Select(i => i.Text).ToList();
 				Assert.Equal(new[] { "&Datei", "&Bearbeiten", "E&xtras", "&Hilfe" }, menus);
 			});
-			Assert.Empty(P.Rec.Errors);
+			Assert.Empty(P.StartErrors);
+		}
+
+		[Fact]
+		public void ShippedConfiguration_LoadsEveryModule_TheirNodesReportsAndCataloguesAreFound() => F.Run(GetType(), nameof(LoadsEveryModule));
+		static void LoadsEveryModule()
+		{
+			var modules = Evdavik.Central.Instance.Get(Evdavik.AppComposition.Markup.AppSetup.LoadedModules);
+			string Of(System.Collections.Generic.IReadOnlyDictionary<string, Evdavik.AppComposition.Markup.AppEnum> k, string name) => k[name].type.Assembly.GetName().Name;
+			Assert.Equal("GesamtRisiko", Of(modules.NodeKatalog, "GesamtRisikoInput"));
+			Assert.Equal("norlebex.StraPos", Of(modules.NodeKatalog, "BSC"));
+			Assert.Equal("norlebex.Wind", Of(modules.ReportKatalog, "ZinsErgebnisWind"));
+			Assert.Equal("norlebexCLibua", Of(modules.ReportKatalog, "REPCLIBUA1"));
+			Assert.Equal("norlebex.Holding", Of(modules.GetKatalog("Frame"), "Holding"));
+			var catalog = Evdavik.Central.Instance.Get(Evdavik.Sole.Catalog);
+			Assert.Equal("norlebex.StraPos.Strategien", catalog.Get<object>("NORLEBEX.Strategien").GetType().FullName);
+			Assert.Equal("norlebex.FinanzNav.definition.SoftFacts", catalog.Get<object>("RN.SoftFacts").GetType().FullName);
+			Assert.Equal("norlebex.FRegeln.Faustregeln", catalog.Get<object>("NORLEBEX.Faustregeln").GetType().FullName);
+			// the modules' tree entries and, in a new document, their extensions' members
+			System.Collections.Generic.IEnumerable<TreeNode> All(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes)));
+			var labels = P.Ui(() => All(P.Window.TreeView1.Nodes).Select(n => n.Text).ToList());
+			Assert.Contains("Windpark", labels);
+			Assert.Contains("Faustregeln", labels);
+			Assert.Contains("Finanzmarktrisiko", labels);
+			P.Rec.Reply = Evdavik.ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() =>
+			{
+				var doc = NavBase.Program.CurrentDocument;
+				Assert.IsType<norlebex.Wind.Windpark>(doc["NORLEBEX.Wind"]);
+				Assert.NotNull(doc["NORLEBEX.FR"]);
+				Assert.IsType<Evdavik.Survey.SurveyResults>(doc["NORLEBEX.Survey"]);
+			});
 		}
 	}
 }

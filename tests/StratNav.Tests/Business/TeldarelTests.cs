@@ -95,9 +95,12 @@ namespace StratNav.Tests
 
 			var errors = new ImportJahresabschluss2(ja, table, 1, lines).Convert();
 
-			Assert.Equal(new[] { 1, 4 }, errors.Select(e => e.Line).ToArray());
+			Assert.Equal(new[] { 1 }, errors.Select(e => e.Line).ToArray());
 			Assert.Equal("umsatz", errors[0].Member);
 			Assert.Equal(5, ja["materialaufwand"], 9);
+			// a sheet of zeros only is reported
+			var zeros = new object[,] { { "Position", "2023" }, { "Umsatz", 0.0 }, { "Material", null }, { "EBIT", null }, { "Steuern", 0.0 } };
+			Assert.Equal("Import consists of Zeros only", new ImportJahresabschluss2(ja, zeros, 1, lines).Convert().Single().Message);
 		}
 
 		[Fact]

@@ -77,11 +77,11 @@ namespace teldarel.uprofil.data.Import
                 if (!value.HasValue)
                     return new ImportError() { Line = line, Member = member, Message = t[line,column]?.ToString()+ " cannot be converted to a number" };
 
+                // Every nonzero value counts toward anyNonzero (written or handled below).
+                if (value != 0)
+                    anyNonzero = true;
                 if (!teldarel.data.Jahresabschluesse.WriteMemberIfPossible(this.ja, member,value.Value))
                 {
-                    // Only values that fail the plain write are counted toward anyNonzero.
-                    if (value != 0)
-                        anyNonzero = true;
                     // Mengengerüst - handle special case! EuE-Steuern in uProfil vorhanden!
                     if (String.Equals(member,"EuESteuern",StringComparison.OrdinalIgnoreCase))
                     {
