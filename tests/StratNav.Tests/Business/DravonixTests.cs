@@ -116,10 +116,10 @@ namespace StratNav.Tests
 			if (central.Settings() == null)
 			{
 				central.SetInformation(new Evdavik.Intern.StandaloneServiceInformation<ISettingsRegister>(Evdavik.GlobalRes.My.SettingsRegister, () => new Evdavik.GlobalRes.My()));
-				var r = central.Get<ISettingsRegister>(Evdavik.GlobalRes.My.SettingsRegister);
-				r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
-				r.SetSettings(central, new DravonixTestSettings(), "LocalFileSettingsProvider");
+				Evdavik.GlobalRes.My.SetSettings(central, new DravonixTestSettings());
 			}
+			if (central.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName) == null)
+				Evdavik.GlobalRes.My.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
 			Catalogue();
 			// the distributions the import picks (the program registers them at start)
 			var reg = (Evdavik.Distribution.Distributions)central.Get(Evdavik.Distribution.Sole.Distributions);

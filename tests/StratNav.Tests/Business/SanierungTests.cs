@@ -48,10 +48,10 @@ namespace StratNav.Tests
             if (central.Settings() == null)
             {
                 central.SetInformation(new StandaloneServiceInformation<ISettingsRegister>(My.SettingsRegister, () => new My()));
-                var r = central.Get<ISettingsRegister>(My.SettingsRegister);
-                r.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
-                r.SetSettings(central, new SanierungTestSettings(), "LocalFileSettingsProvider");
+                My.SetSettings(central, new SanierungTestSettings());
             }
+            if (central.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName) == null)
+                My.AddDefinition(new UserSettingsDefinition<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName.Name, SettingsScope.User, new Evdavik.Sim.QuantilManager()));
             var qm = central.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName);
             if (!qm.List.Cast<Evdavik.Sim.QuantilDefinition>().Any(q => q.Name == "gezKapital"))
                 qm.AddDefinition(new Evdavik.Sim.QuantilDefinition("gezKapital", true, true, false, false, false, false));
