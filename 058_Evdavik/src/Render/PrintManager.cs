@@ -64,9 +64,11 @@ namespace Evdavik.Render
                 psd.PrinterSettings = printersettings;
                 // In metric regions the margins are converted into tenths of a millimetre before
                 // the dialog is shown. After a cancel they are converted back to display units.
-                if (System.Globalization.RegionInfo.CurrentRegion.IsMetric)
+                // Mono's dialog converts them itself, so under Mono they are left as they are.
+                var metric = System.Globalization.RegionInfo.CurrentRegion.IsMetric && Type.GetType("Mono.Runtime") == null;
+                if (metric)
                     pagesettings.Margins = PrinterUnitConvert.Convert(pagesettings.Margins, PrinterUnit.Display, PrinterUnit.TenthsOfAMillimeter);
-                if (psd.ShowDialog() != DialogResult.Cancel || !System.Globalization.RegionInfo.CurrentRegion.IsMetric)
+                if (psd.ShowDialog() != DialogResult.Cancel || !metric)
                     return;
                 pagesettings.Margins = PrinterUnitConvert.Convert(pagesettings.Margins, PrinterUnit.TenthsOfAMillimeter, PrinterUnit.Display);
             }
