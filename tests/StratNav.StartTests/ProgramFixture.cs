@@ -88,7 +88,7 @@ namespace StratNav.Tests
 		public MainWindow Window;
 		public string Dir, Dat;
 		Thread m_ui;
-		readonly Queue<Func<Form, bool>> m_answers = new Queue<Func<Form, bool>>();
+		readonly List<Func<Form, bool>> m_answers = new List<Func<Form, bool>>();
 		readonly HashSet<Form> m_seen = new HashSet<Form>(), m_stray = new HashSet<Form>();
 
 		public void Start()
@@ -99,7 +99,9 @@ namespace StratNav.Tests
 			m_ui = new Thread(() =>
 			{
 				var timer = new System.Windows.Forms.Timer { Interval = 200 };
-				timer.Tick += (s, e) => AnswerForms();
+				// Mono fires no tick while the timer's own Tick handler runs (Timer.Busy): a dialog an answer opens
+				// (a file dialog behind a form's button) would wait unanswered in it, so the tick only posts the answering.
+				timer.Tick += (s, e) => { if (Window != null && Window.IsHandleCreated) Window.BeginInvoke((Action)AnswerForms); else AnswerForms(); };
 				timer.Start();
 				try { StartProgram(); }
 				catch (Exception ex) { failed = ex; ready.Set(); return; }
@@ -189,7 +191,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The next modal forms that open are handed to these answers in turn; an answer returns false for a form it does not take.</summary>
-		public void Answer(params Func<Form, bool>[] answers) { foreach (var a in answers) m_answers.Enqueue(a); }
+		public void Answer(params Func<Form, bool>[] answers) => m_answers.AddRange(answers);
 
 		public int PendingAnswers => m_answers.Count;
 
@@ -198,18 +200,25 @@ namespace StratNav.Tests
 			foreach (var f in Application.OpenForms.Cast<Form>().ToList())
 				if (f != Window && f.Visible && f.Modal && !m_seen.Contains(f))
 				{
-					if (m_answers.Count > 0 ? !m_answers.Peek()(f) : !m_stray.Add(f))
+					if (m_answers.Count > 0)
 					{
-						if (m_answers.Count > 0) continue;
+						// taken before it runs, so a dialog the answer opens goes to the next answer (a later tick)
+						var answer = m_answers[0];
+						m_answers.RemoveAt(0);
+						m_seen.Add(f);
+						bool taken = false;
+						try { taken = answer(f); }
+						finally { if (!taken) { m_answers.Insert(0, answer); m_seen.Remove(f); } }
+					}
+					else if (!m_stray.Add(f))
+					{
 						// a dialog no test expects: recorded as an error and closed, so the command returns
 						Rec.Errors.Add(new Exception("Unexpected dialog " + f.GetType().FullName + ": " + f.Text + " " + string.Join(" | ", All(f).Select(c => c.Text).Concat(f.GetType().GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
 							.Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f))).Where(t => !string.IsNullOrEmpty(t)))));
 						f.DialogResult = DialogResult.Cancel;
 						f.Close();
+						m_seen.Add(f);
 					}
-					else if (m_answers.Count > 0) m_answers.Dequeue();
-					else continue;
-					m_seen.Add(f);
 				}
 		}
 
