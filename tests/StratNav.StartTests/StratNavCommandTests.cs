@@ -38,17 +38,6 @@ namespace StratNav.Tests
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 		static Evdavik.BasicApp.CurrentDocument Current => NavBase.Program.CurrentDocumentInformation;
 
-		/// <summary>One actual and one planned year, as a document has after the first import (valuation needs both).</summary>
-		static void AddYears()
-		{
-			foreach (var list in new[] { Doc.IstJahresabschluesse(), Doc.PlanJahresabschluesse() })
-			{
-				var ja = list.CreateJahresabschluss();
-				ja.enddate = new DateTime(list == Doc.IstJahresabschluesse() ? 2024 : 2025, 12, 31);
-				list.Add(ja);
-			}
-		}
-
 		[Fact]
 		public void FileNew_Save_SaveAs_Open_SaveWithDate() => F.Run(GetType(), nameof(FileNew_Save_SaveAs_Open_SaveWithDate_));
 		static void FileNew_Save_SaveAs_Open_SaveWithDate_()
@@ -58,8 +47,8 @@ namespace StratNav.Tests
 			P.Rec.Reply = ConsoleResult.No; // "SaveChanges?" (the handler counts every document as changed)
 			var old = P.Ui(() => Doc);
 			Assert.Empty(P.Command("FileNew"));
-			P.Ui(() => { Assert.NotSame(old, Doc); AddYears(); Doc.Get(teldarel.data.UP.Allgemeines).firma = "Testfirma"; Current.CurrentFileInfo = new FileInfo(a); });
-			// FileSave: the current file, no dialog
+			P.Ui(() => { Assert.NotSame(old, Doc); Assert.Equal(1, Doc.IstJahresabschluesse().Count); Assert.Equal(1, Doc.PlanJahresabschluesse().Count); Doc.Get(teldarel.data.UP.Allgemeines).firma = "Testfirma"; Current.CurrentFileInfo = new FileInfo(a); });
+			// FileSave: the current file, no dialog; the new document as FileNew gives it (its one actual and one plan year)
 			Assert.Empty(P.Command("FileSave"));
 			Assert.True(new FileInfo(a).Length > 0);
 			// FileSaveAs: the dialog's name
@@ -94,7 +83,6 @@ namespace StratNav.Tests
 		{
 			P.Rec.Reply = ConsoleResult.No;
 			Assert.Empty(P.Command("FileNew"));
-			P.Ui(AddYears);
 		}
 
 		static void NewDocumentWithRisks()

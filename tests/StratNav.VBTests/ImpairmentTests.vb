@@ -71,6 +71,7 @@ Public Class ImpairmentTests
         t.RegisterExtension(New ImpairmentExtension())
         Dim doc As New Evdavik.Documents.XMLBasedDocument(t)
         Dim ist = CType(doc(teldarel.data.JA.ISTJAHRESABSCHLUESSE.Name), teldarel.data.Jahresabschluesse)
+        ist.Clear(True) ' in place of the new document's year
         Dim ja = ist.CreateJahresabschluss()
         ja.enddate = New Date(2024, 12, 31)
         ja("eigenkapital") = 1000

@@ -29,9 +29,9 @@ Public Class UWertFormsTests
 		t.RegisterExtension(New norlebex.Unternehmen.AllgExtension())
 		t.RegisterExtension(New UWExtension())
 		Dim doc As New XMLBasedDocument(t)
-		Dim ist = doc.Get(JA.ISTJAHRESABSCHLUESSE)
+		Dim ist = doc.Get(JA.ISTJAHRESABSCHLUESSE) : ist.Clear(True) ' in place of the new document's year
 		Dim j0 = ist.CreateJahresabschluss() : j0("umsatz") = 1000 : j0("eigenkapital") = 300 : j0("nettobankverbindlichkeiten") = 200 : j0.enddate = New DateTime(2025, 12, 31) : ist.Add(j0)
-		Dim plan = doc.Get(JA.PLANJAHRESABSCHLUESSE)
+		Dim plan = doc.Get(JA.PLANJAHRESABSCHLUESSE) : plan.Clear(True)
 		Dim p = plan.CreateJahresabschluss() : p("umsatz") = 1100 : p.enddate = New DateTime(2026, 12, 31) : plan.Add(p)
 		Return doc
 	End Function

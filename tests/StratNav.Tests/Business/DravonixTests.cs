@@ -158,9 +158,9 @@ namespace StratNav.Tests
 			if (Evdavik.TimeSeries.RFProcess.GetEpsProcess("Normal") == null) Evdavik.TimeSeries.RFProcess.RegisterEps(new Evdavik.TimeSeries.Processes.EpsProcesses.RFNormal());
 			if (Evdavik.TimeSeries.RFProcess.GetXProcess("Direct") == null) Evdavik.TimeSeries.RFProcess.RegisterX(new Evdavik.TimeSeries.RFProcessDirect());
 			Evdavik.TimeSeries.TSSetup.DefaultProcesses = new[] { "RandomWalk", "Normal", "Direct" };
-			var ist = doc.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE);
+			var ist = doc.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE); ist.Clear(true); // in place of the new document's year
 			var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 10000; ja.enddate = new System.DateTime(2025, 12, 31); ist.Add(ja);
-			var plan = doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE);
+			var plan = doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE); plan.Clear(true);
 			for (int y = 2026; y <= 2027; y++)
 			{
 				var p = plan.CreateJahresabschluss(); p["umsatz"] = 10000; p["ReputationsIndexPlan"] = 2; p.enddate = new System.DateTime(y, 12, 31); plan.Add(p);

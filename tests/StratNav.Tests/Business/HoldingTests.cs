@@ -30,6 +30,7 @@ namespace StratNav.Tests
 			var doc = new XMLBasedDocument(Gouvernour.Template);
 			foreach (var (member, jahr) in new[] { (JA.ISTJAHRESABSCHLUESSE, 2025), (JA.PLANJAHRESABSCHLUESSE, 2026) })
 			{
+				doc.Get(member).Clear(true); // in place of the new document's year
 				var ja = doc.Get(member).CreateJahresabschluss();
 				ja["umsatz"] = umsatz; ja["materialaufwand"] = umsatz * 0.6; ja.enddate = new DateTime(jahr, 12, 31);
 				doc.Get(member).Add(ja);

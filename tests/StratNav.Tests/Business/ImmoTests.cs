@@ -193,9 +193,9 @@ namespace StratNav.Tests
 			t.RegisterExtension(new MassnahmenExtension());
 			t.RegisterExtension(new ImmoExtension());
 			var doc = new XMLBasedDocument(t);
-			var ist = doc.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE);
+			var ist = doc.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE); ist.Clear(true); // in place of the new document's year
 			var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 1000; ja.enddate = start.AddDays(-1); ist.Add(ja);
-			var plan = doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE);
+			var plan = doc.Get(teldarel.data.JA.PLANJAHRESABSCHLUESSE); plan.Clear(true);
 			var p = plan.CreateJahresabschluss(); p["umsatz"] = 1100; p.enddate = start.AddYears(1).AddDays(-1); plan.Add(p);
 			// the interest rate factor the interest on liquid funds is computed with
 			Evdavik.TimeSeries.TSSetup.SysDefinitions = new Evdavik.TimeSeries.Data.RFSysDefinitions(new Evdavik.TimeSeries.ITSDef[] {

@@ -88,9 +88,9 @@ namespace StratNav.Tests
             t.RegisterExtension(new SaniExtension());
             t.RegisterExtension(new SaniKreditExtension());
             var doc = new XMLBasedDocument(t);
-            var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE);
+            var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE); ist.Clear(true); // in place of the new document's year
             var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 1000; ja["materialaufwand"] = 600; ja["sonstigeraufwand"] = 300; ja["eigenkapital"] = 200; ja["nettobankverbindlichkeiten"] = 500; ja.enddate = new DateTime(2025, 12, 31); ist.Add(ja);
-            var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE);
+            var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE); plan.Clear(true);
             for (int y = 0; y < 2; y++)
             {
                 var p = plan.CreateJahresabschluss(); p["umsatz"] = 1000; p["materialaufwand"] = 600; p["sonstigeraufwand"] = 300; p["gezKapital"] = 100; p.enddate = new DateTime(2026 + y, 12, 31); plan.Add(p);

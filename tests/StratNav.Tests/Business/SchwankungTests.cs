@@ -52,9 +52,9 @@ namespace StratNav.Tests
             t.RegisterExtension(new teldarel.uprofil.data.ACExtension());
             t.RegisterExtension(new RisikoExtension());
             var doc = new XMLBasedDocument(t);
-            var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE);
+            var ist = doc.Get(JA.ISTJAHRESABSCHLUESSE); ist.Clear(true); // in place of the new document's year
             var ja = ist.CreateJahresabschluss(); ja["umsatz"] = 1000; ja["materialaufwand"] = 600; ja.enddate = new DateTime(2025, 12, 31); ist.Add(ja);
-            var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE);
+            var plan = doc.Get(JA.PLANJAHRESABSCHLUESSE); plan.Clear(true);
             var p = plan.CreateJahresabschluss(); p["umsatz"] = 1000; p["materialaufwand"] = 600; p.enddate = new DateTime(2026, 12, 31); plan.Add(p);
             var pp = doc.Get(JA.PLANPARAMETER);
             pp.Planungsunsicherheiten.Add(new Planungsunsicherheit { name = "umsatz", period = 0, Normal = 0.1 });

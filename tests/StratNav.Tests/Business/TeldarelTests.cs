@@ -218,6 +218,7 @@ namespace StratNav.Tests
 			t.RegisterExtension(new norlebex.Unternehmen.AllgExtension());
 			var doc = new XMLBasedDocument(t);
 			doc.Get(JA.JAPARAMETER).set_ItemObject("BereinigungIMM", true);
+			doc.Get(JA.ISTJAHRESABSCHLUESSE).Clear(true); // in place of the new document's year
 			foreach (var (list, year, umsatz, material) in new[] { (JA.ISTJAHRESABSCHLUESSE, 2024, 1000, 600), (JA.ISTJAHRESABSCHLUESSE, 2025, 1200, 900) })
 			{
 				var ja = doc.Get(list).CreateJahresabschluss();

@@ -62,9 +62,19 @@ namespace teldarel.uprofil.data
             var t = GlobalTemplates.Templates;
             if (m.MemberName == JA.JAPARAMETER.Name) return t.parametertemplate.CreateProvider(true);
             if (m.MemberName == JA.PLANPARAMETER.Name) return new PlanParameter();
-            if (m.MemberName == JA.ISTJAHRESABSCHLUESSE.Name) return new Jahresabschluesse(t.isttemplate, doc, null);
-            if (m.MemberName == JA.PLANJAHRESABSCHLUESSE.Name) return new Jahresabschluesse(t.plantemplate, doc, null);
+            if (m.MemberName == JA.ISTJAHRESABSCHLUESSE.Name) return NewSeries(t.isttemplate, doc, 0);
+            if (m.MemberName == JA.PLANJAHRESABSCHLUESSE.Name) return NewSeries(t.plantemplate, doc, 1);
             return null;
+        }
+
+        /// <summary>A new document has one actual year (last year) and one plan year (this year): the program never lets the last year of a series go (JA.DontDelete) and reads the last one.</summary>
+        static Jahresabschluesse NewSeries(ProviderTemplate template, IWritableDocument doc, int years)
+        {
+            var list = new Jahresabschluesse(template, doc, null);
+            var ja = list.CreateJahresabschluss();
+            ja.AddYears(years);
+            list.Add(ja);
+            return list;
         }
 
         /// <summary>Loaded statements and parameters get their templates (the saved values are read then) and the document as owner.</summary>
