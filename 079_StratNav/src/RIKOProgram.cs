@@ -345,6 +345,7 @@ namespace StratNav
 			var config = jacfg.Wirkungsdefinition;
 			// An empty array replaces null so that the Where and Union below can run.
 			config.schwankungen ??= new teldarel.data.SchwankungsDefinition[0];
+			config.Shares ??= new teldarel.data.VarAnteilShare[0]; // a configuration without shares: read as none (the frames look them up)
 			var jadata = jacfg.Daten["Ist"].data;
 
 			for (int i = 0; i < jadata.Length; i++)

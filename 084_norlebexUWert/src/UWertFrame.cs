@@ -132,6 +132,8 @@ namespace norlebex.UWert
             int periods = NES ? 1 : d.Planungen.Length + adv;
             var seq = adv == 0 ? sample.Sequence.Take(periods) : CreateSequence(d.Wachstum, d.UWParameter, sample, template, periods, adv);
             JASequenceExtension.AddAlternative(setup, periods, new JANewSequence(setup.PrevPeriods, seq).Sequence2);
+            // the loan components read the document's instrument bundles (HoldingFrame sets them the same way)
+            if (doc.Member.ContainsKey(KS.Kredite.ID)) setup.Context["Derivate"] = new InstrumentBuendelManager().NichtLeereNichtDoppelteBuendel(doc, 6, null);
         }
         /// <summary>Konstruktoraufruf der Komponenten.</summary>
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)

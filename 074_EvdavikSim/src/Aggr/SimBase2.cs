@@ -48,6 +48,9 @@ namespace Evdavik.Aggr
                 m_preparecompile.Add(new PrepareCompiledTemplate(Curator.CreateEnv(Curator.defaultnamespace, Curator.classes), Curator.SimulationCompilerOptions()));
                 return;
             }
+            // no template analysis here to mark what effects add to: every writable amount gets an IAdd accessor (actions add to their positions)
+            foreach (var t in m_SimTemplate.GetTemplates().Where(x => x != null && x.Writeable && x.DataType == typeof(double)))
+                t.SetAttribute(AccessorAttributes.AddAttribute, true);
             var env = new CodeEnvironment(SimBodyNamespace);
             // the period class is of the simulation template's provider type (e.g. a Jahresabschluss, which the frames' OrgPeriodsToSimPeriods copy as such)
             var basetype = m_SimTemplate.ProviderType ?? typeof(PropertyProvider);
