@@ -120,8 +120,10 @@ namespace norlebex.UWert
             return ((JASuccessorManager)itd.JAManager).ExtendedSequence(years);
         }
         /// <summary>
-        /// One alternative: the plan years followed by the growth years to the terminal value (the
-        /// horizon as in <see cref="UWertFrameSingle"/>); NPS simulates the plan years only, NES one year.
+        /// The plan years followed by the growth years to the terminal value (the horizon as in
+        /// <see cref="UWertFrameSingle"/>); NPS simulates the plan years only, NES one year. With credits
+        /// one alternative per instrument mix (alternative 0 without derivatives, see CreateEffects), all
+        /// twice under UAE, as in 042's HoldingFrame.
         /// </summary>
         public override void CreateAlternativen(IDocument doc, int years, SimSetup setup)
         {
@@ -131,9 +133,15 @@ namespace norlebex.UWert
             int adv = NES || NPS ? 0 : Math.Max(d.Wachstum.LaengePhase1 + Math.Max(d.UWParameter.Dauer, d.Wachstum.LaengePhase1), 5);
             int periods = NES ? 1 : d.Planungen.Length + adv;
             var seq = adv == 0 ? sample.Sequence.Take(periods) : CreateSequence(d.Wachstum, d.UWParameter, sample, template, periods, adv);
-            JASequenceExtension.AddAlternative(setup, periods, new JANewSequence(setup.PrevPeriods, seq).Sequence2);
-            // the loan components read the document's instrument bundles (HoldingFrame sets them the same way)
-            if (doc.Member.ContainsKey(KS.Kredite.ID)) setup.Context["Derivate"] = new InstrumentBuendelManager().NichtLeereNichtDoppelteBuendel(doc, 6, null);
+            int mixes = 1;
+            if (doc.Member.ContainsKey(KS.Kredite.ID))
+            {
+                var b = new InstrumentBuendelManager().NichtLeereNichtDoppelteBuendel(doc, 6, null);
+                setup.Context["Derivate"] = b;
+                mixes = Math.Max(b.MixCount, 1);
+            }
+            for (int n = 0; n < mixes * (UAE ? 2 : 1); n++)
+                JASequenceExtension.AddAlternative(setup, periods, new JANewSequence(setup.PrevPeriods, seq).Sequence2);
         }
         /// <summary>Konstruktoraufruf der Komponenten.</summary>
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)

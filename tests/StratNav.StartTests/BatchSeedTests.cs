@@ -46,9 +46,14 @@ namespace StratNav.Tests
 				wb.SaveAs(xlsx);
 			}
 			// the companies are valued in the current document: a new one with an overdraft line (the valuation with loans needs one)
+			// and a measure in mix 1 (the overview reads alternative 1, the first mix with instruments)
 			P.Rec.Reply = ConsoleResult.No;
 			Assert.Empty(P.Command("FileNew"));
-			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); NavBase.Program.CurrentDocument.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+			P.Ui(() =>
+			{
+				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); NavBase.Program.CurrentDocument.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate();
+				NavBase.Program.CurrentDocument.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Massnahmen = new[] { new norlebex.Massnahmen.Massnahme { bezeichnung = "Kosten", personalkostenquote = 0.9, Mixe = Mix.Mix1 } };
+			});
 			var cwd = Environment.CurrentDirectory;
 			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
 			var loops = options.loops;
@@ -84,8 +89,7 @@ namespace StratNav.Tests
 					var cells = line.Split(';');
 					Assert.Equal(name, cells[0]);
 					var values = cells.Skip(1).Select(c => double.Parse(c, CultureInfo.CurrentCulture)).ToArray();
-					Assert.NotEmpty(values);
-					Assert.Contains(values, v => !double.IsNaN(v));
+					Assert.False(double.IsNaN(values[2]), line); // the first year's probability of over-indebtedness in alternative 1
 				}
 			}
 			finally { Environment.CurrentDirectory = cwd; options.loops = loops; }
