@@ -41,9 +41,16 @@ namespace StratNav.LicenceTests
 				// no licence stored: the activation dialog asks for one; the user activates (the stand-in refuses any key)
 				var dialog = Window("Strategie-Navigator Lizenzaktivierung");
 				Assert.True(Seen(requests, "HEAD /api/Status -> 200"));
-				Xdo($"windowraise {dialog} mousemove --window {dialog} 260 164 click 1");   // "Lizenz aktivieren"
-				// the stand-in is asked and refuses; the dialog shows the refusal, the user confirms it
-				var refusal = Window("Aktivierungsfehler");
+				// "Lizenz aktivieren" (clicked again if the dialog did not take input yet); the stand-in is asked and
+				// refuses; the dialog shows the refusal, the user confirms it
+				var refusal = "";
+				for (int i = 0; i < 6 && refusal == ""; i++)
+				{
+					Xdo($"windowraise {dialog} mousemove --window {dialog} 260 164 click 1");
+					for (var end = DateTime.Now.AddSeconds(10); refusal == "" && DateTime.Now < end; Thread.Sleep(200))
+						refusal = Xdo("search --name \"^Aktivierungsfehler$\"").Split('\n')[0];
+				}
+				Assert.NotEqual("", refusal);
 				Assert.True(Seen(requests, "POST /api/activation -> 200"));
 				Xdo($"key --window {refusal} Return");
 				Until(() => Xdo("search --name \"^Aktivierungsfehler$\"") == "", "the refusal message to close");

@@ -57,6 +57,8 @@ namespace StratNav.Tests
 			var cwd = Environment.CurrentDirectory;
 			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
 			var loops = options.loops;
+			var quantile = teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren;
+			teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = true; // the switch "Finanzrating Quantile simulieren": the overview's rating column
 			Environment.CurrentDirectory = dir;
 			options.loops = 200; // the user's simulation options: a short run
 			try
@@ -90,9 +92,10 @@ namespace StratNav.Tests
 					Assert.Equal(name, cells[0]);
 					var values = cells.Skip(1).Select(c => double.Parse(c, CultureInfo.CurrentCulture)).ToArray();
 					Assert.False(double.IsNaN(values[2]), line); // the first year's probability of over-indebtedness in alternative 1
+					Assert.InRange(values[0], 1, 5); // the first year's financial rating (class 1..5) in alternative 1
 				}
 			}
-			finally { Environment.CurrentDirectory = cwd; options.loops = loops; }
+			finally { Environment.CurrentDirectory = cwd; options.loops = loops; teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = quantile; }
 		}
 
 		/// <summary>Main's switch -s&lt;seed&gt; (after the licence check): sets the seed of the program's randomizer.</summary>

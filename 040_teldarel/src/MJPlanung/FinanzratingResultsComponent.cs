@@ -33,6 +33,7 @@ namespace teldarel.MJPlanung
                 r.Field.ReverseNiveau = Evdavik.Aggr.Tools.TemplateAttributes.ReverseQuantilNiveau(template.GetSafeTemplate("Finanzrating"));
                 // A simulation run that aborts counts as rating value 5.
                 r.Field.AbortedValue = 5;
+                ini.ResultInitializer.AddResult(r);
             }
         }
     }

@@ -106,6 +106,8 @@ namespace Evdavik.Aggr
             // the extensions' additions and overwrites for this template ("Plan", "Sim", ...: 055, 003, 026, 049, 077)
             Evdavik.Central.Instance.Get(TemplateModifierSet.DefaultInstance).Apply(name, t);
             t.Initialize();
+            // the functions (function="Finanzrating", ...) read their positions through this template, as a compiled template initializes them
+            foreach (var f in t.GetTemplates().OfType<PropertyInitializedFunctionTemplate>()) f.InitializedFunction.Initialize(t);
             return t;
         }
 
