@@ -93,6 +93,7 @@ namespace StratNav.Tests
 					var values = cells.Skip(1).Select(c => double.Parse(c, CultureInfo.CurrentCulture)).ToArray();
 					Assert.False(double.IsNaN(values[2]), line); // the first year's probability of over-indebtedness in alternative 1
 					Assert.InRange(values[0], 1, 5); // the first year's financial rating (class 1..5) in alternative 1
+					Assert.False(new[] { values[8], values[9], values[10], values[12] }.Any(double.IsNaN), line); // its EBIT margin, RAC, RORACE and equity coverage (a plan year)
 				}
 			}
 			finally { Environment.CurrentDirectory = cwd; options.loops = loops; teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = quantile; }

@@ -39,9 +39,9 @@ namespace Evdavik.Aggr.Tools
         public static readonly AttrID<Prop, string> AllowResultAttribute = new AttrID<Prop, string>("allowresult");
         public static bool AllowResult(PropertyValueTemplate pvt) => pvt != null && !string.Equals(pvt.GetAttribute(AllowResultAttribute), "false", System.StringComparison.OrdinalIgnoreCase);
 
-        /// <summary>"true" when lower values are better, so quantile levels of results are reversed (040 FinanzratingResultsComponent).</summary>
+        /// <summary>"true" when higher values are better (results, equity), so quantile levels of results count from the lower end (040 FinanzratingResultsComponent, 037 CockpitResultsComponent); the JA configuration stores it as a flag.</summary>
         public static readonly AttrID<Prop, string> ReverseQuantilNiveauAttribute = new AttrID<Prop, string>("reverseniveau");
-        public static bool ReverseQuantilNiveau(PropertyValueTemplate pvt) => pvt != null && string.Equals(pvt.GetAttribute(ReverseQuantilNiveauAttribute), "true", System.StringComparison.OrdinalIgnoreCase);
+        public static bool ReverseQuantilNiveau(PropertyValueTemplate pvt) => pvt != null && string.Equals(pvt.GetAttribute<object>(ReverseQuantilNiveauAttribute.id)?.ToString(), "true", System.StringComparison.OrdinalIgnoreCase);
     }
 }
 

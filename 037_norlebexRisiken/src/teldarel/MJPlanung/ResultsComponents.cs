@@ -21,6 +21,7 @@ namespace teldarel.MJPlanung
                 r.Field.MitMittelwert = m.Mean || m.MWGrafik;
                 r.Field.MitQuantilen = m.Quantil || m.QGrafik;
                 r.Field.MitVerteilung = m.Verteilung;
+                r.Field.ReverseNiveau = Evdavik.Aggr.Tools.TemplateAttributes.ReverseQuantilNiveau(template.GetTemplate(m.position)); // losses of a result are its lower end (Risikokennzahlen.RAC)
                 ini.ResultInitializer.AddResult(r);
             }
             foreach (var m in cfg.Topkennzahlen.SelectMany(g => g.members))
