@@ -11,19 +11,13 @@ using Xunit;
 namespace StratNav.Tests
 {
 	/// <summary>The batch valuation of several companies from one Excel table (BatchImportExcel) and the seed switch of Main (-s).</summary>
-	[Collection("Program")]
-	public class BatchSeedTests
+	public partial class StratNavCommandTests
 	{
-		readonly ProgramFixture F;
-		public BatchSeedTests(ProgramFixture f) { F = f; }
-		static ProgramHost P => ProgramHost.Current;
-
 		[Fact]
-		public void BatchImportExcel_ValuesEachCompanyAndWritesTheOverview() => F.Run(typeof(BatchSeedTests), nameof(Batch_));
+		public void BatchImportExcel_ValuesEachCompanyAndWritesTheOverview() => F.Run(typeof(StratNavCommandTests), nameof(Batch_));
 		static void Batch_()
 		{
-			var dir = Path.Combine(Path.GetTempPath(), "stratnav-" + Guid.NewGuid().ToString("N").Substring(0, 8));
-			Directory.CreateDirectory(dir);
+			var dir = NewDir();
 			// one row a statement: name, date, the GuV and Bilanz report lines of the JAConfig, payout ratio, growth;
 			// a company's next row with the same name is its plan year
 			var cfg = (teldarel.MJPlanung.JAConfigN)_AggrServicesExtension.JAConfig(Central.Instance.Catalog());
@@ -47,8 +41,7 @@ namespace StratNav.Tests
 			}
 			// the companies are valued in the current document: a new one with an overdraft line (the valuation with loans needs one)
 			// and a measure in mix 1 (the overview reads alternative 1, the first mix with instruments)
-			P.Rec.Reply = ConsoleResult.No;
-			Assert.Empty(P.Command("FileNew"));
+			NewDocument();
 			P.Ui(() =>
 			{
 				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); NavBase.Program.CurrentDocument.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate();
@@ -113,11 +106,10 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
-		public void SeedSwitch_TheSameSeedGivesTheSameSimulation() => F.Run(typeof(BatchSeedTests), nameof(Seed_));
+		public void SeedSwitch_TheSameSeedGivesTheSameSimulation() => F.Run(typeof(StratNavCommandTests), nameof(Seed_));
 		static void Seed_()
 		{
-			P.Rec.Reply = ConsoleResult.No;
-			Assert.Empty(P.Command("FileNew"));
+			NewDocument();
 			P.Ui(() =>
 			{
 				var doc = NavBase.Program.CurrentDocument; // a new document has an actual and a plan year

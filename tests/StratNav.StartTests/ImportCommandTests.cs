@@ -10,29 +10,12 @@ using Xunit;
 namespace StratNav.Tests
 {
 	/// <summary>The import and report commands of the modules (045 ImportVersicherungen, 052 ImportKredite, 060 RisikoberichtWord), run as the main menu runs them.</summary>
-	[Collection("Program")]
-	public class ImportCommandTests
+	public partial class StratNavCommandTests
 	{
-		readonly ProgramFixture F;
-		public ImportCommandTests(ProgramFixture f) { F = f; }
-		static ProgramHost P => ProgramHost.Current;
-		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
-
-		static string NewFile(string name)
-		{
-			var d = Path.Combine(Path.GetTempPath(), "stratnav-" + Guid.NewGuid().ToString("N").Substring(0, 8));
-			Directory.CreateDirectory(d);
-			return Path.Combine(d, name);
-		}
-
-		static void NewDocument()
-		{
-			P.Rec.Reply = ConsoleResult.No;
-			Assert.Empty(P.Command("FileNew"));
-		}
+		static string NewFile(string name) => Path.Combine(NewDir(), name);
 
 		[Fact]
-		public void ImportVersicherungen_AddsTheInsurancesOfTheSheet() => F.Run(typeof(ImportCommandTests), nameof(ImportVersicherungen_));
+		public void ImportVersicherungen_AddsTheInsurancesOfTheSheet() => F.Run(typeof(StratNavCommandTests), nameof(ImportVersicherungen_));
 		static void ImportVersicherungen_()
 		{
 			var xlsx = NewFile("policen.xlsx");
@@ -54,7 +37,7 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
-		public void ImportKredite_AddsTheCreditsOfTheRange() => F.Run(typeof(ImportCommandTests), nameof(ImportKredite_));
+		public void ImportKredite_AddsTheCreditsOfTheRange() => F.Run(typeof(StratNavCommandTests), nameof(ImportKredite_));
 		static void ImportKredite_()
 		{
 			// one credit row (columns A..AM) at A3, the start of the range the dialog proposes (A3:AM7)
@@ -88,7 +71,7 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
-		public void RisikoberichtWord_WritesTheRisksIntoTheReport() => F.Run(typeof(ImportCommandTests), nameof(RisikoberichtWord_));
+		public void RisikoberichtWord_WritesTheRisksIntoTheReport() => F.Run(typeof(StratNavCommandTests), nameof(RisikoberichtWord_));
 		static void RisikoberichtWord_()
 		{
 			NewDocument();

@@ -11,13 +11,8 @@ using Xunit;
 namespace StratNav.Tests
 {
 	/// <summary>FilePageSetup, FilePrintPreview and FilePrint on the risk inventory's page (printing needs a printer: CI adds CUPS-PDF).</summary>
-	[Collection("Program")]
-	public class PrintCommandTests
+	public partial class StratNavCommandTests
 	{
-		readonly ProgramFixture F;
-		public PrintCommandTests(ProgramFixture f) { F = f; }
-		static ProgramHost P => ProgramHost.Current;
-
 		static PageSettings Stored() => Central.Instance.Get<ISettings>(Sole.Settings).Get<PageSettings>(Evdavik.Render.PrintManager.SettingsKey);
 
 		static int Completed()
@@ -32,10 +27,7 @@ namespace StratNav.Tests
 		public void FilePageSetup_FilePrintPreview_FilePrint() => F.Run(GetType(), nameof(Print_));
 		static void Print_()
 		{
-			P.Rec.Reply = ConsoleResult.No;
-			Assert.Empty(P.Command("FileNew"));
-			Assert.Empty(P.Command("FileGenerateRisk"));
-			P.Select("Risikoinventar");
+			NewDocumentWithRisks();
 			// page setup: landscape, left margin 30 mm; the stored page settings take them, the other margins stay (as near as whole millimetres go)
 			var top = P.Ui(() => Stored().Margins.Top);
 			P.Answer(f =>

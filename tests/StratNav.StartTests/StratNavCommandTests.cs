@@ -12,7 +12,7 @@ namespace StratNav.Tests
 {
 	/// <summary>The program's commands (079), run as the main menu runs them, in the started program.</summary>
 	[Collection("Program")]
-	public class StratNavCommandTests
+	public partial class StratNavCommandTests
 	{
 		readonly ProgramFixture F;
 		public StratNavCommandTests(ProgramFixture f) { F = f; }
