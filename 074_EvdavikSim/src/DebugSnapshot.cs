@@ -122,7 +122,8 @@ namespace Evdavik.Sim
 
     /// <summary>
     /// Loop of the traced thread: after every period of every alternative the watched items are
-    /// written to the snapshot. The parameter of the traced thread is kept in DebugParam.
+    /// written to the snapshot, and every finished loop moves it to the next loop. The parameter of
+    /// the traced thread is kept in DebugParam.
     /// </summary>
     public class DebugThreadLoop : ThreadLoop
     {
@@ -142,6 +143,12 @@ namespace Evdavik.Sim
         {
             base.SimulatePeriod();
             dfJA?.DumpPeriod(param);
+        }
+
+        public override void LoopFinish()
+        {
+            base.LoopFinish();
+            dfJA?.EndLoop();
         }
     }
 }

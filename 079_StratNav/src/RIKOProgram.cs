@@ -589,6 +589,8 @@ namespace StratNav
 			// error reports (ReportError, 014 Remoting) carry the program's document and setup (RemoteError) and go to the configured address
 			Evdavik.Diagnostic.Remoting.Callback = new RemoteError();
 			Evdavik.Diagnostic.Remoting.ReportUrl = System.Configuration.ConfigurationManager.AppSettings["ErrorReportUrl"];
+			// simulation runs are debugged in the debug viewer while one listens (RunSimulation sets it on its runs)
+			Evdavik.Sim.Debugger.MyDebugger = new Evdavik.Sim.RemoteDebugger();
 
 			central.Set(Evdavik.Framework.Simulation.Sole.NiveausRequested, central.Settings().Get(Evdavik.Sim.NiveauContent.DefaultSettingsName));
 

@@ -134,6 +134,7 @@ namespace Evdavik.Aggr
 			try
 			{
 				m_sim = m_frame.CreateSimulator(m_doc, m_settings);
+				m_sim.debugger = Debugger.MyDebugger;
 				m_sim.Start();
 				m_sim.run();
 				// the findings go into the document when it keeps simulation results
