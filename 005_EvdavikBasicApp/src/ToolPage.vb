@@ -65,8 +65,10 @@ Public Class ToolPageDefinition
     End Sub
 
     Public Overrides Function CreatePage(ByVal form As Evdavik.Documents.IFormOptions, ByVal doc As Evdavik.Documents.IDocument) As System.Windows.Forms.UserControl
-        ' The page is returned without options, so TBO has to be set before it can load or apply
-        ' values.
-        Return New ToolPage(form)
+        ' The page shows the stored toolbar options and stores them again on apply.
+        Dim settings = Central.Instance.Get(Sole.Settings)
+        Dim page As New ToolPage(form) With {.TBO = If(settings.Get(Of ToolbarOptions)(ToolbarOptions.DefaultSettingsName), New ToolbarOptions)}
+        AddHandler form.ApplyClicked, Sub(ok) settings.Set(ToolbarOptions.DefaultSettingsName, page.TBO)
+        Return page
     End Function
 End Class

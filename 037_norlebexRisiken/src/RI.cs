@@ -14,7 +14,7 @@ namespace norlebex.Risiken
         public static readonly DocMbr<RisikoRelevanz> Risikorelevanz4 = "TELDAREL.RISIKORELEVANZ4";
         public static readonly DocMbr<Versicherungen> Versicherungen = "TELDAREL.VERSICHERUNGEN";
         public static readonly DocMbr<RisikoKostenKalkulator> RisikoKostenKalkulator = "NORLEBEX.RKK";
-        public static readonly DocMbr<int> Expert = "NORLEBEX.EXPERT";
+        public static readonly DocMbr<int> Expert = "TELDAREL.Expert";
         /// <summary>Insurance premiums per period, set by the risk simulator for later frames.</summary>
         public static readonly Evdavik.Sim.SimContextMember<List<double>> CtxPraemien = "RI.Praemien";
     }

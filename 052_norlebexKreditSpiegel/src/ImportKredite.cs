@@ -55,8 +55,8 @@ namespace norlebex.KreditSpiegel
                   kred.waehrung = data.String(6);
 
                   // A failing row throws here and is caught below, so only that row is dropped and
-                  // the import continues with the next.
-                  if (!RFSetup.CurrentDefinitions.IsCurrency(kred.waehrung))
+                  // the import continues with the next. EUR needs no risk factor (NonEuro.CreateKurs).
+                  if (kred.waehrung != "EUR" && !RFSetup.CurrentDefinitions.IsCurrency(kred.waehrung))
                   {
                     throw new InvalidOperationException(string.Format("ungültige Währung {0}", kred.waehrung));
                   }

@@ -35,6 +35,8 @@ namespace RemoteControl
 
         private readonly List<string> m_missingkeys = new List<string>();
         private readonly List<string> m_messages = new List<string>();
+        // Set when the command throws or reports an error, so it does not answer "OK".
+        private bool m_failed;
 
         /// <summary>
         /// Initialize RemoteListener (Singleton in this process)
@@ -126,6 +128,7 @@ namespace RemoteControl
 
             m_missingkeys.Clear();
             m_messages.Clear();
+            m_failed = false;
 
             try
             {
@@ -206,6 +209,7 @@ namespace RemoteControl
             }
             catch (Exception e1)
             {
+                m_failed = true;
                 m_messages.Add("Error: " + e1.Message + " at " + e1.StackTrace);
             }
             finally
@@ -216,7 +220,7 @@ namespace RemoteControl
                 Central.Instance.Set(Sole.ErrorHandler, e);          
             }
 
-            return string.Join("\n", new[] { "OK" }
+            return string.Join("\n", new[] { m_failed ? "Error" : "OK" }
                 .Concat(m_missingkeys.Select(k => "Missing Key " + k))
                 .Concat(m_messages.Select(msg => "Messsage " + msg)));
         }
@@ -347,6 +351,8 @@ namespace RemoteControl
         /// <param name="category"></param>
         public void Prompt(string message, ConsoleCategory category)
         {
+            // The error handler of SendText reports errors as prompts of category Error.
+            m_failed |= category == ConsoleCategory.Error;
             m_messages.Add(message);
         }
 

@@ -629,6 +629,8 @@ Namespace Global.NavBase
 			Try
 				Treebuilder.BuildTree(TreeView, NodeResolver, Program.CurrentDocument)
 				CType(m_mainwindow, PagedFrameWindow).NodeResolverUpdate()
+				' The first root node (the navigator page, the initial navigation) is shown.
+				If TreeView.Nodes.Count > 0 Then TreeView.SelectedNode = TreeView.Nodes(0)
 			Catch ex As Exception
 				Central.Instance.Get(Sole.ErrorHandler).ReportError(ex)
 			End Try

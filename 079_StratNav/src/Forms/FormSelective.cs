@@ -35,18 +35,25 @@ namespace Evdavik.Aggr
 
     /// <summary>
     /// Chooses the parts (chunks) of the current document that "save selective" writes; all are
-    /// ticked at first. ExcludedItems are the names of the parts left out.
+    /// ticked at first and shown by label (their merger's, as "load selective" shows them, else
+    /// their external name). ExcludedItems are the names of the parts left out.
     /// </summary>
     public class FormSaveSelective : FormCheckSelection
     {
+        private class Entry
+        {
+            public XMLBasedDocument.XmlDocDataItem Chunk;
+            public override string ToString() => Chunk.Specification.Merger?.Label ?? Chunk.Specification.ExternalName ?? Chunk.Name;
+        }
+
         public FormSaveSelective() : base("FileSaveSelective")
         {
             if (Central.Instance.CurrentDocumentInformation()?.Document is XMLBasedDocument doc)
                 foreach (var chunk in doc.Chunks)
-                    List.Items.Add(chunk.Name, true);
+                    List.Items.Add(new Entry { Chunk = chunk }, true);
         }
 
-        public IEnumerable<string> ExcludedItems => Unchecked.Cast<string>().ToList();
+        public IEnumerable<string> ExcludedItems => Unchecked.Cast<Entry>().Select(e => e.Chunk.Name).ToList();
     }
 
     /// <summary>

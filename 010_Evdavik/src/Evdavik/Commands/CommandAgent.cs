@@ -295,6 +295,7 @@ namespace Evdavik.Commands
 			private int image = -1;
 			protected EventHandler m_handler;
 			protected bool m_check = false;
+			protected bool m_enabled = true;
 			protected string m_name;
 
 			/// <summary>
@@ -419,11 +420,12 @@ namespace Evdavik.Commands
 			}
 			/// <summary>
 			/// The current handler is attached at once, so items added after SetCommand work
-			/// immediately.
+			/// immediately; items added after the command was disabled are disabled too.
 			/// </summary>
 			protected void AddItemTool(CommandTool cmd)
 			{
 				cmd.AddHandler(m_handler);
+				if (!m_enabled) cmd.Enabled = false;
 				items.Add(cmd);
 			}
 			public void AddItem(MenuItem item)
@@ -460,6 +462,7 @@ namespace Evdavik.Commands
 			{
 				set
 				{
+					m_enabled = value;
 					foreach (CommandTool item in items)
 					{
 						item.Enabled = value;

@@ -33,6 +33,9 @@ namespace norlebex.Risikofaktor
 		public virtual void SetData(Faktoreninventar fi, IEnumerable<ITSDef> definitions)
 		{
 			m_fi = fi;
+			// All factors exist before the first one is simulated: they are simulated together, and
+			// one made later would find the results without its own values.
+			fi?.CurrentSzenario.EnsureCreation(definitions);
 			m_grid.Rows.Clear();
 			m_grid.Columns.Clear();
 			m_grid.Columns.Add("ID", "ID");

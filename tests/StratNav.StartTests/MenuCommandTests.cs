@@ -1,0 +1,114 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using ClosedXML.Excel;
+using Evdavik;
+using Evdavik.Services;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Menu commands and option pages of issue 19, run as the main menu runs them.</summary>
+	public partial class StratNavCommandTests
+	{
+		[Fact]
+		public void Refresh_ANewDocumentShowsItsFirstPage() => F.Run(typeof(StratNavCommandTests), nameof(Refresh_));
+		static void Refresh_()
+		{
+			NewDocument();
+			Assert.Same(P.Ui(() => P.Window.TreeView1.Nodes[0]), P.Ui(() => P.Program.CurrentNode));
+			Assert.Empty(P.Command("Refresh"));
+		}
+
+		[Fact]
+		public void EditOptions_ExpertPageAndToolbarOptionAreApplied() => F.Run(typeof(StratNavCommandTests), nameof(OptionPages_));
+		static void OptionPages_()
+		{
+			NewDocument();
+			P.Answer(f =>
+			{
+				var tabs = ProgramHost.All(f).OfType<TabControl>().Single();
+				foreach (TabPage t in tabs.TabPages) tabs.SelectedTab = t; // a page is made when its tab is first selected
+				var expert = ProgramHost.All(f).OfType<norlebex.Risiken.ExpertPage>().SingleOrDefault();
+				if (expert != null) ProgramHost.All(expert).OfType<ComboBox>().Single().SelectedIndex = 0;
+				ProgramHost.All(f).OfType<CheckBox>().Single(c => c.Name == "LargeIcons").Checked = true;
+				return ProgramHost.Press(f);
+			});
+			P.Command("EditOptions"); // other pages' faults are not this test's
+			Assert.Equal(1, P.Ui(() => Doc.Get(norlebex.Risiken.RI.Expert)));
+			Assert.True(P.Ui(() => Central.Instance.Settings().Get<Evdavik.BasicApp.ToolbarOptions>(Evdavik.BasicApp.ToolbarOptions.DefaultSettingsName)?.UseLargeIcons));
+		}
+
+		[Fact]
+		public void FileSaveSelective_ListsThePartsByTheirLabels() => F.Run(typeof(StratNavCommandTests), nameof(SaveSelectiveLabels_));
+		static void SaveSelectiveLabels_()
+		{
+			NewDocument();
+			string[] items = null;
+			P.Answer(f => { items = ProgramHost.All(f).OfType<CheckedListBox>().Single().Items.Cast<object>().Select(i => i.ToString()).ToArray(); f.DialogResult = DialogResult.Cancel; return true; });
+			Assert.Empty(P.Command("FileSaveSelective"));
+			Assert.Contains("Allgemeines", items); // as "load selective" shows it
+			Assert.DoesNotContain("Evdavik.MTC", items);
+		}
+
+		[Fact]
+		public void Help_MenuItemsAreDisabledWithoutHelpFile() => F.Run(typeof(StratNavCommandTests), nameof(Help_));
+		static void Help_()
+		{
+			var enabled = P.Ui(() => ((Form)P.Window).MainMenuStrip.Items.OfType<ToolStripMenuItem>().SelectMany(m => m.DropDownItems.Cast<ToolStripItem>())
+				.Where(i => i.Name.StartsWith("Help") && i.Name != "HelpAbout").Select(i => i.Enabled).ToList());
+			Assert.Equal(new[] { false, false, false }, enabled);
+		}
+
+		[Fact]
+		public void ImportKredite_TakesACreditInEUR() => F.Run(typeof(StratNavCommandTests), nameof(ImportKrediteEUR_));
+		static void ImportKrediteEUR_()
+		{
+			var xlsx = NewFile("kredite-eur.xlsx");
+			using (var wb = new XLWorkbook())
+			{
+				var z = Enumerable.Repeat<object>(0.0, 39).ToArray();
+				z[0] = "Darlehen E"; z[1] = "Annuität"; z[2] = true; z[3] = false; z[4] = "Firma"; z[5] = 50000.0; z[6] = "EUR";
+				z[7] = z[14] = new DateTime(2020, 1, 1); z[8] = "30/360"; z[10] = z[12] = "%"; z[15] = new DateTime(2024, 12, 31); z[17] = ""; z[18] = z[37] = "jährlich";
+				z[22] = z[25] = z[28] = z[31] = "Festzins"; z[29] = 0.05; z[30] = 1.0; z[34] = z[35] = z[36] = false; z[38] = "Hausbank";
+				var ws = wb.AddWorksheet("Kredite");
+				for (int c = 0; c < z.Length; c++) ws.Cell(3, c + 1).Value = XLCellValue.FromObject(z[c]);
+				wb.SaveAs(xlsx);
+			}
+			NewDocument();
+			P.Answer(ProgramHost.FileDialog(xlsx), f =>
+			{
+				var book = ProgramHost.All(f).OfType<TreeView>().SelectMany(t => t.Nodes.Cast<TreeNode>()).FirstOrDefault(n => n.Text == "kredite-eur.xlsx");
+				if (book == null) return false;
+				book.TreeView.SelectedNode = book.Nodes[0];
+				return ProgramHost.Press(f, "OK");
+			});
+			Assert.Empty(P.Command("ImportKredite"));
+			Assert.Equal("EUR", P.Ui(() => Doc.Get(norlebex.KreditSpiegel.KS.Kredite).kredite.Single().waehrung));
+		}
+
+		[Fact]
+		public void Risikofaktoren_TheOverviewShowsTheExpectedValuesOfEveryFactor() => F.Run(typeof(StratNavCommandTests), nameof(RFOverview_));
+		static void RFOverview_()
+		{
+			NewDocument();
+			P.Select("Risikofaktoren");
+			var rows = P.Ui(() => ProgramHost.All(P.Window).OfType<norlebex.Risikofaktor.FormRFOverview>().Single().Controls.OfType<DataGridView>().Single().Rows.Cast<DataGridViewRow>()
+				.ToDictionary(r => (string)r.Cells["ID"].Value, r => r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Name.StartsWith("EW")).Select(c => c.Value as double? ?? double.NaN).ToArray()));
+			foreach (var id in new[] { "EUR12M", "USD" })
+				Assert.All(rows[id], v => Assert.False(double.IsNaN(v), id));
+		}
+
+		[Fact]
+		public void RemoteOpen_OfABrokenFileAnswersAnError() => F.Run(typeof(StratNavCommandTests), nameof(RemoteOpen_));
+		static void RemoteOpen_()
+		{
+			var broken = NewFile("broken.riko");
+			File.WriteAllText(broken, "no document");
+			// as Main registers the listener
+			P.Ui(() => RemoteControl.RemoteListener.Setup(P.Window, f => Central.Instance.Get(NavBase.Program.DocumentHandlerKey).DoFileOpen(f, true, null)));
+			Assert.StartsWith("Error", new RemoteControl.RemoteListener().SendText("open " + broken));
+		}
+	}
+}
