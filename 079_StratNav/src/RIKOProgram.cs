@@ -476,7 +476,12 @@ namespace StratNav
 						// LoadAppSetup.
 						var newconsole = new CollectPromptConsole(cc);
 						Central.Instance.Set<IConsole>(Sole.Console, newconsole);
-						Evdavik.Aggr.GeneralOptions.CurrentInstance.lang = appsetup.culture;
+						// The configuration's culture (e.g. "de-DE") is the one the program formats with (amounts, numbers,
+						// dates); the options keep its language ("de"), by which the templates' labels are chosen.
+						var culture = string.IsNullOrEmpty(appsetup.culture) ? System.Globalization.CultureInfo.CurrentCulture : System.Globalization.CultureInfo.GetCultureInfo(appsetup.culture);
+						System.Threading.Thread.CurrentThread.CurrentCulture = System.Threading.Thread.CurrentThread.CurrentUICulture = culture;
+						System.Globalization.CultureInfo.DefaultThreadCurrentCulture = System.Globalization.CultureInfo.DefaultThreadCurrentUICulture = culture;
+						Evdavik.Aggr.GeneralOptions.CurrentInstance.lang = culture.TwoLetterISOLanguageName;
 						// These switches are bound before startsplash because the splash reads
 						// MainLogoAboutType through MainLogo().
 						Evdavik.AppComposition.Facility.YLoadedModules.EarlyBinding(typeof(Forms.MainLogo1), "MainLogoAboutType", appsetup.Switch("teldarel.kmu.MainLogo1.MainLogoAboutType"));

@@ -21,7 +21,7 @@ namespace norlebex.uprofil
 			m_input.Data = new Forms.Input.InputData(parameter);
 			m_input.SetCurrency(currency);
 			m_transfer = new Transferer(m_input);
-			m_input.CreateTransferers(m_transfer, parameter);
+			m_input.CreateTransferers(m_transfer, new Forms.Input.PropertyTransfer(parameter)); // the template's members, as PlanInput binds them
 			m_transfer.DataToForm();
 			form.ApplyClicked += ok => m_transfer.FormToData();
 		}

@@ -22,7 +22,7 @@ namespace Evdavik.BaseCtrl.Properties
             {
                 if ((resourceMan == null))
                 {
-                    global::System.Resources.ResourceManager temp = new DrawnResources(); // no image files in the sources: drawn (DrawnResources.cs)
+                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("Evdavik.BaseCtrl.Properties.Resources", typeof(Resources).Assembly);
                     resourceMan = temp;
                 }
                 return resourceMan;
