@@ -377,7 +377,7 @@ namespace RTFEditor
 
         private void InitializeComponent()
         {
-            System.ComponentModel.ComponentResourceManager resources = new RTFIcons(); // no image file in the sources: drawn (RTFIcons.cs)
+            System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(RTFEditor));
             this.toolStrip1 = new System.Windows.Forms.ToolStrip();
             this.m_FontName = new System.Windows.Forms.ToolStripComboBox();
             this.m_FontSize = new System.Windows.Forms.ToolStripComboBox();
