@@ -46,7 +46,7 @@ namespace norlebex.Risiken
 
 			// Levels 1 to 5 are stored, and the list index is one lower, so a stored 3 selects
 			// index 2.
-			ExpertenRelevanz.SelectedIndex =  ( int )unt[ RI.Expert.Name ] - 1;
+			ExpertenRelevanz.SelectedIndex =  ( int )unt[ "TELDAREL.Expert" ] - 1;
 		}
 
 		public void OnCultureChanged()
