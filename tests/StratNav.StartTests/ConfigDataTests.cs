@@ -17,25 +17,6 @@ namespace StratNav.Tests
 		static IEnumerable<TreeNode> Nodes(TreeNode n) => new[] { n }.Concat(n.Nodes.Cast<TreeNode>().SelectMany(Nodes));
 
 		[Fact]
-		public void EditOptions_JAParameterAndGesamtratingPagesOpen() => F.Run(typeof(StratNavCommandTests), nameof(OptionPages_));
-		static void OptionPages_()
-		{
-			NewDocument();
-			var pages = new List<Type>();
-			P.Answer(f =>
-			{
-				var tabs = ProgramHost.All(f).OfType<TabControl>().First();
-				foreach (TabPage t in tabs.TabPages) { tabs.SelectedTab = t; pages.AddRange(t.Controls.Cast<Control>().Select(c => c.GetType())); }
-				f.DialogResult = DialogResult.Cancel;
-				return true;
-			});
-			var errors = P.Command("EditOptions"); // each page is created when its tab is first selected
-			Assert.Contains(typeof(norlebex.uprofil.ParameterPage), pages);
-			Assert.Contains(typeof(teldarel.rating.RatingPage), pages);
-			Assert.Empty(errors);
-		}
-
-		[Fact]
 		public void RiskFolder_NewFolder_AddsAFolder() => F.Run(typeof(StratNavCommandTests), nameof(NewFolder_));
 		static void NewFolder_()
 		{

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -22,20 +23,23 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
-		public void EditOptions_ExpertPageAndToolbarOptionAreApplied() => F.Run(typeof(StratNavCommandTests), nameof(OptionPages_));
+		public void EditOptions_EveryPageOpens_ExpertPageAndToolbarOptionAreApplied() => F.Run(typeof(StratNavCommandTests), nameof(OptionPages_));
 		static void OptionPages_()
 		{
 			NewDocument();
+			var pages = new List<Type>();
 			P.Answer(f =>
 			{
 				var tabs = ProgramHost.All(f).OfType<TabControl>().Single();
-				foreach (TabPage t in tabs.TabPages) tabs.SelectedTab = t; // a page is made when its tab is first selected
+				foreach (TabPage t in tabs.TabPages) { tabs.SelectedTab = t; pages.AddRange(t.Controls.Cast<Control>().Select(c => c.GetType())); } // a page is made when its tab is first selected
 				var expert = ProgramHost.All(f).OfType<norlebex.Risiken.ExpertPage>().SingleOrDefault();
 				if (expert != null) ProgramHost.All(expert).OfType<ComboBox>().Single().SelectedIndex = 0;
 				ProgramHost.All(f).OfType<CheckBox>().Single(c => c.Name == "LargeIcons").Checked = true;
 				return ProgramHost.Press(f);
 			});
-			P.Command("EditOptions"); // other pages' faults are not this test's
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.Contains(typeof(norlebex.uprofil.ParameterPage), pages);
+			Assert.Contains(typeof(teldarel.rating.RatingPage), pages);
 			Assert.Equal(1, P.Ui(() => Doc.Get(norlebex.Risiken.RI.Expert)));
 			Assert.True(P.Ui(() => Central.Instance.Settings().Get<Evdavik.BasicApp.ToolbarOptions>(Evdavik.BasicApp.ToolbarOptions.DefaultSettingsName)?.UseLargeIcons));
 		}
