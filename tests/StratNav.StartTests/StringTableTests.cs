@@ -50,9 +50,14 @@ namespace StratNav.Tests
 			{
 				misses = Misses(() =>
 				{
-					// every node of the tree, selected as a click selects it (its page is built and shown)
-					foreach (var node in P.Ui(() => TreeNodes(P.Window.TreeView1.Nodes).Where(n => !SkippedForOtherIssues(n)).ToList()))
+					// every node of the tree, selected as a click selects it (its page is built and shown); nodes a page adds are walked too
+					var walked = new HashSet<string>();
+					for (TreeNode node; (node = P.Ui(() => TreeNodes(P.Window.TreeView1.Nodes).FirstOrDefault(n => !SkippedForOtherIssues(n) && !walked.Contains(n.FullPath)))) != null;)
+					{
+						walked.Add(P.Ui(() => node.FullPath));
 						P.Ui(() => { P.Window.TreeView1.SelectedNode = node; Application.DoEvents(); if (thrown.Count > 0 && !thrown.Last().StartsWith("at ")) thrown.Add("at " + node.FullPath); });
+					}
+					Assert.True(walked.Count >= 50, walked.Count + " nodes");
 					// Extras -> Einstellungen: each page of the options dialog is created when its tab is first selected
 					P.Answer(f =>
 					{
