@@ -53,7 +53,8 @@ namespace norlebex.Assets
         {
           UseInSimulation.Checked = m_FMR.UseInSimulation;
           NiveauBox.SetPercentValue(m_FMR.Niveau);
-          (chartControl.Chart as LineChartWithSample).Sample = new PointF((float)SchadensverteilungQuantilDefined.GetValue(FMR.Niveau, FMR.Quantile.Select( x => new Confidence(x.niveau, x.value)).ToArray()), (float)FMR.Niveau);
+          if (m_FMR.Quantile != null)
+            (chartControl.Chart as LineChartWithSample).Sample = new PointF((float)SchadensverteilungQuantilDefined.GetValue(FMR.Niveau, FMR.Quantile.Select( x => new Confidence(x.niveau, x.value)).ToArray()), (float)FMR.Niveau);
           UpdateChart();
         }
       }
@@ -161,7 +162,8 @@ namespace norlebex.Assets
         {
           // The box shows percent; FMR stores a fraction.
           FMR.Niveau = newvalue / 100.0;
-          (chartControl.Chart as LineChartWithSample).Sample = new PointF((float)SchadensverteilungQuantilDefined.GetValue(FMR.Niveau, FMR.Quantile.Select(x => new Confidence(x.niveau, x.value)).ToArray()), (float)FMR.Niveau);
+          if (FMR.Quantile != null)
+            (chartControl.Chart as LineChartWithSample).Sample = new PointF((float)SchadensverteilungQuantilDefined.GetValue(FMR.Niveau, FMR.Quantile.Select(x => new Confidence(x.niveau, x.value)).ToArray()), (float)FMR.Niveau);
           UpdateChart();
         }
     }

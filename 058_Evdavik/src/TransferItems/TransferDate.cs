@@ -12,7 +12,11 @@ namespace Evdavik.TransferItems {
         }
 
         public override void DataToForm() {
-            formitem.Text = Conversions.ToString(data);
+            // No date shows now, as .NET's picker does for empty text (Mono's picker parses it and throws).
+            if (formitem is DateTimePicker && string.IsNullOrEmpty(Conversions.ToString(data)))
+                ((DateTimePicker)formitem).Value = DateTime.Now;
+            else
+                formitem.Text = Conversions.ToString(data);
         }
 
         public override void FormToData() {
