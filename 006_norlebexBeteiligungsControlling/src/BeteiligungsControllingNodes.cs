@@ -1,6 +1,7 @@
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
+using Evdavik.Elements.Table;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Render;
@@ -29,6 +30,40 @@ namespace norlebex.BeteiligungsControlling
         {
             base.FromForm();
             if (m_form != null) m_form.GetData();
+        }
+    }
+
+    /// <summary>Tree node where the holdings are entered: one a row (BeteiligungenRowsetFormatter), the toolbar adds and removes rows.</summary>
+    [Node("ZalnoliaCtrlInput", "Beteiligungen")]
+    public class BeteiligungenNode : FormNode
+    {
+        private readonly UserControl m_form = new UserControl();
+        private BeteiligungenRowsetFormatter m_rsf;
+
+        public override Control control()
+        {
+            return m_form;
+        }
+
+        public override void ToForm()
+        {
+            base.ToForm();
+            // Built anew for the document's extra columns (a column each).
+            var data = m_document.Get<ZalnoliaCtrlData>(ZalnoliaCtrlExtension.Data);
+            var table = new HeadedTable { Dock = DockStyle.Fill };
+            var tools = new TableTools { Dock = DockStyle.Left };
+            m_form.Controls.Clear();
+            m_form.Controls.Add(table);
+            m_form.Controls.Add(tools);
+            m_rsf = new BeteiligungenRowsetFormatter(data.list, table, tools, data.extraslist);
+        }
+
+        public override void FromForm()
+        {
+            base.FromForm();
+            if (m_rsf == null) return;
+            m_rsf.GetData();
+            m_document.Get<ZalnoliaCtrlData>(ZalnoliaCtrlExtension.Data).list = (Beteiligungsliste)m_rsf.Rowset;
         }
     }
 

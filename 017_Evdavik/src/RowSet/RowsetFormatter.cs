@@ -92,7 +92,7 @@ namespace RowSet
 			}
 			m_matrix.CellChanged += OnCellChanged;
 			SetData();
-			m_ht?.Initialize(m_matrix);
+			if (m_ht != null) m_ht.matrix = m_matrix; // the view shows it, the headers take its rows and columns
 		}
 
 		/// <summary>Writes every row of the rowset into the matrix.</summary>
