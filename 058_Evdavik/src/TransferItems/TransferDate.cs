@@ -12,9 +12,10 @@ namespace Evdavik.TransferItems {
         }
 
         public override void DataToForm() {
-            // No date shows now, as .NET's picker does for empty text (Mono's picker parses it and throws).
-            if (formitem is DateTimePicker && string.IsNullOrEmpty(Conversions.ToString(data)))
-                ((DateTimePicker)formitem).Value = DateTime.Now;
+            // A picker takes the date as .NET's picker parses its text (no date shows now); Mono's
+            // picker parses text only in its display format and throws on a stored date.
+            if (formitem is DateTimePicker)
+                ((DateTimePicker)formitem).Value = string.IsNullOrEmpty(Conversions.ToString(data)) ? DateTime.Now : DateTime.Parse(Conversions.ToString(data));
             else
                 formitem.Text = Conversions.ToString(data);
         }
