@@ -37,7 +37,8 @@ namespace norlebex.Wind
 	/// <summary>Definition of a cost position of the park's cost structure.</summary>
 	public partial class KostenDef : ICloneable
 	{
-		[XmlAttribute] public string id { get; set; }
+		/// <summary>Joins the position with its cost values; a position added on the options page gets a new one.</summary>
+		[XmlAttribute] public string id { get; set; } = System.Guid.NewGuid().ToString("N");
 		[XmlAttribute] public string label { get; set; }
 		/// <summary>Id of the risk factor driving the price of this cost; empty for none.</summary>
 		[XmlAttribute] public string RF { get; set; }
