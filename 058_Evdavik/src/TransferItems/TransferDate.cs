@@ -12,7 +12,12 @@ namespace Evdavik.TransferItems {
         }
 
         public override void DataToForm() {
-            formitem.Text = Conversions.ToString(data);
+            // A picker takes the date as .NET's picker parses its text (no date shows now); Mono's
+            // picker parses text only in its display format and throws on a stored date.
+            if (formitem is DateTimePicker)
+                ((DateTimePicker)formitem).Value = string.IsNullOrEmpty(Conversions.ToString(data)) ? DateTime.Now : DateTime.Parse(Conversions.ToString(data));
+            else
+                formitem.Text = Conversions.ToString(data);
         }
 
         public override void FormToData() {
