@@ -132,8 +132,6 @@ namespace Evdavik.Elements.Table
 			this.tableView.CellFocus = new System.Drawing.Point(-1, -1);
 			this.tableView.CellSelection = new System.Drawing.Rectangle(0, 0, 0, 0);
 			this.tableView.ColSpan = false;
-			this.tableView.DockPadding.Left = 80;
-			this.tableView.DockPadding.Top = 25;
 			this.tableView.Editable = true;
 			this.tableView.FocusHidden = false;
 			this.tableView.ViewGrid = true;

@@ -1,0 +1,31 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Elements.Table;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Pages that opened empty, threw or computed a wrong figure (issue 20), used as a user would.</summary>
+	public partial class StratNavCommandTests
+	{
+		static IEnumerable<Control> Page => ProgramHost.All(P.Window).Where(c => c.Visible);
+
+		[Fact]
+		public void TablePage_DrawsItsHeadersUnscrolled() => F.Run(GetType(), nameof(TablePage_));
+		static void TablePage_()
+		{
+			NewDocument();
+			P.Select("Geschäftsfelder");
+			P.Ui(() =>
+			{
+				Assert.All(Page.OfType<TableView>(), t => Assert.Equal(Point.Empty, t.AutoScrollPosition));
+				foreach (var h in Page.OfType<TableHeader>()) h.Refresh(); // paints at once: no header item before the first
+			});
+			P.Select("Risikoinventar"); // the window's message loop still runs
+		}
+	}
+}
