@@ -27,5 +27,20 @@ namespace StratNav.Tests
 			});
 			P.Select("Risikoinventar"); // the window's message loop still runs
 		}
+
+		static T Box<T>(string name) where T : Control => Page.OfType<T>().First(c => c.Name == name);
+
+		[Fact]
+		public void Gesamtrisiko_SecondVisitShowsItsPage() => F.Run(GetType(), nameof(Gesamtrisiko_));
+		static void Gesamtrisiko_()
+		{
+			NewDocument();
+			P.Select("Gesamtrisiko Eingabe");
+			P.Select("Gesamtrisiko Kennzahlen");
+			P.Select("Gesamtrisiko Eingabe"); // back to a page visited before: its form, not the last one
+			P.Ui(() => Box<TextBox>("Umsatz").Text = 1234.5.ToString("N"));
+			P.Select("Gesamtrisiko Kennzahlen");
+			Assert.Equal(1234.5.ToString("N"), P.Ui(() => Box<Label>("Umsatz").Text));
+		}
 	}
 }

@@ -51,17 +51,12 @@ namespace HistNav {
                 // then elsewhere.
                 if (m_current + 1 < m_Items.Count)
                     m_Items.RemoveRange(m_current + 1, m_Items.Count - (m_current + 1));
+                // A target already in the list moves to its end.
                 var exist = m_Items.IndexOf(target);
-                if (exist >= 0) {
-                    // A target already in the list is only removed, not appended, and m_current is
-                    // shifted down when it sat before the current entry.
+                if (exist >= 0)
                     m_Items.RemoveAt(exist);
-                    if (exist < m_current)
-                        m_current--;
-                } else {
-                    m_Items.Add(target);
-                    m_current = m_Items.Count - 1;
-                }
+                m_Items.Add(target);
+                m_current = m_Items.Count - 1;
             }
         }
 
