@@ -76,4 +76,12 @@ Public Class CLibuaNode
             Next
         End If
     End Sub
+
+    Protected Overrides Sub OnSetDocument()
+        MyBase.OnSetDocument()
+        ' The category nodes answer into this node's document.
+        For Each n As Evdavik.Nodes.FormNode In Nodes
+            n.Document = m_document
+        Next
+    End Sub
 End Class

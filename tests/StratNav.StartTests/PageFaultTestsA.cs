@@ -42,5 +42,20 @@ namespace StratNav.Tests
 			P.Select("Gesamtrisiko Kennzahlen");
 			Assert.Equal(1234.5.ToString("N"), P.Ui(() => Box<Label>("Umsatz").Text));
 		}
+			[Fact]
+		public void ChecklisteInformationsbedarf_StoresTheAnswers() => F.Run(GetType(), nameof(Checkliste_));
+		static void Checkliste_()
+		{
+			NewDocument();
+			P.Select("Checkliste Informationsbedarf");
+			P.Ui(() => { P.Window.TreeView1.SelectedNode = P.Window.TreeView1.SelectedNode.Nodes[0]; Application.DoEvents(); }); // its first category
+			P.Ui(() =>
+			{
+				var box = Page.OfType<ComboBox>().First(c => "JA1".Equals(c.Tag));
+				Assert.True(box.Enabled);
+				box.SelectedIndex = 1; // vorhanden
+				Assert.Equal(new[] { "JA1" }, new Evdavik.Documents.SafeWrap<norlebex.CLibua.ChecklisteUnterlagenRating>(Doc, "NORLEBEX.CLIBUA").Content.ids);
+			});
+		}
 	}
 }
