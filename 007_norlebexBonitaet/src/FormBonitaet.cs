@@ -51,8 +51,8 @@ namespace norlebex.Bonitaet
             // values are indexes. Reordering or inserting entries changes what saved records show.
             // The arrays are read only here, so external settings must be applied before the
             // control is constructed.
-            grundDataBindingSource.DataSource = Enumerable.Range(0, RatingGrund.Length).Zip(RatingGrund, (x, y) => new BoxData() { key = x, value = y });
-            ratingDataBindingSource1.DataSource = Enumerable.Range(0, RatingNoten.Length).Zip(RatingNoten, (x, y) => new BoxData() { key = x, value = y });
+            grundDataBindingSource.DataSource = Enumerable.Range(0, RatingGrund.Length).Zip(RatingGrund, (x, y) => new BoxData() { key = x, value = y }).ToList();
+            ratingDataBindingSource1.DataSource = Enumerable.Range(0, RatingNoten.Length).Zip(RatingNoten, (x, y) => new BoxData() { key = x, value = y }).ToList();
         }
 
         private void boxGrund_SelectedIndexChanged(object sender, EventArgs e)

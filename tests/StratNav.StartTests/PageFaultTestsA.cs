@@ -30,6 +30,16 @@ namespace StratNav.Tests
 
 		static T Box<T>(string name) where T : Control => Page.OfType<T>().First(c => c.Name == name);
 
+		/// <summary>Enters a box as a user does: focus, then the change (the next box's focus validates it, so its binding writes).</summary>
+		static void Enter<T>(string name, Action<T> set) where T : Control
+		{
+			var c = Box<T>(name);
+			c.Focus();
+			Application.DoEvents();
+			set(c);
+			Application.DoEvents();
+		}
+
 		[Fact]
 		public void Gesamtrisiko_SecondVisitShowsItsPage() => F.Run(GetType(), nameof(Gesamtrisiko_));
 		static void Gesamtrisiko_()
@@ -56,6 +66,24 @@ namespace StratNav.Tests
 				box.SelectedIndex = 1; // vorhanden
 				Assert.Equal(new[] { "JA1" }, new Evdavik.Documents.SafeWrap<norlebex.CLibua.ChecklisteUnterlagenRating>(Doc, "NORLEBEX.CLIBUA").Content.ids);
 			});
+		}
+			[Fact]
+		public void Bonitaet_ShowsAndStoresTheRecord() => F.Run(GetType(), nameof(Bonitaet_));
+		static void Bonitaet_()
+		{
+			NewDocument();
+			P.Select("Bonität");
+			P.Ui(() =>
+			{
+				Assert.Equal(norlebex.Bonitaet.FormBonitaet.RatingGrund.Length, Box<ComboBox>("boxGrund").Items.Count);
+				Enter<ComboBox>("boxGrund", c => c.SelectedIndex = 1);
+				Enter<ComboBox>("boxRating", c => c.SelectedIndex = 2);
+				Enter<TextBox>("tbAnalyst", c => c.Text = "Muster");
+				Enter<ComboBox>("boxGrund", c => { });
+			});
+			P.Select("Risikoinventar");
+			var data = P.Ui(() => norlebex.Bonitaet.BonitaetExtension.Bonitaet.Wrap(Doc).Content);
+			Assert.Equal(new object[] { "Muster", 1, 2 }, new object[] { data.Analyst, data.RatingGrund, data.RatingNote });
 		}
 	}
 }
