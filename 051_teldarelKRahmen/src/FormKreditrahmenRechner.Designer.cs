@@ -81,22 +81,29 @@ namespace teldarel.KRahmen
 			}
 		}
 
+		/// <summary>The factor a box shows in percent (300 for 300 %), as the fraction the model holds (3).</summary>
+		private static double Fraction(DoubleBox box)
+		{
+			box.GetPercentValue(out double fraction);
+			return fraction;
+		}
+
 		private Kreditrahmen InnerKreditrahmen
 		{
 			get
 			{
 				return new Kreditrahmen() {
-                    mobileSA = this.mobileSA.DoubleValue,
-					immobileSA = this.immobileSA.DoubleValue,
-					andereAnlagen = this.andereAnlagen.DoubleValue,
-					geleisteteAnzahlungenSA = this.geleisteteAnzahlungenSA.DoubleValue,
-					forderungen = this.Forderungen.DoubleValue,
-					vorratsvermoegen = this.vorratsvermoegen.DoubleValue,
-					wertpapiereuv = this.WertpapiereUV.DoubleValue,
-					liquidemittel = this.liquideMittel.DoubleValue,
-					EBIT = this.EBIT.DoubleValue,
-					FCF = this.FCF.DoubleValue,
-					gewinn = this.Gewinn.DoubleValue
+                    mobileSA = Fraction(this.mobileSA),
+					immobileSA = Fraction(this.immobileSA),
+					andereAnlagen = Fraction(this.andereAnlagen),
+					geleisteteAnzahlungenSA = Fraction(this.geleisteteAnzahlungenSA),
+					forderungen = Fraction(this.Forderungen),
+					vorratsvermoegen = Fraction(this.vorratsvermoegen),
+					wertpapiereuv = Fraction(this.WertpapiereUV),
+					liquidemittel = Fraction(this.liquideMittel),
+					EBIT = Fraction(this.EBIT),
+					FCF = Fraction(this.FCF),
+					gewinn = Fraction(this.Gewinn)
 				};
 			}
 		}

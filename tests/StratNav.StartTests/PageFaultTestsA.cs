@@ -4,7 +4,10 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using Evdavik;
+using Evdavik.BaseCtrl;
 using Evdavik.Elements.Table;
+using Evdavik.Services;
+using teldarel.data;
 using Xunit;
 
 namespace StratNav.Tests
@@ -84,6 +87,31 @@ namespace StratNav.Tests
 			P.Select("Risikoinventar");
 			var data = P.Ui(() => norlebex.Bonitaet.BonitaetExtension.Bonitaet.Wrap(Doc).Content);
 			Assert.Equal(new object[] { "Muster", 1, 2 }, new object[] { data.Analyst, data.RatingGrund, data.RatingNote });
+		}
+			[Fact]
+		public void Kreditrahmen_FactorsInPercent() => F.Run(GetType(), nameof(Kreditrahmen_));
+		static void Kreditrahmen_()
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				// the plan year: EBIT 300,000, free cash flow 246,000, net income 196,000
+				var ja = Doc.PlanJahresabschluesse().letzter();
+				foreach (var (name, v) in new[] { ("Umsatz", 1000000.0), ("Material", 400000.0), ("Personal", 200000.0), ("Sonstiges", 50000.0), ("Abschreibungen", 50000.0), ("Zinsaufwand", 20000.0), ("steuersatz", 0.3) })
+					ja[name] = v;
+				Assert.Equal(new[] { 300000.0, 246000.0, 196000.0 }, new[] { ja["EBIT"], ja["freecashflow"], ja["Jahresueberschuss"] });
+			});
+			var errors = P.Rec.Errors.Count;
+			P.Select("Kreditrahmen-Rechner");
+			Assert.Equal(errors, P.Rec.Errors.Count); // the plan year has the positions the page reads
+			P.Ui(() =>
+			{
+				Enter<PercentBox>("EBIT", c => c.Text = "300");
+				Enter<PercentBox>("FCF", c => c.Text = "200");
+				Enter<PercentBox>("Gewinn", c => c.Text = "100");
+				var form = Page.OfType<teldarel.KRahmen.FormKreditrahmenRechner>().Single();
+				Assert.Equal(form.formatstring.Format(300000 * 3 + 246000 * 2 + 196000 * 1, false), Box<Label>("MaxKreditrahmen2").Text);
+			});
 		}
 	}
 }
