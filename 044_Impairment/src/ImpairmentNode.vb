@@ -28,6 +28,11 @@ Public Class ImpairmentNode
         m_form.Jahr = ja.jahrgang
         m_form.Data = CType(m_document(ImpairmentExtension.Member), Impairment)
         m_form.BilEigenkapital = ja("eigenkapital")
+        ' The company value of the valuation (mix 0); after tax is after the owners' personal tax when that is switched on.
+        Dim uw As New norlebex.UWert.UWDocument(m_document)
+        Dim wert As Double = norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert()
+        m_form.UWertVSTR = wert
+        m_form.UWertNSTr = If(uw.UWParameter.PersoenlicheSteuer.Enabled, wert * uw.UWParameter.PersoenlicheSteuer.UnternehmensAnteil, wert)
     End Sub
     Public Overrides Sub FromForm()
         m_document(ImpairmentExtension.Member) = m_form.Data

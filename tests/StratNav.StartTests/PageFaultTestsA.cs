@@ -113,5 +113,46 @@ namespace StratNav.Tests
 				Assert.Equal(form.formatstring.Format(300000 * 3 + 246000 * 2 + 196000 * 1, false), Box<Label>("MaxKreditrahmen2").Text);
 			});
 		}
+			[Fact]
+		public void Impairment_ValueInUseFromTheCompanyValue() => F.Run(GetType(), nameof(Impairment_));
+		static void Impairment_()
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+				{
+					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
+					ja["Umsatz"] = 5000;
+				}
+				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); // the valuation with loans needs an overdraft line
+				new norlebex.UWert.UWDocument(Doc).UWParameter.Boersenwert = 2000; // the market value of equity the default (market-oriented) WACC weighs with
+				var qm = Central.Instance.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName); // the results the valuation reads (the options' result list)
+				foreach (var n in "FreeCashflow EBIT Bilanzgewinn eigenkapital fremdkapital verzinslicheVerbindlichkeiten ImpliziterZinssatz nettobankverbindlichkeiten pensionsrueckstellungen eigenkapitalquote betriebsnotwendigesVermoegenCE".Split(' '))
+					if (!qm.List.Cast<Evdavik.Sim.QuantilDefinition>().Any(q => q.Name == n))
+						qm.AddDefinition(new Evdavik.Sim.QuantilDefinition(n, true, true, false, false, false, false));
+			});
+			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
+			var loops = options.loops;
+			options.loops = 200; // the user's simulation options: a short run
+			try
+			{
+				var sf = P.Ui(() => { var f = new Evdavik.Aggr.SimulationForm(P.Window, null, null, new Evdavik.Aggr.DefaultObserver()); f.StartIt(Evdavik.Aggr.SimulationFrame.Frames["UWert"], Doc); return f; }); // the valuation's simulation
+				Assert.True(sf.FinishedEvent.WaitOne(120000));
+				Assert.Null(sf.Run.Error);
+			}
+			finally { options.loops = loops; }
+			P.Select("Impairment-Test");
+			P.Ui(() =>
+			{
+				Enter<PercentBox>("ba", c => c.Text = "10"); // Bewertungsabschlag
+				Enter<DoubleBox>("bwa", c => { });
+				var uw = new norlebex.UWert.UWDocument(Doc);
+				var wert = norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert();
+				Assert.True(wert > 0, wert.ToString());
+				var cur = (teldarel.common.currency)_AggrServicesExtension.Currency(Doc);
+				Assert.Equal(new[] { cur.format(wert), cur.format(wert * (1 - 0.1)) }, new[] { Box<Label>("uw").Text, Box<Label>("NW").Text }); // Nutzungswert = Unternehmenswert * (1 - Abschlag)
+			});
+		}
 	}
 }
