@@ -55,7 +55,8 @@ namespace StratNav.Tests
 			P.Select("Gesamtrisiko Kennzahlen");
 			Assert.Equal(1234.5.ToString("N"), P.Ui(() => Box<Label>("Umsatz").Text));
 		}
-			[Fact]
+
+		[Fact]
 		public void ChecklisteInformationsbedarf_StoresTheAnswers() => F.Run(GetType(), nameof(Checkliste_));
 		static void Checkliste_()
 		{
@@ -70,7 +71,8 @@ namespace StratNav.Tests
 				Assert.Equal(new[] { "JA1" }, new Evdavik.Documents.SafeWrap<norlebex.CLibua.ChecklisteUnterlagenRating>(Doc, "NORLEBEX.CLIBUA").Content.ids);
 			});
 		}
-			[Fact]
+
+		[Fact]
 		public void Bonitaet_ShowsAndStoresTheRecord() => F.Run(GetType(), nameof(Bonitaet_));
 		static void Bonitaet_()
 		{
@@ -88,7 +90,8 @@ namespace StratNav.Tests
 			var data = P.Ui(() => norlebex.Bonitaet.BonitaetExtension.Bonitaet.Wrap(Doc).Content);
 			Assert.Equal(new object[] { "Muster", 1, 2 }, new object[] { data.Analyst, data.RatingGrund, data.RatingNote });
 		}
-			[Fact]
+
+		[Fact]
 		public void Kreditrahmen_FactorsInPercent() => F.Run(GetType(), nameof(Kreditrahmen_));
 		static void Kreditrahmen_()
 		{
@@ -113,7 +116,8 @@ namespace StratNav.Tests
 				Assert.Equal(form.formatstring.Format(300000 * 3 + 246000 * 2 + 196000 * 1, false), Box<Label>("MaxKreditrahmen2").Text);
 			});
 		}
-			[Fact]
+
+		[Fact]
 		public void Impairment_ValueInUseFromTheCompanyValue() => F.Run(GetType(), nameof(Impairment_));
 		static void Impairment_()
 		{

@@ -2,6 +2,10 @@ Imports System.Windows.Forms
 Imports Impairment
 
 Public Class ImpairmentTests
+    Private Class TestSettings
+        Inherits System.Configuration.ApplicationSettingsBase
+    End Class
+
     Private Shared Function Box(ByVal f As FormImpairment, ByVal name As String) As Control
         Return f.Controls.Find(name, True)(0)
     End Function
@@ -62,13 +66,23 @@ Public Class ImpairmentTests
 
     <Fact>
     Public Sub NodeShowsTheTestForTheLastStatementAndKeepsTheInputs()
-        Dim position As New teldarel.data.JAConfig.JAData With {.name = "eigenkapital"}
+        ' the program's settings, which the valuation's members register with
+        System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(NavBase.Program).TypeHandle)
+        Dim central = Evdavik.Central.Instance
+        If Evdavik.Services._CentralServices.Settings(central) Is Nothing Then
+            central.SetInformation(New Evdavik.Intern.StandaloneServiceInformation(Of Evdavik.GlobalRes.ISettingsRegister)(Evdavik.GlobalRes.My.SettingsRegister, Function() New Evdavik.GlobalRes.My()))
+            central.Get(Of Evdavik.GlobalRes.ISettingsRegister)(Evdavik.GlobalRes.My.SettingsRegister).SetSettings(central, New TestSettings(), "LocalFileSettingsProvider")
+        End If
+        Dim positionen = "eigenkapital nettobankverbindlichkeiten pensionsrueckstellungen".Split(" "c).Select(Function(n) New teldarel.data.JAConfig.JAData With {.name = n}).ToArray() ' the valuation reads the debts
         teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(New teldarel.MJPlanung.JAConfigN With {
-            .DatenList = {New teldarel.data.JAConfig.DataSection With {.name = "Basis", .data = {position}}}})
+            .DatenList = {New teldarel.data.JAConfig.DataSection With {.name = "Basis", .data = positionen}}})
         Dim t As New Evdavik.Documents.DocTemplate()
         t.RegisterExtension(New teldarel.uprofil.data.JAExtension())
         t.RegisterExtension(New norlebex.Unternehmen.AllgExtension())
         t.RegisterExtension(New ImpairmentExtension())
+        t.RegisterExtension(New teldarel.uprofil.data.ACExtension()) ' the valuation the page takes the company value from, with the findings it reads
+        t.RegisterExtension(New norlebex.Risiken.RisikoExtension())
+        t.RegisterExtension(New norlebex.UWert.UWExtension())
         Dim doc As New Evdavik.Documents.XMLBasedDocument(t)
         Dim ist = CType(doc(teldarel.data.JA.ISTJAHRESABSCHLUESSE.Name), teldarel.data.Jahresabschluesse)
         ist.Clear(True) ' in place of the new document's year
@@ -80,8 +94,8 @@ Public Class ImpairmentTests
         Dim node As New ImpairmentNode With {.Document = doc}
         node.ToForm()
         Dim f = CType(node.control(), FormImpairment)
-        ' no company value: the recoverable amount is the equity 1000, the impairment 500
-        Assert.Equal(f.currency.Format(500.0), Box(f, "Impairment").Text)
+        ' no valuation run yet: the company value is not known
+        Assert.Equal(f.currency.Format(Double.NaN), Box(f, "uw").Text)
         Assert.StartsWith("2024", Box(f, "Result").Text)
         Box(f, "np").Text = "1200"
         node.FromForm()
