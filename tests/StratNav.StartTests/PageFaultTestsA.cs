@@ -15,7 +15,7 @@ namespace StratNav.Tests
 	/// <summary>Pages that opened empty, threw or computed a wrong figure (issue 20), used as a user would.</summary>
 	public partial class StratNavCommandTests
 	{
-		static IEnumerable<Control> Page => ProgramHost.All(P.Window).Where(c => c.Visible);
+		static IEnumerable<Control> Visible => ProgramHost.All(P.Window).Where(c => c.Visible);
 
 		[Fact]
 		public void TablePage_DrawsItsHeadersUnscrolled() => F.Run(GetType(), nameof(TablePage_));
@@ -25,13 +25,13 @@ namespace StratNav.Tests
 			P.Select("Geschäftsfelder");
 			P.Ui(() =>
 			{
-				Assert.All(Page.OfType<TableView>(), t => Assert.Equal(Point.Empty, t.AutoScrollPosition));
-				foreach (var h in Page.OfType<TableHeader>()) h.Refresh(); // paints at once: no header item before the first
+				Assert.All(Visible.OfType<TableView>(), t => Assert.Equal(Point.Empty, t.AutoScrollPosition));
+				foreach (var h in Visible.OfType<TableHeader>()) h.Refresh(); // paints at once: no header item before the first
 			});
 			P.Select("Risikoinventar"); // the window's message loop still runs
 		}
 
-		static T Box<T>(string name) where T : Control => Page.OfType<T>().First(c => c.Name == name);
+		static T Box<T>(string name) where T : Control => Visible.OfType<T>().First(c => c.Name == name);
 
 		/// <summary>Enters a box as a user does: focus, then the change (the next box's focus validates it, so its binding writes).</summary>
 		static void Enter<T>(string name, Action<T> set) where T : Control
@@ -65,7 +65,7 @@ namespace StratNav.Tests
 			P.Ui(() => { P.Window.TreeView1.SelectedNode = P.Window.TreeView1.SelectedNode.Nodes[0]; Application.DoEvents(); }); // its first category
 			P.Ui(() =>
 			{
-				var box = Page.OfType<ComboBox>().First(c => "JA1".Equals(c.Tag));
+				var box = Visible.OfType<ComboBox>().First(c => "JA1".Equals(c.Tag));
 				Assert.True(box.Enabled);
 				box.SelectedIndex = 1; // vorhanden
 				Assert.Equal(new[] { "JA1" }, new Evdavik.Documents.SafeWrap<norlebex.CLibua.ChecklisteUnterlagenRating>(Doc, "NORLEBEX.CLIBUA").Content.ids);
@@ -112,7 +112,7 @@ namespace StratNav.Tests
 				Enter<PercentBox>("EBIT", c => c.Text = "300");
 				Enter<PercentBox>("FCF", c => c.Text = "200");
 				Enter<PercentBox>("Gewinn", c => c.Text = "100");
-				var form = Page.OfType<teldarel.KRahmen.FormKreditrahmenRechner>().Single();
+				var form = Visible.OfType<teldarel.KRahmen.FormKreditrahmenRechner>().Single();
 				Assert.Equal(form.formatstring.Format(300000 * 3 + 246000 * 2 + 196000 * 1, false), Box<Label>("MaxKreditrahmen2").Text);
 			});
 		}

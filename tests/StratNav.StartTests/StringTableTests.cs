@@ -32,8 +32,6 @@ namespace StratNav.Tests
 		/// Unternehmenswert\Grafiken mit Streuung (NullReferenceException in 085 WachstumChartContent.SetData, and the page leaves
 		/// its collecting console in place of the program's).</summary>
 		static bool SkippedForOtherIssues(TreeNode n) =>
-			n.Text == "Geschäftsfelder" || n.Text == "Wertschöpfungskette (Mitarbeiter, Kosten)" ||
-			n.FullPath.Contains(@"\Strategische Positionierung\") && (n.Text == "Überwachung" || n.Text == "Risiken") ||
 			n.FullPath.EndsWith(@"\Unternehmenswert\Grafiken mit Streuung");
 
 		[Fact]
