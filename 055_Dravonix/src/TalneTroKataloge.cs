@@ -45,7 +45,7 @@ namespace Dravonix
             var f_root = new salg.Variables.PropertyFormulaTemplate<double>("__AO__", String.Join("+", result.ToArray()));
 
             f_root.SetAttribute(saggr.Tools.TemplateAttributes.LabelAttribute, "Gesamtschaden");
-            f_root.SetAttribute(saggr.Tools.TemplateAttributes.AllowResultAttribute, true);
+            f_root.SetAttribute(saggr.Tools.TemplateAttributes.AllowResultAttribute, "true");
 
             // The total is added last, after every formula it refers to.
             formula.Add(f_root);

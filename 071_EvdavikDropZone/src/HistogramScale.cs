@@ -11,6 +11,7 @@ using System.Diagnostics;
 /// of clusters, and the value range it covers.
 /// </summary>
 [DebuggerDisplay("HistogramScale {ToString()}")]
+[Serializable]
 public class HistogramScale : IEquatable<HistogramScale>
 {
     public HistogramStyle Style { get; set; }

@@ -33,6 +33,7 @@ namespace StratNav {
                     value.SetCommand("FileLoadSelective", new EmptyHandler(CmdFileLoadSelective));
                     value.SetCommand("FileGenerateRisk", new EmptyHandler(CmdFileGenerateRisk));
                     value.SetCommand("SimBerater", new EmptyHandler(CmdSimBerater));
+                    value.SetCommand("Simulate", new EmptyHandler(CmdSimulate));
                     value.SetCommand("IstImportExcel", new EmptyHandler(CmdIstImportExcel));
                     value.SetCommand("PlanImportExcel", new EmptyHandler(CmdPlanImportExcel));
                     value.SetCommand("BatchImportExcel", new EmptyHandler(m_batch.CmdBatchImportExcel));
@@ -349,6 +350,11 @@ namespace StratNav {
             fo.AddPage(new norlebex.Risiken.SimLoopsDefinition().CreatePage(fo, doc));
             fo.AddPage(new Evdavik.Aggr.SimMemoryDefinition().CreatePage(fo, doc));
             fo.ShowDialog();
+        }
+
+        /// <summary>Simulates the current document as the remote "simulate" does; the progress form closes when the run has ended.</summary>
+        private void CmdSimulate() {
+            new Evdavik.Aggr.SimulationForm(NavBase.Program.MainWindow, null, null, new Evdavik.Aggr.DefaultObserver()).StartIt(Evdavik.Aggr.SimulationForm.sim, doc);
         }
 
         private void CmdTestDocument() {

@@ -5,6 +5,7 @@ namespace Evdavik.DropZone.Results
 	/// <summary>
 	/// Maps each value to a byte bin index between min and max.
 	/// </summary>
+	[Serializable]
 	public class SimulatedVector : ISimulatedData
 	{
 		private IArray ClusterIndex { get; }
@@ -65,6 +66,7 @@ namespace Evdavik.DropZone.Results
 			int Length { get; }
 		}
 
+		[Serializable]
 		private class InternalArray : IArray
 		{
 			private byte[] m_array;
@@ -81,6 +83,7 @@ namespace Evdavik.DropZone.Results
 			public int Length { get { return m_array.Length; } }
 		}
 
+		[Serializable]
 		private class InternalConst : IArray
 		{
 			readonly byte m_constant;

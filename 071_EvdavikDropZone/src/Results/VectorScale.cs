@@ -3,6 +3,7 @@ namespace Evdavik.DropZone.Results
 	/// <summary>
 	/// Struktur zur Umrechnung von Indizes in Wertebereiche
 	/// </summary>
+	[System.Serializable]
 	public struct VectorScale
 	{
 		readonly double bc;

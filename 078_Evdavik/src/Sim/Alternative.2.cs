@@ -7,6 +7,7 @@ using Evdavik.Framework.Snapshot;
 
 namespace Evdavik.Sim
 {
+	[Serializable]
 	public class AlternativeStyleDefinition
 	{
 		public string ID{ get; set; }
@@ -25,6 +26,7 @@ namespace Evdavik.Sim
 		}
 	}
 
+	[Serializable]
 	public class AggregationStyleDefinition : AlternativeStyleDefinition
 	{
 		public AggregationStyleDefinition()
@@ -90,6 +92,7 @@ namespace Evdavik.Sim
 		}
 	}
 
+	[Serializable]
 	public class AlternativeDefinition
 	{
 		/// <summary>
@@ -123,6 +126,7 @@ namespace Evdavik.Sim
 		}
 	}
 
+	[Serializable]
 	public class AlternativeDefinitions
 	{
 		[XmlElement("Alternative")]

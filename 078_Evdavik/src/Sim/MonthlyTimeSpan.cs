@@ -9,6 +9,7 @@ namespace Evdavik.Framework.Snapshot
 	/// <summary>
 	/// A whole-number count of months; the default value is zero months and counts as Empty.
 	/// </summary>
+	[Serializable]
 	public struct MonthlyTimeSpan : IEquatable<MonthlyTimeSpan>, IXmlSerializable, IComparable<MonthlyTimeSpan>
 	{
 		public static readonly MonthlyTimeSpan Empty = new MonthlyTimeSpan();

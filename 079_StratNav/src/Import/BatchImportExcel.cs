@@ -101,6 +101,8 @@ namespace StratNav.Import
                     // ShowDialog blocks until the simulation form closes, so the findings read
                     // below belong to this company's run.
                     fm.ShowDialog();
+                    if (rs.Error != null)
+                        throw new InvalidOperationException(ja.name + ": " + rs.Error.Message, rs.Error);
 
                     // The company name is set before saving, and the file is named after the
                     // company. Two rows with the same name that are not adjacent overwrite the

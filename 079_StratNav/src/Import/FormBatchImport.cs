@@ -67,11 +67,17 @@ namespace StratNav.Import
 
         public void StartIt()
         {
-            // The wait is registered before Start so a run that finishes at once still signals; -1
-            // means no timeout, true fires once.
-            ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
             m_sim.Start();
             m_timer.Start();
+        }
+
+        protected override void OnShown(EventArgs e)
+        {
+            base.OnShown(e);
+            // The wait is registered once the form has its handle (StopIt is invoked on it); a run
+            // that has already ended still signals (Finished stays set). -1 means no timeout, true
+            // fires once.
+            ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
         }
 
         protected void StopIt()

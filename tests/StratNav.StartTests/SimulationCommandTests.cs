@@ -1,0 +1,157 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The simulation of the current document started from the main window (command "Simulate"), the pages that show its findings, and the other ways a run is started.</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>A new document with statements (pre-tax result 3000) and two quantified risks: 1000 fixed at p=1 and a triangle 1000/2000/6000 at p=0.5.</summary>
+		static void DocumentWithTwoRisks(bool overdraft)
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+				{
+					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
+					ja["Umsatz"] = 5000;
+				}
+			});
+			Assert.Empty(P.Command("FileGenerateRisk"));
+			P.Ui(() =>
+			{
+				var risks = Doc.Risikoinventar().Risiken;
+				foreach (var r in risks) r.ResetSchaeden();
+				var s = risks[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 1000;
+				var t = risks[1].schaeden[0]; t.haeufigkeit = 0.5; t.Damage.Picked = "dreieck";
+				var d = (Evdavik.Distribution.IllustrateDreieck)t.Damage.PickedIllustration; d.Min = 1000; d.Mod = 2000; d.Max = 6000;
+				if (overdraft) { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); }
+			});
+		}
+
+		/// <summary>Runs the command "Simulate" with the valuation frame (UWert) as the program's frame; returns the run once its progress form has closed.</summary>
+		static Evdavik.Aggr.RunSimulation SimulateCommand()
+		{
+			var frame = Evdavik.Aggr.SimulationFrame.DefaultStringName;
+			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
+			Evdavik.Aggr.SimulationFrame.DefaultStringName = "UWert";
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000;
+			try
+			{
+				Assert.Empty(P.Command("Simulate"));
+				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Single()); // the progress form
+				Assert.True(sf.FinishedEvent.WaitOne(300000));
+				for (int i = 0; i < 100 && P.Ui(() => sf.Visible); i++) System.Threading.Thread.Sleep(100);
+				Assert.False(P.Ui(() => sf.Visible));
+				return sf.Run;
+			}
+			finally { Evdavik.Aggr.SimulationFrame.DefaultStringName = frame; Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
+		}
+
+		/// <summary>The page as SaveAsHTML writes it, without its tags.</summary>
+		static string PageText(string page)
+		{
+			P.Select(page);
+			var html = Path.Combine(NewDir(), "page.html");
+			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new List<Form>()));
+			Assert.Empty(P.Command("SaveAsHTML"));
+			return System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(html), "<[^>]*>", " ");
+		}
+
+		[Fact]
+		public void Simulate_TheResultPagesShowTheFindings() => F.Run(typeof(StratNavCommandTests), nameof(Simulate_));
+		static void Simulate_()
+		{
+			DocumentWithTwoRisks(true);
+			var run = SimulateCommand();
+			Assert.Null(run.Error);
+			// the findings are in the document: the mean pre-tax result is 3000 - 1000 - 0.5 * 3000 in every year
+			var findings = P.Ui(() => Doc.Get(Evdavik.Aggr.SimResult.Findings));
+			Assert.Same(run.Ergebnisse, findings);
+			Assert.InRange(findings.Result["ErgebnisVorSteuer", 0, 0].mw, 400, 600);
+			// the risk inventory: the expected losses of the two risks
+			var inventory = PageText("Risikoinventar");
+			Assert.Contains("1,000.00", inventory);
+			Assert.Matches("1,(49|50)[0-9]\\.[0-9]{2}", inventory);
+			PageText("Risiko-Rendite-Profil");
+			PageText("Grafiken mit Streuung");
+		}
+
+		[Fact]
+		public void Simulate_AFailingRunReportsItsError() => F.Run(typeof(StratNavCommandTests), nameof(SimulateFails_));
+		static void SimulateFails_()
+		{
+			DocumentWithTwoRisks(false); // the valuation needs an overdraft line
+			var lines = P.Rec.Lines.Count;
+			var run = SimulateCommand();
+			Assert.NotNull(run.Error);
+			Assert.Contains(run.Error.Message, P.Rec.Lines.Skip(lines));
+		}
+
+		[Fact]
+		public void Korrelationen_OpensWithDravonixLoaded() => F.Run(typeof(StratNavCommandTests), nameof(Korrelationen_));
+		static void Korrelationen_()
+		{
+			NewDocument();
+			var errors = P.Rec.Errors.Count;
+			P.Select("Korrelationen");
+			Assert.Empty(P.Rec.Errors.Skip(errors));
+		}
+
+		[Fact]
+		public void BatchImportExcel_OnANewDocumentReportsTheFailedRun() => F.Run(typeof(StratNavCommandTests), nameof(BatchFails_));
+		static void BatchFails_()
+		{
+			var xlsx = Path.Combine(NewDir(), "batch.xlsx");
+			var cfg = (teldarel.MJPlanung.JAConfigN)_AggrServicesExtension.JAConfig(Central.Instance.Catalog());
+			var lines = cfg.Reports["GuV"].lines.Concat(cfg.Reports["Bilanz"].lines).ToArray();
+			using (var wb = new ClosedXML.Excel.XLWorkbook())
+			{
+				var ws = wb.AddWorksheet("Batch");
+				ws.Cell(1, 1).Value = "Name"; ws.Cell(1, 2).Value = "Stichtag";
+				ws.Cell(2, 1).Value = "Alpha"; ws.Cell(2, 2).Value = new DateTime(2024, 12, 31).ToOADate();
+				for (int i = 0; i < lines.Length + 2; i++) ws.Cell(2, 3 + i).Value = 100 * (lines.Length - i + 2);
+				wb.SaveAs(xlsx);
+			}
+			NewDocument(); // no overdraft line: the valuation run fails at once
+			P.Answer(ProgramHost.FileDialog(xlsx), f =>
+			{
+				if (!(f is Evdavik.ExcImport.SelectExcelTable t)) return false;
+				t.Range.Text = "A1:" + (char)('A' + lines.Length + 2) + "2";
+				var tree = ProgramHost.All(f).OfType<TreeView>().First();
+				tree.SelectedNode = tree.Nodes[0].Nodes[0];
+				return ProgramHost.Press(f, "OK");
+			});
+			var errors = P.Command("BatchImportExcel", 300);
+			Assert.Contains("Alpha", Assert.Single(errors).Message);
+			Assert.Empty(P.Command("FileNew")); // the program goes on
+		}
+
+		/// <summary>The channel the program opens for the remote control (-r&lt;port&gt;), here named after the test process.</summary>
+		static string RemotePort => "RIKO" + System.Diagnostics.Process.GetCurrentProcess().Id;
+
+		/// <summary>Remote "simulate" (057's client calls RemoteListener.Simulate over the IPC channel): the client runs in the test's domain, the program in its own.</summary>
+		[Fact]
+		public void RemoteSimulate_ReturnsTheFindings()
+		{
+			F.Run(typeof(StratNavCommandTests), nameof(Remote_));
+			var listener = (RemoteControl.RemoteListener)Activator.GetObject(typeof(RemoteControl.RemoteListener), "ipc://" + RemotePort + "/" + RemotePort + "RemoteListener.rem");
+			var result = listener.Simulate();
+			Assert.StartsWith("OK", result.Message);
+			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 400, 600); // 3000 - 1000 - 0.5 * 3000
+		}
+		static void Remote_()
+		{
+			DocumentWithTwoRisks(true);
+			P.Ui(() => { RemoteControl.RemoteServer.Initialize(RemotePort); RemoteControl.RemoteListener.Setup(P.Window, f => { }); });
+		}
+	}
+}
