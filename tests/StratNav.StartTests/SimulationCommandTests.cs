@@ -13,7 +13,7 @@ namespace StratNav.Tests
 	/// <summary>The simulation of the current document started from the main window (command "Simulate"), the pages that show its findings, and the other ways a run is started.</summary>
 	public partial class StratNavCommandTests
 	{
-		/// <summary>A new document with statements (pre-tax result 3000) and two quantified risks: 1000 fixed at p=1 and a triangle 1000/2000/6000 at p=0.5.</summary>
+		/// <summary>A new document with statements (pre-tax result 3500 in the plan year) and two quantified risks: 1000 fixed at p=1 and a triangle 1000/2000/6000 at p=0.5.</summary>
 		static void DocumentWithTwoRisks(bool overdraft)
 		{
 			NewDocument();
@@ -24,6 +24,7 @@ namespace StratNav.Tests
 					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
 					ja["Umsatz"] = 5000;
 				}
+				Doc.PlanJahresabschluesse().letzter()["Umsatz"] = 5500; // 10 % growth in the plan year
 			});
 			Assert.Empty(P.Command("FileGenerateRisk"));
 			P.Ui(() =>
@@ -73,16 +74,27 @@ namespace StratNav.Tests
 			DocumentWithTwoRisks(true);
 			var run = SimulateCommand();
 			Assert.Null(run.Error);
-			// the findings are in the document: the mean pre-tax result is 3000 - 1000 - 0.5 * 3000 in every year
+			// the findings are in the document: the mean pre-tax result of the plan year is 3500 - 1000 - 0.5 * 3000
 			var findings = P.Ui(() => Doc.Get(Evdavik.Aggr.SimResult.Findings));
 			Assert.Same(run.Ergebnisse, findings);
-			Assert.InRange(findings.Result["ErgebnisVorSteuer", 0, 0].mw, 400, 600);
+			Assert.InRange(findings.Result["ErgebnisVorSteuer", 0, 0].mw, 900, 1100);
 			// the risk inventory: the expected losses of the two risks
 			var inventory = PageText("Risikoinventar");
 			Assert.Contains("1,000.00", inventory);
 			Assert.Matches("1,(49|50)[0-9]\\.[0-9]{2}", inventory);
 			PageText("Risiko-Rendite-Profil");
 			PageText("Grafiken mit Streuung");
+			// its growth chart: the actual year at 0, then the plan year's growth
+			var growth = P.Ui(() =>
+			{
+				var node = P.Program.CurrentNode;
+				var report = node.GetTreeReport(new Evdavik.Render.ParagraphCreationArguments(true, node.Document));
+				report.SetDocument(node.Document);
+				report.SetData();
+				return report.Statements().OfType<norlebex.UWert.Forms.RenderLineChartWachstum>().Single().chart[0].points.Select(p => p.yvalue).ToArray();
+			});
+			Assert.Equal(0, growth[0]);
+			Assert.Equal(0.1, growth[1], 6);
 		}
 
 		[Fact]
@@ -146,7 +158,7 @@ namespace StratNav.Tests
 			var listener = (RemoteControl.RemoteListener)Activator.GetObject(typeof(RemoteControl.RemoteListener), "ipc://" + RemotePort + "/" + RemotePort + "RemoteListener.rem");
 			var result = listener.Simulate();
 			Assert.StartsWith("OK", result.Message);
-			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 400, 600); // 3000 - 1000 - 0.5 * 3000
+			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 900, 1100); // 3500 - 1000 - 0.5 * 3000
 		}
 		static void Remote_()
 		{
