@@ -71,13 +71,14 @@ namespace StratNav.Import
             m_timer.Start();
         }
 
-        protected override void OnShown(EventArgs e)
+        protected override void OnVisibleChanged(EventArgs e)
         {
-            base.OnShown(e);
-            // The wait is registered once the form has its handle (StopIt is invoked on it); a run
-            // that has already ended still signals (Finished stays set). -1 means no timeout, true
-            // fires once.
-            ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
+            base.OnVisibleChanged(e);
+            // The wait is registered each time the form is shown, when it has its handle (StopIt is
+            // invoked on it); a run that has already ended still signals (Finished stays set). -1
+            // means no timeout, true fires once.
+            if (Visible && m_sim != null)
+                ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
         }
 
         protected void StopIt()
