@@ -67,11 +67,18 @@ namespace StratNav.Import
 
         public void StartIt()
         {
-            // The wait is registered before Start so a run that finishes at once still signals; -1
-            // means no timeout, true fires once.
-            ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
             m_sim.Start();
             m_timer.Start();
+        }
+
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            base.OnVisibleChanged(e);
+            // The wait is registered each time the form is shown, when it has its handle (StopIt is
+            // invoked on it); a run that has already ended still signals (Finished stays set). -1
+            // means no timeout, true fires once.
+            if (Visible && m_sim != null)
+                ThreadPool.RegisterWaitForSingleObject(m_sim.Finished, OnFinishedCallback, null, -1, true);
         }
 
         protected void StopIt()
