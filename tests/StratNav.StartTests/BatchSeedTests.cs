@@ -95,10 +95,14 @@ namespace StratNav.Tests
 		/// <summary>Main's switch -s&lt;seed&gt; (after the licence check): sets the seed of the program's randomizer.</summary>
 		static void SeedAsMainDoes(string seed) => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = seed;
 
-		/// <summary>The simulation of the current document as the program runs it (SimulationForm with the default frame); its mean results.</summary>
+		/// <summary>The simulation of the current document as the program runs it (SimulationForm with the default frame, here a configuration's
+		/// choice of the single-year frame: one period, one alternative); its mean results.</summary>
 		static double[] Simulate()
 		{
+			var frame = Evdavik.Aggr.SimulationFrame.DefaultStringName;
+			Evdavik.Aggr.SimulationFrame.DefaultStringName = "SingleYear";
 			var sf = P.Ui(() => { var f = new Evdavik.Aggr.SimulationForm(P.Window, null, null, new Evdavik.Aggr.DefaultObserver()); f.StartIt(Evdavik.Aggr.SimulationForm.sim, NavBase.Program.CurrentDocument); return f; });
+			Evdavik.Aggr.SimulationFrame.DefaultStringName = frame;
 			Assert.True(sf.FinishedEvent.WaitOne(300000));
 			Assert.Null(sf.Run.Error);
 			var r = sf.Run.Ergebnisse.Result;

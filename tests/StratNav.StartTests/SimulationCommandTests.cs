@@ -38,23 +38,21 @@ namespace StratNav.Tests
 			});
 		}
 
-		/// <summary>Runs the command "Simulate" with the valuation frame (UWert) as the program's frame; returns the run once its progress form has closed.</summary>
+		/// <summary>Runs the command "Simulate" (the shipped configuration's frame is the valuation, UWert); returns the run once its progress form has closed.</summary>
 		static Evdavik.Aggr.RunSimulation SimulateCommand()
 		{
-			var frame = Evdavik.Aggr.SimulationFrame.DefaultStringName;
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimulationFrame.DefaultStringName = "UWert";
 			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000;
 			try
 			{
 				Assert.Empty(P.Command("Simulate"));
-				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Single()); // the progress form
+				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last()); // the progress form
 				Assert.True(sf.FinishedEvent.WaitOne(300000));
 				for (int i = 0; i < 100 && P.Ui(() => sf.Visible); i++) System.Threading.Thread.Sleep(100);
 				Assert.False(P.Ui(() => sf.Visible));
 				return sf.Run;
 			}
-			finally { Evdavik.Aggr.SimulationFrame.DefaultStringName = frame; Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
+			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
 		}
 
 		/// <summary>The page as SaveAsHTML writes it, without its tags.</summary>
@@ -80,8 +78,8 @@ namespace StratNav.Tests
 			Assert.InRange(findings.Result["ErgebnisVorSteuer", 0, 0].mw, 900, 1100);
 			// the risk inventory: the expected losses of the two risks
 			var inventory = PageText("Risikoinventar");
-			Assert.Contains("1,000.00", inventory);
-			Assert.Matches("1,(49|50)[0-9]\\.[0-9]{2}", inventory);
+			Assert.Contains("1.000,00", inventory); // in the configuration's culture (de-DE)
+			Assert.Matches("1\\.(49|50)[0-9],[0-9]{2}", inventory);
 			PageText("Risiko-Rendite-Profil");
 			PageText("Grafiken mit Streuung");
 			// its growth chart: the actual year at 0, then the plan year's growth
@@ -157,12 +155,17 @@ namespace StratNav.Tests
 			F.Run(typeof(StratNavCommandTests), nameof(Remote_));
 			var listener = (RemoteControl.RemoteListener)Activator.GetObject(typeof(RemoteControl.RemoteListener), "ipc://" + RemotePort + "/" + RemotePort + "RemoteListener.rem");
 			var result = listener.Simulate();
+			F.Run(typeof(StratNavCommandTests), nameof(RemoteDone_));
 			Assert.StartsWith("OK", result.Message);
 			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 900, 1100); // 3500 - 1000 - 0.5 * 3000
 		}
+		static int s_loops;
+		static void RemoteDone_() => Evdavik.Aggr.SimOptions.CurrentInstance.loops = s_loops;
 		static void Remote_()
 		{
 			DocumentWithTwoRisks(true);
+			s_loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000; // the listener waits two minutes for the run
 			P.Ui(() => { RemoteControl.RemoteServer.Initialize(RemotePort); RemoteControl.RemoteListener.Setup(P.Window, f => { }); });
 		}
 	}

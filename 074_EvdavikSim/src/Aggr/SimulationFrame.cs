@@ -27,8 +27,9 @@ namespace Evdavik.Aggr
         /// <summary>All registered frames (set up by the program after the modules are loaded).</summary>
         public static SimulationFrames Frames => Central.Instance.Get(SimulationFrames.Key);
 
-        /// <summary>Name of the frame used when nothing else is chosen.</summary>
-        public static string DefaultStringName { get; set; } = "Einjahres";
+        /// <summary>Name of the frame used when nothing else is chosen (the configuration's switch).</summary>
+        [Evdavik.Infrastructure.Attributes.ExternalSwitch("Simulationsrahmen")]
+        public static string DefaultStringName { get; set; } = "SingleYear";
 
         public static SimulationFrame DefaultFrame => Frames?[DefaultStringName] ?? Frames?.FirstOrDefault();
 
