@@ -30,7 +30,7 @@ namespace norlebex.FinanzNav
             // When a comment is requested, printing is refused if no earlier period exists. For
             // example, index 0 means no previous year.
             if (comment != null
-               && ((JAManager)m_ja.JAManager).AllPeriods.IndexOfReference(m_ja) < 1)
+               && ((JAManager)m_document[JAManager.MemberName]).AllPeriods.IndexOfReference(m_ja) < 1)
             {
                 comment = Evdavik.Services._CentralServices.Translator(Central.Instance)["VC.KeinVorjahr"];
                 return false;
@@ -39,7 +39,7 @@ namespace norlebex.FinanzNav
         }
         public override void SetData(Paragraph ri)
         {
-            var list = ((JAManager)m_ja.JAManager).AllPeriods.ToArray();
+            var list = ((JAManager)m_document[JAManager.MemberName]).AllPeriods.ToArray();
             int i = Array.IndexOf(list, m_ja);
             JTree jt;
             // Passes the previous and current accounts, oldest first. RenderCashflow uses the last

@@ -33,12 +33,14 @@ namespace StratNav.Tests
 	public class ProgramFixture : IDisposable
 	{
 		readonly ProgramHost m_host;
-		public ProgramFixture()
+		public ProgramFixture() : this("StratNav.dat") { }
+		protected ProgramFixture(string dat)
 		{
 			var asm = typeof(ProgramFixture).Assembly;
 			var dir = Path.GetDirectoryName(asm.Location);
 			var domain = AppDomain.CreateDomain("StratNav", null, new AppDomainSetup { ApplicationBase = dir, ConfigurationFile = Path.Combine(dir, "StratNav.exe.config") }); // the program's configuration
 			domain.ExecuteAssembly(asm.Location);
+			domain.SetData("dat", dat); // the shipped configuration the program starts with
 			m_host = (ProgramHost)domain.CreateInstanceAndUnwrap(asm.FullName, typeof(ProgramHost).FullName);
 			m_host.Start();
 		}
@@ -166,7 +168,7 @@ namespace StratNav.Tests
 			// the module assemblies the configuration names, loaded from the test's folder (LoadModules
 			// looks for files next to the host program, which is the test runner here)
 			Dir = ProgramDir();
-			Dat = Path.Combine(Dir, "StratNav.dat");
+			Dat = Path.Combine(Dir, (string)AppDomain.CurrentDomain.GetData("dat"));
 			var spec = new StratNav.Frame.Katalog.KatalogSpecification();
 			spec.Add(Evdavik.Aggr.Catalogs.Application);
 			var raw = new StratNav.Frame.Katalog.RawKatalog(spec);

@@ -365,8 +365,8 @@ namespace norlebex.Risiken.Forms
 		protected FormNode CreateNode(teldarel.data.Risiko risk)
 		{
 			FormNode fn = m_rfnd.rootnode.CreateRiskNode(); ;
-			IRisikoChild rc = fn as IRisikoChild;
-			if (rc != null)
+			// the risk's pages below the risk node get the risk too
+			foreach (IRisikoChild rc in fn.FindChild<IRisikoChild>(true))
 			{
 				rc.Risiko = risk;
 			}

@@ -1,0 +1,147 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Nodes;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The program started with the second shipped configuration (StratNav2.dat, packed from 079_StratNav/config2).</summary>
+	public class ProgramFixture2 : ProgramFixture { public ProgramFixture2() : base("StratNav2.dat") { } }
+
+	[CollectionDefinition("Program2")]
+	public class ProgramCollection2 : ICollectionFixture<ProgramFixture2> { }
+
+	/// <summary>Every node of each shipped configuration's tree, selected as the user selects it, on a document with data.</summary>
+	[Collection("Program")]
+	public class TreeWalkTests
+	{
+		readonly ProgramFixture F;
+		public TreeWalkTests(ProgramFixture f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>Node types whose page fails for a fault mended on another branch (issue number): dropped after the merge.</summary>
+		static readonly Dictionary<string, int> Skip = new Dictionary<string, int>
+		{
+		};
+
+		[Fact]
+		public void EveryNodeOfTheShippedTreeShowsItsPage_NewRiskGetsItsPages() => F.Run(typeof(TreeWalkTests), nameof(Walk_));
+		static void Walk_()
+		{
+			DocumentWithData();
+			System.Threading.Thread.Sleep(500);
+			File.AppendAllText("/tmp/h16dbg.txt", "DBG " + P.Window.IsDisposed + " " + P.Window.IsHandleCreated + " " + string.Join("\n", P.Rec.Errors) + "\n");
+			Walk();
+			// "Neues Risiko" on the Risiken page: a new node with the risk's pages
+			P.Select("Risiken");
+			var folder = P.Ui(() => (norlebex.Risiken.Forms.RiskFolderNode)P.Program.CurrentNode);
+			var before = P.Ui(() => folder.Nodes.Count);
+			var errors = P.Rec.Errors.Count;
+			P.Ui(() => { ((norlebex.Risiken.Forms.FormKategoryRoot)folder.control()).EditControl.NewRisiko.PerformClick(); Application.DoEvents(); });
+			Assert.Equal(errors, P.Rec.Errors.Count);
+			Assert.Equal(before + 1, P.Ui(() => folder.Nodes.Count));
+			Assert.True(P.Ui(() => folder.Nodes[before].Nodes.Count) > 0);
+			// a saved document with risks opens with them
+			var file = Path.Combine(Path.GetTempPath(), "treewalk-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".riko");
+			var risks = P.Ui(() => Doc.Risikoinventar().Risiken.Length);
+			P.Ui(() => NavBase.Program.CurrentDocumentInformation.CurrentFileInfo = new FileInfo(file));
+			Assert.Empty(P.Command("FileSave"));
+			Assert.Empty(P.Command("FileNew"));
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileOpen"));
+			P.Select("Risiken");
+			folder = P.Ui(() => (norlebex.Risiken.Forms.RiskFolderNode)P.Program.CurrentNode);
+			Assert.Equal(risks, P.Ui(() => folder.Nodes.Cast<TreeNode>().Count(n => n is norlebex.Risiken.IRisikoChild && n.Nodes.Count > 0)));
+		}
+
+		/// <summary>A new document with statements (one actual, one plan year), the generated risks and a credit.</summary>
+		internal static void DocumentWithData()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			File.AppendAllText("/tmp/h16dbg.txt", "START " + string.Join("\n", P.StartErrors) + "\n");
+			var ee = P.Command("FileNew");
+			P.Ui(() => { var app = Central.Instance.Catalog().Get<Evdavik.AppComposition.Markup.AppSetup>(Evdavik.Aggr.Catalogs.Application); var l = new List<Evdavik.AppComposition.Markup.AppNode>(); app.Nodes[0].GetNodeList(l);
+				foreach (var a in l.Where(x => x.NodeType == "IstJAe")) { var n0 = P.Rec.Errors.Count; FormNode.CreateNode(new NodeCreator(Doc), a); File.AppendAllText("/tmp/h16dbg.txt", "DIRECT " + string.Join("\n", P.Rec.Errors.Skip(n0)) + "\n"); } });
+			File.AppendAllText("/tmp/h16dbg.txt", "NEW " + string.Join("\n", ee.Select(e => e.ToString() + "\nINNER " + string.Join("\n", Flat(e)))) + "\n");
+			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
+			Assert.Empty(P.Command("FileGenerateRisk"));
+			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+		}
+
+		/// <summary>The innermost exception's type, message and where it was thrown.</summary>
+		static string Brief(Exception e)
+		{
+			while (e.InnerException != null) e = e.InnerException;
+			return e.GetType().Name + ": " + e.Message.Split('\n')[0] + " at " + (e.StackTrace ?? "").Split('\n').FirstOrDefault()?.Trim();
+		}
+
+		/// <summary>Mono has no WPF: the 089 module does not load, so its nodes (WPF...) are not created (README).</summary>
+		static bool NoWpf(string error) => Type.GetType("Mono.Runtime") != null && error.StartsWith("NodeType WPF") && error.EndsWith(" not found");
+
+		static IEnumerable<string> Flat(Exception e) { for (; e != null; e = e.InnerException) yield return e.ToString(); }
+		static IEnumerable<TreeNode> All(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes)));
+
+		/// <summary>Selects every node of the tree (nodes a page adds are walked too); fails with every node whose selection reported an error or whose page shows nothing.</summary>
+		internal static void Walk()
+		{
+			var seen = new HashSet<string>();
+			var failures = new List<string>();
+			// an exception in the page's later events (layout, paint) goes to the message loop: recorded, not ending the program
+			System.Threading.ThreadExceptionEventHandler loop = (s, e) => P.Rec.Errors.Add(e.Exception);
+			P.Ui(() => Application.ThreadException += loop);
+			for (int count = 0; count < 3000; count++)
+			{
+				var node = P.Ui(() => All(P.Window.TreeView1.Nodes).OfType<FormNode>().FirstOrDefault(n => !seen.Contains(n.FullPath)));
+				if (node == null) break;
+				var (path, type) = P.Ui(() => (node.FullPath, node.NodeName ?? node.GetType().Name));
+				seen.Add(path);
+				File.AppendAllText("/tmp/h16dbg.txt", "W " + type + " " + path + "\n");
+				if (Skip.ContainsKey(type)) continue;
+				var errors = P.Rec.Errors.Count;
+				string shown = null;
+				try
+				{
+					shown = P.Ui(() =>
+					{
+						P.Window.TreeView1.SelectedNode = node;
+						Application.DoEvents();
+						if (P.Program.CurrentNode != node) return "not selected";
+						var c = node.control();
+						if (c == null || c.Parent == null || !c.Visible) return "no page";
+						if (c.Controls.Count == 0 && c.GetType().Namespace.StartsWith("System.Windows.Forms")) return "empty page";
+						return null;
+					});
+				}
+				catch (Exception ex) { shown = Brief(ex); }
+				var reported = P.Rec.Errors.Skip(errors).Select(Brief).ToList();
+				if (shown != null || reported.Count > 0)
+					failures.Add(type + " (" + path + "): " + string.Join(" | ", new[] { shown }.Concat(reported).Where(x => x != null)));
+			}
+			P.Ui(() => Application.ThreadException -= loop);
+			Assert.True(failures.Count == 0, failures.Count + " nodes fail:\n" + string.Join("\n", failures));
+		}
+	}
+
+	/// <summary>The second shipped configuration's tree (the modules whose extensions clash with the first one's).</summary>
+	[Collection("Program2")]
+	public class TreeWalkTests2
+	{
+		readonly ProgramFixture2 F;
+		public TreeWalkTests2(ProgramFixture2 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheSecondTreeShowsItsPage() => F.Run(typeof(TreeWalkTests2), nameof(Walk_));
+		static void Walk_()
+		{
+			TreeWalkTests.DocumentWithData();
+			TreeWalkTests.Walk();
+		}
+	}
+}
