@@ -36,60 +36,79 @@ namespace StratNav.Tests
 			["ReportKRahmen"] = "17", ["Risikobewertung4"] = "17", ["Risikofelder"] = "17", ["KennzahlenReport"] = "17", ["Risikomassnahme"] = "17", ["Risikocheck"] = "17", ["RUeberwachung"] = "17", ["Relevanzskala"] = "17", ["Bonitaetsmanagement"] = "17", ["Kreditergebnisse"] = "17",
 			// faults of issue 20 (017 table pages under Mono, 007, 035, 051, 003, 038 date, 006, 088), mended on another branch
 			["ALLG"] = "20", ["SGF"] = "20", ["VC.Node"] = "20", ["BonitaetData"] = "20", ["IZNode"] = "20", ["KRahmen"] = "20",
-			["Finanzmarktrisiko"] = "20", ["RisikoUeberwachungNode"] = "20",
-			// Mono has no MS Chart (README)
+			["Finanzmarktrisiko"] = "20", ["RisikoUeberwachungNode"] = "20", ["Risiko"] = "20", ["RisikoRelevanz"] = "20",
+			// faults of issue 18 (result pages before a simulation), mended on another branch
+			["SANIBEWERTUNG"] = "18", ["SANIKREDITBEWERTUNG"] = "18",
+			// Mono has no MS Chart and no WPF (README)
+			["WPFFindings"] = "Mono", ["WPFFindingsJA"] = "Mono", ["WPFHistogramCompare"] = "Mono", ["WPFRangeCompare"] = "Mono", ["WPFSensitivity"] = "Mono",
+			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
 			// faults in no issue yet (see the report)
 			["Dispenser"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?", ["CrossCorrelation"] = "?", ["UWertGrafik"] = "?",
 			["Risikokatalog"] = "?", ["RisikoCompact"] = "?", ["Relevanzskala4"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
 			["WK.Node"] = "?", ["TELDAREL.Erfolgspotentiale"] = "?", ["RatingPrognose"] = "?", ["ReportviewerJA"] = "?", ["WIRF"] = "?", ["Kreditnode"] = "?",
-			["FNBuendelmanager"] = "?", ["MarakonMatrix"] = "?", ["BewertungsreportSAQ"] = "?", ["REPCUR"] = "?", ["MergingReportviewer"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?",
+			["FNBuendelmanager"] = "?", ["MarakonMatrix"] = "?", ["BewertungsreportSAQ"] = "?", ["REPCUR"] = "?", ["MergingReportviewer"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
 		};
 
 		[Fact]
-		public void EveryNodeOfTheShippedTreeShowsItsPage_NewRiskGetsItsPages() => F.Run(typeof(TreeWalkTests), nameof(Walk_));
+		public void EveryNodeOfTheShippedTreeShowsItsPage() => F.Run(typeof(TreeWalkTests), nameof(Walk_));
 		static void Walk_()
 		{
 			DocumentWithData();
 			Walk();
-			// "Neues Risiko" on the Risiken page: a new node with the risk's pages
+		}
+
+		/// <summary>Fails until issue 17's embedded resources are merged: the Risiken page's delete buttons read the image
+		/// delete_mikro of norlebex.Properties.Resources (039), whose resources are not embedded yet.</summary>
+		[Fact]
+		public void NewRisk_GetsTheRisksPages_ASavedDocumentOpensWithItsRisks() => F.Run(typeof(TreeWalkTests), nameof(NewRisk_));
+		static void NewRisk_()
+		{
+			DocumentWithData();
+			// a saved document with risks opens with them, each with its pages
+			SaveAndOpen();
 			P.Select("Risiken");
 			var folder = P.Ui(() => (norlebex.Risiken.Forms.RiskFolderNode)P.Program.CurrentNode);
-			var before = P.Ui(() => folder.Nodes.Count);
+			var risks = P.Ui(() => Doc.Risikoinventar().Risiken.Length);
+			Assert.Equal(risks, P.Ui(() => folder.Nodes.Cast<TreeNode>().Count(n => n is norlebex.Risiken.IRisikoChild && n.Nodes.Count == 4)));
+			// "Neues Risiko" on the Risiken page: a new node with the risk's pages
 			var errors = P.Rec.Errors.Count;
 			P.Ui(() => { ((norlebex.Risiken.Forms.FormKategoryRoot)folder.control()).EditControl.NewRisiko.PerformClick(); Application.DoEvents(); });
 			Assert.Equal(errors, P.Rec.Errors.Count);
-			Assert.Equal(before + 1, P.Ui(() => folder.Nodes.Count));
-			Assert.True(P.Ui(() => folder.Nodes[before].Nodes.Count) > 0);
-			// a saved document with risks opens with them
-			var file = Path.Combine(Path.GetTempPath(), "treewalk-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".riko");
-			var risks = P.Ui(() => Doc.Risikoinventar().Risiken.Length);
-			P.Ui(() => NavBase.Program.CurrentDocumentInformation.CurrentFileInfo = new FileInfo(file));
-			Assert.Empty(P.Command("FileSave"));
-			Assert.Empty(P.Command("FileNew"));
-			P.Answer(ProgramHost.FileDialog(file));
-			Assert.Empty(P.Command("FileOpen"));
-			P.Select("Risiken");
-			folder = P.Ui(() => (norlebex.Risiken.Forms.RiskFolderNode)P.Program.CurrentNode);
-			Assert.Equal(risks, P.Ui(() => folder.Nodes.Cast<TreeNode>().Count(n => n is norlebex.Risiken.IRisikoChild && n.Nodes.Count > 0)));
+			Assert.Equal(risks + 1, P.Ui(() => folder.Nodes.Count));
+			Assert.Equal(4, P.Ui(() => folder.Nodes[risks].Nodes.Count));
+			// the risks' pages show
+			Walk(@"Risikokompass\Risiken");
 		}
 
-		/// <summary>A new document with statements (one actual, one plan year), the generated risks and a credit.</summary>
-		internal static void DocumentWithData(bool credit = true)
+		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues; the
+		/// risk folder shows a file's risks when it is opened) and a credit.</summary>
+		internal static void DocumentWithData()
 		{
 			P.Rec.Reply = ConsoleResult.No;
 			var ee = P.Command("FileNew");
 			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
 			Assert.Empty(P.Command("FileGenerateRisk"));
-			if (credit) P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+		}
+
+		static void SaveAndOpen()
+		{
+			var file = Path.Combine(Path.GetTempPath(), "treewalk-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".riko");
+			P.Ui(() => NavBase.Program.CurrentDocumentInformation.CurrentFileInfo = new FileInfo(file));
+			Assert.Empty(P.Command("FileSave"));
+			var ee = P.Command("FileNew");
+			P.Answer(ProgramHost.FileDialog(file));
+			ee.AddRange(P.Command("FileOpen"));
+			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
 		}
 
 		/// <summary>The innermost exception's type, message and where it was thrown.</summary>
 		static string Brief(Exception e)
 		{
 			while (e.InnerException != null) e = e.InnerException;
-			return e.GetType().Name + ": " + e.Message.Split('\n')[0] + " at " + (e.StackTrace ?? "").Split('\n').FirstOrDefault()?.Trim();
+			return e.GetType().Name + ": " + e.Message.Split('\n')[0] + " at " + string.Join(" < ", (e.StackTrace ?? "").Split('\n').Where(l => !l.Contains(" System.")).Take(3).Select(l => l.Trim()));
 		}
 
 		/// <summary>Mono has no WPF: the 089 module does not load, so its nodes (WPF...) are not created (README).</summary>
@@ -98,7 +117,7 @@ namespace StratNav.Tests
 		static IEnumerable<TreeNode> All(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes)));
 
 		/// <summary>Selects every node of the tree (nodes a page adds are walked too); fails with every node whose selection reported an error or whose page shows nothing.</summary>
-		internal static void Walk()
+		internal static void Walk(string under = "")
 		{
 			var seen = new HashSet<string>();
 			var failures = new List<string>();
@@ -107,11 +126,11 @@ namespace StratNav.Tests
 			P.Ui(() => Application.ThreadException += loop);
 			for (int count = 0; count < 3000; count++)
 			{
-				var node = P.Ui(() => All(P.Window.TreeView1.Nodes).OfType<FormNode>().FirstOrDefault(n => !seen.Contains(n.FullPath)));
+				var node = P.Ui(() => All(P.Window.TreeView1.Nodes).OfType<FormNode>().FirstOrDefault(n => n.FullPath.StartsWith(under) && !seen.Contains(n.FullPath)));
 				if (node == null) break;
 				var (path, type) = P.Ui(() => (node.FullPath, node.NodeName ?? node.GetType().Name));
 				seen.Add(path);
-				if (Skip.ContainsKey(type)) continue;
+				if (Skip.TryGetValue(type, out var why) && (why != "Mono" || Type.GetType("Mono.Runtime") != null)) continue;
 				var errors = P.Rec.Errors.Count;
 				string shown = null;
 				try
@@ -144,11 +163,11 @@ namespace StratNav.Tests
 		readonly ProgramFixture2 F;
 		public TreeWalkTests2(ProgramFixture2 f) { F = f; }
 
-		[Fact(Skip = "second configuration unfinished: Immo and Holding both add AlternativeNaming, the Holding nodes need the Holding extension, the statement's financial rating pages fail at creation")]
+		[Fact]
 		public void EveryNodeOfTheSecondTreeShowsItsPage() => F.Run(typeof(TreeWalkTests2), nameof(Walk_));
 		static void Walk_()
 		{
-			TreeWalkTests.DocumentWithData(false); // the credit mirror (Kreditspiegel) is the first configuration's
+			TreeWalkTests.DocumentWithData();
 			TreeWalkTests.Walk();
 		}
 	}

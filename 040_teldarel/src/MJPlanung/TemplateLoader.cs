@@ -72,6 +72,8 @@ namespace Evdavik.Aggr
 
         public static GlobalTemplates Build(teldarel.data.JAConfig cfg)
         {
+            // the financial rating factories are set by FinanzratingFunction's static constructor, run here if nothing used the type yet
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(teldarel.MJPlanung.FinanzratingFunction).TypeHandle);
             var g = new GlobalTemplates
             {
                 isttemplate = Template<Jahresabschluss>("Ist", cfg, "Basis", "Ist"),
