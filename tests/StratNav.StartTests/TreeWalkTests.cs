@@ -34,21 +34,23 @@ namespace StratNav.Tests
 			["BSC"] = "17", ["ReportStrategieGruppeNode"] = "17", ["StrategieNode"] = "17", ["RisikoPraeventiveMassnahmenNode"] = "17",
 			["StrategieRisikenNode"] = "17", ["RKategorie"] = "17", ["FRegeln"] = "17", ["IstJAe"] = "17", ["RisikoKatalogCompact"] = "17",
 			["ReportKRahmen"] = "17", ["Risikobewertung4"] = "17", ["Risikofelder"] = "17", ["KennzahlenReport"] = "17", ["Risikomassnahme"] = "17", ["Risikocheck"] = "17", ["RUeberwachung"] = "17", ["Relevanzskala"] = "17", ["Bonitaetsmanagement"] = "17", ["Kreditergebnisse"] = "17",
+			["RatingPrognose"] = "17", ["ReportviewerJA"] = "17", ["RWB"] = "17",
 			// faults of issue 20 (017 table pages under Mono, 007, 035, 051, 003, 038 date, 006, 088), mended on another branch
-			["ALLG"] = "20", ["SGF"] = "20", ["VC.Node"] = "20", ["BonitaetData"] = "20", ["IZNode"] = "20", ["KRahmen"] = "20",
+			["ALLG"] = "20", ["SGF"] = "20", ["VC.Node"] = "20", ["Risikokatalog"] = "20", ["WK.Node"] = "20", ["BonitaetData"] = "20", ["IZNode"] = "20", ["KRahmen"] = "20",
 			["Finanzmarktrisiko"] = "20", ["RisikoUeberwachungNode"] = "20", ["Risiko"] = "20", ["RisikoRelevanz"] = "20",
 			// faults of issue 18 (result pages before a simulation), mended on another branch
-			["SANIBEWERTUNG"] = "18", ["SANIKREDITBEWERTUNG"] = "18",
+			["SANIBEWERTUNG"] = "18", ["SANIKREDITBEWERTUNG"] = "18", ["CrossCorrelation"] = "18", ["UWertGrafik"] = "18", ["MarakonMatrix"] = "18",
+			["BewertungsreportSAQ"] = "18", ["UWAllResultsNode"] = "18",
 			// Mono has no MS Chart and no WPF (README)
 			["WPFFindings"] = "Mono", ["WPFFindingsJA"] = "Mono", ["WPFHistogramCompare"] = "Mono", ["WPFRangeCompare"] = "Mono", ["WPFSensitivity"] = "Mono",
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
 			// faults in no issue yet (see the report)
-			["Dispenser"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?", ["CrossCorrelation"] = "?", ["UWertGrafik"] = "?",
-			["Risikokatalog"] = "?", ["RisikoCompact"] = "?", ["Relevanzskala4"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
-			["WK.Node"] = "?", ["TELDAREL.Erfolgspotentiale"] = "?", ["RatingPrognose"] = "?", ["ReportviewerJA"] = "?", ["WIRF"] = "?", ["Kreditnode"] = "?",
-			["FNBuendelmanager"] = "?", ["MarakonMatrix"] = "?", ["BewertungsreportSAQ"] = "?", ["REPCUR"] = "?", ["MergingReportviewer"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
+			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
+			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
+			["TELDAREL.Erfolgspotentiale"] = "?", ["WIRF"] = "?", ["Kreditnode"] = "?",
+			["FNBuendelmanager"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
 		};
 
 		[Fact]

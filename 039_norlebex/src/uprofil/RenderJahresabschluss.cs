@@ -107,10 +107,9 @@ namespace norlebex.uprofil
 			}
 		}
 
-		public override void RenderTable (RenderLayoutArgs r)
+		protected override void CreateContent ()
 		{
-			// One label column, one per statement, plus a delta column when WithDelta is set.
-			m_span = Jahresabschluesse ().Length + 1 + (WithDelta ? 1 : 0);
+			// the table and its span (one label column, one per statement, a delta column when WithDelta is set) come from RenderTable
 			RenderReport ();
 			AdditionalRows (table);
 		}
