@@ -34,7 +34,7 @@ namespace StratNav.Tests
 			["BSC"] = "17", ["ReportStrategieGruppeNode"] = "17", ["StrategieNode"] = "17", ["RisikoPraeventiveMassnahmenNode"] = "17",
 			["StrategieRisikenNode"] = "17", ["RKategorie"] = "17", ["FRegeln"] = "17", ["IstJAe"] = "17", ["RisikoKatalogCompact"] = "17",
 			["ReportKRahmen"] = "17", ["Risikobewertung4"] = "17", ["Risikofelder"] = "17", ["KennzahlenReport"] = "17", ["Risikomassnahme"] = "17", ["Risikocheck"] = "17", ["RUeberwachung"] = "17", ["Relevanzskala"] = "17", ["Bonitaetsmanagement"] = "17", ["Kreditergebnisse"] = "17",
-			["RatingPrognose"] = "17", ["ReportviewerJA"] = "17", ["RWB"] = "17",
+			["RatingPrognose"] = "17", ["ReportviewerJA"] = "17", ["RWB"] = "17", ["WIRF"] = "17",
 			// faults of issue 20 (017 table pages under Mono, 007, 035, 051, 003, 038 date, 006, 088), mended on another branch
 			["ALLG"] = "20", ["SGF"] = "20", ["VC.Node"] = "20", ["Risikokatalog"] = "20", ["WK.Node"] = "20", ["BonitaetData"] = "20", ["IZNode"] = "20", ["KRahmen"] = "20",
 			["Finanzmarktrisiko"] = "20", ["RisikoUeberwachungNode"] = "20", ["Risiko"] = "20", ["RisikoRelevanz"] = "20",
@@ -49,7 +49,7 @@ namespace StratNav.Tests
 			// faults in no issue yet (see the report)
 			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
 			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
-			["TELDAREL.Erfolgspotentiale"] = "?", ["WIRF"] = "?", ["Kreditnode"] = "?",
+			["TELDAREL.Erfolgspotentiale"] = "?", ["Kreditnode"] = "?",
 			["FNBuendelmanager"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
 		};
 
