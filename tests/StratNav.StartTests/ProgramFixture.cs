@@ -168,7 +168,7 @@ namespace StratNav.Tests
 			// the module assemblies the configuration names, loaded from the test's folder (LoadModules
 			// looks for files next to the host program, which is the test runner here)
 			Dir = ProgramDir();
-			Dat = Path.Combine(Dir, (string)AppDomain.CurrentDomain.GetData("dat"));
+			Dat = Path.Combine(Dir, (string)AppDomain.CurrentDomain.GetData("dat") ?? "StratNav.dat");
 			var spec = new StratNav.Frame.Katalog.KatalogSpecification();
 			spec.Add(Evdavik.Aggr.Catalogs.Application);
 			var raw = new StratNav.Frame.Katalog.RawKatalog(spec);
