@@ -65,11 +65,22 @@ namespace StratNav.Tests
 			return System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(html), "<[^>]*>", " ");
 		}
 
+		/// <summary>The statements of the current page's report, with the document's data.</summary>
+		static IEnumerable<object> PageStatements()
+		{
+			var node = P.Program.CurrentNode;
+			var report = node.GetTreeReport(new Evdavik.Render.ParagraphCreationArguments(true, node.Document));
+			report.SetDocument(node.Document);
+			report.SetData();
+			return report.Statements();
+		}
+
 		[Fact]
 		public void Simulate_TheResultPagesShowTheFindings() => F.Run(typeof(StratNavCommandTests), nameof(Simulate_));
 		static void Simulate_()
 		{
 			DocumentWithTwoRisks(true);
+			P.Ui(() => Doc.PlanJahresabschluesse().letzter()["GKR_ROCE"] = 0.12);
 			var run = SimulateCommand();
 			Assert.Null(run.Error);
 			// the findings are in the document: the mean pre-tax result of the plan year is 3500 - 1000 - 0.5 * 3000
@@ -81,16 +92,13 @@ namespace StratNav.Tests
 			Assert.Contains("1.000,00", inventory); // in the configuration's culture (de-DE)
 			Assert.Matches("1\\.(49|50)[0-9],[0-9]{2}", inventory);
 			PageText("Risiko-Rendite-Profil");
+			// its point: x = the WACC, here the cost of equity (no interest-bearing debt: (EKW k + 0) / (EKW + 0)), y = ROCE at the level (its plan value in every loop)
+			var point = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderRRProfil>().Single().chart[0].points[0]);
+			Assert.Equal(new norlebex.UWert.UWDocument(Doc).UWParameter.eigenkapitalkosten, point.xvalue, 6);
+			Assert.Equal(0.12, point.yvalue, 6);
 			PageText("Grafiken mit Streuung");
 			// its growth chart: the actual year at 0, then the plan year's growth
-			var growth = P.Ui(() =>
-			{
-				var node = P.Program.CurrentNode;
-				var report = node.GetTreeReport(new Evdavik.Render.ParagraphCreationArguments(true, node.Document));
-				report.SetDocument(node.Document);
-				report.SetData();
-				return report.Statements().OfType<norlebex.UWert.Forms.RenderLineChartWachstum>().Single().chart[0].points.Select(p => p.yvalue).ToArray();
-			});
+			var growth = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderLineChartWachstum>().Single().chart[0].points.Select(p => p.yvalue).ToArray());
 			Assert.Equal(0, growth[0]);
 			Assert.Equal(0.1, growth[1], 6);
 		}

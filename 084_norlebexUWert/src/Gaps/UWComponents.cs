@@ -89,9 +89,10 @@ namespace norlebex.UWert
         }
     }
 
-    /// <summary>Requests the per-year results the valuation methods read: the payment base, the risk base, sales and interest.</summary>
+    /// <summary>Requests the per-year results the valuation methods read: the payment base, the risk base, sales and interest, and the capital the WACC weighs (WACCParamPerSimYear, UWDCF).</summary>
     public class UWComponent : SimComponent
     {
+        static readonly string[] Kapital = { "eigenkapital", "verzinslicheVerbindlichkeiten", "pensionsrueckstellungen", "fremdkapital", "nettobankverbindlichkeiten", "eigenkapitalquote", "ImpliziterZinssatz", "betriebsnotwendigesVermoegenCE", "EBIT", "Bilanzgewinn" };
         readonly IResultFrame m_frame;
         string[] m_names;
         public UWComponent(IResultFrame frame) { m_frame = frame; }
@@ -109,6 +110,9 @@ namespace norlebex.UWert
                     ini.ResultInitializer.RemoveResult(n);
                     ini.ResultInitializer.AddResult(new ResultRequest(n, ini) { Field = { MitMittelwert = true, MitQuantilen = true, MitVerteilung = true } });
                 }
+            foreach (var n in Kapital)
+                if (setup.PrepareTemplate.SimTemplate.HasTemplate(n))
+                    ini.ResultInitializer.AddResult(n, ini);
         }
     }
 }

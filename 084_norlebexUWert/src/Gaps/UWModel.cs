@@ -156,7 +156,7 @@ namespace norlebex.UWert
         public float YValue(UWDocument doc, int alternative)
         {
             var sra = doc.SimResultAlternative(alternative);
-            if (ytype == RRYType.ROCE) { var q = sra?.Result(Positionen.GKR_ROCE, 0); return q == null ? float.NaN : (float)q.Quantilwert(1 - Niveau); }
+            if (ytype == RRYType.ROCE) { var q = sra?.Result(Positionen.GKR_ROCE, 0); return q == null ? float.NaN : (float)q.Quantilwert(q.ReverseNiveau ? 1 - Niveau : Niveau); }
             var r = sra?.Result(Positionen.EigenkapitalrenditeNachSteuern, 0);
             return r == null ? float.NaN : (float)r.mw;
         }
