@@ -130,11 +130,6 @@ namespace StratNav.Tests
 					ja["Umsatz"] = 5000;
 				}
 				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); // the valuation with loans needs an overdraft line
-				new norlebex.UWert.UWDocument(Doc).UWParameter.Boersenwert = 2000; // the market value of equity the default (market-oriented) WACC weighs with
-				var qm = Central.Instance.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName); // the results the valuation reads (the options' result list)
-				foreach (var n in "FreeCashflow EBIT Bilanzgewinn eigenkapital fremdkapital verzinslicheVerbindlichkeiten ImpliziterZinssatz nettobankverbindlichkeiten pensionsrueckstellungen eigenkapitalquote betriebsnotwendigesVermoegenCE".Split(' '))
-					if (!qm.List.Cast<Evdavik.Sim.QuantilDefinition>().Any(q => q.Name == n))
-						qm.AddDefinition(new Evdavik.Sim.QuantilDefinition(n, true, true, false, false, false, false));
 			});
 			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
 			var loops = options.loops;
