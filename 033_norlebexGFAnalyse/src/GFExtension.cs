@@ -116,7 +116,7 @@ namespace norlebex.GFAnalyse
 			if (form == null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form = new forms.BranchenFragen(b, m_gruppe); }
 			return form;
 		}
-		public override void ToForm() { base.ToForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.SetData(ref b); } }
+		public override void ToForm() { base.ToForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.SetSGF(m_document.Get(GFExtension.SGF)); form.SetData(ref b); } }
 		public override void FromForm() { base.FromForm(); if (form != null) { var b = m_document.Get<BranchenRating>(GFExtension.Branchenrating); form.GetData(ref b); } }
 	}
 }

@@ -35,10 +35,10 @@ namespace StratNav.Tests
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
 			// faults in no issue yet (see the report)
-			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
-			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
-			["TELDAREL.Erfolgspotentiale"] = "?", ["Kreditnode"] = "?",
-			["FNBuendelmanager"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
+			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?",
+			["RisikoCompact"] = "?", ["JATreeNode"] = "?",
+			["Kreditnode"] = "?",
+			["FNBuendelmanager"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
 		};
 
 		[Fact]

@@ -21,22 +21,22 @@ namespace RowSet
 
 		MemberInfo Member
 		{
-			get { return MemberName == null ? null : (MemberInfo)RowType.GetProperty(MemberName) ?? RowType.GetField(MemberName); }
+			get { return MemberName == null ? null : (MemberInfo)RowType.GetProperty(MemberName) ?? (MemberInfo)RowType.GetField(MemberName) ?? RowType.GetMethod(MemberName, Type.EmptyTypes); }
 		}
 		/// <summary>A column without member (filled by an overridden SetLine) holds any value.</summary>
 		public Type ValueType
 		{
-			get { var m = Member; return m is PropertyInfo p ? p.PropertyType : m is FieldInfo f ? f.FieldType : typeof(object); }
+			get { var m = Member; return m is PropertyInfo p ? p.PropertyType : m is FieldInfo f ? f.FieldType : m is MethodInfo g ? g.ReturnType : typeof(object); }
 		}
-		/// <summary>A property without setter is shown but not written back.</summary>
+		/// <summary>A property without setter, or a method (a computed value), is shown but not written back.</summary>
 		public bool bReadOnly
 		{
-			get { return Member is PropertyInfo p && !p.CanWrite; }
+			get { var m = Member; return m is PropertyInfo p && !p.CanWrite || m is MethodInfo; }
 		}
 		public object get_Value(object row)
 		{
 			var m = Member;
-			return m is PropertyInfo p ? p.GetValue(row, null) : ((FieldInfo)m).GetValue(row);
+			return m is PropertyInfo p ? p.GetValue(row, null) : m is MethodInfo g ? g.Invoke(row, null) : ((FieldInfo)m).GetValue(row);
 		}
 		public void set_Value(object row, object value)
 		{
