@@ -34,7 +34,7 @@ namespace norlebex.GFAnalyse.Forms
             }
         }
 
-        protected List<ButtonAndText> lines;
+        protected List<ButtonAndText> lines = new List<ButtonAndText>();
         protected TreeNode basenode;
         protected Geschaeftsfelder m_sgf;
         protected BranchenRating m_branchen;
