@@ -129,6 +129,7 @@ namespace norlebex.GFAnalyse
 		forms.SGF1 form;
 		public override System.Windows.Forms.Control control() => form ?? (form = new forms.SGF1());
 		public override void ToForm() { base.ToForm(); form?.SetData(m_document.Get(GFExtension.SGF), m_document.Currency()); }
+		public override System.Windows.Forms.Control TryGetControl() => form;
 		public override void FromForm() { base.FromForm(); form?.GetData(m_document.Get(GFExtension.SGF)); }
 	}
 

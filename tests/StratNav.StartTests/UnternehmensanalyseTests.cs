@@ -61,5 +61,20 @@ namespace StratNav.Tests
 			Assert.True(P.Rec.Errors.Count == errors, string.Join("\n", P.Rec.Errors.Skip(errors)));
 			Assert.Equal(2, P.Ui(() => frage.GetValue(sgf)));
 		}
+
+		/// <summary>Leaving an analysis of the business fields whose input page was never shown keeps the business fields
+		/// (leaving a node saves its parents too).</summary>
+		[Fact]
+		public void LeavingAnAnalysis_KeepsTheBusinessFields() => F.Run(typeof(UnternehmensanalyseTests), nameof(LeavingAnAnalysis_));
+		static void LeavingAnAnalysis_()
+		{
+			TreeWalkTests.DocumentWithData();
+			var names = P.Ui(() => Doc.Get(GFExtension.SGF)._items.Select(s => s.lang).ToList());
+			var errors = P.Rec.Errors.Count;
+			Open(@"Geschäftsfelder\Status-Quo");
+			Open("Selbsteinschätzung");
+			Assert.True(P.Rec.Errors.Count == errors, string.Join("\n", P.Rec.Errors.Skip(errors)));
+			Assert.Equal(names, P.Ui(() => Doc.Get(GFExtension.SGF)._items.Select(s => s.lang).ToList()));
+		}
 	}
 }
