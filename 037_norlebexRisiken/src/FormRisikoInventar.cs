@@ -145,7 +145,8 @@ namespace norlebex.Risiken
                     if (R.praeventiv.count == 0)
                         R.praeventiv.Add(new PraeventiveMassnahme());
                     R.praeventiv[0].bezeichnung = (string)T[rn, 8].Value;
-                    R.attId.Add((string)T[rn, 9].Value);
+                    if (string.IsNullOrEmpty((string)T[rn, 9].Value) == false)
+                        R.attId.Add((string)T[rn, 9].Value);
                     // An empty year range leaves the existing ValidRange untouched; it is not
                     // cleared.
                     if (string.IsNullOrEmpty((string)T[rn, 7].Value) == false)
