@@ -77,6 +77,7 @@ namespace teldarel.data
     {
         public JAROVorjahrAlternativeManager(Jahresabschluss ja, IPropertyProviderCreator template = null) : base(ja, template)
         {
+            Alternative.IsPrevPinned = true;
             var vj = ja.Vorjahr;
             if (vj == null) return;
             var copy = (Jahresabschluss)vj.CreateCopy();
