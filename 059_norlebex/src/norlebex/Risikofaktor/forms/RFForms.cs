@@ -117,12 +117,13 @@ namespace norlebex.Risikofaktor
 
 		public RFUserDefined()
 		{
-			m_grid = new DataGridView() { Dock = DockStyle.Fill, AutoGenerateColumns = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells };
+			m_grid = new DataGridView() { Dock = DockStyle.Fill, AutoGenerateColumns = false };
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "ID", HeaderText = "ID" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "label", HeaderText = "Bezeichnung" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "group", HeaderText = "Gruppe" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "MinValue", HeaderText = "Min" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "MaxValue", HeaderText = "Max" });
+			m_grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells; // after the columns: Mono sizes the new row's cells while a column is added
 			Controls.Add(m_grid);
 		}
 
