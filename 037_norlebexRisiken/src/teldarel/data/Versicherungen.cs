@@ -33,7 +33,7 @@ namespace teldarel.data
     }
 
     /// <summary>The document's insurances, the insurance-mix style and the positions premiums go to.</summary>
-    [Serializable]
+    [Serializable, System.Xml.Serialization.XmlRoot("Versicherungen")]
     public class Versicherungen : IEnumerable<Versicherung>
     {
         public Versicherung[] items = new Versicherung[0];
