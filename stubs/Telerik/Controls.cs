@@ -146,6 +146,19 @@ namespace Telerik.WinControls.UI
         }
         public void BeginInit() { }
         public void EndInit() { }
+        /// <summary>The list follows a BindingSource that gets another list (Mono's ComboBox keeps the items it read first).</summary>
+        protected override void OnDataSourceChanged(EventArgs e)
+        {
+            base.OnDataSourceChanged(e);
+            if (DataSource is BindingSource bs && !m_followed.Contains(bs)) { m_followed.Add(bs); bs.DataSourceChanged += Rebind; }
+        }
+        readonly List<BindingSource> m_followed = new List<BindingSource>();
+        void Rebind(object sender, EventArgs e)
+        {
+            if (DataSource != sender) return;
+            string display = DisplayMember, value = ValueMember;
+            DataSource = null; DataSource = sender; DisplayMember = display; ValueMember = value;
+        }
     }
 
     public class RadListControl : ListBox, ISupportInitialize
