@@ -34,9 +34,12 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
+			// the Plan template (JAConfig.xml) lacks the positions the rating impact varies and reads (umsatzerloese, materialaufwand,
+			// EBITDASchaden, ImpairmentSchaden, EBITSchaden, gezKapital; aoErgebnis for the measures' residual costs): issue 17
+			["RatingImpact"] = "JAConfig", ["UniversalImpact"] = "JAConfig",
 			// faults in no issue yet (see the report)
-			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
-			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
+			["MergingReportviewer"] = "?", ["StatusQuo"] = "?",
+			["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
 			["TELDAREL.Erfolgspotentiale"] = "?", ["Kreditnode"] = "?",
 			["FNBuendelmanager"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
 		};
@@ -49,8 +52,7 @@ namespace StratNav.Tests
 			Walk();
 		}
 
-		/// <summary>Fails until issue 17's embedded resources are merged: the Risiken page's delete buttons read the image
-		/// delete_mikro of norlebex.Properties.Resources (039), whose resources are not embedded yet.</summary>
+		/// <summary>A saved document opens with its risks, each with its pages; "Neues Risiko" adds one.</summary>
 		[Fact]
 		public void NewRisk_GetsTheRisksPages_ASavedDocumentOpensWithItsRisks() => F.Run(typeof(TreeWalkTests), nameof(NewRisk_));
 		static void NewRisk_()
