@@ -290,6 +290,10 @@ public class AllgemeinesNode : PrintableNode
         m_transfer.add(new TransferItem(form.tbExponentText, data.currency, "exponenttext"));
       }
 
+      form.Branche.DisplayMember = "name";
+      form.Branche.ValueMember = "index";
+      form.Branche.DataSource = AllgExtension.bkz?.titels;
+
       rs =new StringList();
       rsf = new MitarbeiterRowsetFormatter(rs, form.HeadedTable1, form.TableTools1);
     }

@@ -86,7 +86,7 @@ namespace norlebex.uprofil
 				m_transfer = new Transferer (form) {
 					AutoUpdate = true
 				};
-				form.CreateTransferers (m_transfer, m_data.j);
+				form.CreateTransferers (m_transfer, new Forms.Input.PropertyTransfer (m_data.j));
 			}
 			return form;
 		}

@@ -49,7 +49,7 @@ namespace norlebex.Risikofaktor
 
 				m_transfer = new Transferer(form);
 				m_transfer.AutoUpdate = true;
-				form.CreateTransferers(m_transfer, planung);
+				form.CreateTransferers(m_transfer, new uprofil.Forms.Input.PropertyTransfer(planung));
 			}
 
 			return form;
