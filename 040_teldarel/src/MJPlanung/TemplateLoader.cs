@@ -77,7 +77,7 @@ namespace Evdavik.Aggr
             var g = new GlobalTemplates
             {
                 isttemplate = Template<Jahresabschluss>("Ist", cfg, "Basis", "Ist"),
-                plantemplate = Template<Jahresabschluss>("Plan", cfg, "Basis", "Ist", "Plan"),
+                plantemplate = Template<Planjahr>("Plan", cfg, "Basis", "Ist", "Plan"),
                 simtemplate = Template<Jahresabschluss>("Sim", cfg, "Basis", "Ist", "Plan", "Sim"),
                 parametertemplate = Template<JAParameter>("Parameter", cfg, "Parameter"),
             };

@@ -106,6 +106,9 @@ namespace teldarel.data
                         if (ja.Template == null) ja.Template = value;
             }
         }
+        Jahresabschluesse m_ist;
+        /// <summary>The actual series whose latest year the first plan year follows (set on the plan series).</summary>
+        [XmlIgnore] public Jahresabschluesse Ist { get { return m_ist; } set { m_ist = value; Relink(); } }
         [XmlIgnore] public object custom { get; set; }
         JAParameter m_param;
         /// <summary>Statement parameters: as set, else those of the owning document.</summary>
@@ -172,8 +175,9 @@ namespace teldarel.data
         protected void Relink()
         {
             m_list.Sort((a, b) => a.enddate.CompareTo(b.enddate));
+            var vor = m_ist?.letzter();
             for (int i = 0; i < m_list.Count; i++)
-                m_list[i].SetJAManager(this, i == 0 ? null : m_list[i - 1], i == 0);
+                m_list[i].SetJAManager(this, i == 0 ? vor : m_list[i - 1], i == 0 && vor == null);
         }
 
         /// <summary>Knock-out note: text when the latest statement shows negative equity, else "".</summary>

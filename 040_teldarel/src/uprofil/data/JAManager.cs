@@ -63,14 +63,14 @@ namespace teldarel.uprofil.data
             if (m.MemberName == JA.JAPARAMETER.Name) return t.parametertemplate.CreateProvider(true);
             if (m.MemberName == JA.PLANPARAMETER.Name) return new PlanParameter();
             if (m.MemberName == JA.ISTJAHRESABSCHLUESSE.Name) return NewSeries(t.isttemplate, doc, 0);
-            if (m.MemberName == JA.PLANJAHRESABSCHLUESSE.Name) return NewSeries(t.plantemplate, doc, 1);
+            if (m.MemberName == JA.PLANJAHRESABSCHLUESSE.Name) return NewSeries(t.plantemplate, doc, 1, doc[JA.ISTJAHRESABSCHLUESSE.Name] as Jahresabschluesse);
             return null;
         }
 
         /// <summary>A new document has one actual year (last year) and one plan year (this year): the program never lets the last year of a series go (JA.DontDelete) and reads the last one.</summary>
-        static Jahresabschluesse NewSeries(ProviderTemplate template, IWritableDocument doc, int years)
+        static Jahresabschluesse NewSeries(ProviderTemplate template, IWritableDocument doc, int years, Jahresabschluesse ist = null)
         {
-            var list = new Jahresabschluesse(template, doc, null);
+            var list = new Jahresabschluesse(template, doc, null) { Ist = ist };
             var ja = list.CreateJahresabschluss();
             ja.AddYears(years);
             list.Add(ja);
@@ -85,6 +85,7 @@ namespace teldarel.uprofil.data
             if (de[JA.JAPARAMETER.Name] is JAParameter p && p.Template == null) p.Template = t.parametertemplate;
             Attach(de[JA.ISTJAHRESABSCHLUESSE.Name] as Jahresabschluesse, t.isttemplate, de.document);
             Attach(de[JA.PLANJAHRESABSCHLUESSE.Name] as Jahresabschluesse, t.plantemplate, de.document);
+            if (de[JA.PLANJAHRESABSCHLUESSE.Name] is Jahresabschluesse plan) plan.Ist = de[JA.ISTJAHRESABSCHLUESSE.Name] as Jahresabschluesse;
         }
 
         static void Attach(Jahresabschluesse list, ProviderTemplate template, IDocument doc)
