@@ -19,6 +19,7 @@ namespace teldarel.data
     /// One annual statement (Jahresabschluss): the values of the JA template's positions for one
     /// closing date, linked to the statement of the year before.
     /// </summary>
+    [XmlInclude(typeof(Planjahr))]
     public class Jahresabschluss : PropertyProvider
     {
         [XmlIgnore] public Jahresabschluss Vorjahr { get; set; }
