@@ -61,8 +61,8 @@ namespace teldarel.KRahmen
         }
 
         /// <summary>
-        /// member is the Jahresabschluss position, and krmember is the weight property looked up
-        /// case-insensitively; a missing property throws.
+        /// member is the Jahresabschluss position, and krmember is the weight field looked up
+        /// case-insensitively; a missing field throws.
         /// </summary>
         private void ErgLine1(TableRow row, string member, string krmember)
         {
@@ -71,7 +71,7 @@ namespace teldarel.KRahmen
             row.AddCell(CulturePositionLabel.GetLabel(member), false);
             row.AddCell(currency.Format(pl[member]), false).align = ContentAlignment.MiddleRight;
             // Weights are printed as percentages. Example: 0.75 prints as 75%.
-            row.AddCell(Conversions.ToDouble(kr.GetType().GetProperty(krmember, BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase).GetValue(kr, null)).ToString("0.#%"), false).align = ContentAlignment.MiddleRight;
+            row.AddCell(Conversions.ToDouble(kr.GetType().GetField(krmember, BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase).GetValue(kr)).ToString("0.#%"), false).align = ContentAlignment.MiddleRight;
         }
 
         public override void RenderTable(RenderLayoutArgs r)
