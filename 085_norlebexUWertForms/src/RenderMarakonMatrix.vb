@@ -177,14 +177,14 @@ Public Class RMarakonChart
         YAxis.ticklabels.Add(YAxis.minvalue, YAxis.minvalue.ToString("0.#%"))
         YAxis.ticklabels.Add(YAxis.maxvalue, YAxis.maxvalue.ToString("0.#%"))
         YAxis.ticklabels.Add(0, 0.ToString("0.#%"))
-        YAxis.ticklabels.Add(Me.horzline, String.Format("{0}={1:0.#%}", "WACC", Me.horzline))
+        If Not Single.IsNaN(Me.horzline) Then YAxis.ticklabels(Me.horzline) = String.Format("{0}={1:0.#%}", "WACC", Me.horzline)
         YAxis.topgap = 0
 
         XAxis.ticklabels.Clear()
         XAxis.ticklabels.Add(XAxis.minvalue, XAxis.minvalue.ToString("0.#%"))
         XAxis.ticklabels.Add(XAxis.maxvalue, XAxis.maxvalue.ToString("0.#%"))
         XAxis.ticklabels.Add(0, 0.ToString("0.#%"))
-        XAxis.ticklabels.Add(Me.vertline, Me.vertline.ToString("0.#%"))
+        If Not Single.IsNaN(Me.vertline) Then XAxis.ticklabels(Me.vertline) = Me.vertline.ToString("0.#%")
         XAxis.topgap = 0
         ' Crossing at the minima puts both axes on the chart's bottom and left edges instead of at
         ' zero.
