@@ -75,7 +75,7 @@ namespace norlebex.UWert
         {            
             double z = this.Ergebnisbezug.ZahlungNachSteuer(year);
 
-            double umsatz = m_sra.Result((string)Positionen.umsatz, year).mw;
+            double umsatz = m_sra?.Result((string)Positionen.umsatz, year)?.mw ?? double.NaN;
 
             return this.saq.SEAbschlag(z, umsatz, year);
         }
@@ -90,7 +90,7 @@ namespace norlebex.UWert
             double zahlung = this.Ergebnisbezug.ZahlungNachSteuer(year);
 
             //umsatz ist immer Syn -> immer zuverlässig, nicht problema-spezifisch
-            double umsatz = m_sra.Result((string)Positionen.umsatz, year).mw;
+            double umsatz = m_sra?.Result((string)Positionen.umsatz, year)?.mw ?? double.NaN;
             // The safety discount is based on the uncorrected payment, but it is taken off the
             // corrected payment.
             return this.saq.SEquivalence(zahlung - this.Zahlungskorrektur(year), this.saq.SEAbschlag(zahlung, umsatz, year));
@@ -127,7 +127,7 @@ namespace norlebex.UWert
             for (int year = 0; year < TVPeriod; year++)
             {
                 D.StepTo(year);
-                double diskZeile = D.Diskont(this.u.Steuersatz * this.u.steuersatz0b * S.EinzelDiskontFaktor(0, year) * m_sra.Result((string)Positionen.verbindlichkeitenBanken, year).mw);
+                double diskZeile = D.Diskont(this.u.Steuersatz * this.u.steuersatz0b * S.EinzelDiskontFaktor(0, year) * (m_sra?.Result((string)Positionen.verbindlichkeitenBanken, year)?.mw ?? double.NaN));
                 ts += diskZeile;
 
                 if (this.Verkaufsjahr(year))
@@ -146,7 +146,7 @@ namespace norlebex.UWert
             // Discounting the terminal value uses the factor at TVPeriod - 1, which is the end of
             // the last plan year.
             D.StepTo(TVPeriod - 1);
-            double tsTV = u.Steuersatz * u.steuersatz0b * dfP  * m_sra.Result((string)Positionen.verbindlichkeitenBanken, TVPeriod).mw / D.CurrentDiskontFaktor(0.0)  / DiskontzinsTV(df);
+            double tsTV = u.Steuersatz * u.steuersatz0b * dfP  * (m_sra?.Result((string)Positionen.verbindlichkeitenBanken, TVPeriod)?.mw ?? double.NaN) / D.CurrentDiskontFaktor(0.0)  / DiskontzinsTV(df);
             // With a notional sale, the terminal shield is reduced by the sales tax share.
             if (u.HasVerkaufFiktiv())
                 tsTV *= (1 - this.u.PersoenlicheSteuer.VerkaufsSteuer);

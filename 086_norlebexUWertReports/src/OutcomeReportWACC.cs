@@ -60,8 +60,8 @@ namespace norlebex.UWert.Reports
             int realtvperiod = m_doc.UWParameter.RealRepresentativePeriod(tvperiod);
             ac = doc.ACParam;
             this.mix = mix;
-            // Needs doc.Sim to be non-null; missing results give NaN, not an exception.
-            Evdavik.Sim.Result result = m_doc.Sim.Result[doc.UWParameter.ergebnisbezug, realtvperiod, this.mix];
+            // Without a simulation (doc.Sim null) or a result the values are NaN, not an exception.
+            Evdavik.Sim.Result result = m_doc.Sim?.Result[doc.UWParameter.ergebnisbezug, realtvperiod, this.mix];
             if (result == null)
             {
                 Result = double.NaN;
@@ -72,7 +72,7 @@ namespace norlebex.UWert.Reports
                 Result = result.mw;
                 conditionalergebnis = result.conditionalmw ?? double.NaN;
             }
-            ergebnis0 = m_doc.Sim.Result[doc.UWParameter.ergebnisbezug, Frsp, this.mix];
+            ergebnis0 = m_doc.Sim?.Result[doc.UWParameter.ergebnisbezug, Frsp, this.mix];
             // With no abort condition the cumulative PD is zero and its label stays null.
             if (ac.IsAbortEmpty)
             {
@@ -80,7 +80,7 @@ namespace norlebex.UWert.Reports
             }
             else
             {
-                Evdavik.Sim.Likeliness l = doc.Sim.Likeliness[ac.AbortCondition, tvperiod, mix];
+                Evdavik.Sim.Likeliness l = doc.Sim?.Likeliness[ac.AbortCondition, tvperiod, mix];
                 PDkum = l == null ? double.NaN : l.Probability;
                 IResultPositionLabel label = Evdavik.Aggr.DefaultResultLabel.PositionResultLabel(doc.doc);
                 PDkumlabel = label.PositionLabel(ac.AbortCondition, FormatGrading.A33_Prozent);
@@ -116,7 +116,7 @@ namespace norlebex.UWert.Reports
                     return doc.Sim.Likeliness[ac.AbortCondition+"2", tvperiod, mix].Probability;
                 case PDAnpassen.Finanzrating:
                     label = lfactory.PositionLabel("FinanzratingPD", FormatGrading.A33_Prozent);
-                    return doc.Sim.Result["FinanzratingPD", tvperiod, mix]?.mw ?? double.NaN;
+                    return doc.Sim?.Result["FinanzratingPD", tvperiod, mix]?.mw ?? double.NaN;
                 case PDAnpassen.FinanzratingMittelwert:
                     label = "Finanzrating Mittelwerte";
                     // Converts the mean financial rating into a probability.

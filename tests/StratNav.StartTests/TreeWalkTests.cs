@@ -33,7 +33,7 @@ namespace StratNav.Tests
 			["WPFFindings"] = "Mono", ["WPFFindingsJA"] = "Mono", ["WPFHistogramCompare"] = "Mono", ["WPFRangeCompare"] = "Mono", ["WPFSensitivity"] = "Mono",
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
-			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
+			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
 			// faults in no issue yet (see the report)
 			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
 			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
