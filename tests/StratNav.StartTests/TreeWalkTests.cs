@@ -35,10 +35,12 @@ namespace StratNav.Tests
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
 			// faults in no issue yet (see the report)
-			["Dispenser"] = "?", ["MergingReportviewer"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
+			["Dispenser"] = "?", ["RatingImpact"] = "?", ["UniversalImpact"] = "?", ["RFUserDefined"] = "?", ["StatusQuo"] = "?",
 			["RisikoCompact"] = "?", ["JATreeNode"] = "?", ["BranchenNode"] = "?", ["GFErfolgspotentiale"] = "?",
-			["TELDAREL.Erfolgspotentiale"] = "?", ["Kreditnode"] = "?",
-			["FNBuendelmanager"] = "?", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
+			["TELDAREL.Erfolgspotentiale"] = "?",
+			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")", ["Scorecard"] = "?", ["StrategieCockpit"] = "?", ["ReportKrise"] = "?", ["BranchenAttr"] = "?",
+			// second configuration: its JAConfig lacks the Plan/Sim positions the restructuring credits (077: langfristige/kurzfristigeBankverbindlichkeiten, verbindlichkeitenBankenHaftung) and the asset schedule (001: sonstigerAufwandLeasing) overwrite, so loading the extensions stops at program start and the number format of the parameter pages stays unset
+			["SANIPARAMETER"] = "config2 JAConfig", ["SANIANPASSUNG"] = "config2 JAConfig",
 		};
 
 		[Fact]
