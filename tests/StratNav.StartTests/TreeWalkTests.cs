@@ -33,13 +33,13 @@ namespace StratNav.Tests
 			["WPFFindings"] = "Mono", ["WPFFindingsJA"] = "Mono", ["WPFHistogramCompare"] = "Mono", ["WPFRangeCompare"] = "Mono", ["WPFSensitivity"] = "Mono",
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
-			["BewertungsreportRisikoprofil"] = "Mono", ["Investigate"] = "Mono",
+			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
 			// the Plan template (JAConfig.xml) lacks the positions the rating impact varies and reads (umsatzerloese, materialaufwand,
 			// EBITDASchaden, ImpairmentSchaden, EBITSchaden, gezKapital; aoErgebnis for the measures' residual costs): issue 17
 			["RatingImpact"] = "JAConfig", ["UniversalImpact"] = "JAConfig",
-			// faults in no issue yet (see the report)
-			["MergingReportviewer"] = "?", ["Kreditnode"] = "?",
-			["FNBuendelmanager"] = "?", ["SANIPARAMETER"] = "?", ["SANIANPASSUNG"] = "?",
+			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
+			// second configuration: its JAConfig lacks the Plan/Sim positions the restructuring credits (077: langfristige/kurzfristigeBankverbindlichkeiten, verbindlichkeitenBankenHaftung) and the asset schedule (001: sonstigerAufwandLeasing) overwrite, so loading the extensions stops at program start and the number format of the parameter pages stays unset
+			["SANIPARAMETER"] = "config2 JAConfig", ["SANIANPASSUNG"] = "config2 JAConfig",
 		};
 
 		[Fact]
