@@ -181,12 +181,15 @@ namespace Evdavik.Nodes
         {
             var collector = new CollectPromptConsole(Services._CentralServices.Console(Central.Instance));
             var stack = new Basics.ServiceStack<IConsole>(Central.Instance, Sole.Console, collector);
-            // Reports flagged AlwaysRecreate are rebuilt on every ToForm, not only the first time.
-            if (!m_created || Form.Report.AlwaysRecreate)
-                this.CreateFormReport();
-            base.ToForm();
-            Form.render();
-            stack.Restore();
+            try
+            {
+                // Reports flagged AlwaysRecreate are rebuilt on every ToForm, not only the first time.
+                if (!m_created || Form.Report.AlwaysRecreate)
+                    this.CreateFormReport();
+                base.ToForm();
+                Form.render();
+            }
+            finally { stack.Restore(); } // a report that throws leaves the program's console in place
             collector.PushToInner();
         }
 

@@ -16,8 +16,8 @@ namespace teldarel.uprofil.data
             : base()
         {
             this.AddSpecification(SimResult.AC.DefaultSpecification("ACParam", new DefaultOverwriteMerger(SimResult.AC, "Abbruchbedingung/KapInterval", null)));
-            // the findings of the last run, read by the valuations (084 UWDocument) and written after a run; none before the first run
-            this.AddSpecification(new MemberSpecification<Evdavik.Sim.Findings>(SimResult.Findings) { AutoCreate = false });
+            // the findings of the last run, read by the valuations (084 UWDocument) and written after a run
+            this.AddSpecification(new MemberSpecification<Evdavik.Sim.Findings>(SimResult.Findings));
             this.m_DisplayName = "TELDAREL AC";
         }
         /// <summary>
