@@ -40,8 +40,6 @@ namespace StratNav.Tests
 			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
 			// second configuration: its JAConfig lacks the Plan/Sim positions the restructuring credits (077: langfristige/kurzfristigeBankverbindlichkeiten, verbindlichkeitenBankenHaftung) and the asset schedule (001: sonstigerAufwandLeasing) overwrite, so loading the extensions stops at program start and the number format of the parameter pages stays unset
 			["SANIPARAMETER"] = "config2 JAConfig", ["SANIANPASSUNG"] = "config2 JAConfig",
-			// the restructuring's valuation pages read the findings of a run as if there were one: before the first run they throw (IndexOutOfRange)
-			["SANIBEWERTUNG"] = "no run yet", ["SANIKREDITBEWERTUNG"] = "no run yet",
 		};
 
 		[Fact]

@@ -190,7 +190,7 @@ namespace norlebex.Sanierung.Kredite
 			table = new TableDef();
 
 			sim = doc.Get<Findings>(SimResult.Findings);
-			if (sim == null)
+			if (sim == null || sim.MaxAlternatives == 0)
 			{
 				table.align = ContentAlignment.MiddleCenter;
 				table.AddRow().AddCell(Central.Instance.Get<Evdavik.ILocalizeString>(Sole.Translator)["VC.KeineSimulation"]);

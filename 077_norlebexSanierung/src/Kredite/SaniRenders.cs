@@ -75,7 +75,7 @@ namespace norlebex.Sanierung.Kredite
 			var sim = doc.Get<Findings>(SimResult.Findings);
 			// Without simulation results, a single centered message row is drawn across the page
 			// width and nothing else is computed.
-			if (sim == null)
+			if (sim == null || sim.MaxAlternatives == 0)
 			{
 				base.table.align = ContentAlignment.MiddleCenter;
 				TableRow r1 = table.AddRow();
@@ -225,7 +225,7 @@ namespace norlebex.Sanierung.Kredite
 			this.table.align = ContentAlignment.TopLeft;
 			var sim = data.Sim;
 
-			if (sim == null)
+			if (sim == null || sim.MaxAlternatives == 0)
 			{
 				this.table.align = ContentAlignment.MiddleCenter;
 				TableRow r1 = table.AddRow();
