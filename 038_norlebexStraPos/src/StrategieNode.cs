@@ -56,6 +56,9 @@ namespace norlebex.StraPos
 		protected StrategieGroupInventar grp;
 		protected INumberConvertible<double> m_currency;
 		protected Strategieinventar m_si;
+		// The page is built with the node but filled only by ToForm; a child page left first saves
+		// this node too (its parents are left with it), and a page never filled has nothing to read back.
+		private bool m_filled;
 		#endregion
 
 		/// <summary>
@@ -205,6 +208,7 @@ namespace norlebex.StraPos
 
 		public override void ToForm()
 		{
+			m_filled = true;
 			base.ToForm();
 
 			Mitarbeiter ma = m_document.Get(Allg.MITARBEITER);
@@ -219,6 +223,7 @@ namespace norlebex.StraPos
 
 		public override void FromForm()
 		{
+			if (!m_filled) return;
 			base.FromForm();
 			str.soll = form.Soll.Value;
 			str.ist = form.Ist.Value;

@@ -51,6 +51,8 @@ namespace norlebex.Risiken.Forms
 				// through SetData from their parent.
 				RiskFolderNodeData rf = new RiskFolderNodeData(m_document["NORLEBEX.RISKFOLDER"] as RiskRootFolder, this,m_document.Risikoinventar()); 
 				SetData(rf, rf.root.root);
+				// A bulk insert (generated or imported risks) raises no RiskInsert: the tree is rebuilt as on opening.
+				rf.inventar.RiskBulkOperation += () => SetData(new RiskFolderNodeData(rf.root, this, rf.inventar), rf.root.root);
 			}
 		}
 		public RiskRootFolder Root
