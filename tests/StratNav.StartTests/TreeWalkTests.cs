@@ -74,8 +74,8 @@ namespace StratNav.Tests
 			Walk(@"Risikokompass\Risiken");
 		}
 
-		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues; the
-		/// risk folder shows a file's risks when it is opened) and a credit.</summary>
+		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues and the
+		/// risk folder) and a credit.</summary>
 		internal static void DocumentWithData()
 		{
 			P.Rec.Reply = ConsoleResult.No;
