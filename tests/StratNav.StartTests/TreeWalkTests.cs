@@ -34,12 +34,10 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
-			// the Plan template (JAConfig.xml) lacks the positions the rating impact varies and reads (umsatzerloese, materialaufwand,
-			// EBITDASchaden, ImpairmentSchaden, EBITSchaden, gezKapital; aoErgebnis for the measures' residual costs): issue 17
-			["RatingImpact"] = "JAConfig", ["UniversalImpact"] = "JAConfig",
+			// its multi-year page builds its working years with JASequenceAlternativeManager, whose copies are not marked IsPrevPinned:
+			// ImpactPeriod refuses them (NotSupportedException "changable year is not pinned", 032 RenderUniversalImpactMultiYear.OnDocumentChanged)
+			["UniversalImpact"] = "year copies not pinned",
 			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
-			// second configuration: its JAConfig lacks the Plan/Sim positions the restructuring credits (077: langfristige/kurzfristigeBankverbindlichkeiten, verbindlichkeitenBankenHaftung) and the asset schedule (001: sonstigerAufwandLeasing) overwrite, so loading the extensions stops at program start and the number format of the parameter pages stays unset
-			["SANIPARAMETER"] = "config2 JAConfig", ["SANIANPASSUNG"] = "config2 JAConfig",
 			// the restructuring's valuation pages read the findings of a run as if there were one: before the first run they throw (IndexOutOfRange)
 			["SANIBEWERTUNG"] = "no run yet", ["SANIKREDITBEWERTUNG"] = "no run yet",
 		};
