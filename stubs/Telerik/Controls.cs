@@ -117,6 +117,8 @@ namespace Telerik.WinControls.UI
     {
         public RootRadElement RootElement { get; } = new RootRadElement();
         public DateTime? NullableValue { get => Value; set { if (value.HasValue) Value = value.Value; } }
+        /// <summary>Telerik's picker takes DateTime.MinValue (its null date) as "no date"; the plain picker refuses it (before MinDate).</summary>
+        public new DateTime Value { get => base.Value; set { if (value != DateTime.MinValue) base.Value = value; } }
         public void BeginInit() { }
         public void EndInit() { }
     }
