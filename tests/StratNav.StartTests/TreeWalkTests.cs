@@ -34,9 +34,6 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
-			// its multi-year page builds its working years with JASequenceAlternativeManager, whose copies are not marked IsPrevPinned:
-			// ImpactPeriod refuses them (NotSupportedException "changable year is not pinned", 032 RenderUniversalImpactMultiYear.OnDocumentChanged)
-			["UniversalImpact"] = "year copies not pinned",
 			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
 		};
 

@@ -91,7 +91,7 @@ namespace teldarel.data
     public class JAROSequenceAlternativeManager : JASequenceAlternativeManager
     {
         public JAROSequenceAlternativeManager(string name, IEnumerable<Jahresabschluss> items, IPropertyProviderCreator readonlytemplate = null)
-            : base(name, items, 0, readonlytemplate) { }
+            : base(name, items, 0, readonlytemplate) { foreach (Jahresabschluss ja in Sequence) ja.IsPrevPinned = true; }
     }
 
     /// <summary>
