@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
-using ClosedXML.Excel;
 using Evdavik;
 using Evdavik.Services;
 using Xunit;
@@ -51,26 +50,6 @@ namespace StratNav.Tests
 			P.Answer(f => { items = ProgramHost.All(f).OfType<ListView>().Single().Items.Count; f.DialogResult = DialogResult.Cancel; return true; });
 			Assert.Empty(P.Command("TrendGrafik"));
 			Assert.True(items > 0);
-		}
-
-		[Fact]
-		public void ImportVersicherungen_TakesALiabilityPolicy() => F.Run(typeof(StratNavCommandTests), nameof(Haftpflicht_));
-		static void Haftpflicht_()
-		{
-			var xlsx = NewFile("haftpflicht.xlsx");
-			using (var wb = new XLWorkbook())
-			{
-				var ws = wb.AddWorksheet("Policen");
-				var row = new object[] { "Deckungsumfang", "Versicherungssumme", "Selbstbehalt", "Höchstentschädigung", "Versicherer", "VS-Nr.", "Prämie", "Beginn", "Ende", "Besonderheiten",
-					"Betriebshaftpflicht", 3000000.0, 2500.0, 6000000.0, "HDI", "VS-2", 800.0, new DateTime(2024, 1, 1), new DateTime(2025, 1, 1), "keine" };
-				for (int i = 0; i < row.Length; i++) ws.Cell(1 + i / 10, 1 + i % 10).Value = XLCellValue.FromObject(row[i]);
-				wb.SaveAs(xlsx);
-			}
-			NewDocument();
-			P.Answer(f => f.Name == "SelectExcelFileDialog" && ProgramHost.Press(f, "...") && ProgramHost.Press(f, "OK"), ProgramHost.FileDialog(xlsx));
-			Assert.Empty(P.Command("ImportVersicherungen"));
-			var v = P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).items.Single(x => x.police == "Betriebshaftpflicht"));
-			Assert.Equal("Haftpflicht", P.Ui(() => norlebex.Risiken.Versicherung.VersicherungExtension.versicherungskategorien.Kategorie(v.kategorie).name));
 		}
 
 		[Fact]

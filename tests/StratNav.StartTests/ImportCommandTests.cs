@@ -23,7 +23,8 @@ namespace StratNav.Tests
 			{
 				var ws = wb.AddWorksheet("Policen");
 				var row = new object[] { "Deckungsumfang", "Versicherungssumme", "Selbstbehalt", "Höchstentschädigung", "Versicherer", "VS-Nr.", "Prämie", "Beginn", "Ende", "Besonderheiten",
-					"Feuer", 1000000.0, 5000.0, 2000000.0, "Allianz", "VS-1", 1200.0, new DateTime(2024, 1, 1), new DateTime(2025, 1, 1), "keine" };
+					"Feuer", 1000000.0, 5000.0, 2000000.0, "Allianz", "VS-1", 1200.0, new DateTime(2024, 1, 1), new DateTime(2025, 1, 1), "keine",
+					"Betriebshaftpflicht", 3000000.0, 2500.0, 6000000.0, "HDI", "VS-2", 800.0, new DateTime(2024, 1, 1), new DateTime(2025, 1, 1), "keine" };
 				for (int i = 0; i < row.Length; i++) ws.Cell(1 + i / 10, 1 + i % 10).Value = XLCellValue.FromObject(row[i]);
 				wb.SaveAs(xlsx);
 			}
@@ -34,6 +35,9 @@ namespace StratNav.Tests
 			var v = P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).items.Single(x => x.police == "Feuer"));
 			Assert.Equal("Allianz", v.gesellschaft);
 			Assert.Equal(1200.0, v.praemieSng);
+			// a liability policy lands in its category (Versicherungskategorien.xml gives "Haftpflicht" its policy types)
+			var h = P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).items.Single(x => x.police == "Betriebshaftpflicht"));
+			Assert.Equal("Haftpflicht", P.Ui(() => norlebex.Risiken.Versicherung.VersicherungExtension.versicherungskategorien.Kategorie(h.kategorie).name));
 		}
 
 		[Fact]
