@@ -95,7 +95,7 @@ Public Class WachstumChartContent
             r = New DataPoint
             ' Every phase-0 point gets the same rate: revenue of the first plan year over its
             ' previous year, minus 1. Example: 110 against 100 gives 0.10.
-            r.yvalue = udoc.Planungen(0)("umsatz") / udoc.Jahresabschluesse.letzter()("umsatz") - 1
+            r.yvalue = udoc.Planungen(0)("umsatz") / udoc.Planungen(0).Vorjahr("umsatz") - 1
             r.label = (year Mod 100).ToString("00")
             year += 1
             datapoints.Add(r)

@@ -92,6 +92,23 @@ namespace StratNav.Tests
 			finally { Environment.CurrentDirectory = cwd; options.loops = loops; teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = quantile; }
 		}
 
+		/// <summary>A new document (its actual and plan year: revenue 5000, costs 1000 each) with the catalogue's risks, one of them quantified (1000 at p=0.5).</summary>
+		static void DocumentWithOneRisk()
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				var doc = NavBase.Program.CurrentDocument; // a new document has an actual and a plan year
+				foreach (var ja in new[] { doc.IstJahresabschluesse().letzter(), doc.PlanJahresabschluesse().letzter() })
+				{
+					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
+					ja["Umsatz"] = 5000;
+				}
+			});
+			Assert.Empty(P.Command("FileGenerateRisk")); // the risks of the catalogue, one of them quantified
+			P.Ui(() => { var s = NavBase.Program.CurrentDocument.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 0.5; s.Damage.FixedValue = 1000; });
+		}
+
 		/// <summary>Main's switch -s&lt;seed&gt; (after the licence check): sets the seed of the program's randomizer.</summary>
 		static void SeedAsMainDoes(string seed) => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = seed;
 
@@ -113,18 +130,7 @@ namespace StratNav.Tests
 		public void SeedSwitch_TheSameSeedGivesTheSameSimulation() => F.Run(typeof(StratNavCommandTests), nameof(Seed_));
 		static void Seed_()
 		{
-			NewDocument();
-			P.Ui(() =>
-			{
-				var doc = NavBase.Program.CurrentDocument; // a new document has an actual and a plan year
-				foreach (var ja in new[] { doc.IstJahresabschluesse().letzter(), doc.PlanJahresabschluesse().letzter() })
-				{
-					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["Umsatz"] = 5000;
-				}
-			});
-			Assert.Empty(P.Command("FileGenerateRisk")); // the risks of the catalogue, one of them quantified
-			P.Ui(() => { var s = NavBase.Program.CurrentDocument.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 0.5; s.Damage.FixedValue = 1000; });
+			DocumentWithOneRisk();
 			SeedAsMainDoes("42");
 			var first = Simulate();
 			SeedAsMainDoes("42");

@@ -16,18 +16,7 @@ namespace StratNav.Tests
 		public void Simulation_WritesTheWatchedItemsToTheDebugViewer() => F.Run(typeof(StratNavCommandTests), nameof(Debug_));
 		static void Debug_()
 		{
-			NewDocument();
-			P.Ui(() =>
-			{
-				var doc = NavBase.Program.CurrentDocument;
-				foreach (var ja in new[] { doc.IstJahresabschluesse().letzter(), doc.PlanJahresabschluesse().letzter() })
-				{
-					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["Umsatz"] = 5000;
-				}
-			});
-			Assert.Empty(P.Command("FileGenerateRisk"));
-			P.Ui(() => { var s = NavBase.Program.CurrentDocument.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 0.5; s.Damage.FixedValue = 1000; });
+			DocumentWithOneRisk();
 			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
 			var (loops, threads) = (options.loops, options.NumThreads);
 			options.loops = 20;

@@ -56,6 +56,8 @@ namespace StratNav.Tests
 				z[34] = z[35] = z[36] = false; z[37] = "jährlich"; z[38] = "Hausbank";
 				var ws = wb.AddWorksheet("Kredite");
 				for (int c = 0; c < z.Length; c++) ws.Cell(3, c + 1).Value = XLCellValue.FromObject(z[c]);
+				z[0] = "Darlehen E"; z[5] = 50000.0; z[6] = "EUR"; // a credit in the home currency, which needs no risk factor
+				for (int c = 0; c < z.Length; c++) ws.Cell(4, c + 1).Value = XLCellValue.FromObject(z[c]);
 				wb.SaveAs(xlsx);
 			}
 			NewDocument();
@@ -68,8 +70,9 @@ namespace StratNav.Tests
 				return ProgramHost.Press(f, "OK");
 			});
 			Assert.Empty(P.Command("ImportKredite"));
-			var k = P.Ui(() => Doc.Get(norlebex.KreditSpiegel.KS.Kredite).kredite.Single());
-			Assert.Equal("Darlehen A", k.bezeichnung);
+			var kredite = P.Ui(() => Doc.Get(norlebex.KreditSpiegel.KS.Kredite).kredite.ToList());
+			Assert.Equal("EUR", Assert.Single(kredite, x => x.bezeichnung == "Darlehen E").waehrung);
+			var k = Assert.Single(kredite, x => x.bezeichnung == "Darlehen A");
 			Assert.Equal(100000, k.nominal);
 			Assert.Equal("Hausbank", k.bank);
 		}

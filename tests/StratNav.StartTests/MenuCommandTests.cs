@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
-using ClosedXML.Excel;
 using Evdavik;
 using Evdavik.Services;
 using Xunit;
@@ -63,33 +62,6 @@ namespace StratNav.Tests
 			var enabled = P.Ui(() => ((Form)P.Window).MainMenuStrip.Items.OfType<ToolStripMenuItem>().SelectMany(m => m.DropDownItems.Cast<ToolStripItem>())
 				.Where(i => i.Name.StartsWith("Help") && i.Name != "HelpAbout").Select(i => i.Enabled).ToList());
 			Assert.Equal(new[] { false, false, false }, enabled);
-		}
-
-		[Fact]
-		public void ImportKredite_TakesACreditInEUR() => F.Run(typeof(StratNavCommandTests), nameof(ImportKrediteEUR_));
-		static void ImportKrediteEUR_()
-		{
-			var xlsx = NewFile("kredite-eur.xlsx");
-			using (var wb = new XLWorkbook())
-			{
-				var z = Enumerable.Repeat<object>(0.0, 39).ToArray();
-				z[0] = "Darlehen E"; z[1] = "Annuität"; z[2] = true; z[3] = false; z[4] = "Firma"; z[5] = 50000.0; z[6] = "EUR";
-				z[7] = z[14] = new DateTime(2020, 1, 1); z[8] = "30/360"; z[10] = z[12] = "%"; z[15] = new DateTime(2024, 12, 31); z[17] = ""; z[18] = z[37] = "jährlich";
-				z[22] = z[25] = z[28] = z[31] = "Festzins"; z[29] = 0.05; z[30] = 1.0; z[34] = z[35] = z[36] = false; z[38] = "Hausbank";
-				var ws = wb.AddWorksheet("Kredite");
-				for (int c = 0; c < z.Length; c++) ws.Cell(3, c + 1).Value = XLCellValue.FromObject(z[c]);
-				wb.SaveAs(xlsx);
-			}
-			NewDocument();
-			P.Answer(ProgramHost.FileDialog(xlsx), f =>
-			{
-				var book = ProgramHost.All(f).OfType<TreeView>().SelectMany(t => t.Nodes.Cast<TreeNode>()).FirstOrDefault(n => n.Text == "kredite-eur.xlsx");
-				if (book == null) return false;
-				book.TreeView.SelectedNode = book.Nodes[0];
-				return ProgramHost.Press(f, "OK");
-			});
-			Assert.Empty(P.Command("ImportKredite"));
-			Assert.Equal("EUR", P.Ui(() => Doc.Get(norlebex.KreditSpiegel.KS.Kredite).kredite.Single().waehrung));
 		}
 
 		[Fact]
