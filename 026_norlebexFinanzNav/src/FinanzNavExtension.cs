@@ -100,7 +100,7 @@ namespace norlebex.FinanzNav
 						() => (PropertyValueTemplate)new PropertyDelegateTemplate (
 							"Finanzrating",
 							new PropertyDelegateTemplate.ExternalFunction (
-								ikr.Rating))));
+								ikr.Rating), true)));
 			// Credit positions are set up for all keywords except "Ist" and "Parameter".
 			KreditPositionen.InitializeTemplate (x => x != "Ist" && x != "Parameter", tms);
 			tms.Add (

@@ -17,6 +17,12 @@ namespace StratNav.Tests
 	[CollectionDefinition("Program2")]
 	public class ProgramCollection2 : ICollectionFixture<ProgramFixture2> { }
 
+	/// <summary>The program started with the third shipped configuration (StratNav3.dat, packed from 079_StratNav/config3).</summary>
+	public class ProgramFixture3 : ProgramFixture { public ProgramFixture3() : base("StratNav3.dat") { } }
+
+	[CollectionDefinition("Program3")]
+	public class ProgramCollection3 : ICollectionFixture<ProgramFixture3> { }
+
 	/// <summary>Every node of each shipped configuration's tree, selected as the user selects it, on a document with data.</summary>
 	[Collection("Program")]
 	public class TreeWalkTests
@@ -150,6 +156,22 @@ namespace StratNav.Tests
 
 		[Fact]
 		public void EveryNodeOfTheSecondTreeShowsItsPage() => F.Run(typeof(TreeWalkTests2), nameof(Walk_));
+		static void Walk_()
+		{
+			TreeWalkTests.DocumentWithData();
+			TreeWalkTests.Walk();
+		}
+	}
+
+	/// <summary>The third shipped configuration's tree (Immo, KxKreditrahmen, FNav).</summary>
+	[Collection("Program3")]
+	public class TreeWalkTests3
+	{
+		readonly ProgramFixture3 F;
+		public TreeWalkTests3(ProgramFixture3 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheThirdTreeShowsItsPage() => F.Run(typeof(TreeWalkTests3), nameof(Walk_));
 		static void Walk_()
 		{
 			TreeWalkTests.DocumentWithData();
