@@ -79,8 +79,9 @@ Public Class CLibuaNode
 
     Protected Overrides Sub OnSetDocument()
         MyBase.OnSetDocument()
-        ' The category nodes answer into this node's document.
+        ' The category nodes answer into this node's document member.
         For Each n As Evdavik.Nodes.FormNode In Nodes
+            If TypeOf n Is ReportCURNode Then DirectCast(n, ReportCURNode).member = member
             n.Document = m_document
         Next
     End Sub

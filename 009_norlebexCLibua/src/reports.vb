@@ -12,6 +12,8 @@ Public Class ReportCURNode
 #Region " forms &co "
     Protected form As FormCLibua
     Protected m_c As DocumentCategory
+    ''' <summary>The document member the answers are kept in (node switch; the bank-talk checklist keeps them in TELDAREL.CUR).</summary>
+    Public member As String = "NORLEBEX.CLIBUA"
     Public Sub New(ByVal c As DocumentCategory)
         m_c = c
         MyBase.Text = c.name
@@ -33,7 +35,7 @@ Public Class ReportCURNode
     ''' </summary>
     Public Overrides Sub ToForm()
         If Not (m_document Is Nothing) Then
-            Me.form.data = New Documents.SafeWrap(Of ChecklisteUnterlagenRating)(m_document, "NORLEBEX.CLIBUA").Content
+            Me.form.data = New Documents.SafeWrap(Of ChecklisteUnterlagenRating)(m_document, member).Content
         End If
     End Sub
 

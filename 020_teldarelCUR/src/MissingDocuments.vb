@@ -14,6 +14,6 @@ Public Class CURExtension
     Inherits Evdavik.Documents.Extension
 
     Public Sub New()
-        AddSpecification(New Evdavik.Documents.MemberSpecification(Of ChecklisteUnterlagenRating)("TELDAREL.CUR", "Checkliste Bankgespräch"))
+        AddSpecification(New Evdavik.Documents.MemberSpecification(Of ChecklisteUnterlagenRating)("TELDAREL.CUR"))
     End Sub
 End Class
