@@ -9,7 +9,7 @@ namespace norlebex.Holding
     /// </summary>
     public class AffiliateImport : UserControl
     {
-        readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AutoGenerateColumns = false };
+        readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AutoGenerateColumns = false, AllowUserToAddRows = false };
         readonly Button m_add = new Button { Text = "Hinzufügen", Dock = DockStyle.Bottom };
         HoldingData m_data;
 

@@ -22,7 +22,7 @@ namespace norlebex.Holding
         /// <summary>
         /// Created lazily by control() and reused afterwards.
         /// </summary>
-        RFMixControl m_form;
+        teldarel.MJPlanung.FormBuendel m_form;
         SafeWrap<HoldingData> m_holding;
         IAlternativeLabel m_names;
 
@@ -38,7 +38,7 @@ namespace norlebex.Holding
         /// </summary>
         public override System.Windows.Forms.Control control()
         {
-            return m_form ?? (m_form = new RFMixControl());
+            return m_form ?? (m_form = new teldarel.MJPlanung.FormBuendel());
         }
 
         protected override void OnSetDocument()
@@ -80,6 +80,7 @@ namespace norlebex.Holding
                 }
                 members.Add(grp);
             }
+            m_form.SetData(members);
             base.ToForm();
         }
     }

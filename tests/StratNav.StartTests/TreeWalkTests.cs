@@ -159,6 +159,9 @@ namespace StratNav.Tests
 		static void Walk_()
 		{
 			TreeWalkTests.DocumentWithData();
+			// the holding pages read a subsidiary: the document itself, saved
+			var file = HoldingCommandTests.SaveAs();
+			ProgramHost.Current.Ui(() => ((norlebex.Holding.HoldingData)NavBase.Program.CurrentDocument["VC.Holding"]).affiliates.AddNew().Filename = file);
 			TreeWalkTests.Walk();
 		}
 	}
