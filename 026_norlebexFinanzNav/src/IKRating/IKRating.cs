@@ -141,7 +141,7 @@ namespace norlebex.FinanzNav.IKRating {
 				this.init();
 			}
 			IDocument custom = (IDocument)((Jahresabschluss)j).JAManager.custom;
-			string branche = custom["RATNAV.RBranche"].ToString();
+			string branche = (string)custom["RATNAV.RBranche"];
 			// The industry lookup only runs again when the document's branche differs from the
 			// cached one.
 			if (!string.Equals(branche, this.m_branche, StringComparison.OrdinalIgnoreCase)) {
