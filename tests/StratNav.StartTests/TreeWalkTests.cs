@@ -74,14 +74,14 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues and the
-		/// risk folder) and a credit.</summary>
+		/// risk folder) and a credit (where the document has the credit mirror).</summary>
 		internal static void DocumentWithData()
 		{
 			P.Rec.Reply = ConsoleResult.No;
 			var ee = P.Command("FileNew");
 			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
 			Assert.Empty(P.Command("FileGenerateRisk"));
-			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+			P.Ui(() => { var ks = Doc.Get(norlebex.KreditSpiegel.KS.Kredite); if (ks == null) return; var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); ks.AddKredit(kr); kr.OnActivate(); });
 		}
 
 		static void SaveAndOpen()

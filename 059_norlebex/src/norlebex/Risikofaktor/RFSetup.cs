@@ -17,7 +17,8 @@ namespace norlebex.Risikofaktor
 	{
 		public int RFJahre { get; set; } = 5;
 		[System.Obsolete("not per document, using static currentDocument")]
-		public string[] waehrungen { get => new RFDefinitions((Evdavik.Documents.IReadonlyDoc)NavBase.Program.CurrentDocumentInformation?.Document).currencies().Select(x => x.ID).ToArray(); }
+		// Before any document is open (an extension's OnLoad) the system-defined currencies.
+		public string[] waehrungen { get => (NavBase.Program.CurrentDocumentInformation?.Document is Evdavik.Documents.IReadonlyDoc doc ? new RFDefinitions(doc) : TSSetup.SysDefinitions).currencies().Select(x => x.ID).ToArray(); }
 		public string Planszenario { get; set; } = "Szenario 1";
 		public LiMiZinsertragJARelation LiMiZinsertrag { get; set; }
 		public int MixAlternatives { get; set; } = 5;
