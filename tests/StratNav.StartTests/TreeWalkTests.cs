@@ -40,7 +40,7 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
-			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
+			["FNBuendelmanager"] = "FNav's manager (026) lists the credits of the credit mirror (KS.Kredite, extension Kreditspiegel) and the assets and leasing of the fixed-asset schedule (extension Anlagespiegel) beside FNav's optional credits; no shipped configuration loads the three together (the third has FNav without the other two)",
 		};
 
 		[Fact]
