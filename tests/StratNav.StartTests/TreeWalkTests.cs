@@ -40,7 +40,7 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
-			["FNBuendelmanager"] = "its manager reads the member RatNav.Kreditspiegel of the extension FNav (026), which the configuration does not load; loading it fails at a template given an instance method (\"Method has to be static\")",
+			["FNBuendelmanager"] = "FNav's manager (026) lists the credits of the credit mirror (KS.Kredite, extension Kreditspiegel) and the assets and leasing of the fixed-asset schedule (extension Anlagespiegel) beside FNav's optional credits; no shipped configuration loads the three together (the third has FNav without the other two)",
 		};
 
 		[Fact]
@@ -74,14 +74,14 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues and the
-		/// risk folder) and a credit.</summary>
+		/// risk folder) and a credit (where the document has the credit mirror).</summary>
 		internal static void DocumentWithData()
 		{
 			P.Rec.Reply = ConsoleResult.No;
 			var ee = P.Command("FileNew");
 			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
 			Assert.Empty(P.Command("FileGenerateRisk"));
-			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+			P.Ui(() => { var ks = Doc.Get(norlebex.KreditSpiegel.KS.Kredite); if (ks == null) return; var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); ks.AddKredit(kr); kr.OnActivate(); });
 		}
 
 		static void SaveAndOpen()
