@@ -43,7 +43,7 @@ namespace norlebex.UWert{
 			m_planungen=new SimpleJahresabschluesse (m_doc.PlanJahresabschluesse ().ToArray ());
 			m_wachstum = VC.WACHSTUM.Wrap(doc);
 			m_uwParameter = VC.UWPARAMETER.Wrap(m_doc);
-			m_massnahmen = norlebex.Massnahmen.MN.MASSNAHMEN.Wrap(m_doc);
+			m_massnahmen = norlebex.Massnahmen.MN.MASSNAHMEN.WrapIfPresent(m_doc);
 			m_findings = SimResult.Findings.Wrap(m_doc);
 			// The cache of results per scenario is rebuilt whenever the findings change. Otherwise
 			// entries would refer to outdated simulations.

@@ -39,7 +39,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Runs the command "Simulate" (the shipped configuration's frame is the valuation, UWert); returns the run once its progress form has closed.</summary>
-		static Evdavik.Aggr.RunSimulation SimulateCommand()
+		internal static Evdavik.Aggr.RunSimulation SimulateCommand()
 		{
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
 			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000;

@@ -81,7 +81,11 @@ namespace StratNav.Tests
 			var ee = P.Command("FileNew");
 			Assert.Empty(ee.SelectMany(e => e.Message.Split('\n')).Where(l => l.Trim().Length > 0 && !NoWpf(l)));
 			Assert.Empty(P.Command("FileGenerateRisk"));
-			P.Ui(() => { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); });
+			P.Ui(() =>
+			{
+				if (Doc.Member.ContainsKey(norlebex.KreditSpiegel.KS.Kredite.ID)) { var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate(); }
+				if (Doc.Member.ContainsKey("NORLEBEX.IMMO")) ImmoSimulationTests.Property(Doc.PlanJahresabschluesse()[0].startdate);
+			});
 		}
 
 		static void SaveAndOpen()

@@ -77,6 +77,7 @@ namespace Evdavik.Aggr
   /// Splits a result of the simulated alternative 0 by a condition into two result alternatives: 1 ("Betrieb") takes
   /// the value of the runs in which the condition does not hold, 2 ("Insolvenz") of those in which it holds; the
   /// other alternative counts the run as aborted, so its conditional figures are the means given the condition.
+  /// Without a condition (no abort condition set) every run goes to alternative 1.
   /// </summary>
   public class TwoInOneResult : Effect
   {
@@ -113,7 +114,7 @@ namespace Evdavik.Aggr
     {
       base.Claim(ep);
       ep.Add(m_result, op.Read);
-      ep.Add("_Condition_" + m_condition, op.Read);
+      if (m_condition != null) ep.Add("_Condition_" + m_condition, op.Read);
     }
 
     public override IAction CreateStagedAction(ActionCreateParam param) =>
@@ -139,7 +140,7 @@ namespace Evdavik.Aggr
         m_with = param.DropVector[m_r.m_with];
         if (!m_regular) return;
         m_source.Initialize(param);
-        m_condition = new ConditionValueBufferS(param.simperiod, m_r.m_condition, param.Thread);
+        if (m_r.m_condition != null) m_condition = new ConditionValueBufferS(param.simperiod, m_r.m_condition, param.Thread);
       }
 
       public void Action(ActionParameter param)
@@ -151,7 +152,7 @@ namespace Evdavik.Aggr
           return;
         }
         double v = m_source.GetValue(param);
-        bool holds = m_condition.Complied;
+        bool holds = m_condition?.Complied ?? false;
         if (holds) { m_without?.SetAborted(); m_with?.SetRegular(v); }
         else { m_with?.SetAborted(); m_without?.SetRegular(v); }
       }

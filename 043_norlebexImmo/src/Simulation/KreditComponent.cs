@@ -90,8 +90,7 @@ namespace norlebex.Immo.Simulation
       
       Effect abort = null;
       var ac = setup.Context.Get<IDocument>(Ctx.Document).Get<ACParam>(SimResult.AC);
-      // The bankruptcy effect exists only if an abort condition is set; otherwise the returned
-      // array holds a null entry in its last slot.
+      // The bankruptcy effect exists only if an abort condition is set; otherwise it is left out.
       if (ac != null && !ac.IsAbortEmpty)
         abort = new EffectBankrupt(ac.AbortCondition, credits);
 
@@ -104,7 +103,7 @@ namespace norlebex.Immo.Simulation
                 assetsale,
                 emergency,
                 abort
-            };
+            }.Where(x => x != null);
     }
 
     public void RegisterRFQ(ResultInitializer ini, string AbortCondition, AlternativePeriod ay)
