@@ -64,7 +64,7 @@ namespace StratNav.Tests
 		/// <summary>
 		/// "Simulation starten" on a document with the property (no abort condition: no page sets one), its overdraft line and a
 		/// 10-year annuity loan of 150,000 at 5 %: the findings go into the document, with the loan's remaining debt and the
-		/// property's emergency value; the report of the property's credits shows them.
+		/// property's emergency value; the report of the property's credits shows the loan ranked on the page of the credit ranks.
 		/// </summary>
 		[Fact]
 		public void Simulate_RunsThePropertyModelWithItsCredits() => F.Run(typeof(ImmoSimulationTests), nameof(Simulate_));
@@ -76,6 +76,9 @@ namespace StratNav.Tests
 				id = "D1", bezeichnung = "Darlehen", nominal = 150000, anfang = Doc.PlanJahresabschluesse()[0].startdate, kalender = "30/360",
 				Phasen = new norlebex.KreditSpiegel.KreditPhase[] { new norlebex.KreditSpiegel.PhaseAnnuitaet { TotalLength = new norlebex.Divers.DaySpan(10, 0, 0), Zinssatz = new norlebex.Risikofaktor.ZinsDefinition(0.05) } },
 			}));
+			// the loan ranks first on the page of the credit ranks
+			P.Select("Kreditränge");
+			P.Ui(() => { var grid = (System.Windows.Forms.DataGridView)P.Program.CurrentNode.control(); grid.Rows[1].Cells["Rang"].Value = 1.0; });
 			var run = StratNavCommandTests.SimulateCommand();
 			Assert.Null(run.Error);
 			var f = P.Ui(() => Doc.Get(Evdavik.Aggr.SimResult.Findings));
@@ -86,9 +89,10 @@ namespace StratNav.Tests
 			// ten times a year's contract rent of the two offices (2 * 100 m² * 10 EUR * 12) covers it in full
 			Assert.Equal(240000, f.Result["Notverkehrswert", 0, 0].mw, 6);
 			Assert.Equal(1, f.Result["Kredit_2_RFQ", 0, 0].mw, 6);
-			var errors = P.Rec.Errors.Count;
-			P.Select("Immobilien-Kredite");
-			Assert.Empty(P.Rec.Errors.Skip(errors));
+			// the report lists the ranked loan with its remaining debt at the end of the first year
+			var report = StratNavCommandTests.PageText("Immobilien-Kredite");
+			Assert.Contains("Rang 1: Darlehen", report);
+			Assert.Contains("138.074,31", report);
 		}
 	}
 }

@@ -56,7 +56,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The page as SaveAsHTML writes it, without its tags.</summary>
-		static string PageText(string page)
+		internal static string PageText(string page)
 		{
 			P.Select(page);
 			var html = Path.Combine(NewDir(), "page.html");

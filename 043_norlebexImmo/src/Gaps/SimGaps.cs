@@ -159,16 +159,3 @@ namespace Evdavik.Aggr
     }
   }
 }
-
-namespace norlebex.KreditSpiegel
-{
-  /// <summary>
-  /// The creditors ranked together with the credits of the credit inventory (node of the credit ranks). Besides the
-  /// credits no further creditors are kept in this program, so the list is empty.
-  /// </summary>
-  public static class KreditPriorityNode
-  {
-    public class Creditor { public string ID, Label; }
-    public static Creditor[] CreateList() => new Creditor[0];
-  }
-}
