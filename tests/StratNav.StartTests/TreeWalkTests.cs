@@ -74,7 +74,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A new document with statements (one actual, one plan year), the generated risks (in the risk catalogues and the
-		/// risk folder) and a credit.</summary>
+		/// risk folder), a credit where the document has the credit mirror and a property where it has the real-estate model.</summary>
 		internal static void DocumentWithData()
 		{
 			P.Rec.Reply = ConsoleResult.No;
