@@ -39,7 +39,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Runs the command "Simulate" (the shipped configuration's frame is the valuation, UWert); returns the run once its progress form has closed.</summary>
-		static Evdavik.Aggr.RunSimulation SimulateCommand()
+		internal static Evdavik.Aggr.RunSimulation SimulateCommand()
 		{
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
 			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000;
@@ -56,7 +56,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The page as SaveAsHTML writes it, without its tags.</summary>
-		static string PageText(string page)
+		internal static string PageText(string page)
 		{
 			P.Select(page);
 			var html = Path.Combine(NewDir(), "page.html");
