@@ -94,15 +94,17 @@ namespace norlebex.FinanzNav
 		{
 			var ikr = IKRating ();
 			// The rating property is only installed when the "RN.Rating" configuration file is
-			// loaded; otherwise IKRating() returns null and the rating fields are skipped.
+			// loaded; otherwise IKRating() returns null and the rating fields are skipped. "Sim" gets
+			// the initialized function below (a filtered overwrite would win over it).
 			if (ikr != null)
-				tms.Add (x => x != "Parameter", new TemplateOverwrite (
+				tms.Add (x => x != "Parameter" && x != "Sim", new TemplateOverwrite (
 						() => (PropertyValueTemplate)new PropertyDelegateTemplate (
 							"Finanzrating",
 							new PropertyDelegateTemplate.ExternalFunction (
 								ikr.Rating), true)));
-			// Credit positions are set up for all keywords except "Ist" and "Parameter".
-			KreditPositionen.InitializeTemplate (x => x != "Ist" && x != "Parameter", tms);
+			// Credit positions are set up for all keywords except "Ist", "Parameter" and "Sim" (which
+			// gets its own below: a filtered overwrite would win over them).
+			KreditPositionen.InitializeTemplate (x => x != "Ist" && x != "Parameter" && x != "Sim", tms);
 			tms.Add (
 				"Sim",
 				new ITemplateModifier[]{
