@@ -181,4 +181,26 @@ namespace StratNav.Tests
 			TreeWalkTests.Walk();
 		}
 	}
+
+	/// <summary>The program started with the fourth shipped configuration (StratNav4.dat, packed from 079_StratNav/config4).</summary>
+	public class ProgramFixture4 : ProgramFixture { public ProgramFixture4() : base("StratNav4.dat") { } }
+
+	[CollectionDefinition("Program4")]
+	public class ProgramCollection4 : ICollectionFixture<ProgramFixture4> { }
+
+	/// <summary>The fourth shipped configuration's tree (KxKreditrahmen without the credit mirror and the valuation).</summary>
+	[Collection("Program4")]
+	public class TreeWalkTests4
+	{
+		readonly ProgramFixture4 F;
+		public TreeWalkTests4(ProgramFixture4 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheFourthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(Walk_));
+		static void Walk_()
+		{
+			TreeWalkTests.DocumentWithData();
+			TreeWalkTests.Walk();
+		}
+	}
 }
