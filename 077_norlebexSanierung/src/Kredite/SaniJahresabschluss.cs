@@ -42,9 +42,9 @@ namespace norlebex.Sanierung.Kredite
 		{
 			base.AdditionalFindings(findings);
 
-			// An abort condition of "never" means no run defaults: PD2 is seeded with zero and
+			// An abort condition of "never" (or none set) means no run defaults: PD2 is seeded with zero and
 			// every Ausfall flag is held constant false instead of being driven per loop.
-			bool never = string.Equals(SecondRun.m_abortcondition, "never", StringComparison.OrdinalIgnoreCase);
+			bool never = string.IsNullOrEmpty(SecondRun.m_abortcondition) || string.Equals(SecondRun.m_abortcondition, "never", StringComparison.OrdinalIgnoreCase);
 
 			if (never)
 			{
