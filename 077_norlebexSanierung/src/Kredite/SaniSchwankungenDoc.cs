@@ -16,8 +16,13 @@ namespace norlebex.Sanierung.Kredite
 
 		public override Schwankungen Normal(int year)
 		{
-			// Every year gets an empty fluctuation set.
-			return new Schwankungen();
+			// Every year draws the restructuring plan adjustments (page SANIANPASSUNG) as triangles, without a normal part.
+			Schwankungen s = new Schwankungen();
+			SaniAnpassungen a = Document.Get(Basics.DREIECK);
+			if (a != null && !a.Disabled)
+				foreach (SaniAnpassung an in a.anpassungen)
+					s[an.MemberName] = new norlebex.Risiken.Planungsunsicherheit { name = an.MemberName, Dreieck = new norlebex.Risiken.DreieckParameter { minimum = an.minimum, normal = an.normal, maximum = an.maximum } };
+			return s;
 		} // Normal
 	} // SaniSchwankungenDoc
 } // norlebex.Sanierung.Kredite
