@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The restructuring simulation (frame SaniYear) that "Simulate" runs in the second configuration, and the restructuring pages that show its findings.</summary>
+	/// <summary>"Simulate" in the second configuration runs the restructuring frame (SaniYear); the restructuring pages show its findings.</summary>
 	[Collection("Program2")]
 	public class SaniSimulationTests
 	{
@@ -18,76 +18,81 @@ namespace StratNav.Tests
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		[Fact]
-		public void Simulate_RunsTheRestructuringFrame() => F.Run(typeof(SaniSimulationTests), nameof(Simulate_));
+		public void Simulate_RunsTheRestructuringFrame_ItsPagesShowTheFindings() => F.Run(typeof(SaniSimulationTests), nameof(Simulate_));
 		static void Simulate_()
 		{
-			TreeWalkTests.DocumentWithData();
+			TreeWalkTests.DocumentWithData(); // with an overdraft line
 			P.Ui(() =>
 			{
 				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
 				{
 					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["BilanzsummeAktiv"] = 4000;
-					ja["Umsatz"] = 5000;
-					ja["nettobankverbindlichkeiten"] = 800;
+					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
 				}
 				var ki = Doc.Get(norlebex.KreditSpiegel.KS.Kredite);
-				ki.kredite[0].nominal = 300; // the overdraft line's limit
+				ki.kredite[0].nominal = 300; // the overdraft's limit; a loan of 500
 				var loan = norlebex.KreditSpiegel.KSSetup.CreateTilgung(); loan.nominal = 500; loan.anfang = Doc.IstJahresabschluesse().letzter().enddate.AddDays(1);
 				loan.Phasen[1].PeriodInMonths = 12; loan.Phasen[1].Zinssatz.Festzins = 0.05; loan.Phasen[1].TotalLength = new norlebex.Divers.DaySpan(5, 0, 0);
 				ki.AddKredit(loan); loan.OnActivate();
 			});
-			// the restructuring parameters as the user enters them on their page
+			// a subsidiary: the holding names the alternatives after it and "Konzern"
+			var file = HoldingCommandTests.SaveAs();
+			P.Ui(() => ((norlebex.Holding.HoldingData)Doc["VC.Holding"]).affiliates.AddNew().Filename = file);
+			// the restructuring parameters and a plan adjustment (material costs up to +30 %) as the user enters them
 			P.Select("Sanierung Parameter");
 			P.Ui(() =>
 			{
 				var boxes = ProgramHost.All(P.Program.CurrentNode.control()).OfType<TextBox>().ToDictionary(b => b.Name);
-				boxes["EKZInvestor"].Text = "300"; boxes["ZuflussGesellschafter"].Text = "50"; boxes["AnteilAmUnternehmen"].Text = "40";
+				foreach (var (box, text) in new[] { ("EKZInvestor", "300"), ("ZuflussGesellschafter", "50"), ("AnteilAmUnternehmen", "40") })
+				{
+					boxes[box].Focus(); boxes[box].Text = text; boxes["Beratung"].Focus(); Application.DoEvents(); // the focus leaves the box
+				}
 			});
 			P.Select("Sanierung Plananpassung");
 			P.Ui(() =>
 			{
-				var lines = ProgramHost.All(P.Program.CurrentNode.control()).OfType<norlebex.Sanierung.AnpassungLine>().ToList();
-				foreach (var l in lines) Console.WriteLine("DBG LINE " + l.LabelControl.Text + " " + l.Minimum.Text + " " + l.Minimum.Enabled + " " + l.Minimum.Visible);
-				var line = lines.First(l => l.LabelControl.Text.StartsWith("Material"));
+				var line = ProgramHost.All(P.Program.CurrentNode.control()).OfType<norlebex.Sanierung.AnpassungLine>().First(l => l.LabelControl.Text.StartsWith("Material"));
 				line.Maximum.Focus(); line.Maximum.Text = "30"; line.Normal.Focus(); Application.DoEvents();
-				Console.WriteLine("DBG DREIECK " + string.Join(",", Doc.Get(Evdavik.Aggr.Basics.DREIECK).anpassungen.Select(a => a.member + "=" + a.minimum + "/" + a.normal + "/" + a.maximum)));
 			});
-			P.Select("Sanierung Bewertung");
-			var sp = P.Ui(() => new norlebex.Sanierung.SaniDocument(Doc).sp);
-			Console.WriteLine("DBG sp " + sp.EKZInvestor + " " + sp.ZuflussGesellschafter + " " + sp.AnteilAmUnternehmen);
-			var file = HoldingCommandTests.SaveAs();
-			P.Ui(() => ((norlebex.Holding.HoldingData)Doc["VC.Holding"]).affiliates.AddNew().Filename = file);
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 500;
-			Evdavik.Aggr.RunSimulation run;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 1000;
+			Evdavik.Sim.Findings f;
 			try
 			{
 				Assert.Empty(P.Command("Simulate"));
 				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
 				Assert.True(sf.FinishedEvent.WaitOne(300000));
-				run = sf.Run;
+				Assert.Null(sf.Run.Error);
+				f = sf.Run.Ergebnisse;
 			}
 			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
-			Console.WriteLine("DBG frame " + run.GetType().GetField("m_frame", System.Reflection.BindingFlags.NonPublic|System.Reflection.BindingFlags.Instance)?.GetValue(run));
-			Console.WriteLine("DBG " + run.Error);
-			Assert.Null(run.Error);
-			var f = run.Ergebnisse;
-			foreach (var n in new[] { "EBIT", "Umsatz", "Material", "ErgebnisVorSteuer", "gezKapital", "UnternehmenswertOhneSanierung", "UnternehmenswertMitSanierung", "WertaenderungInvestor", "WertaenderungAlteigentuemer", "NBVMinderung", "eigenkapital", "nettobankverbindlichkeiten", "freecashflow" })
-				for (int al = 0; al < f.MaxAlternatives; al++) for (int p = 0; p < f.MaxPeriods; p++) Console.WriteLine("DBG R " + n + " " + p + "/" + al + " = " + f.Result[n, p, al]?.mw);
-			Console.WriteLine("DBG names " + P.Ui(() => { var l = Evdavik.Aggr.AlternativeNamingDefault.Instance(Doc); return l.GetType() + " " + l.NumberToName(0, default(Evdavik.Formatting.FormatGrading)) + " / " + l.NumberToName(1, default(Evdavik.Formatting.FormatGrading)); }));
-			try { TreeWalkTests.Walk(); } catch (Exception x) { Console.WriteLine("DBG WALK " + x.Message); }
-			foreach (var page in new[] { "Sanierung Bewertung", "Sanierung Kreditbewertung", "Sanierung Parameter", "Sanierung Plananpassung", "Bündelmanager (Sanierung)" })
-			{
-				var errs = P.Rec.Errors.Count;
-				P.Select(page);
-				var html = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "sani-page.html");
-				P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new System.Collections.Generic.List<Form>()));
-				var ee = P.Command("SaveAsHTML");
-				Console.WriteLine("DBG PAGE " + page + " errors: " + string.Join(" | ", P.Rec.Errors.Skip(errs).Concat(ee)));
-				if (System.IO.File.Exists(html)) Console.WriteLine("DBG " + System.Text.RegularExpressions.Regex.Replace(System.Text.RegularExpressions.Regex.Replace(System.IO.File.ReadAllText(html), "<[^>]*>", " "), "\\s+", " "));
-				System.IO.File.Delete(html);
-			}
+			// without / with restructuring; the material costs 1000 rise by (0 + 0 + 30 %) / 3 on average: EBIT 5000 - 2100
+			Assert.Equal(2, f.MaxAlternatives);
+			Assert.InRange(f.Result["EBIT", 0, 1].mw, 2880, 2920);
+			// the company value with restructuring carries the investor's 300 less the 50 to the shareholders (no waivers);
+			// the investor's change in value: 40 % of it less 300
+			double ohne = f.Result["UnternehmenswertOhneSanierung", 0, 0].mw, mit = f.Result["UnternehmenswertMitSanierung", 0, 0].mw;
+			Assert.Equal(250, mit - ohne, 6);
+			var investor = f.Result["WertaenderungInvestor", 0, 0].mw;
+			Assert.Equal(0.4 * mit - 300, investor, 6);
+			// the pages: the investor's row (mean return = change / 300) and the valuation of both credits
+			var cur = P.Ui(() => Doc.Get(Evdavik.Aggr.Allg.CURRENCYChangable));
+			var bewertung = PageText("Sanierung Bewertung");
+			Assert.Contains(cur.format(investor), bewertung);
+			Assert.Contains(string.Format(new System.Globalization.CultureInfo("de-DE"), "{0:0.0%}", investor / 300), bewertung);
+			var kredite = PageText("Sanierung Kreditbewertung");
+			Assert.Contains("Kontokorrent", kredite);
+			Assert.Contains("Tilgung", kredite);
+		}
+
+		/// <summary>The page as SaveAsHTML writes it, without its tags.</summary>
+		static string PageText(string page)
+		{
+			P.Select(page);
+			var html = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "sani-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".html");
+			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new System.Collections.Generic.List<Form>()));
+			Assert.Empty(P.Command("SaveAsHTML"));
+			return System.Net.WebUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Replace(System.IO.File.ReadAllText(html), "<[^>]*>", " "));
 		}
 	}
 }

@@ -93,7 +93,7 @@ namespace Evdavik.TransferItems {
             string comment = string.Empty;
             bool ok = validate(ref comment);
             errorprovider?.SetError(formitem, ok ? string.Empty : comment);
-            if (ok) validated?.Invoke();
+            if (ok) { FormToData(); validated?.Invoke(); }
         }
     }
 }
