@@ -38,7 +38,7 @@ namespace StratNav.Tests
 			// a subsidiary: the holding names the alternatives after it and "Konzern"
 			var file = HoldingCommandTests.SaveAs();
 			P.Ui(() => ((norlebex.Holding.HoldingData)Doc["VC.Holding"]).affiliates.AddNew().Filename = file);
-			// the restructuring parameters and a plan adjustment (material costs up to +30 %) as the user enters them
+			// the restructuring parameters and a plan adjustment (sales down to -30 %) as the user enters them
 			P.Select("Sanierung Parameter");
 			P.Ui(() =>
 			{
@@ -51,8 +51,8 @@ namespace StratNav.Tests
 			P.Select("Sanierung Plananpassung");
 			P.Ui(() =>
 			{
-				var line = ProgramHost.All(P.Program.CurrentNode.control()).OfType<norlebex.Sanierung.AnpassungLine>().First(l => l.LabelControl.Text.StartsWith("Material"));
-				line.Maximum.Focus(); line.Maximum.Text = "30"; line.Normal.Focus(); Application.DoEvents();
+				var line = ProgramHost.All(P.Program.CurrentNode.control()).OfType<norlebex.Sanierung.AnpassungLine>().First(l => l.LabelControl.Text.StartsWith("Umsatz"));
+				line.Minimum.Focus(); line.Minimum.Text = "-30"; line.Normal.Focus(); Application.DoEvents();
 			});
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
 			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 1000;
@@ -66,9 +66,9 @@ namespace StratNav.Tests
 				f = sf.Run.Ergebnisse;
 			}
 			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
-			// without / with restructuring; the material costs 1000 rise by (0 + 0 + 30 %) / 3 on average: EBIT 5000 - 2100
+			// without / with restructuring; the sales 5000 fall by (-30 % + 0 + 0) / 3 on average: EBIT 4500 - 2000
 			Assert.Equal(2, f.MaxAlternatives);
-			Assert.InRange(f.Result["EBIT", 0, 1].mw, 2880, 2920);
+			Assert.InRange(f.Result["EBIT", 0, 1].mw, 2440, 2560);
 			// the company value with restructuring carries the investor's 300 less the 50 to the shareholders (no waivers);
 			// the investor's change in value: 40 % of it less 300
 			double ohne = f.Result["UnternehmenswertOhneSanierung", 0, 0].mw, mit = f.Result["UnternehmenswertMitSanierung", 0, 0].mw;
