@@ -75,6 +75,16 @@ namespace StratNav.Tests
 			return report.Statements();
 		}
 
+		/// <summary>A loan (not an overdraft): the credit actions write its interest and the bank liabilities into the simulated year.</summary>
+		[Fact]
+		public void Simulate_ADocumentWithALoan() => F.Run(typeof(StratNavCommandTests), nameof(SimulateLoan_));
+		static void SimulateLoan_()
+		{
+			DocumentWithTwoRisks(true);
+			P.Ui(() => { var loan = norlebex.KreditSpiegel.KSSetup.CreateTilgung(); loan.nominal = 500; loan.anfang = Doc.IstJahresabschluesse().letzter().enddate.AddDays(1); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(loan); loan.OnActivate(); });
+			Assert.Null(SimulateCommand().Error);
+		}
+
 		[Fact]
 		public void Simulate_TheResultPagesShowTheFindings() => F.Run(typeof(StratNavCommandTests), nameof(Simulate_));
 		static void Simulate_()
