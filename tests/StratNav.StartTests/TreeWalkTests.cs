@@ -40,7 +40,6 @@ namespace StratNav.Tests
 			["WPFTrendcharts"] = "Mono", ["WPFChartSettings"] = "Mono",
 			["Bewertungsreport"] = "Mono", ["WindNavigator"] = "Mono", ["SENSAN"] = "Mono", ["MSTrendChart"] = "Mono", ["BewertungsreportWACC"] = "Mono",
 			["BewertungsreportRisikoprofil"] = "Mono", ["BewertungsreportSAQ"] = "Mono", ["Investigate"] = "Mono",
-			["FNBuendelmanager"] = "FNav's manager (026) lists the credits of the credit mirror (KS.Kredite, extension Kreditspiegel) and the assets and leasing of the fixed-asset schedule (extension Anlagespiegel) beside FNav's optional credits; no shipped configuration loads the three together (the third has FNav without the other two)",
 		};
 
 		[Fact]
