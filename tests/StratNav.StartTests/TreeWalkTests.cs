@@ -200,10 +200,27 @@ namespace StratNav.Tests
 
 		[Fact]
 		public void EveryNodeOfTheFourthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(Walk_));
-		static void Walk_()
+		internal static void Walk_()
 		{
 			TreeWalkTests.DocumentWithData();
 			TreeWalkTests.Walk();
 		}
+	}
+
+	/// <summary>The program started with the sixth shipped configuration (StratNav6.dat, packed from 079_StratNav/config6).</summary>
+	public class ProgramFixture6 : ProgramFixture { public ProgramFixture6() : base("StratNav6.dat") { } }
+
+	[CollectionDefinition("Program6")]
+	public class ProgramCollection6 : ICollectionFixture<ProgramFixture6> { }
+
+	/// <summary>The sixth shipped configuration's tree (the wind park with its simulation).</summary>
+	[Collection("Program6")]
+	public class TreeWalkTests6
+	{
+		readonly ProgramFixture6 F;
+		public TreeWalkTests6(ProgramFixture6 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheSixthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
 	}
 }

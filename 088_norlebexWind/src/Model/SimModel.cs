@@ -125,12 +125,23 @@ namespace norlebex.Wind
 	/// <summary>The simulation inputs of all scenarios of a park (index = scenario number drawn under "Szenario").</summary>
 	public class SimSzenarioHolder
 	{
-		public readonly SimSzenario[] szenarien;
+		public readonly Windpark Park;
+		/// <summary>Built by Register, before the effects create their actions.</summary>
+		public SimSzenario[] szenarien { get; private set; }
 
-		public SimSzenarioHolder(Windpark park, Int<Dispenser> szenarioIndex, DestinyComposer composer)
+		public SimSzenarioHolder(Windpark park)
 		{
-			SimSzenario.RegisterKosten(szenarioIndex, park, composer);
-			szenarien = park.Szenarien.Select(sz => new SimSzenario(park, sz, park.MaxYears, szenarioIndex, composer)).ToArray();
+			Park = park;
+		}
+
+		/// <summary>
+		/// Registers the park's cost groups and capacity with the run's destiny and builds the scenarios; needs the scenario
+		/// index and the risk factors' Wind_X, Strompreis_X and price factors (the run's destiny step, 088 WindparkEffect).
+		/// </summary>
+		public void Register(Int<Dispenser> szenarioIndex, DestinyComposer composer)
+		{
+			SimSzenario.RegisterKosten(szenarioIndex, Park, composer);
+			szenarien = Park.Szenarien.Select(sz => new SimSzenario(Park, sz, Park.MaxYears, szenarioIndex, composer)).ToArray();
 		}
 	}
 }

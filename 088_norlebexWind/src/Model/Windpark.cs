@@ -148,6 +148,8 @@ namespace norlebex.Wind
 		[Category("Park"), DisplayName("Max. simulierte Cluster")] public int MaxSimCluster { get; set; } = 10;
 		[Category("Park"), DisplayName("Abschreibungsdauer (Jahre)")] public int Abschreibungsdauer { get; set; } = 16;
 		[Category("Park"), DisplayName("Geförderter Strompreis")] public double Foerderpreis { get; set; }
+		/// <summary>Total investment, paid in the quarters of the scenarios' investment shares (the run's "Investitionssumme").</summary>
+		[Category("Park"), DisplayName("Investitionssumme")] public double Investitionssumme { get; set; }
 		[Category("Park"), DisplayName("Diskontierungszins")] public double Diskontfaktor { get; set; } = 0.05;
 		/// <summary>Cost values entered at park level.</summary>
 		[Browsable(false)] public List<Kosten> __Costs { get; set; } = new List<Kosten>();
