@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using Evdavik.Services;
 using norlebex.Wind;
 using Xunit;
@@ -17,7 +18,7 @@ namespace StratNav.Tests
 		/// <summary>
 		/// A park of three plan years with one scenario (all of the investment of 380,000 in its first quarter) and one cluster of
 		/// two 1-MW turbines running from the park's start, wind 2000 full-load hours and an electricity price of 50 (both fixed),
-		/// two cost rows of the cluster: maintenance 10,000 a turbine paid yearly in advance, operation 5 a MWh.
+		/// two cost rows of the cluster entered on its page: maintenance 10,000 a turbine paid yearly in advance, operation 5 a MWh.
 		/// Each year pays 2 MW * 2000 h * 50 = 200,000 less 2 * 10,000 and 5 * 2 * 2000, i.e. 160,000. At the rates of
 		/// "Interner Zins" (discount 10 %, credit 2.5 %, debit 7 %) the present value is
 		/// 160,000 * (1/1.1 + 1/1.1² + 1/1.1³) - 380,000 = 17,896.32, the internal rate r solves
@@ -49,8 +50,15 @@ namespace StratNav.Tests
 				park.Szenarien[0].InvSpread = new[] { 1.0 };
 				var cl = park.Szenarien[0].cluster[0];
 				(cl.Inbetriebnahme, cl.Betriebsdauer, cl.NumberOfDevices) = (park.StartPoint, 20, 2);
-				cl.__Costs.Add(new Kosten { id = "wartung", fix = 10000, fixmin = 10000, fixmax = 10000, validto = 99 });
-				cl.__Costs.Add(new Kosten { id = "betrieb", variable = 5, varmin = 5, varmax = 5, validto = 99 });
+			});
+			// the cluster's costs entered on its page, valid in its operating years 1 to 3
+			P.Select("Cluster 1");
+			P.Ui(() =>
+			{
+				var grid = ProgramHost.All(ProgramHost.All(P.Window).OfType<KostenControl>().Single()).OfType<System.Windows.Forms.DataGridView>().Single();
+				foreach (var (row, col, value) in new[] { (0, "fixmin", 10000.0), (0, "fix", 10000.0), (0, "fixmax", 10000.0), (1, "varmin", 5.0), (1, "variable", 5.0), (1, "varmax", 5.0) })
+					grid.Rows[row].Cells[col].Value = value;
+				grid.Rows[0].Cells["validto"].Value = grid.Rows[1].Cells["validto"].Value = 3;
 			});
 			var run = StratNavCommandTests.SimulateCommand();
 			Assert.Null(run.Error);

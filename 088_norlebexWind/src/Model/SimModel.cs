@@ -24,7 +24,12 @@ namespace norlebex.Wind
 
 	public partial class KostenDef : IFittingDef { }
 	public partial class WirkungsgradDef : IFittingDef { }
-	public partial class Kosten : IFittable { }
+	public partial class Kosten : IFittable
+	{
+		/// <summary>validfrom and validto as the cost page (KostenControl) shows them: operating years counted from 1.</summary>
+		[XmlIgnore] public int validfrom1 { get => validfrom + 1; set => validfrom = value - 1; }
+		[XmlIgnore] public int validto1 { get => validto + 1; set => validto = value - 1; }
+	}
 
 	/// <summary>Efficiency entered for a definition: triangular (min, plan, max) in the years validfrom..validto of a cluster.</summary>
 	public class Wirkungsgrad : IFittable
