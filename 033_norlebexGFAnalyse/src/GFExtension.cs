@@ -26,7 +26,7 @@ namespace norlebex.GFAnalyse
 		public GFExtension()
 		{
 			AddSpecification(new MemberSpecification(SGF.Name, typeof(Geschaeftsfelder), "Geschaeftsfelder"));
-			AddSpecification(new MemberSpecification(EP.Name, typeof(Erfolgspotential), "Erfolgspotential") { Merger = new DefaultOverwriteMerger(EP, "Erfolgspotentiale", SGF.Name) });
+			AddSpecification(new MemberSpecification(EP.Name, typeof(Erfolgspotential), "Erfolgspotential") { Merger = new DefaultOverwriteMerger(EP, "Erfolgspotentiale der Geschäftsfelder", SGF.Name) });
 			AddSpecification(new MemberSpecification(Branchenrating.Name, typeof(BranchenRating), "BranchenRating"));
 		}
 

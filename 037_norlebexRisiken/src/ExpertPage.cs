@@ -35,8 +35,6 @@ namespace norlebex.Risiken
 			// OnApply Eventhandler einbinden
 			form.ApplyClicked += new ApplyClickedHandler(OnApply);
 
-			ResourceCulture.Handle(this);
-
 			//Combobox
 			ExpertenRelevanz.Items.Clear();
 			// Clearing also drops the designer's blank sixth entry. This leaves exactly five
@@ -47,6 +45,9 @@ namespace norlebex.Risiken
 			// Levels 1 to 5 are stored, and the list index is one lower, so a stored 3 selects
 			// index 2.
 			ExpertenRelevanz.SelectedIndex =  ( int )unt[ "TELDAREL.Expert" ] - 1;
+
+			// translates the entries filled above
+			ResourceCulture.Handle(this);
 		}
 
 		public void OnCultureChanged()

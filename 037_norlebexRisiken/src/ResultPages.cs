@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Evdavik.Documents;
+using Evdavik.Services;
 using Evdavik.Framework.Simulation;
 using Evdavik.Sim;
 
@@ -45,7 +46,7 @@ namespace norlebex.Risiken
         {
             m_getResultList = getResultList;
             var top = new FlowLayoutPanel { Dock = DockStyle.Top, Height = 30 };
-            top.Controls.Add(new Label { Text = title, AutoSize = true, Padding = new Padding(0, 6, 6, 0) });
+            top.Controls.Add(new Label { Text = Evdavik.Central.Instance.Translator()[title], AutoSize = true, Padding = new Padding(0, 6, 6, 0) });
             top.Controls.Add(m_positions);
             var add = new Button { Text = "+", Width = 30 };
             add.Click += (s, e) => { if (m_positions.SelectedItem is PositionItem p) AddPosition(p.Name); };

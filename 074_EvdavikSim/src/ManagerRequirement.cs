@@ -89,14 +89,14 @@ namespace Evdavik.Sim
       return string.Format("{0}={1}", m_Name, m_Options);
     }
 
-    [XmlAttribute("Options")]
+    [XmlAttribute("Options"), Browsable(false)]
     public int __options__
     {
       get { return (int)m_Options; }
       set { m_Options = (options)value; }
     }
 
-    [XmlIgnore]
+    [XmlIgnore, Browsable(false)]
     public bool AnyStatic
     {
       get => (m_Options & options.staticany) != 0;
@@ -112,7 +112,7 @@ namespace Evdavik.Sim
       }
     }
 
-    [XmlIgnore]
+    [XmlIgnore, Browsable(false)]
     public bool IsEmpty => m_Options == 0;
 
     public string Label => LabelFunction(Name);

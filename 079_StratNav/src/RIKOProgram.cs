@@ -396,6 +396,7 @@ namespace StratNav
 			manager.Repair();
 
 			Central.Instance.Set(Catalogs.QuantilManager, manager);
+			Evdavik.Sim.QuantilDefinition.LabelFunction = Evdavik.Aggr.CulturePositionLabel.GetLabel; // the requests' labels (Ergebnisse)
 
 			foreach (var m in jacfg.Results[0].members)
 			{

@@ -111,6 +111,10 @@ namespace StratNav.Tests
 			var growth = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderLineChartWachstum>().Single().chart[0].points.Select(p => p.yvalue).ToArray());
 			Assert.Equal(0, growth[0]);
 			Assert.Equal(0.1, growth[1], 6);
+			// the correlation page picks two simulated results: its buttons show their labels (a key is translated to another text)
+			P.Select("Korrelationen");
+			var picked = P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Telerik.WinControls.UI.RadDropDownButton>().Select(b => b.Text).ToList());
+			Assert.Equal(2, picked.Count(t => t != "(keine)" && t == P.Ui(() => Central.Instance.Translator()[t])));
 		}
 
 		[Fact]

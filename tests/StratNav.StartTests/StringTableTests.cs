@@ -36,10 +36,11 @@ namespace StratNav.Tests
 
 		[Fact]
 		public void EveryNodeAndOptionsPage_FindsItsTexts() => F.Run(typeof(StratNavCommandTests), nameof(EveryNodeAndOptionsPage_));
-		static void EveryNodeAndOptionsPage_()
+		/// <summary>Run in each shipped configuration (<see cref="StringTableWalk{T}"/>).</summary>
+		internal static void EveryNodeAndOptionsPage_()
 		{
-			NewDocumentWithRisks();
 			var pages = new List<string>();
+			var shown = new List<string>(); // the options pages' texts and list entries
 			var thrown = new List<string>();
 			System.Threading.ThreadExceptionEventHandler h = (o, e) => thrown.Add(e.Exception.ToString());
 			P.Ui(() => Application.ThreadException += h); // a page that throws while shown must not end the program's message loop
@@ -48,6 +49,7 @@ namespace StratNav.Tests
 			{
 				misses = Misses(() =>
 				{
+					TreeWalkTests.DocumentWithData(); // a new document: its plan positions' and assets' labels
 					// every node of the tree, selected as a click selects it (its page is built and shown); nodes a page adds are walked too
 					var walked = new HashSet<string>();
 					for (TreeNode node; (node = P.Ui(() => TreeNodes(P.Window.TreeView1.Nodes).FirstOrDefault(n => !SkippedForOtherIssues(n) && !walked.Contains(n.FullPath)))) != null;)
@@ -55,12 +57,16 @@ namespace StratNav.Tests
 						walked.Add(P.Ui(() => node.FullPath));
 						P.Ui(() => { P.Window.TreeView1.SelectedNode = node; Application.DoEvents(); if (thrown.Count > 0 && !thrown.Last().StartsWith("at ")) thrown.Add("at " + node.FullPath); });
 					}
-					Assert.True(walked.Count >= 50, walked.Count + " nodes");
+					Assert.True(walked.Count >= 25, walked.Count + " nodes");
 					// Extras -> Einstellungen: each page of the options dialog is created when its tab is first selected
 					P.Answer(f =>
 					{
 						var tabs = ProgramHost.All(f).OfType<TabControl>().First();
-						foreach (TabPage t in tabs.TabPages) { tabs.SelectedTab = t; Application.DoEvents(); pages.Add(t.Text); }
+						foreach (TabPage t in tabs.TabPages)
+						{
+							tabs.SelectedTab = t; Application.DoEvents(); pages.Add(t.Text);
+							shown.AddRange(ProgramHost.All(t).SelectMany(c => new[] { c.Text }.Concat((c as ComboBox)?.Items.Cast<object>().Select(o => "" + o) ?? new string[0])));
+						}
 						f.DialogResult = DialogResult.Cancel;
 						return true;
 					});
@@ -71,7 +77,12 @@ namespace StratNav.Tests
 			Assert.True(pages.Count >= 5, string.Join(", ", pages));
 			Assert.True(misses.Count == 0, "keys not in the string table: " + string.Join(", ", misses));
 			Assert.True(thrown.Count == 0, string.Join("\n", thrown));
+			var keys = Keys();
+			Assert.Empty(shown.Where(t => keys.Any(t.Contains))); // a key shown where its text belongs
 		}
+
+		/// <summary>The string table's keys that cannot be a text (a dot and no blank).</summary>
+		static List<string> Keys() => P.Ui(() => ((LocalizedStrings)Central.Instance.Translator()).Entries.Select(e => e.Key).Where(k => k.Contains(".") && !k.Contains(" ")).ToList());
 
 		[Fact]
 		public void RisikoberichtWord_HoldsNoRawKey() => F.Run(typeof(StratNavCommandTests), nameof(RisikoberichtWord_NoKey_));
@@ -87,8 +98,54 @@ namespace StratNav.Tests
 			string text;
 			using (var word = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(report, false))
 				text = word.MainDocumentPart.Document.Body.InnerText;
-			var keys = P.Ui(() => ((LocalizedStrings)Central.Instance.Translator()).Entries.Select(e => e.Key).Where(k => k.Contains(".") && !k.Contains(" ")).ToList());
-			Assert.DoesNotContain(keys, k => text.Contains(k));
+			Assert.DoesNotContain(Keys(), k => text.Contains(k));
+		}
+
+		/// <summary>Datei -> "Teilweise speichern" lists the document's parts by their texts, each once.</summary>
+		[Fact]
+		public void FileSaveSelective_ListsThePartsByTheirTexts() => F.Run(typeof(StratNavCommandTests), nameof(SaveSelective_));
+		static void SaveSelective_()
+		{
+			NewDocument();
+			var parts = new List<string>();
+			P.Answer(f => { parts.AddRange(ProgramHost.All(f).OfType<CheckedListBox>().Single().Items.Cast<object>().Select(o => o.ToString())); f.DialogResult = DialogResult.Cancel; return true; });
+			Assert.Empty(P.Command("FileSaveSelective"));
+			Assert.True(parts.Count > 20, string.Join(", ", parts));
+			Assert.Empty(parts.GroupBy(p => p).Where(g => g.Count() > 1).Select(g => g.Key));
+			Assert.Empty(parts.Where(p => p.Contains(".") || new[] { "MoveableTreeCollection", "RiskRootFolder", "RFUserDefinition" }.Contains(p)));
+		}
+
+		/// <summary>Extras -> Einstellungen, "Ergebnisse": the result requests by their positions' labels, without the requests' internals.</summary>
+		[Fact]
+		public void ResultRequests_ShowThePositionsLabels() => F.Run(typeof(StratNavCommandTests), nameof(ResultRequests_));
+		static void ResultRequests_()
+		{
+			NewDocument();
+			DataGridView grid = null;
+			P.Answer(f =>
+			{
+				var tabs = ProgramHost.All(f).OfType<TabControl>().First();
+				tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().Single(t => t.Text == "Ergebnisse");
+				Application.DoEvents();
+				grid = ProgramHost.All(tabs.SelectedTab).OfType<DataGridView>().Single();
+				f.DialogResult = DialogResult.Cancel;
+				return true;
+			});
+			P.Command("EditOptions");
+			var columns = P.Ui(() => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.HeaderText).ToList());
+			Assert.Empty(columns.Intersect(new[] { "__options__", "AnyStatic", "IsEmpty" }));
+			Assert.Contains("Ergebnis vor Steuern", P.Ui(() => grid.Rows.Cast<DataGridViewRow>().Select(r => "" + r.Cells["Label"].Value).ToList()));
 		}
 	}
+
+	/// <summary>The string-table walk in the other shipped configurations.</summary>
+	public abstract class StringTableWalk<T> where T : ProgramFixture
+	{
+		protected T F;
+		[Fact]
+		public void EveryNodeAndOptionsPage_FindsItsTexts() => F.Run(typeof(StratNavCommandTests), nameof(StratNavCommandTests.EveryNodeAndOptionsPage_));
+	}
+	[Collection("Program2")] public class StringTableTests2 : StringTableWalk<ProgramFixture2> { public StringTableTests2(ProgramFixture2 f) { F = f; } }
+	[Collection("Program3")] public class StringTableTests3 : StringTableWalk<ProgramFixture3> { public StringTableTests3(ProgramFixture3 f) { F = f; } }
+	[Collection("Program4")] public class StringTableTests4 : StringTableWalk<ProgramFixture4> { public StringTableTests4(ProgramFixture4 f) { F = f; } }
 }

@@ -36,14 +36,14 @@ namespace Evdavik.Aggr
     /// <summary>
     /// Chooses the parts (chunks) of the current document that "save selective" writes; all are
     /// ticked at first and shown by label (their merger's, as "load selective" shows them, else
-    /// their external name). ExcludedItems are the names of the parts left out.
+    /// their external name's text in the string table). ExcludedItems are the names of the parts left out.
     /// </summary>
     public class FormSaveSelective : FormCheckSelection
     {
         private class Entry
         {
             public XMLBasedDocument.XmlDocDataItem Chunk;
-            public override string ToString() => Chunk.Specification.Merger?.Label ?? Chunk.Specification.ExternalName ?? Chunk.Name;
+            public override string ToString() => Chunk.Specification.Merger?.Label ?? Central.Instance.Translator()[Chunk.Specification.ExternalName ?? Chunk.Name];
         }
 
         public FormSaveSelective() : base("FileSaveSelective")

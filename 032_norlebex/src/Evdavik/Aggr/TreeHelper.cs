@@ -64,7 +64,7 @@ namespace Evdavik.Aggr.TreeHelper
 
 	/// <summary>
 	/// Position picker on a drop-down button: a click opens the tree of positions, choosing a node
-	/// sets Selected and the button text (callers listen to TextChanged). "(keine)" clears it.
+	/// sets Selected and the button text, its label (callers listen to TextChanged). "(keine)" clears it.
 	/// </summary>
 	public class TreeEditorElement
 	{
@@ -93,7 +93,7 @@ namespace Evdavik.Aggr.TreeHelper
 		public string Selected
 		{
 			get { return m_selected; }
-			set { m_selected = value; m_button.Text = value ?? (TreeView.Nodes.Count > 0 ? TreeView.Nodes[0].Text : string.Empty); }
+			set { m_selected = value; m_button.Text = value != null ? CulturePositionLabel.GetLabel(value) : TreeView.Nodes.Count > 0 ? TreeView.Nodes[0].Text : string.Empty; }
 		}
 
 		void Choose(TreeNode node) => Selected = node.Index == 0 && node.Parent == null && node.Name.Length == 0 ? null : node.Text;
