@@ -91,6 +91,11 @@ namespace StratNav
                 new StandaloneServiceInformation<ISettingsRegister>(
                     My.SettingsRegister, () => new My()));
 
+            // 2g) Resource culture (the language of the property forms' and graph labels)
+            central.SetInformation(
+                new StandaloneServiceInformation<IResourceCulture>(
+                    Sole.Resources, () => new Evdavik.GlobalRes.Resources()));
+
             // 3) Register all user-settings definitions and bind Default .NET settings.
             ISettingsRegister settingsRegister = central.Get<ISettingsRegister>(My.SettingsRegister);
             settingsRegister.AddDefinition(new UserSettingsDefinition<RecentFileList>(

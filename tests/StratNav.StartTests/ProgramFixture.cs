@@ -130,7 +130,7 @@ namespace StratNav.Tests
 		void StartProgram()
 		{
 			var central = Central.Instance;
-			// Main's services (Program.cs 2a-2f), the error handler and consoles record instead of showing boxes
+			// Main's services (Program.cs 2a-2g), the error handler and consoles record instead of showing boxes
 			central.Set(Sole.ErrorHandler, (IErrorHandler)Rec);
 			central.Set(Sole.Console, (IConsole)Rec);
 			central.Set(Sole.LocaleConsole, (IConsole)Rec);
@@ -138,6 +138,7 @@ namespace StratNav.Tests
 			central.SetInformation(new StandaloneServiceInformation<ILocalizeString>(Sole.Translator, () => new DesignTimeStrings()));
 			central.SetInformation(new StandaloneServiceInformation<ISwitchConverter>(Switch.SwitchConverter, () => new Evdavik.AppComposition.Markup.SwitchConverter()));
 			central.SetInformation(new StandaloneServiceInformation<ISettingsRegister>(My.SettingsRegister, () => new My()));
+			central.SetInformation(new StandaloneServiceInformation<IResourceCulture>(Sole.Resources, () => new Evdavik.GlobalRes.Resources()));
 			var r = central.Get<ISettingsRegister>(My.SettingsRegister);
 			Define(r, RecentFileList.DefaultSettingsName.Name, new RecentFileList());
 			Define(r, RIKOProgram.ConfigStackSettings.Name, new ConfigStack());
