@@ -10,6 +10,7 @@ using Evdavik.Services;
 using teldarel.data;
 using Evdavik.Aggr;
 using Evdavik.Commands;
+using Evdavik.Framework.Infrastructure;
 
 namespace norlebex.TrendCharts
 {
@@ -33,7 +34,7 @@ namespace norlebex.TrendCharts
 				};
 				// Without a document yet, OnSetDocument applies the settings later.
 				if (m_document != null)
-					m_form.Settings = (UserSettings)m_document["Evdavik.US"];
+					m_form.Settings = (IUserSettings)m_document["Evdavik.US"];
 			}
 			return m_form;
 		}
@@ -71,7 +72,7 @@ namespace norlebex.TrendCharts
 			m_tc = UP.TrendCharts.Wrap(m_document);
 			m_tc.Content.SelectionChanged += OnTrendChartsChanged;
 			if (m_form != null)
-				m_form.Settings = (UserSettings)m_document["Evdavik.US"];
+				m_form.Settings = (IUserSettings)m_document["Evdavik.US"];
 		}
 
 		protected void OnTrendChartsChanged()

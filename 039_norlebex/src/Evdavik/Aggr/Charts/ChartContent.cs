@@ -228,7 +228,7 @@ namespace Evdavik.Aggr.Charts
 	public class TrendChartControl : MultiChartControl
 	{
 		public MultiChartControl Charts1 => this;
-		public Evdavik.Commands.UserSettings Settings { get; set; }
+		public Evdavik.Framework.Infrastructure.IUserSettings Settings { get; set; }
 	}
 }
 
