@@ -77,9 +77,9 @@ namespace norlebex.StraPos
 						messwert.DatumDt = (DateTime)m[i, 0].Value;
 					else
 						messwert.DatumDt = DateTime.Today;
-					// Casts to float even when only the remark is filled, so a row with a remark
-					// but no value is not read as zero.
-					messwert.WertSg = (float)m[i, 1].Value;
+					// A row with a remark but no value keeps no value (NaN), not zero.
+					if (m[i, 1].Value != null)
+						messwert.WertSg = (float)m[i, 1].Value;
 					messwert.anmerkung = (string)m[i, 2].Value;
 					messwerte.Add(messwert);
 				}
@@ -107,14 +107,13 @@ namespace norlebex.StraPos
 			else
 			{
 				Evdavik.Elements.Table.BaseTableMatrix m = form.IstWerte.matrix;
-				// Shows at most as many readings as the table currently has rows; later ones are
-				// not shown.
-				int n = Math.Min(str.messwerte.Length, m.Rows);
+				// The form is shared: the table takes as many rows as this dimension has readings.
+				int n = str.messwerte.Length;
 				((Evdavik.Elements.Table.FullTableMatrix)m).Reinitialize(n, false);
 				for (int i = 0; i <= n - 1; i++)
 				{
 					m[i, 0].Value = str.messwerte[i].DatumDt;
-					m[i, 1].Value = str.messwerte[i].WertSg;
+					m[i, 1].Value = float.IsNaN(str.messwerte[i].WertSg) ? null : (object)str.messwerte[i].WertSg;
 					m[i, 2].Value = str.messwerte[i].anmerkung;
 				}
 				form.IstWerte.matrix = form.IstWerte.matrix;

@@ -11,16 +11,18 @@ namespace norlebex.StraPos.forms
 	public class RisikoUeberwachung : BaseControl
 	{
 		internal readonly ColoredTabControl CTab;
-		public readonly Panel Zyklus2 = new Panel { Left = 16, Top = 40, Width = 560, Height = 24 };
+		public readonly Panel Zyklus2 = new Panel { Left = 264, Top = 40, Width = 560, Height = 24 };
 		public readonly RadioCollection<int> zyklus = new RadioCollection<int>();
 		public readonly TextBox bewertung = Box(72), StrategischeKennzahl = Box(100), messgroesse = Box(128), SchwelleGelb = Box(156, 80), SchwelleRot = Box(184, 80);
-		public readonly HeadedTable IstWerte = new HeadedTable { Left = 16, Top = 216, Width = 360, Height = 160 };
+		public readonly HeadedTable IstWerte = new HeadedTable { Left = 48, Top = 216, Width = 328, Height = 160 };
+		readonly TableTools tools = new TableTools { Dock = DockStyle.None, Left = 16, Top = 216, Size = new System.Drawing.Size(29, 160) };
 		public readonly Evdavik.Elements.Chart.BaseChartControl LineChartControl1 = new Evdavik.Elements.Chart.BaseChartControl { Left = 384, Top = 216, Width = 300, Height = 160 };
-		readonly ComboBox owner = new ComboBox { Left = 16, Top = 384, Width = 200 };
-		readonly CheckedListBox parents = new CheckedListBox { Left = 224, Top = 384, Width = 460, Height = 80, CheckOnClick = true };
+		readonly ComboBox owner = new ComboBox { Left = 16, Top = 404, Width = 200 };
+		readonly CheckedListBox parents = new CheckedListBox { Left = 264, Top = 404, Width = 420, Height = 80, CheckOnClick = true };
 		StrategieDimension m_str;
 
-		static TextBox Box(int top, int width = 560) => new TextBox { Left = 16, Top = top, Width = width };
+		static TextBox Box(int top, int width = 420) => new TextBox { Left = 264, Top = top, Width = width };
+		static Label Caption(string text, int left, int top) => new Label { Text = text, Left = left, Top = top + 3, Width = 240 };
 
 		public RisikoUeberwachung(string[] tabitems, int cursel)
 		{
@@ -34,8 +36,36 @@ namespace norlebex.StraPos.forms
 				Zyklus2.Controls.Add(rb);
 				zyklus.add(rb, z.Item1);
 			}
-			IstWerte.matrix = new FullTableMatrix(0, new[] { typeof(DateTime), typeof(float), typeof(string) });
-			Controls.AddRange(new Control[] { CTab, Zyklus2, bewertung, StrategischeKennzahl, messgroesse, SchwelleGelb, SchwelleRot, IstWerte, LineChartControl1, owner, parents });
+			var m = new FullTableMatrix(0, new[] { typeof(DateTime), typeof(float), typeof(string) });
+			m.Column[0].name = T["VC.Datum"];
+			m.Column[0].width = 80f;
+			m.Column[1].name = T["SPos.Ist"];
+			m.Column[1].width = 70f;
+			m.Column[2].name = T["VC.Bemerkung"];
+			m.Column[2].width = 170f;
+			IstWerte.matrix = m;
+			tools.ButtonClick += OnTools;
+			Controls.AddRange(new Control[] { CTab, Zyklus2, bewertung, StrategischeKennzahl, messgroesse, SchwelleGelb, SchwelleRot, tools, IstWerte, LineChartControl1, owner, parents });
+			foreach (var (key, left, top) in new[] { ("VC.UeberwachungsuBewertungszyklus", 16, 40), ("VC.VerantwortlichBewertung", 16, 72), ("VC.StrategischeKennzahl", 16, 100),
+				("VC.BeschreibungMessgrößeErmittlungsverfahren", 16, 128), ("SPos.SchwelleGelb", 16, 156), ("SPos.SchwelleRot", 16, 184), ("SPos.Verantwortlicher", 16, 384), ("VC.Ursachen", 264, 384) })
+				Controls.Add(Caption(T[key], left, top));
+		}
+
+		/// <summary>The table tools add, insert, delete and move the rows of the readings.</summary>
+		void OnTools(object sender, ToolBarButtonClickEventArgs e)
+		{
+			var m = (FullTableMatrix)IstWerte.matrix;
+			int y = IstWerte.table.CellFocus.Y;
+			switch ((string)e.Button.Tag)
+			{
+				case "AddLine": m.InsertLine(m.Rows); break;
+				case "InsertBefore": if (y >= 0) m.InsertLine(y); break;
+				case "InsertAfter": if (y >= 0) m.InsertLine(y + 1); break;
+				case "DeleteLine": if (y >= 0) m.DeleteLine(y); break;
+				case "MoveUp": if (y > 0) m.SwapLineData(y, y - 1); break;
+				case "MoveDown": if (y >= 0 && y < m.Rows - 1) m.SwapLineData(y, y + 1); break;
+			}
+			IstWerte.matrix = m;
 		}
 
 		/// <summary>Dimensions of the inventory (other than this one) that this one builds on.</summary>
