@@ -33,6 +33,18 @@ Public Class ImpairmentNode
         Dim wert As Double = norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert()
         m_form.UWertVSTR = wert
         m_form.UWertNSTr = If(uw.UWParameter.PersoenlicheSteuer.Enabled, wert * uw.UWParameter.PersoenlicheSteuer.UnternehmensAnteil, wert)
+        ' The valuation's parameters (its costs grow with the sales, 084 AdvanceYear); the WACC of the first year.
+        Dim p = uw.UWParameter, w = uw.Wachstum, pct = teldarel.common.currency.percentonedigit
+        m_form.Wachstumsrate1.Text = pct.Format(w.WachstumsrateUmsatz1)
+        m_form.Wachstumsrate2.Text = pct.Format(w.WachstumsrateUmsatz2)
+        m_form.LaengePhase1.Text = w.LaengePhase1.ToString()
+        m_form.Nachfragewachstum.Text = pct.Format(p.Nachfragewachstumsrate)
+        m_form.WachstumFix.Text = Evdavik.Central.Instance.Translator()("VC.ja")
+        m_form.Fremdkapitalkosten.Text = pct.Format(p.fremdkapitalzins)
+        m_form.Eigenkapitalkosten.Text = pct.Format(p.EKKZ(m_document, New norlebex.UWert.EKKParamPerYear(uw.Planungen(0)("eigenkapitalquote"))))
+        m_form.WACC.Text = pct.Format(New norlebex.UWert.Unternehmenswertmodell(uw, 0, New Evdavik.Aggr.Lengths(uw, -1)).WACC(0))
+        m_form.Steuersatz.Text = pct.Format(p.Steuersatz)
+        m_form.cur1.Text = m_form.currency.unit : m_form.cur2.Text = m_form.currency.unit : m_form.cur3.Text = m_form.currency.unit
     End Sub
     Public Overrides Sub FromForm()
         m_document(ImpairmentExtension.Member) = m_form.Data
