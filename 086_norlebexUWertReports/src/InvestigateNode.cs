@@ -4,6 +4,7 @@ using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
+using Evdavik.Services;
 
 namespace norlebex.UWert.Reports {
 
@@ -14,7 +15,7 @@ namespace norlebex.UWert.Reports {
     public InvestigateNode() {
       // A new control is created per node, unlike the shared static form in BuendelManagerNode.
       m_form = new InvestigateControl();
-      Nodes.Add(new UWAllResultsNode());
+      Nodes.Add(new UWAllResultsNode { Text = Central.Instance.Translator()["VC.Bewertungsvarianten"] });
     }
 
     public override System.Windows.Forms.Control control() {

@@ -97,14 +97,14 @@ namespace norlebex.UWert.Reports
             // wACCTypDataGridViewTextBoxColumn
             // 
             this.wACCTypDataGridViewTextBoxColumn.DataPropertyName = "WACCTyp";
-            this.wACCTypDataGridViewTextBoxColumn.HeaderText = "WACCTyp";
+            this.wACCTypDataGridViewTextBoxColumn.HeaderText = "WACC-Art";
             this.wACCTypDataGridViewTextBoxColumn.Name = "wACCTypDataGridViewTextBoxColumn";
             this.wACCTypDataGridViewTextBoxColumn.ReadOnly = true;
             // 
             // risikomassDataGridViewTextBoxColumn
             // 
             this.risikomassDataGridViewTextBoxColumn.DataPropertyName = "Risikomass";
-            this.risikomassDataGridViewTextBoxColumn.HeaderText = "Risikomass";
+            this.risikomassDataGridViewTextBoxColumn.HeaderText = "Risikomaß";
             this.risikomassDataGridViewTextBoxColumn.Name = "risikomassDataGridViewTextBoxColumn";
             this.risikomassDataGridViewTextBoxColumn.ReadOnly = true;
             // 
@@ -125,21 +125,21 @@ namespace norlebex.UWert.Reports
             // blockwise
             // 
             this.blockwise.DataPropertyName = "blockwise";
-            this.blockwise.HeaderText = "blockwise";
+            this.blockwise.HeaderText = "blockweise";
             this.blockwise.Name = "blockwise";
             this.blockwise.ReadOnly = true;
             // 
             // usepensionskosten
             // 
             this.usepensionskosten.DataPropertyName = "usepensionskosten";
-            this.usepensionskosten.HeaderText = "usepensionskosten";
+            this.usepensionskosten.HeaderText = "Pensionskosten";
             this.usepensionskosten.Name = "usepensionskosten";
             this.usepensionskosten.ReadOnly = true;
             // 
             // pDAnpassenDataGridViewTextBoxColumn
             // 
             this.pDAnpassenDataGridViewTextBoxColumn.DataPropertyName = "PDAnpassen";
-            this.pDAnpassenDataGridViewTextBoxColumn.HeaderText = "PDAnpassen";
+            this.pDAnpassenDataGridViewTextBoxColumn.HeaderText = "PD-Anpassung";
             this.pDAnpassenDataGridViewTextBoxColumn.Name = "pDAnpassenDataGridViewTextBoxColumn";
             this.pDAnpassenDataGridViewTextBoxColumn.ReadOnly = true;
             // 
