@@ -73,7 +73,7 @@ Public Class ImpairmentTests
             central.SetInformation(New Evdavik.Intern.StandaloneServiceInformation(Of Evdavik.GlobalRes.ISettingsRegister)(Evdavik.GlobalRes.My.SettingsRegister, Function() New Evdavik.GlobalRes.My()))
             central.Get(Of Evdavik.GlobalRes.ISettingsRegister)(Evdavik.GlobalRes.My.SettingsRegister).SetSettings(central, New TestSettings(), "LocalFileSettingsProvider")
         End If
-        Dim positionen = "eigenkapital nettobankverbindlichkeiten pensionsrueckstellungen".Split(" "c).Select(Function(n) New teldarel.data.JAConfig.JAData With {.name = n}).ToArray() ' the valuation reads the debts
+        Dim positionen = "eigenkapital eigenkapitalquote nettobankverbindlichkeiten pensionsrueckstellungen".Split(" "c).Select(Function(n) New teldarel.data.JAConfig.JAData With {.name = n}).ToArray() ' the valuation reads the debts and the equity ratio
         teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(New teldarel.MJPlanung.JAConfigN With {
             .DatenList = {New teldarel.data.JAConfig.DataSection With {.name = "Basis", .data = positionen}}})
         Dim t As New Evdavik.Documents.DocTemplate()
