@@ -56,7 +56,10 @@ namespace norlebex.Assets
 		}
 	}
 
-	/// <summary>Editor of one asset position: its properties in a property grid.</summary>
+	/// <summary>
+	/// Editor of one asset position: its properties in a property grid. The node binds the article through
+	/// Preview.SetArticle; its preview builds the events from the document's plan years and risk factors.
+	/// </summary>
 	public class ArticleForm : UserControl, IArticleControl
 	{
 		readonly PropertyGrid m_grid = new PropertyGrid { Dock = DockStyle.Fill };
@@ -64,20 +67,18 @@ namespace norlebex.Assets
 		{
 			Controls.Add(m_grid);
 			Preview = new ArticlePreview(null);
+			Preview.ArticleSet += (s, e) =>
+			{
+				m_grid.SelectedObject = Preview.Article;
+				Preview.Context = Preview.Document == null ? null : new AssetEventContext(Preview.Document);
+			};
 		}
 		public Article Article
 		{
 			get { return Preview.Article; }
-			set { Preview.SetArticle(value, Preview.Document); m_grid.SelectedObject = value; }
+			set { Preview.SetArticle(value, Preview.Document); }
 		}
 		public ArticlePreview Preview { get; }
-
-		// The node binds the article through Preview.SetArticle, so the grid picks it up when shown.
-		protected override void OnVisibleChanged(EventArgs e)
-		{
-			base.OnVisibleChanged(e);
-			if (Visible && m_grid.SelectedObject != Preview.Article) m_grid.SelectedObject = Preview.Article;
-		}
 	}
 	public class FormGold : ArticleForm { }
 	public class FormGoldEUR : ArticleForm { }

@@ -161,7 +161,11 @@ namespace Evdavik.Inventory
 			Article = article;
 			Document = doc;
 			Spots = article.Preview.Spots;
+			ArticleSet?.Invoke(this, EventArgs.Empty);
 		}
+
+		/// <summary>Raised when SetArticle binds the article and document the editor shows.</summary>
+		public event EventHandler ArticleSet;
 
 		public void ForcedUpdateEventsAndSpots()
 		{
@@ -192,7 +196,14 @@ namespace Evdavik.Inventory
 		}
 
 		public string Id { get; set; }
-		public string Label { get; set; }
+
+		/// <summary>The article's name; its tree node (003 ArticleNode) follows it.</summary>
+		public string Label
+		{
+			get => m_label;
+			set { if (value != m_label) { m_label = value; OnPropertyChanged(nameof(Label)); } }
+		}
+		string m_label;
 
 		[XmlIgnore]
 		public ArticlePreview Preview { get; }
@@ -227,7 +238,8 @@ namespace Evdavik.Inventory
 	{
 		public string Name { get; set; }
 
-		public BindingList<Article> List { get; } = new BindingList<Article>();
+		/// <summary>The articles; a new one comes from the page's IArticleCreator (the binding's AddingNew), as Article is abstract.</summary>
+		public BindingList<Article> List { get; } = new BindingList<Article> { AllowNew = true };
 
 		[XmlIgnore]
 		public IDocument Document { get; private set; }
