@@ -103,17 +103,7 @@ namespace norlebex.Risiken
 		/// </summary>
 		private bool OnDelete(int n)
 		{
-			teldarel.data.Risiko risiko;
-			if (this.Kategorie == null)
-			{
-				risiko = this.m_inventar.Risiken[n];
-			}
-			else
-			{
-				// Index n counts within the category's risks in enumeration order; if n is out of
-				// range, risiko is null and the Predefined check throws.
-				risiko = this.m_inventar.RiskByKategorie(this.Kategorie.sign).Skip(n).FirstOrDefault<teldarel.data.Risiko>();
-			}
+			teldarel.data.Risiko risiko = this.RiskAt(n);
 			if (risiko.Predefined)
 			{
 				return false;
@@ -124,6 +114,17 @@ namespace norlebex.Risiken
 			}
 			this.m_inventar.Delete(risiko);
 			return true;
+		}
+		/// <summary>The risk of the page's n-th button: the n-th of the inventory, or of the category when one is set.</summary>
+		protected virtual teldarel.data.Risiko RiskAt(int n)
+		{
+			if (this.Kategorie == null)
+			{
+				return this.m_inventar.Risiken[n];
+			}
+			// Index n counts within the category's risks in enumeration order; if n is out of
+			// range, the risk is null and the Predefined check throws.
+			return this.m_inventar.RiskByKategorie(this.Kategorie.sign).Skip(n).FirstOrDefault<teldarel.data.Risiko>();
 		}
 		public string NeuText
 		{

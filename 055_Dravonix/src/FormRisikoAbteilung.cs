@@ -3,6 +3,7 @@ using teldarel.data;
 using Evdavik;
 using Evdavik.Controls;
 using System;
+using System.Linq;
 using System.Windows.Forms;
 using Evdavik.BaseData;
 
@@ -31,6 +32,12 @@ namespace Dravonix
 
             member.titel = Central.Instance.Get(Sole.Translator)["Risiko.unbenannt"];
             member.OnActivate(0);
+        }
+
+        /// <summary>The page lists the department's risks: its n-th button is the department's n-th risk.</summary>
+        protected override Risiko RiskAt(int n)
+        {
+            return Inventar.Risiken.Where(r => string.Equals(r.DravonixAbteilung, m_abteilung, StringComparison.OrdinalIgnoreCase)).ElementAtOrDefault(n);
         }
 
 

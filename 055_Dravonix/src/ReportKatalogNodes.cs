@@ -1,4 +1,6 @@
+using System.Linq;
 using Evdavik.Nodes;
+using teldarel.data;
 
 namespace Dravonix {
 	/// <summary>Ressort grouping node (no report of its own): HA reports, or HA groups of department reports.</summary>
@@ -36,15 +38,22 @@ namespace Dravonix {
 		}
 	}
 
-	/// <summary>Overview over all units (shown with "Mit CVar").</summary>
+	/// <summary>Overview over all units (shown with "Mit CVar"): the whole, then each Ressort, HA and department the run requested.</summary>
 	public class ReportOverviewNode : ReportAbteilungNode {
 		public ReportOverviewNode() : base(null) { }
+		protected override System.Collections.Generic.IEnumerable<Named> Units =>
+			new[] { new Named { name = "", Label = "Gesamt" } }.Concat(DravonixExtension.Katalog.Ressorts.SelectMany(r =>
+				new Named[] { r }.Concat(r.Hauptabteilungen.SelectMany(h => new Named[] { h }.Concat(h.Abteilungen)))));
 	}
 
-	/// <summary>Risks of one department of the catalogue: FormRisikoAbteilung, whose new risks belong to the department.</summary>
+	/// <summary>
+	/// Risks of one department of the catalogue: a risk page (RisikoCompact) for each risk whose DravonixAbteilung is the
+	/// department, in the inventory's order, and FormRisikoAbteilung listing them, whose new risks belong to the department.
+	/// </summary>
 	public class RisikoAbteilungNode : PrintableNavigatorNode {
 		public Abteilung Abteilung { get; }
 		FormRisikoAbteilung m_form;
+		Risikoinventar m_inventar;
 		public RisikoAbteilungNode(Abteilung a) : base() {
 			Abteilung = a;
 			Text = a.Label;
@@ -52,7 +61,38 @@ namespace Dravonix {
 		public override System.Windows.Forms.Control control() => m_form ?? (m_form = new FormRisikoAbteilung(Abteilung.name));
 		public override void ToForm() {
 			base.ToForm();
-			((FormRisikoAbteilung)control()).Inventar = norlebex.Risiken.RI.Risikoinventar.Wrap(m_document).Content;
+			((FormRisikoAbteilung)control()).Inventar = m_inventar;
+		}
+
+		bool Mine(Risiko r) => string.Equals(r.DravonixAbteilung, Abteilung.name, System.StringComparison.OrdinalIgnoreCase);
+
+		protected override void OnSetDocument() {
+			base.OnSetDocument();
+			m_inventar = norlebex.Risiken.RI.Risikoinventar.Wrap(m_document).Content;
+			m_inventar.RiskBulkOperation += Rebuild;
+			m_inventar.RiskInsert += (risk, before) => {
+				if (!Mine(risk)) return;
+				Nodes.Insert(m_inventar.Risiken.Where(Mine).ToList().IndexOf(risk), RiskNode(risk));
+				m_form?.UpdateButtons(Nodes);
+			};
+			m_inventar.RiskDelete += risk => {
+				foreach (var n in Nodes.OfType<norlebex.Risiken.IRisikoChild>().Where(n => n.Risiko == risk).ToList()) Nodes.Remove((System.Windows.Forms.TreeNode)n);
+				m_form?.UpdateButtons(Nodes);
+			};
+			Rebuild();
+		}
+
+		void Rebuild() {
+			Nodes.Clear();
+			foreach (var risk in m_inventar.Risiken.Where(Mine)) Nodes.Add(RiskNode(risk));
+			m_form?.UpdateButtons(Nodes);
+		}
+
+		FormNode RiskNode(Risiko risk) {
+			var node = new norlebex.Risiken.RisikoCompactNode();
+			((norlebex.Risiken.IRisikoChild)node).Risiko = risk;
+			node.Document = m_document;
+			return node;
 		}
 	}
 }

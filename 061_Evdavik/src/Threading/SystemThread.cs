@@ -56,8 +56,10 @@ namespace Evdavik.Threading
                 // WaitAny returns 0 only for episode start. Quit ends the loop.
                 while (WaitHandle.WaitAny(m_startorbreak) == 0)
                 {
+                    // break, not return: the finished handle below is set on leaving, else the master that
+                    // has just started this episode waits for it forever (an error in another slave)
                     if (Termination.IsAbortRequested)
-                        return;
+                        break;
                     RunEpisode();
                     m_episodeFinished.Set();
                     i++;
