@@ -206,4 +206,21 @@ namespace StratNav.Tests
 			TreeWalkTests.Walk();
 		}
 	}
+
+	/// <summary>The program started with the fifth shipped configuration (StratNav5.dat, packed from 079_StratNav/config5).</summary>
+	public class ProgramFixture5 : ProgramFixture { public ProgramFixture5() : base("StratNav5.dat") { } }
+
+	[CollectionDefinition("Program5")]
+	public class ProgramCollection5 : ICollectionFixture<ProgramFixture5> { }
+
+	/// <summary>The fifth shipped configuration's tree (the Dravonix frame, its catalogues and the asset inventory).</summary>
+	[Collection("Program5")]
+	public class TreeWalkTests5
+	{
+		readonly ProgramFixture5 F;
+		public TreeWalkTests5(ProgramFixture5 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheFifthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), "Walk_");
+	}
 }

@@ -27,7 +27,7 @@ namespace StratNav.Tests
 			public IEnumerable<IKatalogElement> Elements => new IKatalogElement[0];
 		}
 
-		// the catalogue as shipped in 079_StratNav/config/Dravonix.Ressorts.xml
+		// the first Ressort of the catalogue shipped in 079_StratNav/config/Dravonix.Ressorts.xml
 		const string Xml = "<TalneTro><Ressort name=\"R1\" Label=\"Ressort 1\"><HA name=\"HA1\" Label=\"Hauptabteilung 1\">"
 			+ "<Abteilung name=\"A1\" Label=\"Abteilung 1\" /></HA></Ressort></TalneTro>";
 
