@@ -148,7 +148,7 @@ namespace norlebex.KreditSpiegel {
 		private void Nominalzins_TextChanged(object sender, System.EventArgs e) {
 			if (m_phase != null) {
 				double v;
-				Nominalzins.GetDoubleValue(out v);
+				Nominalzins.GetPercentValue(out v);
 				m_phase.Zinssatz.Festzins = v;
 			}
 		}
@@ -188,7 +188,7 @@ namespace norlebex.KreditSpiegel {
 	        m_phase = (PhaseAnnuitaet)value;
 	        this.Duration.Span = m_phase.TotalLength;
 	        this.Zahlungsweise.PeriodInMonths = m_phase.PeriodInMonths;
-	        this.Nominalzins.SetDoubleValue(m_phase.Zinssatz.Festzins);
+	        this.Nominalzins.SetPercentValue(m_phase.Zinssatz.Festzins);
 		    }
 	    }
 	}

@@ -79,12 +79,12 @@ namespace norlebex.KreditSpiegel
 		public override double Tilgung(PhaseAbsolute ph, Interval interval, ZinsParam z)
 			{
 			double periodlen = PeriodLength.Absolute("30/360", ph.PhaseBegin).LengthInYears;
-			double facint =  m_zins.Festzins * periodlen;
+			double facint =  Zinssatz.Festzins * periodlen;
 			// With a zero rate the annuity formula would divide by zero, so NaN marks the result
 			// as undefined.
 			if (facint == 0) return double.NaN; // invalid 0 denominator exception
 			if (PeriodInMonths == 0) return 0;
-			double rate = RateProPeriode(ph.RestschuldEndeVorphase, m_zins.Festzins, periodlen, ProjectedPeriods());
+			double rate = RateProPeriode(ph.RestschuldEndeVorphase, Zinssatz.Festzins, periodlen, ProjectedPeriods());
 			// The first repayment is the payment less the interest; each later one grows by (1+i),
 			// so payment = repayment + interest in every period.
 			double bank = rate - facint * ph.RestschuldEndeVorphase;
@@ -102,10 +102,10 @@ namespace norlebex.KreditSpiegel
 		public override double Zinsaufwand(PhaseAbsolute ph, Interval interval, ZinsParam z)
 			{
 			double periodlen = PeriodLength.Absolute("30/360", ph.PhaseBegin).LengthInYears;
-			double facint =  m_zins.Festzins * periodlen;
+			double facint =  Zinssatz.Festzins * periodlen;
 			if (facint == 0) return double.NaN; // invalid 0 denominator exception
 			if (PeriodInMonths == 0) return 0;
-			double rate = RateProPeriode(ph.RestschuldEndeVorphase, m_zins.Festzins, periodlen, ProjectedPeriods());
+			double rate = RateProPeriode(ph.RestschuldEndeVorphase, Zinssatz.Festzins, periodlen, ProjectedPeriods());
 			// The interest in a period is the payment less that period's repayment, counted by
 			// period start.
 			double rate1 = rate - facint * ph.RestschuldEndeVorphase;

@@ -23,12 +23,12 @@ namespace norlebex.KreditSpiegel
 		public override double Tilgung(PhaseAbsolute ph, Interval interval, ZinsParam z)
 			{
 			double periodlen = PeriodLength.Absolute("30/360", ph.PhaseBegin).LengthInYears;
-			double facint = m_zins.Festzins * periodlen;
+			double facint = Zinssatz.Festzins * periodlen;
 			if (facint == 0) return double.NaN; // invalid 0 denominator exception
 			if (PeriodInMonths == 0) return 0;
 			// Only the debt above the balloon is amortised by the annuity.
 			double schuld = ph.RestschuldEndeVorphase - Rest(ph.Kredit);
-			double rate = RateProPeriode(schuld, m_zins.Festzins, periodlen, ProjectedPeriods());
+			double rate = RateProPeriode(schuld, Zinssatz.Festzins, periodlen, ProjectedPeriods());
 			double bank = rate - facint * schuld;
 			double s = 0;
 			foreach (KalenderInterval K in AbsoluteIntervals(ph))
@@ -43,11 +43,11 @@ namespace norlebex.KreditSpiegel
 		public override double Zinsaufwand(PhaseAbsolute ph, Interval interval, ZinsParam z)
 			{
 			double periodlen = PeriodLength.Absolute("30/360", ph.PhaseBegin).LengthInYears;
-			double facint = m_zins.Festzins * periodlen;
+			double facint = Zinssatz.Festzins * periodlen;
 			if (facint == 0) return double.NaN; // invalid 0 denominator exception
 			if (PeriodInMonths == 0) return 0;
 			double schuld = ph.RestschuldEndeVorphase - Rest(ph.Kredit);
-			double rate = RateProPeriode(schuld, m_zins.Festzins, periodlen, ProjectedPeriods());
+			double rate = RateProPeriode(schuld, Zinssatz.Festzins, periodlen, ProjectedPeriods());
 			double rate1 = rate - facint * schuld;
 			double s = 0;
 			// The balloon stays outstanding the whole time, so its interest is added to each

@@ -75,6 +75,10 @@ namespace StratNav.Tests
 			var k = Assert.Single(kredite, x => x.bezeichnung == "Darlehen A");
 			Assert.Equal(100000, k.nominal);
 			Assert.Equal("Hausbank", k.bank);
+			// the list converts the USD credit with the factor USD before the page "Risikofaktoren" was visited
+			var errors = P.Rec.Errors.Count;
+			P.Select("Kreditspiegel");
+			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 
 		[Fact]

@@ -22,6 +22,7 @@ namespace norlebex.Divers
 		private readonly DoubleBox m_factor = new DoubleBox { Left = 290, Top = 0, Width = 45 };
 		private readonly CheckBox m_fix = new CheckBox { Left = 340, Top = 0, Width = 120, AutoSize = true };
 		private ErrorProvider m_ep;
+		private ZinsDefinition m_def;
 		private string m_textstring = "VC.Zinssatz";
 
 		public FlexZinsControl()
@@ -30,7 +31,10 @@ namespace norlebex.Divers
 			Height = 24; Width = 470;
 			m_ref.Items.Add(ZinsDefinition.FIX);
 			m_ref.SelectedIndex = 0;
-			m_ref.SelectedIndexChanged += (s, e) => { bool var = !IsFixSelected; m_factor.Enabled = var; m_fix.Enabled = var; };
+			m_ref.SelectedIndexChanged += (s, e) => { bool var = !IsFixSelected; m_factor.Enabled = var; m_fix.Enabled = var; Store(); };
+			m_zins.TextChanged += (s, e) => Store();
+			m_factor.TextChanged += (s, e) => Store();
+			m_fix.CheckedChanged += (s, e) => Store();
 			m_factor.SetDoubleValue(1.0);
 			OnCultureChanged();
 		}
@@ -44,29 +48,38 @@ namespace norlebex.Divers
 
 		private bool IsFixSelected => m_ref.SelectedItem as string == ZinsDefinition.FIX;
 
-		/// <summary>The rate shown; reading it builds a new definition from the fields.</summary>
+		/// <summary>The rate shown: the definition given, which the fields edit in place (a new one when none was given).</summary>
 		public ZinsDefinition Definition
 		{
 			get
 			{
-				var z = new ZinsDefinition();
-				if (m_zins.GetDoubleValue(out double p)) z.Festzins = p / 100; else m_ep?.SetError(m_zins, "?");
-				z.Varzins = m_ref.SelectedItem as string ?? ZinsDefinition.FIX;
-				if (!IsFixSelected)
-				{
-					if (m_factor.GetDoubleValue(out double f)) z.Factor = f;
-					z.FixFromStart = m_fix.Checked;
-				}
-				return z;
+				if (m_def == null) { m_def = new ZinsDefinition(); Store(); }
+				return m_def;
 			}
 			set
 			{
 				var z = value ?? new ZinsDefinition();
+				m_def = null; // filling the fields writes into no definition
 				FillReferences(z.Varzins);
 				m_zins.SetPercentValue(z.Festzins);
 				m_ref.SelectedItem = z.IsFix ? ZinsDefinition.FIX : z.Varzins;
 				m_factor.SetDoubleValue(z.Factor);
 				m_fix.Checked = z.FixFromStart;
+				m_def = z;
+			}
+		}
+
+		private void Store()
+		{
+			if (m_def == null) return;
+			bool ok = m_zins.GetDoubleValue(out double p);
+			if (ok) m_def.Festzins = p / 100;
+			m_ep?.SetError(m_zins, ok ? "" : "?");
+			m_def.Varzins = m_ref.SelectedItem as string ?? ZinsDefinition.FIX;
+			if (!IsFixSelected)
+			{
+				if (m_factor.GetDoubleValue(out double f)) m_def.Factor = f;
+				m_def.FixFromStart = m_fix.Checked;
 			}
 		}
 

@@ -69,6 +69,7 @@ namespace norlebex.Risikofaktor
 		public double ConvertToEUR(double amount, int year, string currency)
 		{
 			if (string.IsNullOrEmpty(currency) || currency == "EUR") return amount;
+			if (!ContainsKey(currency)) m_szenario.EnsureCreation(RFSetup.CurrentDefinitions.All); // the factors not made yet (the page "Risikofaktoren" makes them)
 			if (!ContainsKey(currency)) throw new InvalidOperationException("Währung " + currency + " ist kein Risikofaktor");
 			return amount / this[currency][year];
 		}
