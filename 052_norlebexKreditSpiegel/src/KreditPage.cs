@@ -1,41 +1,35 @@
 using System;
 using System.Linq;
-using System.Windows.Forms;
+using Evdavik.Aggr;
 using Evdavik.Documents;
 
 namespace norlebex.KreditSpiegel
 {
 	/// <summary>
-	/// Options page "Kreditspiegel-ABS": the key figure the ABS credits are judged by and the way
-	/// the overdraft use is spread over the overdraft credits; written to the document's
-	/// DispoParameter on OK/Apply.
+	/// Options page "Kreditspiegel-ABS": the document's overdraft parameters in the credit mirror's editor
+	/// (credit line by the key figure of the first plan year, its style, the threshold, the distribution
+	/// method; the ABS credits are judged by the same key figure); each entry goes into the parameters.
 	/// </summary>
-	public class KreditPage : UserControl
+	public class KreditPage : FormDispoParameter
 	{
-		private readonly DispoParameter m_dp;
-		private readonly ComboBox m_kennzahl = new ComboBox { Left = 160, Top = 8, Width = 220, DropDownStyle = ComboBoxStyle.DropDownList };
-		private readonly ComboBox m_methode = new ComboBox { Left = 160, Top = 38, Width = 220, DropDownStyle = ComboBoxStyle.DropDownList };
+		private readonly DispoParameter m_param;
 
 		public KreditPage(IFormOptions form, DispoParameter dp)
 		{
-			m_dp = dp;
-			Controls.Add(new Label { Text = "Kennzahl für ABS", Left = 8, Top = 11, AutoSize = true });
-			Controls.Add(new Label { Text = "Verteilung Kontokorrent", Left = 8, Top = 41, AutoSize = true });
-			Controls.Add(m_kennzahl);
-			Controls.Add(m_methode);
-			var kz = KSSetup.Dispokennzahlen()?.Kennzahlen ?? new DispoKennzahl[0];
-			m_kennzahl.Items.AddRange(kz);
-			m_kennzahl.SelectedItem = kz.FirstOrDefault(k => dp != null && string.Equals(k.member, dp.abskennzahl, StringComparison.OrdinalIgnoreCase));
-			m_methode.Items.AddRange(Enum.GetNames(typeof(DispoMethod)));
-			m_methode.SelectedItem = (dp?.DispoMethod ?? DispoMethod.Zins).ToString();
-			if (form != null) form.ApplyClicked += bOK => { if (bOK) Apply(); };
+			m_param = dp;
+			AutoScroll = true;
 		}
 
-		public void Apply()
+		/// <summary>The formula editors fill their lists when they load, so the parameters are shown after that.</summary>
+		protected override void OnLoad(EventArgs e)
 		{
-			if (m_dp == null) return;
-			if (m_kennzahl.SelectedItem is DispoKennzahl k) m_dp.abskennzahl = k.member;
-			if (m_methode.SelectedItem is string m) m_dp.DispoMethod = (DispoMethod)Enum.Parse(typeof(DispoMethod), m);
+			base.OnLoad(e);
+			var doc = new RDoc(NavBase.Program.CurrentDocument);
+			SetCurrency(doc.currency);
+			SetDP(m_param, doc.planungen.Length > 0 ? doc.planungen[0] : doc.Jahresabschluesse.letzter(), null); // without the credit line calculator (its own page)
+			KontokorrentAktuell.Text = doc.currency.format(doc.Get(KS.Kredite).DispoKredite.kredite.Sum(k => k.nominal));
+			MaxLimi.Text = m_param.MaxLimi.ToString("N2");
+			MaxLimi.Validated += (s, a) => { if (double.TryParse(MaxLimi.Text, out double v)) m_param.MaxLimi = v; };
 		}
 	}
 }

@@ -70,13 +70,13 @@ namespace Evdavik.Sim
     }
 
     /// <summary>
-    /// Pushes the value of every condition source of a regular loop to its condition target.
+    /// Pushes the value of every condition source of a regular loop to its condition target and its period slot.
     /// </summary>
     internal class ConditionCountRegular : IAction
     {
         private readonly IResultSourceAndTarget<bool>[] m_conditions;
         private readonly ICompetence m_competence;
-        private (IValueSource<bool> source, DropVector.CPusher pusher)[] m_push;
+        private (IValueSource<bool> source, DropVector.CPusher pusher, IPropertyAccessor<bool> slot)[] m_push;
 
         public ConditionCountRegular(IEnumerable<IResultSourceAndTarget<bool>> conditions, ICompetence competence)
         {
@@ -88,12 +88,12 @@ namespace Evdavik.Sim
 
         public void Initialize(ActionParameter param)
         {
-            var list = new List<(IValueSource<bool>, DropVector.CPusher)>();
+            var list = new List<(IValueSource<bool>, DropVector.CPusher, IPropertyAccessor<bool>)>();
             foreach (var c in m_conditions)
             {
                 c.Source.Initialize(param);
-                var pusher = param.DropVector.Condition(c.Target);
-                if (pusher != null) list.Add((c.Source, pusher));
+                // the condition's slot of the period ("_Condition_" + name), which combined conditions (OrCondition) read
+                list.Add((c.Source, param.DropVector.Condition(c.Target), param.SimTemplate.AccessorOf<bool>("_Condition_" + c.Source.Name)));
             }
             m_push = list.ToArray();
         }
@@ -101,7 +101,11 @@ namespace Evdavik.Sim
         public void Action(ActionParameter param)
         {
             for (int i = 0; i < m_push.Length; i++)
-                m_push[i].pusher.SetRegular(m_push[i].source.GetValue(param));
+            {
+                bool value = m_push[i].source.GetValue(param);
+                if (m_push[i].slot != null) m_push[i].slot[param.simperiod] = value;
+                m_push[i].pusher?.SetRegular(value);
+            }
         }
     }
 

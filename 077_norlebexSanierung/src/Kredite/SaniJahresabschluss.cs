@@ -129,6 +129,9 @@ namespace norlebex.Sanierung.Kredite
 			int Verbesserung1ID = 0;
 			int[] UmschuldungPro = new int[2];
 			int[] UmschuldungPool = new int[2];
+			// loops by the first default period without (V) and with restructuring (W), MaxPeriods for none
+			int[,] VW = new int[findings.MaxPeriods + 1, findings.MaxPeriods + 1];
+			int[] ausfall = new int[2];
 			UmschuldungPro[0] = 0;
 			UmschuldungPro[1] = 0;
 			UmschuldungPool[0] = 0;
@@ -218,6 +221,7 @@ namespace norlebex.Sanierung.Kredite
 							ausfallid = p;
 							break;
 						}
+					ausfall[al] = ausfallid < 0 ? findings.MaxPeriods : ausfallid;
 					// Only default-free runs enter the refinancing pool; refinancing counts when
 					// terminal free cash flow capitalised at WACC exceeds net bank debt, e.g. 10 /
 					// 0.08 = 125 > 100.
@@ -245,9 +249,12 @@ namespace norlebex.Sanierung.Kredite
 						}
 					}
 				}
-
+				VW[ausfall[0], ausfall[1]]++;
 			}
 
+			for (int i = 0; i <= findings.MaxPeriods; ++i)
+				for (int j = 0; j <= findings.MaxPeriods; ++j)
+					findings.AddLikeliness(new Likeliness(new ResultName(string.Format("V{0}W{1}", i + 1, j + 1), 0, 0), (double)VW[i, j] / m_loops));
 			// Shares of loops in which investor or former owners gain, over all loops.
 			findings.AddLikeliness(new Likeliness(new ResultName("VerbesserungInvestor", 0, 0), (double)Verbesserung1ID
 				/ (double)m_loops));

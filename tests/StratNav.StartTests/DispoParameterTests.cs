@@ -1,0 +1,69 @@
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Services;
+using norlebex.KreditSpiegel;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The overdraft parameters on the options page "Kreditspiegel" (052 FormDispoParameter), in the second configuration's restructuring run.</summary>
+	[Collection("Program2")]
+	public class DispoParameterTests
+	{
+		readonly ProgramFixture2 F;
+		public DispoParameterTests(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>Bank debt of 800 under a credit line of 1,000 is never illiquid; over a line of 500 it is illiquid, and so
+		/// insolvent, in every run; the bank's row on "Sanierung Bewertung" has its probability of a gain.</summary>
+		[Fact]
+		public void CreditLine_OfTheOptionsPage_DecidesIlliquidity() => F.Run(typeof(DispoParameterTests), nameof(CreditLine_));
+		static void CreditLine_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			P.Command("FileNew"); // the WPF result nodes are missing under Mono
+			P.Ui(() =>
+			{
+				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo());
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) ja["verbindlichkeitenBanken"] = 800;
+			});
+			var f = Simulate("1000");
+			Assert.All(Conditions(f, "Illiquiditaet"), p => Assert.Equal(0, p));
+			f = Simulate("500");
+			Assert.All(Conditions(f, "Illiquiditaet").Concat(Conditions(f, "Insolvenz")), p => Assert.Equal(1, p));
+			// the bank's probability of a gain: no abort condition set, so no run defaults (never, never), where the values with and without are equal
+			Assert.Equal(0, P.Ui(() => new norlebex.Sanierung.Kredite.BankRenditen(Doc).WktPositiveWertaenderung));
+		}
+
+		static System.Collections.Generic.IEnumerable<double> Conditions(Evdavik.Sim.Findings f, string name) =>
+			Enumerable.Range(0, f.MaxPeriods).SelectMany(p => new[] { 0, 1 }.Select(a => f.Likeliness[name, p, a].Probability));
+
+		/// <summary>Enters the lower credit line ("maximaler Kreditrahmen" below the key figure's lower bound) and simulates.</summary>
+		static Evdavik.Sim.Findings Simulate(string line)
+		{
+			P.Answer(f =>
+			{
+				var page = ProgramHost.All(f).OfType<TabPage>().First(t => t.Text == "Kreditspiegel");
+				((TabControl)page.Parent).SelectedTab = page;
+				Application.DoEvents();
+				ProgramHost.All(page).Single(b => b.Name == "UnterKreditrahmen").Text = line;
+				f.ValidateChildren();
+				return ProgramHost.Press(f, "OK");
+			});
+			Assert.Empty(P.Command("EditOptions"));
+			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 100;
+			try
+			{
+				Assert.Empty(P.Command("Simulate"));
+				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
+				Assert.True(sf.FinishedEvent.WaitOne(300000));
+				Assert.Null(sf.Run.Error);
+				return sf.Run.Ergebnisse;
+			}
+			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
+		}
+	}
+}
