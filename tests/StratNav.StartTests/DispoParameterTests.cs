@@ -27,6 +27,9 @@ namespace StratNav.Tests
 			P.Ui(() =>
 			{
 				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo());
+				var loan = KSSetup.CreateTilgung(); loan.nominal = 500; loan.anfang = Doc.IstJahresabschluesse().letzter().enddate.AddDays(1); // a loan the bank values
+				loan.Phasen[1].Zinssatz.Festzins = 0.05; loan.Phasen[1].TotalLength = new norlebex.Divers.DaySpan(5, 0, 0);
+				Doc.Get(KS.Kredite).AddKredit(loan);
 				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) ja["verbindlichkeitenBanken"] = 800;
 			});
 			var f = Simulate("1000");
