@@ -204,7 +204,8 @@ namespace Evdavik.Elements.Chart
 		protected RectangleF m_ChartRect;
 
 		public ChartLegend Legende { get; } = new ChartLegend();
-		public SizeF size { get; set; }
+		/// <summary>The extent of the laid out title, axes and legend.</summary>
+		public SizeF size => new SizeF(YAxis.width + XAxis.width + Legende.width, Math.Max(titel.height + YAxis.height + XAxis.height, Legende.height));
 		public BarChartLines Lines { get; set; }
 
 		public ChartDef() : this(new TitelDef(), new XAxisDef(), new YAxisDef(), Color.White) { }
@@ -367,7 +368,6 @@ namespace Evdavik.Elements.Chart
 			XAxis.axisposition = YAxis.ScaleValue(YAxis.axiscross) - YAxis.height;
 			YAxis.axisposition = XAxis.ScaleValue(XAxis.axiscross);
 			Legende.Location = new PointF(chartrect.Right, 0);
-			size = new SizeF(YAxis.width + XAxis.width + Legende.width, Math.Max(titel.height + YAxis.height + XAxis.height, Legende.height));
 		}
 		/// <summary>Stretches the y axis so the whole chart is the given height.</summary>
 		public void SetFullHeight(float height)

@@ -113,9 +113,8 @@ namespace norlebex.Risiken
 
         protected void FillColumn(PropertyProvider jahr, string column)
         {
-            // The grid column index is reused as the DataTable column index, so both must keep the
-            // same column order.
-            FillColumn(jahr, this.treeGridView1.Columns[column].Index);
+            // the table's own column: a grid bound to it need not show the column yet (Mono's grid makes none for a column added to the bound table)
+            FillColumn(jahr, dt.Columns[column].Ordinal);
         }
 
         protected void FillColumn(PropertyProvider jahr, int column)
@@ -241,6 +240,7 @@ namespace norlebex.Risiken
                 foreach (DataColumn column in m_yearcolumns)
                 {
                     dt.Columns.Remove(column);
+                    if (treeGridView1.Columns.Contains(column.ColumnName)) treeGridView1.Columns.Remove(column.ColumnName); // the one added below
                 }
                 m_yearcolumns.Clear();
                 // neue Datenspalten anlegen
@@ -251,6 +251,8 @@ namespace norlebex.Risiken
                     DataColumn column = new DataColumn("J" + ix, typeof(object));
                     m_yearcolumns.Add(column);
                     dt.Columns.Add(column);
+                    // the grid's column for it, which Mono's grid does not make for a column added to its bound table
+                    if (!treeGridView1.Columns.Contains(column.ColumnName)) treeGridView1.Columns.Add(new DataGridViewTextBoxColumn { Name = column.ColumnName, DataPropertyName = column.ColumnName });
                 }
                 // spaltenwerte neu vergeben
                 ThreadPool.QueueUserWorkItem(Fill);

@@ -90,7 +90,6 @@ namespace StratNav.Tests
 		static void Simulate_()
 		{
 			DocumentWithTwoRisks(true);
-			P.Ui(() => Doc.PlanJahresabschluesse().letzter()["GKR_ROCE"] = 0.12);
 			var run = SimulateCommand();
 			Assert.Null(run.Error);
 			// the findings are in the document: the mean pre-tax result of the plan year is 3500 - 1000 - 0.5 * 3000
@@ -102,10 +101,11 @@ namespace StratNav.Tests
 			Assert.Contains("1.000,00", inventory); // in the configuration's culture (de-DE)
 			Assert.Matches("1\\.(49|50)[0-9],[0-9]{2}", inventory);
 			PageText("Risiko-Rendite-Profil");
-			// its point: x = the WACC, here the cost of equity (no interest-bearing debt: (EKW k + 0) / (EKW + 0)), y = ROCE at the level (its plan value in every loop)
+			// its point: x = the WACC, here the cost of equity (no interest-bearing debt: (EKW k + 0) / (EKW + 0)), y = ROCE at the level 95 %:
+			// the pre-tax result over the adjusted total (equity 1000), in the half of the loops without the triangle risk (3500 - 1000) / 1000
 			var point = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderRRProfil>().Single().chart[0].points[0]);
 			Assert.Equal(new norlebex.UWert.UWDocument(Doc).UWParameter.eigenkapitalkosten, point.xvalue, 6);
-			Assert.Equal(0.12, point.yvalue, 6);
+			Assert.Equal(2.5, point.yvalue, 6);
 			PageText("Grafiken mit Streuung");
 			// its growth chart: the actual year at 0, then the plan year's growth
 			var growth = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderLineChartWachstum>().Single().chart[0].points.Select(p => p.yvalue).ToArray());

@@ -111,6 +111,8 @@ namespace teldarel.data
             [XmlAttribute] public string name;
             [XmlAttribute] public string formula;
             [XmlAttribute] public string label;
+            /// <summary>Value of the position in a new statement (as 008 TemplateConfig's JAData), else 0.</summary>
+            [XmlAttribute] public string DefaultValue;
             [XmlAnyAttribute] public XmlAttribute[] attributes;
 
             /// <summary>Value of a free attribute, null when missing.</summary>
@@ -125,6 +127,7 @@ namespace teldarel.data
             public void ToTemplate(PropertyValueTemplate template)
             {
                 if (!string.IsNullOrEmpty(label)) template.SetAttribute(new Evdavik.Algebra.Attributes.AttrID<Prop, string>("label"), label);
+                if (DefaultValue != null) template.DefaultValue = DefaultValue;
                 if (attributes != null)
                     foreach (var a in attributes)
                     {

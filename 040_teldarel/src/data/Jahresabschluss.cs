@@ -20,7 +20,7 @@ namespace teldarel.data
     /// closing date, linked to the statement of the year before.
     /// </summary>
     [XmlInclude(typeof(Planjahr))]
-    public class Jahresabschluss : PropertyProvider
+    public class Jahresabschluss : PropertyProvider, ICopyFrom
     {
         [XmlIgnore] public Jahresabschluss Vorjahr { get; set; }
         [XmlIgnore] public IJAManager JAManager { get; set; }
@@ -77,6 +77,12 @@ namespace teldarel.data
         public void AddYears(int years) { enddate = enddate.AddYears(years); }
 
         public override string ToString() { return bezeichnung; }
+
+        // a copy of the positions this statement can write (032 ImpactPeriod.Reset restores a trial year from its original)
+        bool ICopyFrom.CanFastCopy(Type source) { return false; }
+        void ICopyFrom.CopyFrom(PropertyProvider source) { Jahresabschluesse.CopyWhatPossible(source, this); }
+        void ICopyFrom.CopyDoubleFrom(PropertyProvider source) { Jahresabschluesse.CopyWhatPossible(source, this); }
+        void ICopyFrom.InitializeCopy(ProviderTemplate Template, bool bSave) { }
     }
 
     /// <summary>

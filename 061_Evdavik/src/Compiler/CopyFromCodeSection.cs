@@ -48,7 +48,8 @@ namespace Evdavik.Compiler
         /// </summary>
         public override void RegisterEnvironment(CodingParameter cp)
         {
-            cp.CurrentClass.AddInterface<ICopyFrom>(true);
+            // listed even where the base class implements it (040 Jahresabschluss): the explicit members below re-implement it
+            cp.CurrentClass.AddInterface<ICopyFrom>(false);
             t = cp.CurrentClass.template;
             foreach (var s in m_sourceAssembly)
                 cp.env.referencedassemblies.Add(s);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
 
@@ -65,6 +66,8 @@ namespace Evdavik.BaseCtrl
 				left = c.AbsoluteRight;
 			}
 			foreach (IFormAlign l in lines) l.SetFormAlign(this);
+			// the boxes the lines stand in take their final size (Input stacks its boxes by it)
+			foreach (var b in lines.OfType<Control>().Select(l => l.Parent).OfType<GenericJABox>().Distinct()) b.FitLines();
 		}
 		static void Collect(Control c, List<IFormAlign> lines)
 		{
@@ -73,11 +76,10 @@ namespace Evdavik.BaseCtrl
 		}
 	}
 
-	/// <summary>A scrolling box of lines stacked from top to bottom (e.g. one line per year or instrument), with separator titles.</summary>
+	/// <summary>A box of lines stacked from top to bottom (e.g. one line per year or instrument), with separator titles and its own (Text) above them; it grows with its lines.</summary>
 	public class GenericJABox : Panel
 	{
 		int m_bottom;
-		public GenericJABox() { AutoScroll = true; }
 
 		/// <summary>Names of lines not to be shown (null: all).</summary>
 		public string[] HiddenLines { get; set; }
@@ -85,17 +87,33 @@ namespace Evdavik.BaseCtrl
 		public void AddLine(Control line, int height)
 		{
 			if (HiddenLines != null && Array.IndexOf(HiddenLines, line.Name) >= 0) return;
-			line.Location = new Point(0, m_bottom + AutoScrollPosition.Y);
-			Controls.Add(line);
-			m_bottom += height;
+			if (Controls.Count == 0 && !string.IsNullOrEmpty(Text)) { var title = Separator(Text); Place(title, title.Height + 2); } // the box's title above its first line
+			Place(line, height);
 		}
 
 		public void AddSeparator(string text)
 		{
-			var l = new Label { Text = text, AutoSize = false, Width = Math.Max(100, ClientSize.Width), Font = new Font(Font, FontStyle.Bold) };
-			l.Height = l.PreferredHeight + 4;
+			var l = Separator(text);
 			AddLine(l, l.Height + 2);
 		}
+
+		Label Separator(string text)
+		{
+			var l = new Label { Text = text, AutoSize = false, Width = Math.Max(100, ClientSize.Width), Font = new Font(Font, FontStyle.Bold) };
+			l.Height = l.PreferredHeight + 4;
+			return l;
+		}
+
+		void Place(Control line, int height)
+		{
+			line.Location = new Point(0, m_bottom);
+			Controls.Add(line);
+			m_bottom += height;
+			Height = m_bottom;
+		}
+
+		/// <summary>Widens the box to its widest line.</summary>
+		public void FitLines() => Width = Math.Max(Width, Controls.Cast<Control>().Select(c => c.Right).DefaultIfEmpty(0).Max());
 
 		public void Clear()
 		{

@@ -1,0 +1,143 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik.BaseCtrl;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The statement pages and reports on the figures a user enters (issue 30, statements).</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>A new document whose actual and plan year hold: sales 1000, material 400, staff 200, other 50, depreciation 50,
+		/// interest 20 (pre-tax result 280), equity 500, cash 100, pensions 100, net bank debt 200.</summary>
+		static void Statement()
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+					foreach (var (k, v) in new[] { ("Umsatz", 1000.0), ("Material", 400.0), ("Personal", 200.0), ("Sonstiges", 50.0), ("Abschreibungen", 50.0), ("Zinsaufwand", 20.0),
+						("Eigenkapital", 500.0), ("Liquiditaet", 100.0), ("pensionsrueckstellungen", 100.0), ("nettobankverbindlichkeiten", 200.0) })
+						ja[k] = v;
+			});
+		}
+
+		static string Page(string page) => System.Net.WebUtility.HtmlDecode(PageText(page));
+
+		[Fact]
+		public void InputPages_ShowTheirTitleAndEveryLine() => F.Run(GetType(), nameof(InputPages_));
+		static void InputPages_()
+		{
+			Statement();
+			foreach (var (page, title, last, text) in new[] { ("GuV", "Gewinn- und Verlustrechnung", "Zinsaufwand", "20,00"), ("Plan-Bilanz", "Plan-Bilanz", "nettobankverbindlichkeiten", "200,00"),
+				("Planannahmen", "In der Planung verwendete Parameter", "Plan_USD", "1,00") }) // a factor of RF.xml, 1 unless planned
+			{
+				P.Select(page);
+				P.Ui(() =>
+				{
+					var box = Visible.OfType<GenericJABox>().Single();
+					Assert.Equal(title, box.Controls[0].Text);
+					var line = box.Controls[last];
+					Assert.Contains(ProgramHost.All(line).OfType<TextBox>(), t => t.Text.Trim() == text); // its input
+					Assert.True(box.ClientRectangle.Contains(line.Bounds), page + ": " + line.Bounds + " outside " + box.ClientRectangle); // the whole section shows
+				});
+			}
+		}
+
+		[Fact]
+		public void DuPont_TheRatiosOfTheStatement() => F.Run(GetType(), nameof(DuPont_));
+		static void DuPont_()
+		{
+			Statement();
+			var text = Page("DuPont");
+			// the adjusted total 500 + 100 + 200 = 800: return on sales 280 / 1000, turnover 1000 / 800, ROCE 28 % * 1.25, return on equity 280 / 500
+			foreach (var (label, value) in new[] { ("Eigenkapitalrendite vor Steuern", "56,0%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "35,0%"), ("Umsatzrendite", "28,0%"),
+				("Kapitalumschlag \\(operativ\\)", "1,25"), ("Bilanzsumme \\(bereinigt\\)", "800,00 €") })
+				Assert.Matches(label + "\\s+" + value, text);
+		}
+
+		[Fact]
+		public void Bonitaetsmanagement_RowsLabelledWithTheirValues_TheRatingReportsShow() => F.Run(GetType(), nameof(Bonitaetsmanagement_));
+		static void Bonitaetsmanagement_()
+		{
+			Statement();
+			var text = Page("Bonitätsmanagement");
+			// EBIT 280 + 20, its margin 300 / 1000, ROCE 280 / 800
+			foreach (var (label, value) in new[] { ("Umsatzerlöse", "1.000,00 €"), ("EBIT", "300,00 €"), ("Ergebnis vor Steuern", "280,00 €"), ("Netto-Bankverbindlichkeiten", "200,00 €"),
+				("EBIT-Marge", "30%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "35%") })
+				Assert.Matches(label + "\\s+" + value, text);
+			Assert.DoesNotContain("unendlich", text);
+			Assert.Matches("Umsatzerlöse\\s+1\\.000,00 €", Page("SuP-Bericht"));
+			var errors = P.Rec.Errors.Count;
+			Assert.Contains("Gesamtrating Ist", Page("Gesamtrating Selbsteinschätzung"));
+			Assert.Contains("AAA/AA", Page("Rating-Cockpit-Light")); // its table of risk and future potential
+			Assert.Equal(errors, P.Rec.Errors.Count);
+		}
+
+		[Fact]
+		public void JAUebersicht_ShowsThePlanYears() => F.Run(GetType(), nameof(JAUebersicht_));
+		static void JAUebersicht_()
+		{
+			Statement();
+			P.Select("JA-Übersicht");
+			var grid = P.Ui(() => Visible.OfType<Evdavik.TGV.TreeGridView>().Single());
+			for (int i = 0; i < 50 && P.Ui(() => grid.Rows[0].Cells["J0"].Value) is DBNull; i++) System.Threading.Thread.Sleep(100); // filled on a thread-pool thread
+			Assert.Equal(1000.0, P.Ui(() => grid.Rows[0].Cells["J0"].Value));
+		}
+
+		/// <summary>The impact pages reset their trial year from the plan year before each trial (032 ImpactPeriod.Reset).</summary>
+		[Fact]
+		public void RatingImpact_ResetsItsTrialYear() => F.Run(GetType(), nameof(RatingImpact_));
+		static void RatingImpact_()
+		{
+			Statement();
+			var errors = P.Rec.Errors.Count;
+			P.Select("Rating-Wirkung");
+			P.Select("Universelle Wirkung");
+			Assert.DoesNotContain(P.Rec.Errors.Skip(errors), e => e is InvalidCastException);
+			P.Select("Risikoinventar"); // what the trial then writes fails in this configuration (umsatzerloese is a formula): the page is left
+		}
+
+		[Fact]
+		public void StatusQuo_SaveAsHTML_WithItsChart() => F.Run(GetType(), nameof(StatusQuo_));
+		static void StatusQuo_()
+		{
+			NewDocument();
+			P.Select("Status-Quo");
+			var html = Path.Combine(NewDir(), "page.html");
+			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new List<Form>()));
+			Assert.Empty(P.Command("SaveAsHTML"));
+			Assert.Matches("<img [^>]*width=\"[1-9][0-9]+\" height=\"[1-9][0-9]+\"", File.ReadAllText(html));
+		}
+	}
+
+	/// <summary>The second configuration's actual year takes its figures on its statement pages.</summary>
+	[Collection("Program2")]
+	public class StatementPages2Tests
+	{
+		readonly ProgramFixture2 F;
+		public StatementPages2Tests(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+
+		[Fact]
+		public void TheActualYear_TakesItsBalanceSheet() => F.Run(typeof(StatementPages2Tests), nameof(Bilanz_));
+		static void Bilanz_()
+		{
+			P.Rec.Reply = Evdavik.ConsoleResult.No;
+			P.Command("FileNew");
+			P.Select("Bilanz");
+			P.Ui(() =>
+			{
+				var line = ProgramHost.All(P.Window).OfType<norlebex.uprofil.IstInputControl>().Single(c => c.Name == "Eigenkapital");
+				line.InputControl.Focus(); line.InputControl.Text = "500"; Application.DoEvents();
+			});
+			P.Select("Finanzrating"); // leaving the page writes it back
+			Assert.Equal(500, P.Ui(() => NavBase.Program.CurrentDocument.IstJahresabschluesse().letzter()["Eigenkapital"]));
+		}
+	}
+}
