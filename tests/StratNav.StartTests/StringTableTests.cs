@@ -148,4 +148,6 @@ namespace StratNav.Tests
 	[Collection("Program2")] public class StringTableTests2 : StringTableWalk<ProgramFixture2> { public StringTableTests2(ProgramFixture2 f) { F = f; } }
 	[Collection("Program3")] public class StringTableTests3 : StringTableWalk<ProgramFixture3> { public StringTableTests3(ProgramFixture3 f) { F = f; } }
 	[Collection("Program4")] public class StringTableTests4 : StringTableWalk<ProgramFixture4> { public StringTableTests4(ProgramFixture4 f) { F = f; } }
+	[Collection("Program5")] public class StringTableTests5 : StringTableWalk<ProgramFixture5> { public StringTableTests5(ProgramFixture5 f) { F = f; } }
+	[Collection("Program6")] public class StringTableTests6 : StringTableWalk<ProgramFixture6> { public StringTableTests6(ProgramFixture6 f) { F = f; } }
 }

@@ -221,7 +221,9 @@ namespace StratNav.Tests
 		public TreeWalkTests5(ProgramFixture5 f) { F = f; }
 
 		[Fact]
-		public void EveryNodeOfTheFifthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), "Walk_");
+		public void EveryNodeOfTheFifthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
+	}
+
 	/// <summary>The program started with the sixth shipped configuration (StratNav6.dat, packed from 079_StratNav/config6).</summary>
 	public class ProgramFixture6 : ProgramFixture { public ProgramFixture6() : base("StratNav6.dat") { } }
 
