@@ -213,6 +213,7 @@ Partial Public Class FormAnlage: _
     Public Sub New(ByVal bShowLeasing As Boolean)
         m_set = 0
         Me.InitializeComponent()
+        AfaPercent.NumberFormat = teldarel.common.currency.percentoneoptionaldigit
         ' Each radio button is paired with the value that check returns when it is selected.
         ' The same pairing drives both the getter and the setter of anlage.
         m_afatyp = New BaseCtrl.RadioCollection(Of Anlage.Abschreibungstyp)
@@ -557,10 +558,12 @@ Partial Public Class FormAnlage: _
 
     Private Sub AHK_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles AHK.TextChanged
         AHK.GetDoubleValue(m_anlage.AHKAnfang)
+        UpdateZahlungsreihe()
     End Sub
 
     Private Sub Buchwert_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Buchwert.TextChanged
         Buchwert.GetDoubleValue(m_anlage.BWAnfang)
+        UpdateZahlungsreihe()
     End Sub
 
     Private Sub RadioInvestition2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RadioInvestition2.CheckedChanged
@@ -569,10 +572,12 @@ Partial Public Class FormAnlage: _
 
     Private Sub RadioAfa2_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadioAfa2.CheckedChanged
         m_anlage.Abschreibung = DirectCast(Me.m_afatyp.check, Anlage.Abschreibungstyp)
+        UpdateZahlungsreihe()
     End Sub
 
     Private Sub RadioAfa3_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadioAfa3.CheckedChanged
         m_anlage.Abschreibung = DirectCast(Me.m_afatyp.check, Anlage.Abschreibungstyp)
+        UpdateZahlungsreihe()
     End Sub
 
     Private Sub ParameterAfA_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ParameterAfA.TextChanged
@@ -589,6 +594,7 @@ Partial Public Class FormAnlage: _
 
     Private Sub AfaPercent_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles AfaPercent.TextChanged
         AfaPercent.GetDoubleValue(m_anlage.AfaPercent)
+        UpdateZahlungsreihe()
     End Sub
 
     Private Sub FirstAbschreibung_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles FirstAbschreibung.TextChanged

@@ -149,6 +149,7 @@ Public Class FormAnlageGeneric
 
     'This call is required by the Windows Form Designer.
     InitializeComponent()
+    AfaPercent.NumberFormat = CType(teldarel.common.currency.percentoneoptionaldigit, INumberConvertible(Of Double))
     Evdavik.Basics.ResourceCulture.Handle(Me)
 
     m_afatyp = New RadioCollection(Of Anlage.Abschreibungstyp)
