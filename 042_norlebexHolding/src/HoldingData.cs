@@ -121,11 +121,12 @@ namespace norlebex.Holding
             {
                 // Throws if a configured file is missing; an entry without a file name fails here
                 // as well.
-                FileStream fs = new FileStream(item.Filename, System.IO.FileMode.Open);
                 XMLBasedDocument affiliate = new XMLBasedDocument(Gouvernour.Template);
-                affiliate.Load(fs, "Filename");
-                affiliate.LoadData();
-                fs.Close();
+                using (FileStream fs = new FileStream(item.Filename, System.IO.FileMode.Open))
+                {
+                    affiliate.Load(fs, "Filename");
+                    affiliate.LoadData();
+                }
                 ret.Add(affiliate);
             }
             m_cache = ret.ToArray();
