@@ -37,8 +37,9 @@ namespace norlebex.FinanzNav
 			{
 				var seltable = new SelectExcelTable();
 				seltable.Range.Text = range;
-				if (seltable.ShowDialog() == DialogResult.OK)
-					read(fi, new ObjectImport((object[,])seltable.ImportedTable(), ObjectImport.FromCellName(seltable.Range.Text.Split(':')[0])));
+				// ImportedTable has reported an unknown sheet or range and gives null: nothing is read
+				if (seltable.ShowDialog() == DialogResult.OK && seltable.ImportedTable() is object[,] table)
+					read(fi, new ObjectImport(table, ObjectImport.FromCellName(seltable.Range.Text.Split(':')[0])));
 			}
 			catch (SelectExcelWorkbook.ExcelNotFoundException)
 			{
