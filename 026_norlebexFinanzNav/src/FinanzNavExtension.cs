@@ -95,13 +95,14 @@ namespace norlebex.FinanzNav
 			var ikr = IKRating ();
 			// The rating property is only installed when the "RN.Rating" configuration file is
 			// loaded; otherwise IKRating() returns null and the rating fields are skipped. "Sim" gets
-			// the initialized function below (a filtered overwrite would win over it).
+			// the initialized function below (a filtered overwrite would win over it). The rating is a
+			// probability of default, shown in percent.
 			if (ikr != null)
 				tms.Add (x => x != "Parameter" && x != "Sim", new TemplateOverwrite (
-						() => (PropertyValueTemplate)new PropertyDelegateTemplate (
+						() => new PropertyDelegateTemplate (
 							"Finanzrating",
 							new PropertyDelegateTemplate.ExternalFunction (
-								ikr.Rating), true)));
+								ikr.Rating), true).SetFormat ("percent")));
 			// Credit positions are set up for all keywords except "Ist", "Parameter" and "Sim" (which
 			// gets its own below: a filtered overwrite would win over them).
 			KreditPositionen.InitializeTemplate (x => x != "Ist" && x != "Parameter" && x != "Sim", tms);
