@@ -39,7 +39,7 @@ namespace StratNav.Tests
 			});
 			Assert.Equal(new[] { 900.0, 800.0 }, bw);
 			// a generic position's page takes "10" as 10 % too
-			P.Select("konzessionen");
+			P.Select("Konzessionen, Schutzrechte");
 			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).First(c => c.Name == "AfaPercent").Text = "10");
 			Assert.Equal(0.1, P.Ui(() => ((norlebex.Anlagespiegel.AnlagenodeGeneric)P.Program.CurrentNode).MAnlage.afaPercent), 6);
 		}

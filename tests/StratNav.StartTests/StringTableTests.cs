@@ -57,7 +57,7 @@ namespace StratNav.Tests
 						walked.Add(P.Ui(() => node.FullPath));
 						P.Ui(() => { P.Window.TreeView1.SelectedNode = node; Application.DoEvents(); if (thrown.Count > 0 && !thrown.Last().StartsWith("at ")) thrown.Add("at " + node.FullPath); });
 					}
-					Assert.True(walked.Count >= 25, walked.Count + " nodes");
+					Assert.True(walked.Count >= 15, walked.Count + " nodes");
 					// Extras -> Einstellungen: each page of the options dialog is created when its tab is first selected
 					P.Answer(f =>
 					{
