@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
-using System.Runtime.InteropServices;
 
 namespace Evdavik.Distribution
 {
@@ -94,13 +93,6 @@ namespace Evdavik.Distribution
 		}
 		#endregion
 
-		#region P/Invoke signatures
-
-		[DllImport("User32", SetLastError=true)]
-		private static extern int MsgWaitForMultipleObjects (int nCount, IntPtr pHandles, Int16 bWaitAll, int dwMilliseconds, int dwWakeMask);
-
-		#endregion
-
 		#region helper methods
 		
 		private void DoModalLoop()
@@ -108,9 +100,9 @@ namespace Evdavik.Distribution
 			while (_DropDownHolder.Visible)
 			{
 				Application.DoEvents();
-				// Waits at most 5 ms for input, so the loop does not spin at full CPU while
-				// polling Visible.
-				MsgWaitForMultipleObjects(1, IntPtr.Zero, 1, 5, 0xFF);
+				// Waits 5 ms, so the loop does not spin at full CPU while polling Visible (a sleep, as
+				// user32's MsgWaitForMultipleObjects is there under Windows only, not under Mono).
+				System.Threading.Thread.Sleep(5);
 			}
 		}
 

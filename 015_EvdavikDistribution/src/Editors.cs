@@ -20,6 +20,9 @@ namespace Evdavik.Distribution
 		{
 			m_binder = new FormattedBinder(illustration);
 			Controls.Add(m_table);
+			// as large as its rows, so the drop-down that holds it (CabinetControl) shows them whole
+			AutoSize = true;
+			AutoSizeMode = AutoSizeMode.GrowAndShrink;
 		}
 
 		private Label Row(Control input, string caption, Label unit)
@@ -30,6 +33,7 @@ namespace Evdavik.Distribution
 			m_table.Controls.Add(input, 1, row);
 			m_table.Controls.Add(unit, 2, row);
 			m_captions.Add(new KeyValuePair<Label, string>(label, caption));
+			OnCultureChanged();
 			return unit;
 		}
 

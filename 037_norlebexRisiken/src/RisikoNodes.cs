@@ -83,6 +83,13 @@ namespace norlebex.Risiken
 
 		}
 
+		/// <summary>The page's fields are bound to the risk: validating them writes what is typed (as focus leaving a field does).</summary>
+		public override void FromForm()
+		{
+			base.FromForm();
+			m_form?.ValidateChildren();
+		}
+
 		Risiko IRisikoChild.Risiko
 		{
 			get {return m_risiko;}

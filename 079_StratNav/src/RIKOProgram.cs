@@ -589,6 +589,8 @@ namespace StratNav
 
 			// The document always counts as changed.
 			documentHandler.AlwaysDirty = true;
+			// a save first writes back the page on screen, as leaving it does (FormNode.CanLeave)
+			documentHandler.PrepareSave += (s, e) => CurrentNode?.Save();
 			central.Set(DocumentStreamerKey, streamer);
 			central.Set(NavBase.Program.DocumentHandlerKey, documentHandler);
 			// error reports (ReportError, 014 Remoting) carry the program's document and setup (RemoteError) and go to the configured address

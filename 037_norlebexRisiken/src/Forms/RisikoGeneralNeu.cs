@@ -19,6 +19,9 @@ namespace norlebex.Risiken.Forms
     public RisikoGeneralNeu()
     {
       InitializeComponent();
+      // A context of its own binds the fields at once: Mono binds a field only when it first takes its parent's
+      // context, which it missed when another page of the risk was shown first (the fields stayed empty).
+      BindingContext = new BindingContext();
 
       // Designer bounds are 46 pixels wide, so longer translated labels need to grow.
       lblKategorie.AutoSize = true;
@@ -26,6 +29,8 @@ namespace norlebex.Risiken.Forms
       lblBezeichnung.AutoSize = true;
       lblMitarbeiter.AutoSize = true;
       lblFeld.AutoSize = true;
+      // An attachment added on the page goes to the risk at once, as the measures' pages do it.
+      boxAttachment.AttachmentsChanged += (s, e) => m_Risiko.attId = boxAttachment.AttList;
 
       ResourceCulture.Handle(this);
     }

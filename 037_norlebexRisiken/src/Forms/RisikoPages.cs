@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows.Forms;
 using Evdavik.Documents;
 using Evdavik.Formatting;
+using Evdavik.Services;
 using teldarel.data;
 
 namespace norlebex.Risiken.Forms
@@ -63,6 +64,13 @@ namespace norlebex.Risiken.Forms
             Controls.Add(m_grid);
             Controls.Add(m_info);
             Controls.Add(m_tabs);
+            // Input a column can't take is refused with a message and the cell's value restored: no cell stays
+            // in edit mode (Mono shows nothing and keeps it, and the next Bind's Columns.Clear then fails).
+            m_grid.DataError += (s, e) =>
+            {
+                Evdavik.Central.Instance.Console()?.Prompt(string.Format(Evdavik.Central.Instance.Translator()["Risiko.UngueltigeEingabe"], m_grid.Columns[e.ColumnIndex].HeaderText), Evdavik.ConsoleCategory.Error);
+                m_grid.CancelEdit();
+            };
         }
 
         public Risiko Risiko => m_risiko;
@@ -96,11 +104,29 @@ namespace norlebex.Risiken.Forms
     {
         protected INumberConvertible<double> m_currency;
         protected IRisikoRelevanz m_bewertung;
+        /// <summary>The loss distribution of the current scenario: a fixed amount is typed in, any distribution set on its button's drop-down.</summary>
+        protected readonly Evdavik.Distribution.CabinetTextControl m_damage = new Evdavik.Distribution.CabinetTextControl { Dock = DockStyle.Bottom };
 
         public RisikoBewertung()
         {
             m_grid.CellEndEdit += OnCellEndEdit;
             m_grid.CellFormatting += OnCellFormatting;
+            Controls.Add(m_damage);
+            m_grid.CurrentCellChanged += (s, e) => SetDamage((m_grid.CurrentRow?.DataBoundItem as Schaden)?.Damage);
+        }
+
+        private void SetDamage(Evdavik.Distribution.Cabinet damage)
+        {
+            if (m_damage.Cabinet != null) m_damage.Cabinet.PropertyChanged -= OnDamageChanged;
+            m_damage.Cabinet = damage;
+            if (damage != null) damage.PropertyChanged += OnDamageChanged;
+        }
+
+        /// <summary>Figures are drawn from the distribution only when its parameters are valid (a triangle being typed in may not yet be).</summary>
+        private void OnDamageChanged(object sender, System.ComponentModel.PropertyChangedEventArgs e)
+        {
+            m_grid.Invalidate();
+            if (string.IsNullOrEmpty(((Evdavik.Distribution.Cabinet)sender).PickedIllustration.Validate())) ShowKennzahlen();
         }
 
         /// <summary>Shows the positions the risk acts on.</summary>
@@ -114,6 +140,7 @@ namespace norlebex.Risiken.Forms
             m_risiko = risiko;
             m_currency = currency;
             m_bewertung = bewertung;
+            m_damage.NumberFormatCluster = currency == null ? null : new teldarel.common.GenericFormatCluster(currency);
             Bind(risiko?.schaeden, ("beschreibung", "Szenario"), ("haeufigkeit", "Wahrscheinlichkeit p.a."));
             // The loss amount (a field of the scenario) is an unbound column: shown in
             // CellFormatting, taken as fixed amount in CellEndEdit.
@@ -126,7 +153,7 @@ namespace norlebex.Risiken.Forms
             if (e.RowIndex < 0 || m_grid.Columns[e.ColumnIndex].Name != "Damage" || !(m_grid.Rows[e.RowIndex].DataBoundItem is Schaden s)) return;
             if (m_grid.IsCurrentCellInEditMode && m_grid.CurrentCell.RowIndex == e.RowIndex && m_grid.CurrentCell.ColumnIndex == e.ColumnIndex) return;
             var c = s.Damage;
-            e.Value = c == null || Evdavik.Distribution.CabinetExtension.IsNullOrEmpty(c) ? "" : c.IsFix ? Fmt(c.FixedValue) : c.ToString();
+            e.Value = c == null || Evdavik.Distribution.CabinetExtension.IsNullOrEmpty(c) ? "" : c.IsFix ? Fmt(c.FixedValue) : m_currency == null ? c.ToString() : s.VerteilungsParameter.Description(m_currency);
             e.FormattingApplied = true;
         }
 

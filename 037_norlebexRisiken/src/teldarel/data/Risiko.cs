@@ -22,11 +22,15 @@ namespace teldarel.data
         public string id;
         public string cat = "";
         public string catnr;
-        public string feld;
-        public string owner;
-        public DateTime erfassungsdatum = DateTime.Today;
+        // properties, as the identification page (RisikoGeneralNeu) binds them
+        public string feld { get; set; }
+        public string owner { get; set; }
+        public DateTime erfassungsdatum { get; set; } = DateTime.Today;
         public DateTime last;
-        public string Risikobeschreibung, RisikoEinflussfaktoren, RisikoIndividuelleBeschreibung, RisikoWechselwirkungen;
+        public string Risikobeschreibung { get; set; }
+        public string RisikoEinflussfaktoren { get; set; }
+        public string RisikoIndividuelleBeschreibung { get; set; }
+        public string RisikoWechselwirkungen { get; set; }
         public string bewertung, pruefung, messgroesse, dokumentation;
         /// <summary>Monitoring cycle in months; 0 means none.</summary>
         public int zyklus;
@@ -180,7 +184,7 @@ namespace teldarel.data
         public bool IsEmpty() => Evdavik.Distribution.CabinetExtension.IsNullOrEmpty(m_cabinet);
         /// <summary>Mean of the loss distribution (0 when empty), as Schaden.erwartungswert (h-imp, for 060).</summary>
         public double Erwartungswert() { if (IsEmpty()) return 0.0; if (m_cabinet.IsFix) return m_cabinet.FixedValue; var d = m_cabinet.CreateDistribution(); return Enumerable.Range(0, 50).Average(i => d.Draw((2 * i + 1) / 100.0)); }
-        public string Description(Evdavik.Formatting.INumberConvertible<double> currency) => m_cabinet?.ToString() ?? "";
+        public string Description(Evdavik.Formatting.INumberConvertible<double> currency) => m_cabinet?.PickedIllustration.Description(currency) ?? "";
     }
 
     /// <summary>A list of measures; count is the number of entries.</summary>
