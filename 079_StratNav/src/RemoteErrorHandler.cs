@@ -40,6 +40,9 @@ namespace StratNav
                     {
                             if (ex is WebException)
                                 console.Prompt(ex.Message, ConsoleCategory.Internet);
+                            else // the report form shows the error and sends it with the user's comment (014 Remoting)
+                                using (var form = new TypedErrorForm { Err = Remoting.CreateMessage(ex) })
+                                    form.ShowDialog();
                             break;
                     }
                     catch (WebException exc)
