@@ -14,16 +14,16 @@ namespace StratNav.Tests
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A new document whose actual and plan year hold: sales 1000, material 400, staff 200, other 50, depreciation 50,
-		/// interest 20 (pre-tax result 280), equity 500, cash 100, pensions 100, net bank debt 200.</summary>
-		static void Statement()
+		/// interest 20 (pre-tax result 280), equity 500, cash 100, pensions 100, net bank debt 200 (each times k).</summary>
+		static void Statement(double k = 1)
 		{
 			NewDocument();
 			P.Ui(() =>
 			{
 				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
-					foreach (var (k, v) in new[] { ("Umsatz", 1000.0), ("Material", 400.0), ("Personal", 200.0), ("Sonstiges", 50.0), ("Abschreibungen", 50.0), ("Zinsaufwand", 20.0),
+					foreach (var (n, v) in new[] { ("Umsatz", 1000.0), ("Material", 400.0), ("Personal", 200.0), ("Sonstiges", 50.0), ("Abschreibungen", 50.0), ("Zinsaufwand", 20.0),
 						("Eigenkapital", 500.0), ("Liquiditaet", 100.0), ("pensionsrueckstellungen", 100.0), ("nettobankverbindlichkeiten", 200.0) })
-						ja[k] = v;
+						ja[n] = v * k;
 			});
 		}
 
@@ -72,6 +72,8 @@ namespace StratNav.Tests
 				("EBIT-Marge", "30%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "35%") })
 				Assert.Matches(label + "\\s+" + value, text);
 			Assert.DoesNotContain("unendlich", text);
+			Assert.Matches("Bilanzsumme\\s+900,00 €", text); // 800 and cash 100: equity, pensions and the bank liabilities, net plus cash
+			Assert.Matches("Eigenkapitalquote\\s+55\\.56%", text); // 500 / 900
 			Assert.Matches("Umsatzerlöse\\s+1\\.000,00 €", Page("SuP-Bericht"));
 			var errors = P.Rec.Errors.Count;
 			Assert.Contains("Gesamtrating Ist", Page("Gesamtrating Selbsteinschätzung"));
@@ -90,17 +92,19 @@ namespace StratNav.Tests
 			Assert.Equal(1000.0, P.Ui(() => grid.Rows[0].Cells["J0"].Value));
 		}
 
-		/// <summary>The impact pages reset their trial year from the plan year before each trial (032 ImpactPeriod.Reset).</summary>
+		/// <summary>The impact pages vary the plan year's positions (revenue first) until the financial rating of equity and cash
+		/// changes class: equity 500,000 rates 2.5 and no cash 5, 3.75 in all; the subscribed capital (this configuration's equity)
+		/// of class 3.5 is 750,000 (equity rates 2), of class 4.5 150,000 (4); revenue does not move this rating.</summary>
 		[Fact]
-		public void RatingImpact_ResetsItsTrialYear() => F.Run(GetType(), nameof(RatingImpact_));
+		public void RatingImpact_TheCapitalOfEachClass() => F.Run(GetType(), nameof(RatingImpact_));
 		static void RatingImpact_()
 		{
-			Statement();
+			Statement(1000);
+			P.Ui(() => Doc.PlanJahresabschluesse().letzter()["Liquiditaet"] = 0);
 			var errors = P.Rec.Errors.Count;
-			P.Select("Rating-Wirkung");
-			P.Select("Universelle Wirkung");
-			Assert.DoesNotContain(P.Rec.Errors.Skip(errors), e => e is InvalidCastException);
-			P.Select("Risikoinventar"); // what the trial then writes fails in this configuration (umsatzerloese is a formula): the page is left
+			Assert.Matches("Gezeichnetes Kapital\\s+NaN €\\s+NaN €\\s+750\\.000,00 €\\s+500\\.000,00 €\\s+150\\.000,00 €", Page("Rating-Wirkung"));
+			Assert.Matches("Gezeichnetes Kapital\\s+150\\.000,00 €\\s+Plan: 500\\.000,00 €\\s+Diff: -350\\.000,00 €\\s+Z:4,5", Page("Universelle Wirkung"));
+			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 
 		[Fact]

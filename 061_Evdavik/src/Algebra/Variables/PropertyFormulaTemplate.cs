@@ -69,8 +69,15 @@ namespace Evdavik.Algebra.Variables
 
         protected abstract object TypeConversion(object value);
 
+        /// <summary>
+        /// A formula that only names another position is its synonym (the compiled accessors read and
+        /// write it there, see AccessorCode): the value is written to that position. Any other formula
+        /// cannot be written.
+        /// </summary>
         public override void set_Value(PropertyProvider provider, object value)
         {
+            var synonym = provider.Template?.GetTemplate(formula.Trim());
+            if (synonym != null && synonym != this) { synonym.set_Value(provider, value); return; }
             throw new InvalidOperationException("Cannot write value of " + m_name);
         }
 
