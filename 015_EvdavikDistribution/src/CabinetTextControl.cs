@@ -159,9 +159,9 @@ namespace Evdavik.Distribution
                 if (nfc != null)
                     cc.NumberFormat = nfc["currency"];
 				_TextBox.Text = cc.ConvertToString(m_Cabinet);
-				// Only a cabinet with the "Fix" distribution can be typed into; any other is
-				// read-only and beige.
-				_TextBox.ReadOnly = m_Cabinet.Picked!="Fix";
+				// Only a cabinet with the fixed distribution ("fix", as the cabinet names it; the
+				// list's "Fix" too) can be typed into; any other is read-only and beige.
+				_TextBox.ReadOnly = !string.Equals(m_Cabinet.Picked, "fix", StringComparison.OrdinalIgnoreCase);
 				_TextBox.BackColor = _TextBox.ReadOnly ? Color.Beige : Color.White;
 			}
 			else

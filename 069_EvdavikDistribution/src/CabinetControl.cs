@@ -106,7 +106,7 @@ namespace Evdavik.Distribution
 				{
 					string member = (string)boxDistribution.Items [i].GetType ().GetProperty ("Member").GetValue (boxDistribution.Items [i], null);
 
-					if (member == cabinet.Picked)
+					if (string.Equals (member, cabinet.Picked, StringComparison.OrdinalIgnoreCase)) // the cabinet's "fix" is the list's "Fix"
 					{
 						index = i;
 						break;

@@ -93,6 +93,7 @@ namespace StratNav.Tests
 			P.Ui(() =>
 			{
 				var pick = Find<ComboBox>(holder);
+				Assert.Equal("Fester Wert", pick.Text); // the scenario's fixed amount is picked
 				pick.SelectedValue = "dreieck";
 				typeof(ComboBox).GetMethod("OnSelectionChangeCommitted", Hidden).Invoke(pick, new object[] { EventArgs.Empty }); // as the user's pick
 				var editor = Find<Evdavik.Distribution.EditorDreieck>(holder);

@@ -43,5 +43,33 @@ namespace StratNav.Tests
 			Assert.Contains("Eigenkapital 1.200,00 €", page);
 			Assert.Contains("Liquide Mittel 700,00 €", page);
 		}
+
+		/// <summary>A new risk's loss of 1000 at probability 1, typed into the amount box below its assessment's scenarios:
+		/// the run's mean pre-tax result falls from 3000 (5000 - 1000 - 1000) by it.</summary>
+		[Fact]
+		public void Simulate_ATypedFixedLossLowersThePreTaxResult() => F.Run(typeof(SingleYearResultPagesTests), nameof(TypedLoss_));
+		static void TypedLoss_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() => { var ja = NavBase.Program.CurrentDocument.PlanJahresabschluesse().letzter(); ja["Umsatz"] = 5000; ja["Material"] = 1000; ja["Personal"] = 1000; });
+			P.Select("Risiken");
+			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Button>().First(b => b.Text == "Neues Risiko").PerformClick());
+			P.Select("Bewertung");
+			P.Ui(() =>
+			{
+				var page = norlebex.Risiken.RisikoBewertungNode.Form;
+				page.Grid.CurrentCell = page.Grid[1, 0]; page.Grid.BeginEdit(true); page.Grid.EditingControl.Text = "1"; page.Grid.EndEdit();
+				var box = ProgramHost.All(page).OfType<Evdavik.Distribution.CabinetTextControl>().Single().Controls.OfType<TextBox>().Single();
+				Assert.False(box.ReadOnly);
+				box.Text = "1000";
+				typeof(Control).GetMethod("OnValidated", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { System.EventArgs.Empty }); // leaving the box
+			});
+			Assert.Empty(P.Command("Simulate"));
+			var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
+			Assert.True(sf.FinishedEvent.WaitOne(300000));
+			Assert.Null(sf.Run.Error);
+			Assert.Equal(2000, sf.Run.Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw, 6);
+		}
 	}
 }
