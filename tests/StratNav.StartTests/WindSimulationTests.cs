@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Windows.Forms;
 using Evdavik.Services;
 using norlebex.Wind;
 using Xunit;
@@ -16,9 +17,9 @@ namespace StratNav.Tests
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>
-		/// A park of three plan years with one scenario (all of the investment of 380,000 in its first quarter) and one cluster of
-		/// two 1-MW turbines running from the park's start, wind 2000 full-load hours and an electricity price of 50 (both fixed),
-		/// two cost rows of the cluster entered on its page: maintenance 10,000 a turbine paid yearly in advance, operation 5 a MWh.
+		/// A park of three plan years with one scenario (all of the investment of 380,000 in its first quarter, entered on its page)
+		/// and one cluster of two 1-MW turbines running from the park's start, wind 2000 full-load hours and an electricity price of
+		/// 50 (both fixed, entered on "Risikofaktoren-Definition"), two cost rows of the cluster entered on its page: maintenance 10,000 a turbine paid yearly in advance, operation 5 a MWh.
 		/// Each year pays 2 MW * 2000 h * 50 = 200,000 less 2 * 10,000 and 5 * 2 * 2000, i.e. 160,000. At the rates of
 		/// "Interner Zins" (discount 10 %, credit 2.5 %, debit 7 %) the present value is
 		/// 160,000 * (1/1.1 + 1/1.1² + 1/1.1³) - 380,000 = 17,896.32, the internal rate r solves
@@ -32,14 +33,6 @@ namespace StratNav.Tests
 			TreeWalkTests.DocumentWithData();
 			P.Ui(() =>
 			{
-				var rfi = Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario;
-				foreach (var (id, value) in new[] { ("Wind", 2000.0), ("Strompreis", 50.0) })
-				{
-					var rf = rfi[id];
-					rf.Chain.Validate(rf.Parameter);
-					rf.Parameter["sigma"] = 0.0;
-					rf.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = value;
-				}
 				var zins = Doc.Get(norlebex.IZ.IZExtension.Data);
 				(zins.Diskontzins, zins.Habenzins, zins.Sollzins) = (0.10, 0.025, 0.07);
 				var park = (Windpark)Doc["NORLEBEX.Wind"];
@@ -47,15 +40,26 @@ namespace StratNav.Tests
 				park.kostenstruktur.positionen.Clear();
 				park.kostenstruktur.Add(new KostenDef { id = "wartung", label = "Wartung", RF = "", scope = Scope.cluster, Payment = PaymentMethod.yearlybefore });
 				park.kostenstruktur.Add(new KostenDef { id = "betrieb", label = "Betrieb", RF = "", scope = Scope.cluster, Payment = PaymentMethod.permanent });
-				park.Szenarien[0].InvSpread = new[] { 1.0 };
 				var cl = park.Szenarien[0].cluster[0];
 				(cl.Inbetriebnahme, cl.Betriebsdauer, cl.NumberOfDevices) = (park.StartPoint, 20, 2);
 			});
+			// the factors' start values (t = -1) on "Risikofaktoren-Definition": a random walk without noise keeps them every year
+			P.Select("Risikofaktoren-Definition");
+			foreach (var (id, value) in new[] { ("Wind", "2000"), ("Strompreis", "50") })
+				P.Ui(() =>
+				{
+					var g = Grids()[0];
+					g.CurrentCell = g[0, Enumerable.Range(0, g.RowCount).Single(i => (string)g[0, i].Value == id)];
+					Type(Grids()[1][0, 0], value);
+				});
+			// the whole investment in the first quarter, on the scenario's page
+			P.Select("Szenario 1");
+			P.Ui(() => Type(Grids().Single(g => g.Columns.Contains("share"))["share", 0], "1"));
 			// the cluster's costs entered on its page, valid in its operating years 1 to 3
 			P.Select("Cluster 1");
 			P.Ui(() =>
 			{
-				var grid = ProgramHost.All(ProgramHost.All(P.Window).OfType<KostenControl>().Single()).OfType<System.Windows.Forms.DataGridView>().Single();
+				var grid = Grids().Single();
 				foreach (var (row, col, value) in new[] { (0, "fixmin", 10000.0), (0, "fix", 10000.0), (0, "fixmax", 10000.0), (1, "varmin", 5.0), (1, "variable", 5.0), (1, "varmax", 5.0) })
 					grid.Rows[row].Cells[col].Value = value;
 				grid.Rows[0].Cells["validto"].Value = grid.Rows[1].Cells["validto"].Value = 3;
@@ -68,6 +72,19 @@ namespace StratNav.Tests
 			var report = StratNavCommandTests.PageText("Zinsergebnis");
 			Assert.Contains("InternerZins 12,7%", System.Text.RegularExpressions.Regex.Replace(report, @"\s+", " "));
 			Assert.Contains("Barwert 17.896", System.Text.RegularExpressions.Regex.Replace(report, @"\s+", " "));
+		}
+
+		static System.Collections.Generic.List<DataGridView> Grids() => ProgramHost.All(P.Window).OfType<DataGridView>().Where(g => g.Visible).ToList();
+
+		/// <summary>Types the text into the cell and leaves it, as the user does.</summary>
+		static void Type(DataGridViewCell cell, string text)
+		{
+			var g = cell.DataGridView;
+			g.CurrentCell = cell;
+			g.BeginEdit(true);
+			g.EditingControl.Text = text;
+			g.EndEdit();
+			g.CurrentCell = null;
 		}
 	}
 }

@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace norlebex.Wind
@@ -71,11 +72,22 @@ namespace norlebex.Wind
 		public event ClusterClickedHandler ClusterClicked;
 		Szenario m_szenario;
 
+		/// <summary>The scenario's share of the investment in each quarter of the plan years (its InvSpread).</summary>
+		readonly DataGridView anteile = new DataGridView { Dock = DockStyle.Left, Width = 230, AllowUserToAddRows = false, AllowUserToDeleteRows = false, RowHeadersVisible = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
+		BindingList<InvShare> m_anteile;
+
 		public FormSzenario() : base(true)
 		{
 			neu.Click += (s, e) => m_szenario.cluster.Add(new Cluster
 				{ name = "Cluster " + (m_szenario.cluster.Count + 1), Inbetriebnahme = DateTime.Today.AddYears(3), Betriebsdauer = 30 });
 			loeschen.Click += (s, e) => { if (list.SelectedItem is Cluster cl) m_szenario.cluster.Remove(cl); };
+			Controls.Add(anteile);
+			anteile.CellValueChanged += (s, e) => m_szenario.InvSpread = m_anteile.Select(a => a.share).ToArray();
+			anteile.DataBindingComplete += (s, e) =>
+			{
+				(anteile.Columns["quartal"].HeaderText, anteile.Columns["quartal"].ReadOnly) = ("Quartal ab", true);
+				anteile.Columns["share"].HeaderText = "Anteil (1 = 100 %)";
+			};
 		}
 
 		public void SetData(Windpark park, Szenario szenario)
@@ -84,6 +96,10 @@ namespace norlebex.Wind
 			grid.SelectedObject = szenario;
 			kosten.SetData(park.kostenstruktur, szenario.__Costs, Scope.szenario);
 			ShowChildren(szenario.cluster);
+			// a quarter of the plan years a row, from the park's start
+			m_anteile = new BindingList<InvShare>(Enumerable.Range(0, park.MaxYears * 4).Select(q => new InvShare
+				{ quartal = park.StartPoint.AddMonths(3 * q).ToShortDateString(), share = q < szenario.InvSpread?.Length ? szenario.InvSpread[q] : 0 }).ToList());
+			anteile.DataSource = m_anteile;
 		}
 
 		protected override void OnChildClicked(object child) => ClusterClicked?.Invoke((Cluster)child);

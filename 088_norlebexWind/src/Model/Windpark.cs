@@ -125,8 +125,7 @@ namespace norlebex.Wind
 		[Category("Szenario"), DisplayName("Wahrscheinlichkeit")]
 		public double wkt { get => m_wkt; set => Set(ref m_wkt, value, "wkt"); }
 		/// <summary>Share of the total investment per quarter, quarter 0 = first quarter of the first plan year.</summary>
-		[Category("Szenario"), DisplayName("Investitionsanteile je Quartal")]
-		public double[] InvSpread { get; set; }
+		[Browsable(false)] public double[] InvSpread { get; set; }
 		[Browsable(false)] public BindingList<Cluster> cluster { get; set; } = new BindingList<Cluster>();
 
 		/// <summary>The clusters that produce something: devices present and a device power above 0.</summary>

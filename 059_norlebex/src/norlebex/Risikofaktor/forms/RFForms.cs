@@ -10,11 +10,13 @@ namespace norlebex.Risikofaktor
 {
 	/// <summary>
 	/// Grid of the defined risk factors: one row per definition with id, label, group, bounds,
-	/// processes and the expected values of the simulated years.
+	/// processes and the expected values of the simulated years; below it the selected factor's
+	/// processes and parameters (FormRFProcess), whose edits update its row.
 	/// </summary>
 	public class FormRFDefinition : UserControl
 	{
 		protected readonly DataGridView m_grid;
+		protected readonly FormRFProcess m_process = new FormRFProcess { Dock = DockStyle.Bottom };
 		protected Faktoreninventar m_fi;
 
 		public FormRFDefinition()
@@ -26,13 +28,30 @@ namespace norlebex.Risikofaktor
 				AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 			};
 			Controls.Add(m_grid);
+			Controls.Add(m_process);
+			Resize += (s, e) => m_process.Height = Height / 2;
+			// (Mono raises it while a row is added, before its cells hold their values)
+			m_grid.SelectionChanged += (s, e) => { if (m_fi != null && m_grid.CurrentRow?.Cells["ID"].Value is string id) m_process.SetFaktor(m_fi.CurrentSzenario[id]); };
 		}
 
 		protected virtual int Years => FormRFProcess.T;
 
+		void FaktorChanged(object sender, string id, string property)
+		{
+			var rf = m_fi.CurrentSzenario[id];
+			foreach (var row in m_grid.Rows.Cast<DataGridViewRow>().Where(r => (string)r.Cells["ID"].Value == id))
+			{
+				row.Cells["processes"].Value = string.Join(", ", rf.ProcessIDs);
+				for (int y = 0; y < Years; y++) row.Cells["EW" + y].Value = rf.Erwartungswert(y);
+			}
+			m_grid.AutoResizeColumns();
+		}
+
 		public virtual void SetData(Faktoreninventar fi, IEnumerable<ITSDef> definitions)
 		{
+			if (m_fi != null) m_fi.CurrentSzenario.RFChanged -= FaktorChanged;
 			m_fi = fi;
+			if (fi != null) fi.CurrentSzenario.RFChanged += FaktorChanged;
 			// All factors exist before the first one is simulated: they are simulated together, and
 			// one made later would find the results without its own values.
 			fi?.CurrentSzenario.EnsureCreation(definitions);
@@ -76,6 +95,7 @@ namespace norlebex.Risikofaktor
 	/// <summary>Overview of the expected values of all risk factors over the simulated years.</summary>
 	public class FormRFOverview : FormRFDefinitionSimple
 	{
+		public FormRFOverview() { m_process.Visible = false; }
 	}
 
 	/// <summary>Lists the effects (Wirkungen) of the risk factors on the plan figures.</summary>
