@@ -460,7 +460,7 @@ namespace teldarel.KRahmen
 			//
 			//LliquideMittel
 			//
-			this.LliquideMittel.Anchor = AnchorStyles.Left;
+			this.LliquideMittel.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LliquideMittel.Location = new Point(12, 214);
 			this.LliquideMittel.Name = "LliquideMittel";
 			this.LliquideMittel.Size = new Size(152, 26);
@@ -495,7 +495,7 @@ namespace teldarel.KRahmen
 			//
 			//LWertpapiereUV
 			//
-			this.LWertpapiereUV.Anchor = AnchorStyles.Left;
+			this.LWertpapiereUV.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LWertpapiereUV.Location = new Point(12, 188);
 			this.LWertpapiereUV.Name = "LWertpapiereUV";
 			this.LWertpapiereUV.Size = new Size(152, 26);
@@ -530,7 +530,7 @@ namespace teldarel.KRahmen
 			//
 			//LVorratsvermoegen
 			//
-			this.LVorratsvermoegen.Anchor = AnchorStyles.Left;
+			this.LVorratsvermoegen.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LVorratsvermoegen.Location = new Point(12, 162);
 			this.LVorratsvermoegen.Name = "LVorratsvermoegen";
 			this.LVorratsvermoegen.Size = new Size(152, 26);
@@ -565,7 +565,7 @@ namespace teldarel.KRahmen
 			//
 			//LForderungen
 			//
-			this.LForderungen.Anchor = AnchorStyles.Left;
+			this.LForderungen.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LForderungen.Location = new Point(12, 136);
 			this.LForderungen.Name = "LForderungen";
 			this.LForderungen.Size = new Size(152, 26);
@@ -600,7 +600,7 @@ namespace teldarel.KRahmen
 			//
 			//LgeleisteteAnzahlungenSA
 			//
-			this.LgeleisteteAnzahlungenSA.Anchor = AnchorStyles.Left;
+			this.LgeleisteteAnzahlungenSA.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LgeleisteteAnzahlungenSA.Location = new Point(12, 110);
 			this.LgeleisteteAnzahlungenSA.Name = "LgeleisteteAnzahlungenSA";
 			this.LgeleisteteAnzahlungenSA.Size = new Size(152, 26);
@@ -635,7 +635,7 @@ namespace teldarel.KRahmen
 			//
 			//LandereAnlagen
 			//
-			this.LandereAnlagen.Anchor = AnchorStyles.Left;
+			this.LandereAnlagen.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LandereAnlagen.Location = new Point(12, 84);
 			this.LandereAnlagen.Name = "LandereAnlagen";
 			this.LandereAnlagen.Size = new Size(152, 26);
@@ -670,7 +670,7 @@ namespace teldarel.KRahmen
 			//
 			//LimmobileSA
 			//
-			this.LimmobileSA.Anchor = AnchorStyles.Left;
+			this.LimmobileSA.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LimmobileSA.Location = new Point(12, 58);
 			this.LimmobileSA.Name = "LimmobileSA";
 			this.LimmobileSA.Size = new Size(152, 26);
@@ -705,7 +705,7 @@ namespace teldarel.KRahmen
 			//
 			//LmobileSA
 			//
-			this.LmobileSA.Anchor = AnchorStyles.Left;
+			this.LmobileSA.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LmobileSA.Location = new Point(12, 32);
 			this.LmobileSA.Name = "LmobileSA";
 			this.LmobileSA.Size = new Size(152, 26);
@@ -827,7 +827,7 @@ namespace teldarel.KRahmen
 			//
 			//LJahresueberschuss
 			//
-			this.LJahresueberschuss.Anchor = AnchorStyles.Left;
+			this.LJahresueberschuss.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LJahresueberschuss.Location = new Point(12, 84);
 			this.LJahresueberschuss.Name = "LJahresueberschuss";
 			this.LJahresueberschuss.Size = new Size(120, 26);
@@ -861,7 +861,7 @@ namespace teldarel.KRahmen
 			//
 			//LFCF
 			//
-			this.LFCF.Anchor = AnchorStyles.Left;
+			this.LFCF.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LFCF.Location = new Point(12, 58);
 			this.LFCF.Name = "LFCF";
 			this.LFCF.Size = new Size(154, 26);
@@ -895,7 +895,7 @@ namespace teldarel.KRahmen
 			//
 			//LEBIT
 			//
-			this.LEBIT.Anchor = AnchorStyles.Left;
+			this.LEBIT.Anchor = AnchorStyles.Top | AnchorStyles.Left;
 			this.LEBIT.Location = new Point(12, 32);
 			this.LEBIT.Name = "LEBIT";
 			this.LEBIT.Size = new Size(152, 26);

@@ -262,6 +262,8 @@ namespace norlebex.KreditSpiegel
 			// 
 			// formLiquiditaetsParameter1
 			// 
+			this.formLiquiditaetsParameter1.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
 			this.formLiquiditaetsParameter1.AutoScroll = true;
 			this.formLiquiditaetsParameter1.Location = new System.Drawing.Point(0, 0);
 			this.formLiquiditaetsParameter1.Name = "formLiquiditaetsParameter1";

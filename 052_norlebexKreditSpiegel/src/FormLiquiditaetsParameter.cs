@@ -115,6 +115,7 @@ namespace norlebex.KreditSpiegel
                 return;
             }
             formKreditrahmenRechner1.Visible = true;
+            formKreditrahmenRechner1.CreateTransferer(kr).DataToForm();
             formKreditrahmenRechner1.planung = j;
            
         }

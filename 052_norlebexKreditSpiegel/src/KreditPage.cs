@@ -1,4 +1,5 @@
 using System;
+using System.ComponentModel;
 using System.Linq;
 using Evdavik.Aggr;
 using Evdavik.Documents;
@@ -8,7 +9,8 @@ namespace norlebex.KreditSpiegel
 	/// <summary>
 	/// Options page "Kreditspiegel-ABS": the document's overdraft parameters in the credit mirror's editor
 	/// (credit line by the key figure of the first plan year, its style, the threshold, the distribution
-	/// method; the ABS credits are judged by the same key figure); each entry goes into the parameters.
+	/// method; the ABS credits are judged by the same key figure); each entry goes into the parameters, the
+	/// credit-line calculator's weights into the document's TELDAREL.Kreditrahmen.
 	/// </summary>
 	public class KreditPage : FormDispoParameter
 	{
@@ -26,10 +28,14 @@ namespace norlebex.KreditSpiegel
 			base.OnLoad(e);
 			var doc = new RDoc(NavBase.Program.CurrentDocument);
 			SetCurrency(doc.currency);
-			SetDP(m_param, doc.planungen.Length > 0 ? doc.planungen[0] : doc.Jahresabschluesse.letzter(), null); // without the credit line calculator (its own page)
+			SetDP(m_param, doc.planungen.Length > 0 ? doc.planungen[0] : doc.Jahresabschluesse.letzter(), doc.Get(teldarel.KRahmen.KR.Kreditrahmen));
 			KontokorrentAktuell.Text = doc.currency.format(doc.Get(KS.Kredite).DispoKredite.kredite.Sum(k => k.nominal));
 			MaxLimi.Text = m_param.MaxLimi.ToString("N2");
-			MaxLimi.Validated += (s, a) => { if (double.TryParse(MaxLimi.Text, out double v)) m_param.MaxLimi = v; };
+			// the box beside the line (FormLiquiditaetsParameter's) edits the same threshold: this one writes only what is typed into it, and shows what that one takes
+			MaxLimi.Validated += (s, a) => { if (MaxLimi.Modified && double.TryParse(MaxLimi.Text, out double v)) m_param.MaxLimi = v; };
+			PropertyChangedEventHandler show = (s, a) => { if (a.PropertyName == "MaxLimi") MaxLimi.Text = m_param.MaxLimi.ToString("N2"); };
+			m_param.PropertyChanged += show;
+			Disposed += (s, a) => m_param.PropertyChanged -= show;
 		}
 	}
 }

@@ -40,6 +40,40 @@ namespace StratNav.Tests
 			Assert.Equal(0, P.Ui(() => new norlebex.Sanierung.Kredite.BankRenditen(Doc).WktPositiveWertaenderung));
 		}
 
+		/// <summary>The credit-line calculator beside the line computes from the first plan year: 10,000 movables at 50 %
+		/// and 20,000 receivables at 25 % give 10,000, each label beside its box; the factor goes into the document's weights, the
+		/// threshold into the parameters (the page's own threshold box shows it and, untouched, keeps it).</summary>
+		[Fact]
+		public void CreditLineCalculator_OfTheOptionsPage_ComputesFromThePlanYear() => F.Run(typeof(DispoParameterTests), nameof(Calculator_));
+		static void Calculator_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			P.Command("FileNew");
+			P.Ui(() => { var j = new Evdavik.Aggr.RDoc(Doc).planungen[0]; j["mobileSA"] = 10000; j["forderungen"] = 20000; });
+			string sum = null, shown = null;
+			int offset = 0;
+			P.Answer(f =>
+			{
+				var page = ProgramHost.All(f).OfType<TabPage>().First(t => t.Text == "Kreditspiegel");
+				((TabControl)page.Parent).SelectedTab = page;
+				Application.DoEvents();
+				ProgramHost.All(page).Single(b => b.Name == "mobileSA").Text = "50";
+				ProgramHost.All(page).Single(b => b.Name == "Forderungen").Text = "25";
+				ProgramHost.All(page).First(b => b.Name == "MaxLimi").Text = "9"; // FormLiquiditaetsParameter's
+				sum = ProgramHost.All(page).Single(b => b.Name == "MaxKreditrahmen1").Text;
+				offset = ProgramHost.All(page).Single(b => b.Name == "LmobileSA").Top - ProgramHost.All(page).Single(b => b.Name == "mobileSA").Top;
+				f.ValidateChildren();
+				shown = ProgramHost.All(page).Last(b => b.Name == "MaxLimi").Text;
+				return ProgramHost.Press(f, "OK");
+			});
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.StartsWith("10.000,00", sum);
+			Assert.InRange(offset, -10, 0);
+			Assert.Equal("9,00", shown);
+			Assert.Equal(0.5, P.Ui(() => Doc.Get(teldarel.KRahmen.KR.Kreditrahmen).mobileSA));
+			Assert.Equal(9, P.Ui(() => Doc.Get(KS.DispoParameter).MaxLimi));
+		}
+
 		static System.Collections.Generic.IEnumerable<double> Conditions(Evdavik.Sim.Findings f, string name) =>
 			Enumerable.Range(0, f.MaxPeriods).SelectMany(p => new[] { 0, 1 }.Select(a => f.Likeliness[name, p, a].Probability));
 
