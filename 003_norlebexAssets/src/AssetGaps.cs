@@ -58,7 +58,8 @@ namespace norlebex.Assets
 
 	/// <summary>
 	/// Editor of one asset position: its properties in a property grid. The node binds the article through
-	/// Preview.SetArticle; its preview builds the events from the document's plan years and risk factors.
+	/// Preview.SetArticle; its preview builds the events from the document's plan years and risk factors and the
+	/// article's inventory.
 	/// </summary>
 	public class ArticleForm : UserControl, IArticleControl
 	{
@@ -70,7 +71,8 @@ namespace norlebex.Assets
 			Preview.ArticleSet += (s, e) =>
 			{
 				m_grid.SelectedObject = Preview.Article;
-				Preview.Context = Preview.Document == null ? null : new AssetEventContext(Preview.Document);
+				var inv = (Preview.Document?["NORLEBEX.Inventar"] as AssetStock)?.GetInventar(((GroupedArticle)Preview.Article).Group);
+				Preview.Context = inv == null ? null : new AssetEventContext(Preview.Document) { Inventar = inv, trajectory = inv }; // an FX position buys by its inventory's relation
 			};
 		}
 		public Article Article

@@ -24,6 +24,7 @@ namespace norlebex.Assets
 		private System.ComponentModel.IContainer components = null;
 		private string m_group;
 		private bool m_set;
+		private readonly System.Collections.Generic.List<Article> m_added = new System.Collections.Generic.List<Article>(); // the new rows' articles since the page was shown
 
 		public FormInventar()
 		{
@@ -37,6 +38,52 @@ namespace norlebex.Assets
 			// properties.
 			dataGridView1.AutoGenerateColumns=false;
 			dataGridView1.DataSource=m_binding;
+			// A typed name ends the adding of the new row's article (Mono's grid, moving on to its next new row,
+			// cancels an article still being added).
+			dataGridView1.CellEndEdit += (s, e) => m_binding.EndEdit();
+		}
+
+		/// <summary>
+		/// Ends the new row when the page is left: a typed name stays an article, the articles of new rows left
+		/// without a name are dropped. The grid is unbound meanwhile (Mono's bound grid adds an article whenever its
+		/// current cell lands on the last row) and bound again when the page shows its inventory.
+		/// </summary>
+		public void EndNew()
+		{
+			dataGridView1.EndEdit();
+			m_binding.EndEdit();
+			dataGridView1.DataSource = null;
+			foreach (var a in m_added.FindAll(a => string.IsNullOrEmpty(a.Label)))
+				m_inventar.List.Remove(a);
+			m_added.Clear();
+		}
+
+		/// <summary>
+		/// The grid adds one new row's article at a time: Mono's grid, while it adds the item of the row the user
+		/// entered, takes the added row for its new row and would add a second one. Esc in the new row leaves its
+		/// article without a name (dropped when the page is left): Mono's grid, cancelling that article where it is
+		/// its only row, loses its current cell.
+		/// </summary>
+		class InventarGrid : DataGridView
+		{
+			bool m_adding;
+			protected override void OnUserAddedRow(DataGridViewRowEventArgs e)
+			{
+				if (m_adding) return;
+				m_adding = true;
+				try { base.OnUserAddedRow(e); }
+				finally { m_adding = false; }
+			}
+
+			protected override bool ProcessDataGridViewKey(KeyEventArgs e)
+			{
+				if (e.KeyCode == Keys.Escape && CurrentCell != null && CurrentCell.RowIndex == NewRowIndex)
+				{
+					if (IsCurrentCellInEditMode) { EditingControl.Text = ""; EndEdit(); return true; }
+					(DataSource as BindingSource)?.EndEdit();
+				}
+				return base.ProcessDataGridViewKey(e);
+			}
 		}
 
 		public string Group
@@ -73,6 +120,7 @@ namespace norlebex.Assets
 				BetaRelation.Checked = ((AssetInventar)m_inventar).UseBeta;
 				m_set = false;
 				m_binding.DataSource = m_inventar.List;
+				dataGridView1.DataSource = m_binding;
 			}
 		}
 
@@ -97,6 +145,7 @@ namespace norlebex.Assets
 			// Creator must be assigned before the grid adds a row, since every new row comes from
 			// this factory.
 			e.NewObject = m_creator.CreateArticle();
+			m_added.Add((Article)e.NewObject);
 		}
 
 		private void Marktrelation_CheckedChanged(object sender, System.EventArgs e)
@@ -139,7 +188,7 @@ namespace norlebex.Assets
 		/// </summary>
 		private void InitializeComponent()
 		{
-			dataGridView1 = new System.Windows.Forms.DataGridView();
+			dataGridView1 = new InventarGrid();
 			Label = new System.Windows.Forms.DataGridViewTextBoxColumn();
 			BetaRelation = new System.Windows.Forms.RadioButton();
 			MarktRelation = new System.Windows.Forms.RadioButton();

@@ -113,6 +113,13 @@ namespace norlebex.Assets
 			Form.Inventar = Inventar;
 		}
 
+		/// <summary>Leaving the page ends its new row (FormInventar.EndNew).</summary>
+		public override void Deactivate()
+		{
+			base.Deactivate();
+			m_form?.EndNew();
+		}
+
 		Article IArticleCreator.CreateArticle()
 		{
 			switch (m_group)

@@ -239,7 +239,18 @@ namespace Evdavik.Inventory
 		public string Name { get; set; }
 
 		/// <summary>The articles; a new one comes from the page's IArticleCreator (the binding's AddingNew), as Article is abstract.</summary>
-		public BindingList<Article> List { get; } = new BindingList<Article> { AllowNew = true };
+		public ArticleList List { get; } = new ArticleList { AllowNew = true };
+
+		/// <summary>
+		/// A list of articles whose bound views see Article's properties whatever kind its first article is (Mono's
+		/// binding takes the first item's type, so a grid column found the name's place among Article's properties
+		/// would read another property of a gold position).
+		/// </summary>
+		public class ArticleList : BindingList<Article>, ITypedList
+		{
+			public PropertyDescriptorCollection GetItemProperties(PropertyDescriptor[] listAccessors) => TypeDescriptor.GetProperties(typeof(Article));
+			public string GetListName(PropertyDescriptor[] listAccessors) => nameof(Article);
+		}
 
 		[XmlIgnore]
 		public IDocument Document { get; private set; }

@@ -120,10 +120,8 @@ namespace teldarel.data
 
         public void Clear() { m_risiken.Clear(); RiskBulkOperation?.Invoke(); }
 
-        public void AddRange(IEnumerable<Risiko> risks)
-        {
-            foreach (var r in risks.ToList()) { var x = r; add(ref x); }
-        }
+        /// <summary>Appends many risks as AddBulk does (an import: the views rebuild once).</summary>
+        public void AddRange(IEnumerable<Risiko> risks) => AddBulk(risks);
 
         /// <summary>Appends many risks (ids made unique) and tells the views once (RiskBulkOperation).</summary>
         public void AddBulk(IEnumerable<Risiko> risks)

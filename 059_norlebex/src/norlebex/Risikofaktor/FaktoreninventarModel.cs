@@ -57,7 +57,14 @@ namespace norlebex.Risikofaktor
 
 		#region IFaktoreninventar (expected values)
 
-		public IRisikofaktor this[string key] => ContainsKey(key) ? new RFErwartungswert(m_szenario[key]) : null;
+		public IRisikofaktor this[string key]
+		{
+			get
+			{
+				if (!ContainsKey(key)) m_szenario.EnsureCreation(RFSetup.CurrentDefinitions.All); // the defined factors, as a run makes them (RFComponent)
+				return ContainsKey(key) ? new RFErwartungswert(m_szenario[key]) : null;
+			}
+		}
 
 		public IRisikofaktorYear this[string key, int year] => new SimFaktorYear() { faktor = this[key], year = year };
 
@@ -83,12 +90,16 @@ namespace norlebex.Risikofaktor
 		}
 	}
 
-	/// <summary>The expected values of a factor as a series.</summary>
+	/// <summary>
+	/// The expected values of a factor as a series. Before the first plan year (the year before the plan, as the
+	/// asset positions read it) a factor holds its first year's value where the configuration assumes the factors
+	/// constant before it (NORLEBEX.RF AssumeConstantFaktorBeforeYear0), else it has none (NaN).
+	/// </summary>
 	public class RFErwartungswert : IRisikofaktor
 	{
 		private readonly Evdavik.TimeSeries.Risikofaktor m_rf;
 		public RFErwartungswert(Evdavik.TimeSeries.Risikofaktor rf) { m_rf = rf; }
-		public double this[int year] => m_rf.Erwartungswert(year);
+		public double this[int year] => year >= 0 ? m_rf.Erwartungswert(year) : RFSetup.Configuration.AssumeConstantFaktorBeforeYear0 ? m_rf.Erwartungswert(0) : double.NaN;
 		public double GrowthRate(int year) => this[year] / this[year - 1];
 	}
 
