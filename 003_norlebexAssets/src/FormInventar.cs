@@ -60,9 +60,9 @@ namespace norlebex.Assets
 
 		/// <summary>
 		/// The grid adds one new row's article at a time: Mono's grid, while it adds the item of the row the user
-		/// entered, takes the added row for its new row and would add a second one. Esc in the new row leaves its
-		/// article without a name (dropped when the page is left): Mono's grid, cancelling that article where it is
-		/// its only row, loses its current cell.
+		/// entered, takes the added row for its new row and would add a second one. Esc while a name is typed into the
+		/// new row leaves its article without a name (dropped when the page is left): Mono's grid, cancelling that
+		/// article where it is its only row, loses its current cell.
 		/// </summary>
 		class InventarGrid : DataGridView
 		{
@@ -77,10 +77,11 @@ namespace norlebex.Assets
 
 			protected override bool ProcessDataGridViewKey(KeyEventArgs e)
 			{
-				if (e.KeyCode == Keys.Escape && CurrentCell != null && CurrentCell.RowIndex == NewRowIndex)
+				if (e.KeyCode == Keys.Escape && IsCurrentCellInEditMode && CurrentCell.RowIndex == NewRowIndex)
 				{
-					if (IsCurrentCellInEditMode) { EditingControl.Text = ""; EndEdit(); return true; }
-					(DataSource as BindingSource)?.EndEdit();
+					EditingControl.Text = "";
+					EndEdit();
+					return true;
 				}
 				return base.ProcessDataGridViewKey(e);
 			}
