@@ -37,7 +37,10 @@ namespace StratNav.Tests
 			f = Simulate("500");
 			Assert.All(Conditions(f, "Illiquiditaet").Concat(Conditions(f, "Insolvenz")), p => Assert.Equal(1, p));
 			// the bank's probability of a gain: no abort condition set, so no run defaults (never, never), where the values with and without are equal
-			Assert.Equal(0, P.Ui(() => new norlebex.Sanierung.Kredite.BankRenditen(Doc).WktPositiveWertaenderung));
+			// by name: the program takes the references of the loaded assemblies (this one too) as its modules, and beside a reference
+			// to the restructuring credits the third configuration's Finanznavigator refuses to start
+			var bank = System.Type.GetType("norlebex.Sanierung.Kredite.BankRenditen, norlebex.Sanierung.Kredite", true);
+			Assert.Equal(0.0, P.Ui(() => (double)bank.GetProperty("WktPositiveWertaenderung").GetValue(System.Activator.CreateInstance(bank, Doc))));
 		}
 
 		/// <summary>The credit-line calculator beside the line computes from the first plan year: 10,000 movables at 50 %
