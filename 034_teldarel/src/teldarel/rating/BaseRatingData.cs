@@ -99,8 +99,8 @@ namespace teldarel.rating
             // NaN is passed through unchanged so that callers can recognise an undetermined value.
             if (float.IsNaN(value)) return value;
             IRisikoOptions opt = RisikoOptions;
-            // Inverse of R15_To_P, clamped to 1..5. With rfaktor 0.04258 and rpotenz 3.693, P
-            // 0.04258 gives 1, and larger P values give proportionally higher grades up to 5.
+            // Inverse of R15_To_P, clamped to 1..5. With rfaktor 0.0004258 (0.04258 %) and rpotenz
+            // 3.693, P 0.0004258 gives 1, and larger P values give proportionally higher grades up to 5.
             return (float)Math.Min(5, Math.Max(1, Math.Pow(value / opt.rfaktor, 1 / opt.rpotenz)));
         }
 
@@ -122,8 +122,8 @@ namespace teldarel.rating
         {
             if (float.IsNaN(value)) return value;
             IRisikoOptions opt = RisikoOptions;
-            // With rfaktor 0.04258 and rpotenz 3.693, an input of 2 gives about 0.04258 * 12.93,
-            // roughly 0.55. The result is not clamped, so only inputs between 1 and 5 stay inside
+            // P is a fraction, as the scales compare it: rfaktor 0.0004258 (the 0.04258 % above) and
+            // rpotenz 3.693 give about 0.0055 for 2 and 0.16 for 5. The result is not clamped, so only inputs between 1 and 5 stay inside
             // the range that P_To_R15 maps back.
             return (float)(opt.rfaktor * Math.Pow(value, opt.rpotenz));
         }

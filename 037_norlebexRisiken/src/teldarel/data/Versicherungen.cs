@@ -129,8 +129,8 @@ namespace teldarel.data
         public double podmax { get; set; } = 0.2;
         public double ekqmean { get; set; } = 0.3;
         public double epsilon { get; set; } = 0.01;
-        public double rpotenz { get; set; } = 1.0;
-        public double rfaktor { get; set; } = 1.0;
+        public double rpotenz { get; set; } = 3.693;
+        public double rfaktor { get; set; } = 0.0004258;
         public double PoDRelevanz3 { get; set; } = 0.001;
         public double PoDRelevanz4 { get; set; } = 0.01;
         public double PoDRelevanz5 { get; set; } = 0.05;
