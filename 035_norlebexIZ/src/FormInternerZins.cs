@@ -1,13 +1,16 @@
 using System.Windows.Forms;
+using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Formatting;
+using Evdavik.Services;
 
 namespace norlebex.IZ
 {
-	/// <summary>Edits the rates of IZData (in percent); each validated entry is written into the data object.</summary>
+	/// <summary>Edits the rates of IZData (in percent); each validated entry is written into the data object, one that is no number is marked as the statement pages do.</summary>
 	public class FormInternerZins : BaseControl
 	{
 		readonly PercentBox m_diskont = new PercentBox(), m_haben = new PercentBox(), m_soll = new PercentBox();
+		readonly ErrorProvider m_fehler = new ErrorProvider();
 		IZData m_data;
 
 		public INumberConvertible<double> Currency { get; set; }
@@ -20,6 +23,7 @@ namespace norlebex.IZ
 				Controls.Add(new Label { Text = text, Left = 10, Top = y + 3, Width = 160 });
 				box.Left = 180; box.Top = y; box.Width = 80;
 				box.ValueValidated += v => FromBoxes();
+				box.Validating += (s, e) => m_fehler.SetError(box, box.GetDoubleValue(out _) ? "" : Central.Instance.Translator()["Validate.Number"] + " " + box.Text);
 				Controls.Add(box);
 				y += 28;
 			}
@@ -31,6 +35,7 @@ namespace norlebex.IZ
 			set
 			{
 				m_data = value;
+				m_fehler.Clear();
 				if (value == null) return;
 				m_diskont.SetPercentValue(value.Diskontzins);
 				m_haben.SetPercentValue(value.Habenzins);

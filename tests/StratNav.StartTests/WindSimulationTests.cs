@@ -59,7 +59,7 @@ namespace StratNav.Tests
 			P.Select("Cluster 1");
 			P.Ui(() =>
 			{
-				var grid = Grids().Single();
+				var grid = Grids().Single(g => g.Columns.Contains("fix")); // the cost grid, beside the efficiencies
 				foreach (var (row, col, value) in new[] { (0, "fixmin", 10000.0), (0, "fix", 10000.0), (0, "fixmax", 10000.0), (1, "varmin", 5.0), (1, "variable", 5.0), (1, "varmax", 5.0) })
 					grid.Rows[row].Cells[col].Value = value;
 				grid.Rows[0].Cells["validto"].Value = grid.Rows[1].Cells["validto"].Value = 3;

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using System.Windows.Forms;
@@ -6,7 +7,7 @@ using System.Windows.Forms;
 namespace norlebex.Wind
 {
 	/// <summary>
-	/// Edit page shared by the park, scenario and cluster forms: a property grid for the item and,
+	/// Edit page shared by the park, scenario and cluster forms: a property grid for the item, its costs and efficiencies and,
 	/// where the item has children, a list of them with "Neu"/"Löschen"; double click on a child
 	/// raises the form's click event (the nodes select the child node).
 	/// </summary>
@@ -19,11 +20,19 @@ namespace norlebex.Wind
 		readonly Panel kinder = new Panel { Dock = DockStyle.Right, Width = 220 };
 		/// <summary>The cost values of the item for the cost positions of its scope.</summary>
 		protected readonly KostenControl kosten = new KostenControl { Dock = DockStyle.Bottom, Height = 180 };
+		/// <summary>The efficiency values of the item for the efficiency positions of its scope ("Wirkungsgrade"): min, plan, max in its operating years.</summary>
+		protected readonly DataGridView wirkungsgrade = new DataGridView { Dock = DockStyle.Bottom, Height = 90, AutoGenerateColumns = false, AllowUserToAddRows = false, AllowUserToDeleteRows = false, RowHeadersVisible = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
+		WirkungsgradDef[] m_wirkungsgradDefs;
 
 		public WindItemForm(bool withChildren)
 		{
 			Controls.Add(grid);
 			Controls.Add(kosten);
+			foreach (var (name, text) in new[] { ("id", "Wirkungsgrad"), ("min", "Minimum"), ("plan", "Plan"), ("max", "Maximum"), ("validfrom1", "Ab Betriebsjahr"), ("validto1", "Bis Betriebsjahr") })
+				wirkungsgrade.Columns.Add(new DataGridViewTextBoxColumn { Name = name, DataPropertyName = name, HeaderText = text, ReadOnly = name == "id" });
+			new AscendingValidator<double>(wirkungsgrade, wirkungsgrade.Columns["min"], wirkungsgrade.Columns["plan"], wirkungsgrade.Columns["max"]);
+			wirkungsgrade.CellFormatting += (s, e) => { if (e.ColumnIndex == 0 && e.RowIndex < m_wirkungsgradDefs.Length) e.Value = m_wirkungsgradDefs[e.RowIndex].label; };
+			Controls.Add(wirkungsgrade);
 			if (withChildren)
 			{
 				kinder.Controls.Add(list);
@@ -35,6 +44,15 @@ namespace norlebex.Wind
 		}
 
 		protected virtual void OnChildClicked(object child) { }
+
+		/// <summary>As the cost grid: a value set for each efficiency position of the scope, one missing added with the position's default years.</summary>
+		protected void ShowWirkungsgrade(Windpark park, List<Wirkungsgrad> werte, Scope scope)
+		{
+			m_wirkungsgradDefs = park.wirkungsgradstruktur.positionen.Where(d => d.scope == scope).ToArray();
+			foreach (var d in m_wirkungsgradDefs.Where(d => !werte.Any(w => w.id == d.id)))
+				werte.Add(new Wirkungsgrad { id = d.id, validfrom = d.DefaultValidFrom, validto = d.DefaultValidTo });
+			wirkungsgrade.DataSource = m_wirkungsgradDefs.Select(d => werte.First(w => w.id == d.id)).ToArray();
+		}
 
 		protected void ShowChildren<T>(BindingList<T> children)
 		{
@@ -60,6 +78,7 @@ namespace norlebex.Wind
 			m_park = park;
 			grid.SelectedObject = park;
 			kosten.SetData(park.kostenstruktur, park.__Costs, Scope.park);
+			ShowWirkungsgrade(park, park.__Efficiencies, Scope.park);
 			ShowChildren(park.Szenarien);
 		}
 
@@ -95,6 +114,7 @@ namespace norlebex.Wind
 			m_szenario = szenario;
 			grid.SelectedObject = szenario;
 			kosten.SetData(park.kostenstruktur, szenario.__Costs, Scope.szenario);
+			ShowWirkungsgrade(park, szenario.__Efficiencies, Scope.szenario);
 			ShowChildren(szenario.cluster);
 			// a quarter of the plan years a row, from the park's start
 			m_anteile = new BindingList<InvShare>(Enumerable.Range(0, park.MaxYears * 4).Select(q => new InvShare
@@ -113,6 +133,7 @@ namespace norlebex.Wind
 		{
 			grid.SelectedObject = cluster;
 			kosten.SetData(park.kostenstruktur, cluster.__Costs, Scope.cluster);
+			ShowWirkungsgrade(park, cluster.__Efficiencies, Scope.cluster);
 		}
 	}
 }

@@ -40,6 +40,9 @@ namespace norlebex.Wind
 		[XmlAttribute] public double max { get; set; } = 1;
 		[XmlAttribute] public int validfrom { get; set; }
 		[XmlAttribute] public int validto { get; set; }
+		/// <summary>validfrom and validto as the item's page shows them: operating years counted from 1 (as Kosten's).</summary>
+		[XmlIgnore] public int validfrom1 { get => validfrom + 1; set => validfrom = value - 1; }
+		[XmlIgnore] public int validto1 { get => validto + 1; set => validto = value - 1; }
 	}
 
 	public partial class FittingStructure<T> where T : IFittingDef

@@ -52,7 +52,8 @@ namespace norlebex.Wind
 	/// <summary>Definition of an efficiency position (e.g. the start-up performance).</summary>
 	public partial class WirkungsgradDef : ICloneable
 	{
-		[XmlAttribute] public string id { get; set; }
+		/// <summary>Joins the position with its efficiency values; a position added on the options page gets a new one.</summary>
+		[XmlAttribute] public string id { get; set; } = System.Guid.NewGuid().ToString("N");
 		[XmlAttribute] public string label { get; set; }
 		[XmlIgnore] public string Label { get => label; set => label = value; }
 		[XmlAttribute] public Scope scope { get; set; }
