@@ -58,6 +58,9 @@ namespace Evdavik
 		/// <param name="ex">exception</param>
 		public void ReportError(Exception ex)
 		{
+			// An error while one is reported (the online report writes the document) is only shown: reported, it would be
+			// reported again without end.
+			if (m_reporting) { UserMessage(ex); return; }
 			// The finally block clears the flag even when reporting throws or returns early.
 			m_reporting = true;
 			try
