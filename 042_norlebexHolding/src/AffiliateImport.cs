@@ -37,6 +37,9 @@ namespace norlebex.Holding
                     if (dlg.ShowDialog(this) == DialogResult.OK) files = dlg.FileNames;
             foreach (var f in files)
             {
+                // a file that is no document is reported, not added (the pages read every subsidiary)
+                try { HoldingData.LoadAffiliate(f); }
+                catch (Exception ex) { Evdavik.Services._CentralServices.ErrorHandler(Evdavik.Central.Instance).ReportError(ex); continue; }
                 var item = m_data.affiliates.AddNew();
                 item.Filename = f;
             }

@@ -121,16 +121,26 @@ namespace norlebex.Holding
             {
                 // Throws if a configured file is missing; an entry without a file name fails here
                 // as well.
-                XMLBasedDocument affiliate = new XMLBasedDocument(Gouvernour.Template);
-                using (FileStream fs = new FileStream(item.Filename, System.IO.FileMode.Open))
+                ret.Add(LoadAffiliate(item.Filename));
+            }
+            m_cache = ret.ToArray();
+            return m_cache;
+        }
+
+        /// <summary>Reads a subsidiary's document; a file that is none gives the reading error File → Open gives.</summary>
+        public static IDocument LoadAffiliate(string filename)
+        {
+            XMLBasedDocument affiliate = new XMLBasedDocument(Gouvernour.Template);
+            try
+            {
+                using (FileStream fs = new FileStream(filename, System.IO.FileMode.Open))
                 {
                     affiliate.Load(fs, "Filename");
                     affiliate.LoadData();
                 }
-                ret.Add(affiliate);
             }
-            m_cache = ret.ToArray();
-            return m_cache;
+            catch (Exception ex) when (!(ex is IOException)) { throw new IOException(string.Format("Lesefehler in Datei {0}", filename), ex); }
+            return affiliate;
         }
 
         public HashSet<string> RFNames()
