@@ -511,15 +511,16 @@ namespace norlebex.Wind
         }
 
         /// <summary>
-        /// The simulated rates of the park: mean and the 5%/95% quantiles of the internal rate, the
-        /// present value and the Baldwin rate (empty without a simulation).
+        /// The simulated rates of the park: mean and the quantiles at the run's levels (SimOptions.Niveaus) of the internal
+        /// rate, the present value and the Baldwin rate, then the probabilities of the conditions IZ1/IZ2 (IZEffect; empty without a simulation).
         /// </summary>
         public override void RenderTable(RenderLayoutArgs r)
         {
             table = new Evdavik.Elements.Table.TableDef();
             var row = table.AddRow(new Evdavik.Elements.Table.TableRow());
             row.isheader = true;
-            foreach (var h in new[] { "", "Erwartungswert", "5%-Quantil", "95%-Quantil" }) row.AddCell(h, false);
+            var niveaus = SimOptions.CurrentInstance.Niveaus;
+            foreach (var h in new[] { "", "Erwartungswert" }.Concat(niveaus.Select(n => string.Format("{0:0.#%}-Quantil", n)))) row.AddCell(h, false);
             Findings f = unt?.Get(SimResult.Findings);
             if (f == null) return;
             foreach (var name in new[] { "InternerZins", "Barwert", "BaldwinZins" })
@@ -528,8 +529,16 @@ namespace norlebex.Wind
                 if (res == null) continue;
                 string fmt = "{0:" + Evdavik.Aggr.Charts.RenderVerteilung.NumberFormat(name) + "}";
                 row = table.AddRow(new Evdavik.Elements.Table.TableRow());
-                row.AddCell(name, false);
-                foreach (var v in new[] { res.mw, res.Quantilwert(0.05), res.Quantilwert(0.95) }) row.AddCell(string.Format(fmt, v), false);
+                row.AddCell(CulturePositionLabel.GetLabel(name), false);
+                foreach (var v in new[] { res.mw }.Concat(niveaus.Select(res.Quantilwert))) row.AddCell(string.Format(fmt, v), false);
+            }
+            foreach (var name in new[] { "IZ1", "IZ2" })
+            {
+                var l = f.Likeliness[new ResultName(name, 0, 0)];
+                if (l == null) continue;
+                row = table.AddRow(new Evdavik.Elements.Table.TableRow());
+                row.AddCell(CulturePositionLabel.GetLabel(name), false);
+                row.AddCell(string.Format("{0:0.#%}", l.Probability), false);
             }
         }
     }

@@ -67,9 +67,9 @@ namespace norlebex.Wind
   }
 
   /// <summary>
-  /// The park's effects: its draws and each year's payment (WindparkEffect), the year's DCF and, in the last year (the internal
+  /// The park's effects: its draws and each year's payment (WindparkEffect), the year's DCF (requested each year) and, in the last year (the internal
   /// rate reads every year's payment), the internal rate, present value and Baldwin rate at the rates of "Interner Zins" (035),
-  /// requested as the run's results (period 0) that the report ZinsErgebnisWind reads.
+  /// requested as the run's results (period 0, with their histograms) that the report ZinsErgebnisWind reads and charts.
   /// </summary>
   public class WindComponent : SimComponent
   {
@@ -91,10 +91,11 @@ namespace norlebex.Wind
     {
       ini.AddEffect(m_park);
       ini.AddEffect(m_dcf);
+      ini.ResultInitializer.AddResult(new ResultRequest("DCFYear", ini) { Field = { MitVerteilung = true } });
       if (ini.Period != ini.Parent.Periods - 1) return;
       ini.AddEffect(m_iz);
       foreach (var name in new[] { "InternerZins", "Barwert", "BaldwinZins" })
-        ini.ResultInitializer.AddResult(new ResultRequest(name, new Competence(0, ini.Alternative)));
+        ini.ResultInitializer.AddResult(new ResultRequest(name, new Competence(0, ini.Alternative)) { Field = { MitVerteilung = true } });
     }
   }
 

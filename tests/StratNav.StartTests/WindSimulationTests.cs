@@ -70,7 +70,7 @@ namespace StratNav.Tests
 			Assert.Equal(17896.32, run.Ergebnisse.Result["Barwert", 0, 0].mw, 2);
 			Assert.Equal(0.089992, run.Ergebnisse.Result["BaldwinZins", 0, 0].mw, 6);
 			var report = StratNavCommandTests.PageText("Zinsergebnis");
-			Assert.Contains("InternerZins 12,7%", System.Text.RegularExpressions.Regex.Replace(report, @"\s+", " "));
+			Assert.Contains("Interner Zins 12,7%", System.Text.RegularExpressions.Regex.Replace(report, @"\s+", " "));
 			Assert.Contains("Barwert 17.896", System.Text.RegularExpressions.Regex.Replace(report, @"\s+", " "));
 		}
 

@@ -209,7 +209,7 @@ namespace Evdavik.Aggr
 			if (m_run.Finished.WaitOne(0))
 			{
 				m_timer.Stop();
-				if (m_run.Error != null) Central.Instance.Console().Prompt(m_run.Error.Message, ConsoleCategory.Error);
+				if (m_run.Error != null) Central.Instance.Console().Prompt(m_run.Error.GetBaseException().Message, ConsoleCategory.Error);
 				Close();
 			}
 		}
