@@ -522,7 +522,7 @@ namespace norlebex.Wind
             var niveaus = SimOptions.CurrentInstance.Niveaus;
             foreach (var h in new[] { "", "Erwartungswert" }.Concat(niveaus.Select(n => string.Format("{0:0.#%}-Quantil", n)))) row.AddCell(h, false);
             Findings f = unt?.Get(SimResult.Findings);
-            if (f == null) return;
+            if (f == null) { table.Render(r.g); return; }
             foreach (var name in new[] { "InternerZins", "Barwert", "BaldwinZins" })
             {
                 Result res = f.Result[new ResultName(name, 0, 0)];
@@ -540,6 +540,7 @@ namespace norlebex.Wind
                 row.AddCell(CulturePositionLabel.GetLabel(name), false);
                 row.AddCell(string.Format("{0:0.#%}", l.Probability), false);
             }
+            table.Render(r.g);
         }
     }
 

@@ -26,7 +26,7 @@ namespace StratNav.Tests
 		static string Page(string node) => Regex.Replace(System.Net.WebUtility.HtmlDecode(StratNavCommandTests.PageText(node)), @"\s+", " ");
 
 		/// <summary>"Zinsergebnis" shows the quantiles at the levels the run computes (the options' 95 % and 99 %; one scenario, fixed
-		/// factors: each the mean), its rows labelled.</summary>
+		/// factors: each the mean), its rows labelled, on the screen as in its HTML.</summary>
 		[Fact]
 		public void Simulate_TheReportShowsTheQuantilesTheRunComputes() => F.Run(typeof(WindReportTests), nameof(Report_));
 		static void Report_()
@@ -37,15 +37,26 @@ namespace StratNav.Tests
 			Assert.Contains("Interner Zins 12,7% 12,7% 12,7%", page);
 			Assert.Contains("Barwert 17.896 17.896 17.896", page);
 			Assert.Contains("Baldwin-Zins 9,0% 9,0% 9,0%", page);
+			Assert.True(P.Ui(() => ((Evdavik.Nodes.PrintableRenderedNode)P.Program.CurrentNode).GetTables().Single().size.Height) > 0); // drawn on the page too
 		}
 
-		/// <summary>The results the report charts (internal rate, Baldwin rate) and the present value carry their histograms.</summary>
+		/// <summary>The results the report charts (internal rate, Baldwin rate) and the present value carry their histograms, which the
+		/// report's two charts draw.</summary>
 		[Fact]
 		public void Simulate_TheChartedResultsCarryHistograms() => F.Run(typeof(WindReportTests), nameof(Histograms_));
 		static void Histograms_()
 		{
 			var f = Run();
 			foreach (var name in new[] { "InternerZins", "Barwert", "BaldwinZins" }) Assert.NotNull(f.Result[name, 0, 0].Histogram);
+			P.Ui(() =>
+			{
+				var doc = NavBase.Program.CurrentDocument;
+				var report = Evdavik.Render.Paragraphs.GetItem("ZinsErgebnisWind").CreateParagraph(new Evdavik.Render.ParagraphCreationArguments(false, doc));
+				new Evdavik.Render.Report(report).SetDocument(doc);
+				report.SetData();
+				foreach (var chart in report.Statements().OfType<Evdavik.Aggr.Charts.RenderVerteilung>().Select(c => c.chart))
+					Assert.True(chart[0].Length > 0 && chart.YAxis.maxvalue > 0); // its bars on a scaled axis
+			});
 		}
 
 		/// <summary>After a run "Zinsergebnis" shows the conditions IZ1/IZ2 (internal rate undefined / not unique: never here), and the

@@ -37,6 +37,7 @@ namespace Evdavik.Aggr.Charts
 			if (h?.cluster == null) return;
 			var row = chart[0];
 			row.points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
+			chart.ScaleXAxis(); chart.ScaleYAxis();
 		}
 
 		/// <summary>heading of the chart (088 ZinsCockpit)</summary>
@@ -52,6 +53,7 @@ namespace Evdavik.Aggr.Charts
 			var h = res?.Histogram;
 			if (h?.cluster == null) return;
 			chart[0].points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
+			chart.ScaleXAxis(); chart.ScaleYAxis();
 		}
 
 		void IRenderDocument.SetDocument(IDocument doc)
