@@ -22,6 +22,9 @@ namespace norlebex.Risiken.Forms
       // A context of its own binds the fields at once: Mono binds a field only when it first takes its parent's
       // context, which it missed when another page of the risk was shown first (the fields stayed empty).
       BindingContext = new BindingContext();
+      // A risk without a field leaves no value selected: Mono writes that as DBNull, which the string refuses, and
+      // the failed field then stops ValidateChildren (RisikoNode.FromForm) before the description fields are written.
+      boxFeld.DataBindings["SelectedValue"].DataSourceNullValue = null;
 
       // Designer bounds are 46 pixels wide, so longer translated labels need to grow.
       lblKategorie.AutoSize = true;
