@@ -93,7 +93,7 @@ namespace Evdavik.TransferItems {
             string comment = string.Empty;
             bool ok = validate(ref comment);
             errorprovider?.SetError(formitem, ok ? string.Empty : comment);
-            if (ok) { FormToData(); validated?.Invoke(); }
+            if (ok && !Disabled) { FormToData(); validated?.Invoke(); } // a disabled item (another node's on a shared form) neither writes nor redraws
         }
     }
 }

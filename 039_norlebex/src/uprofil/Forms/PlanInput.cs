@@ -331,8 +331,8 @@ namespace norlebex.uprofil.Forms {
                 PlanInputControl c = o as PlanInputControl;
                 if (c != null) {
                     // Percentage-styled input lines are left alone, so a global change does not
-                    // scale ratios.
-                    if (c.numberstyle != Evdavik.Formatting.numberstyle.Prozent) {
+                    // scale ratios; sum lines follow their inputs.
+                    if (c.numberstyle != Evdavik.Formatting.numberstyle.Prozent && !(c is PlanSummeControl)) {
                         c.ProzentControl.Text = prozente;
                         c.UpdateResult();
                     }
