@@ -1,9 +1,12 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Services;
 using norlebex.uprofil;
-using teldarel.data;
 using Xunit;
 
 namespace StratNav.Tests
@@ -77,10 +80,10 @@ namespace StratNav.Tests
 						ja[n] = v;
 			});
 			Select("Jahresabschlüsse", 1, "Cash-Flow-Rechnung");
-			var html = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "cashflow-" + System.Guid.NewGuid().ToString("N").Substring(0, 8) + ".html");
-			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new System.Collections.Generic.List<Form>()));
+			var html = Path.Combine(Path.GetTempPath(), "cashflow-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".html");
+			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new List<Form>()));
 			Assert.Empty(P.Command("SaveAsHTML"));
-			var text = System.Net.WebUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Replace(System.IO.File.ReadAllText(html), "<[^>]*>", " "));
+			var text = System.Net.WebUtility.HtmlDecode(Regex.Replace(File.ReadAllText(html), "<[^>]*>", " "));
 			Assert.Matches("Mittelfluss aus dem Result\\s+360,00 €", text);
 			Assert.Matches("Fondsveränderungen\\s+60,00 €", text);
 		}
@@ -108,7 +111,7 @@ namespace StratNav.Tests
 			});
 			Assert.Equal(errors, P.Rec.Errors.Count);
 			var plan = P.Ui(() => Doc.PlanJahresabschluesse()[0]);
-			Assert.Equal(new[] { 1100.0, 440.0, 22.0, 308.0 }, P.Ui(() => new[] { "Umsatz", "Material", "Zinsaufwand", "ErgebnisVorSteuer" }.Select(n => System.Math.Round(plan[n], 2)).ToArray()));
+			Assert.Equal(new[] { 1100.0, 440.0, 22.0, 308.0 }, P.Ui(() => new[] { "Umsatz", "Material", "Zinsaufwand", "ErgebnisVorSteuer" }.Select(n => Math.Round(plan[n], 2)).ToArray()));
 		}
 	}
 }
