@@ -32,7 +32,7 @@ Imports System.Xml.Serialization
     Public OpenCopySaveMode As Integer
     Public OpenCopySaveLocation As String
     Public OpenCopySaveOverwrite As Integer
-    Public Property AutoSave As Integer
+    <System.ComponentModel.DisplayName("Automatisch speichern (Minuten)")> Public Property AutoSave As Integer
         Get
             Return _autosavetime
         End Get

@@ -54,6 +54,8 @@ namespace norlebex.Risiken
             Controls.Add(m_grid);
             Controls.Add(top);
             m_positions.DropDown += (s, e) => FillPositions();
+            // the columns headed by their texts in the string table (Results.<property>)
+            m_grid.DataBindingComplete += (s, e) => { foreach (DataGridViewColumn c in m_grid.Columns) c.HeaderText = Evdavik.Central.Instance.Translator()["Results." + c.DataPropertyName]; };
         }
 
         protected sealed class PositionItem
@@ -85,6 +87,7 @@ namespace norlebex.Risiken
         public ResultPage(IFormOptions form, QuantilCollection list, string title, Func<IEnumerable<IDisplayPosition>> getResultList) : base(title, getResultList)
         {
             m_list = list;
+            m_grid.DataBindingComplete += (s, e) => m_grid.Columns["Name"].Visible = false; // the position's key; "Label" shows its text
             m_grid.DataSource = m_list;
         }
 
@@ -110,6 +113,7 @@ namespace norlebex.Risiken
             m_request = request ?? new CorrelationRequest();
             m_pairs = new System.ComponentModel.BindingList<CorrelationPair>(m_request.Pairs.Select(p => new CorrelationPair { Position1 = p.Position1, Position2 = p.Position2 }).ToList());
             m_grid.DataSource = m_pairs;
+            m_grid.CellFormatting += (s, e) => { if (e.Value is string name) { e.Value = Evdavik.Aggr.CulturePositionLabel.GetLabel(name); e.FormattingApplied = true; } }; // the positions' labels
             if (form != null) form.ApplyClicked += bOK => { if (bOK) Save(); };
         }
 

@@ -12,7 +12,7 @@ namespace norlebex.Risiken
     public class RisikoAggregationPage : UserControl
     {
         protected readonly RisikoOptions m_edit = new RisikoOptions();
-        protected readonly PropertyGrid m_grid = new PropertyGrid { Dock = DockStyle.Fill, ToolbarVisible = false, PropertySort = PropertySort.Alphabetical };
+        protected readonly PropertyGrid m_grid = new PropertyGrid { Dock = DockStyle.Fill, ToolbarVisible = false, PropertySort = PropertySort.CategorizedAlphabetical };
 
         public RisikoAggregationPage(IFormOptions form)
         {

@@ -5,7 +5,7 @@ namespace norlebex.Immo
   /// </summary>
   public class ContractOpportunity
   {
-    public double weight { get;set;}
-    public string prototype { get; set; }
+    [System.ComponentModel.DisplayName("Gewicht")] public double weight { get;set;}
+    [System.ComponentModel.DisplayName("Vertragsvorlage")] public string prototype { get; set; }
   }
 }

@@ -119,12 +119,12 @@ namespace norlebex.Immo
         /// <summary>
         /// Plain auto-properties; setting them raises no PropertyChanged.
         /// </summary>
-        public double wkt { get; set; }
-        public string description { get; set; }
-        public double RentReduktion { get; set; }
-        public double CostReduktion { get; set; }
+        [DisplayName("Wahrscheinlichkeit")] public double wkt { get; set; }
+        [DisplayName("Beschreibung")] public string description { get; set; }
+        [DisplayName("Mietminderung")] public double RentReduktion { get; set; }
+        [DisplayName("Kostenminderung")] public double CostReduktion { get; set; }
 
-        public Cabinet damage
+        [DisplayName("Schaden")] public Cabinet damage
         {
             get
             {
@@ -142,7 +142,7 @@ namespace norlebex.Immo
             }
         }
 
-        public Cabinet duration
+        [DisplayName("Dauer")] public Cabinet duration
         {
             get
             {
@@ -459,7 +459,7 @@ namespace norlebex.Immo
     public class KnownContract : INotifyPropertyChanged
     {
         private string m_contractor;
-        public string Prototype { get; set; }
+        [DisplayName("Vertragsvorlage")] public string Prototype { get; set; }
         /// <summary>
         /// Public fields, left null by the constructor and never watched for changes.
         /// </summary>
@@ -467,7 +467,7 @@ namespace norlebex.Immo
         public RentalRoll Rent2;
         public CostList Costs;
 
-        public string contractor
+        [DisplayName("Mieter")] public string contractor
         {
             get
             {
@@ -483,12 +483,12 @@ namespace norlebex.Immo
             }
         }
 
-        public System.DateTime Vertragsbeginn { get; set; }
-        public bool NondeductableVAT { get; set; }
-        public int Vertragslaufzeit { get; set; }
-        public int Optionslaufzeit { get; set; }
-        public int Optionsanzahl { get; set; }
-        public int ContractCount { get; set; }
+        [DisplayName("Beginn")] public System.DateTime Vertragsbeginn { get; set; }
+        [DisplayName("Nicht abziehbare Vorsteuer")] public bool NondeductableVAT { get; set; }
+        [DisplayName("Laufzeit (Monate)")] public int Vertragslaufzeit { get; set; }
+        [DisplayName("Optionslaufzeit (Monate)")] public int Optionslaufzeit { get; set; }
+        [DisplayName("Anzahl Optionen")] public int Optionsanzahl { get; set; }
+        [DisplayName("Anzahl Verträge")] public int ContractCount { get; set; }
 
         public KnownContract()
         {
@@ -501,7 +501,7 @@ namespace norlebex.Immo
         /// Derived from ContractCount, so it is left out of the XML and recomputed after loading.
         /// </summary>
         [System.Xml.Serialization.XmlIgnore]
-        public int RealContractCount
+        [DisplayName("Anzahl Verträge (mind. 1)")] public int RealContractCount
         {
             get
             {
@@ -535,8 +535,8 @@ namespace norlebex.Immo
     {
         private Cabinet m_price;
 
-        public string cid { get; set; }
-        public Cabinet price
+        [DisplayName("Klasse")] public string cid { get; set; }
+        [DisplayName("Höhe")] public Cabinet price
         {
             get
             {

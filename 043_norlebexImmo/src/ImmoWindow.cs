@@ -116,6 +116,7 @@ namespace norlebex.Immo {
 			if(pvt is not null) {
 				if(pvt.DataType == typeof(Evdavik.Distribution.Cabinet)) {
 					var ct = new Evdavik.Distribution.CabinetTextControl();
+					if(pvt.GetAttribute(Evdavik.Aggr.Tools.TemplateAttributes.FormatAttribute) == "unitless") ct.NumberFormatCluster = new GenericFormatCluster(new currency() { text = "" }); // a number, not an amount
 					ct.Dock = DockStyle.Fill;
 					pbi.ControlProperty = "Cabinet";
 					pbi.Control = ct;

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -42,6 +43,7 @@ namespace StratNav.Tests
 			var pages = new List<string>();
 			var shown = new List<string>(); // the options pages' texts and list entries
 			var thrown = new List<string>();
+			var members = new List<string>(); // grid labels that are member names
 			System.Threading.ThreadExceptionEventHandler h = (o, e) => thrown.Add(e.Exception.ToString());
 			P.Ui(() => Application.ThreadException += h); // a page that throws while shown must not end the program's message loop
 			List<string> misses;
@@ -66,11 +68,15 @@ namespace StratNav.Tests
 						{
 							tabs.SelectedTab = t; Application.DoEvents(); pages.Add(t.Text);
 							shown.AddRange(ProgramHost.All(t).SelectMany(c => new[] { c.Text }.Concat((c as ComboBox)?.Items.Cast<object>().Select(o => "" + o) ?? new string[0])));
+							members.AddRange(MemberNames(t).Select(m => t.Text + ": " + m));
 						}
 						f.DialogResult = DialogResult.Cancel;
 						return true;
 					});
 					P.Command("EditOptions");
+					// Datei -> "Teilweise speichern": the document's parts
+					P.Answer(f => { shown.AddRange(ProgramHost.All(f).OfType<CheckedListBox>().Single().Items.Cast<object>().Select(o => "" + o)); f.DialogResult = DialogResult.Cancel; return true; });
+					P.Command("FileSaveSelective");
 				});
 			}
 			finally { P.Ui(() => Application.ThreadException -= h); }
@@ -79,7 +85,14 @@ namespace StratNav.Tests
 			Assert.True(thrown.Count == 0, string.Join("\n", thrown));
 			var keys = Keys();
 			Assert.Empty(shown.Where(t => keys.Any(t.Contains))); // a key shown where its text belongs
+			Assert.Empty(members);
 		}
+
+		/// <summary>The grids' labels that are their members' names: a property grid's properties without a display name, a table's columns headed by their property's name.</summary>
+		internal static IEnumerable<string> MemberNames(Control page) => ProgramHost.All(page).Where(c => c.Visible).SelectMany(c =>
+			c is PropertyGrid g && g.SelectedObject != null ? TypeDescriptor.GetProperties(g.SelectedObject, new Attribute[] { BrowsableAttribute.Yes }).Cast<PropertyDescriptor>().Where(p => !p.Attributes.OfType<DisplayNameAttribute>().Any()).Select(p => p.Name)
+			: c is DataGridView d ? d.Columns.Cast<DataGridViewColumn>().Where(k => k.Visible && k.HeaderText != "" && k.HeaderText == k.DataPropertyName).Select(k => k.HeaderText)
+			: Enumerable.Empty<string>());
 
 		/// <summary>The string table's keys that cannot be a text (a dot and no blank).</summary>
 		static List<string> Keys() => P.Ui(() => ((LocalizedStrings)Central.Instance.Translator()).Entries.Select(e => e.Key).Where(k => k.Contains(".") && !k.Contains(" ")).ToList());
@@ -135,6 +148,7 @@ namespace StratNav.Tests
 			var columns = P.Ui(() => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.HeaderText).ToList());
 			Assert.Empty(columns.Intersect(new[] { "__options__", "AnyStatic", "IsEmpty" }));
 			Assert.Contains("Ergebnis vor Steuern", P.Ui(() => grid.Rows.Cast<DataGridViewRow>().Select(r => "" + r.Cells["Label"].Value).ToList()));
+			Assert.DoesNotContain("ErgebnisVorSteuer", P.Ui(() => grid.Rows.Cast<DataGridViewRow>().SelectMany(r => r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => "" + c.FormattedValue)).ToList()));
 		}
 	}
 

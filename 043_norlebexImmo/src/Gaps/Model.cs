@@ -110,8 +110,8 @@ namespace norlebex.Immo
   /// <summary>Share of the construction costs paid in a month counted from the construction start.</summary>
   public class ConstructionShare
   {
-    public int Month { get; set; }
-    public double share { get; set; }
+    [DisplayName("Monat")] public int Month { get; set; }
+    [DisplayName("Anteil")] public double share { get; set; }
   }
 
   public class ConstructionShareList : BindingList<ConstructionShare> { }

@@ -137,9 +137,10 @@ namespace norlebex.Wind
 	/// <summary>The wind park document member ("NORLEBEX.Wind"; also the "NORLEBEX.Kosten" template).</summary>
 	public partial class Windpark
 	{
-		public FittingStructure<KostenDef> kostenstruktur { get; set; } = new FittingStructure<KostenDef>();
-		public FittingStructure<WirkungsgradDef> wirkungsgradstruktur { get; set; } = new FittingStructure<WirkungsgradDef>();
-		public BindingList<Szenario> Szenarien { get; set; } = new BindingList<Szenario>();
+		// edited on the options pages "Kostenstruktur" and "Wirkungsgrade" and in the page's list of scenarios
+		[Browsable(false)] public FittingStructure<KostenDef> kostenstruktur { get; set; } = new FittingStructure<KostenDef>();
+		[Browsable(false)] public FittingStructure<WirkungsgradDef> wirkungsgradstruktur { get; set; } = new FittingStructure<WirkungsgradDef>();
+		[Browsable(false)] public BindingList<Szenario> Szenarien { get; set; } = new BindingList<Szenario>();
 
 		[Category("Park"), DisplayName("Leistung je Anlage (MW)")] public double PowerOfDevices { get; set; } = 1;
 		[Category("Park"), DisplayName("Beginn der Planung")] public DateTime StartPoint { get; set; } = new DateTime(DateTime.Today.Year, 1, 1);

@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.Linq;
 using Evdavik.Attachments;
 
@@ -124,30 +125,32 @@ namespace teldarel.data
         /// <summary>The options in use; Setup creates them.</summary>
         public static RisikoOptions Current { get; private set; } = new RisikoOptions();
 
-        public double p1 { get; set; } = 1.0;
-        public double p2 { get; set; } = 1.0;
-        public double podmax { get; set; } = 0.2;
-        public double ekqmean { get; set; } = 0.3;
-        public double epsilon { get; set; } = 0.01;
+        [Category("Gesamtrating"), DisplayName("Potenz Höchstschadenadjustierung")] public double p1 { get; set; } = 1.0;
+        [Category("Gesamtrating"), DisplayName("Potenz Relevanzadjustierung")] public double p2 { get; set; } = 1.0;
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD max eines Risikos")] public double podmax { get; set; } = 0.2;
+        [Category("Gesamtrating"), DisplayName("Mittlere Eigenkapitalquote")] public double ekqmean { get; set; } = 0.3;
+        [Category("Gesamtrating"), DisplayName("Epsilon für Risikobewertung")] public double epsilon { get; set; } = 0.01;
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD-Berechnung: Potenz")]
         public double rpotenz { get; set; } = 1.0;
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD-Berechnung: Faktor")]
         public double rfaktor { get; set; } = 1.0;
-        public double PoDRelevanz3 { get; set; } = 0.001;
-        public double PoDRelevanz4 { get; set; } = 0.01;
-        public double PoDRelevanz5 { get; set; } = 0.05;
-        public double Beta { get; set; } = 1.0;
-        public double BadInfluence { get; set; }
-        public double BadInfluenceWeight { get; set; }
-        public double hswniveau { get; set; } = 0.95;
-        public bool rtf { get; set; }
-        public bool HSWSchaetzung { get; set; } = true;
-        public bool methode2003 { get; set; }
-        public bool ShowPoD { get; set; }
-        public bool RFPOD { get; set; }
-        public bool MaßnahmeIstZustandTextZeigen { get; set; }
-        public bool VR { get; set; }
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD für Relevanz 3")] public double PoDRelevanz3 { get; set; } = 0.001;
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD für Relevanz 4")] public double PoDRelevanz4 { get; set; } = 0.01;
+        [Category("Ausfallwahrscheinlichkeit (PD)"), DisplayName("PD für Relevanz 5")] public double PoDRelevanz5 { get; set; } = 0.05;
+        [Category("Gesamtrating"), DisplayName("Gewicht des Simulationsergebnisses")] public double Beta { get; set; } = 1.0;
+        [Category("Gesamtrating"), DisplayName("Grenze für schlechte Teilratings (1-5, 5 = aus)")] public double BadInfluence { get; set; }
+        [Category("Gesamtrating"), DisplayName("Höhergewichtung Überhang (0 = aus)")] public double BadInfluenceWeight { get; set; }
+        [Category("Höchstschaden"), DisplayName("Höchstschaden-Niveau")] public double hswniveau { get; set; } = 0.95;
+        [Category("Gesamtrating"), DisplayName("Schäden an der Bilanzsumme messen")] public bool rtf { get; set; }
+        [Category("Höchstschaden"), DisplayName("Höchstschaden schätzen")] public bool HSWSchaetzung { get; set; } = true;
+        [Category("Gesamtrating"), DisplayName("Rating nach Methode 2003")] public bool methode2003 { get; set; }
+        [Category("Anzeige"), DisplayName("PD beim Rating anzeigen")] public bool ShowPoD { get; set; }
+        [Category("Anzeige"), DisplayName("PD bei den wichtigen Ratingfaktoren")] public bool RFPOD { get; set; }
+        [Category("Anzeige"), DisplayName("Leeren Ist-/Soll-Zustand benennen")] public bool MaßnahmeIstZustandTextZeigen { get; set; }
+        [Category("Anzeige"), DisplayName("Risikopositionen in der Risikomappe")] public bool VR { get; set; }
         /// <summary>Show the correlation matrix on the planning-uncertainty page.</summary>
-        public bool ShowKorrelation { get; set; } = true;
-        public string scalename { get; set; } = "";
+        [Category("Anzeige"), DisplayName("Korrelationen bei Planungsunsicherheiten")] public bool ShowKorrelation { get; set; } = true;
+        [Category("Gesamtrating"), DisplayName("Ratingskala")] public string scalename { get; set; } = "";
 
         public double PodRelevanz(relevanz r)
         {
