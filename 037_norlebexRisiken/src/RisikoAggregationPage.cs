@@ -13,7 +13,7 @@ namespace norlebex.Risiken
     public class RisikoAggregationPage : UserControl
     {
         protected readonly RisikoOptions m_edit = new RisikoOptions(), m_shown = new RisikoOptions();
-        protected readonly PropertyGrid m_grid = new PropertyGrid { Dock = DockStyle.Fill, ToolbarVisible = false, PropertySort = PropertySort.Alphabetical };
+        protected readonly PropertyGrid m_grid = new PropertyGrid { Dock = DockStyle.Fill, ToolbarVisible = false, PropertySort = PropertySort.CategorizedAlphabetical };
 
         public RisikoAggregationPage(IFormOptions form)
         {
