@@ -73,9 +73,6 @@ namespace Evdavik.TimeSeries
             : this()
         {
             this.id = id;
-            // a factor made for a definition (RFSzenario, e.g. by the options' cost pages) gets its processes' parameters
-            // (their defaults) at once: the document writes them (AnyElement), which fails for one not set
-            ValidateAll();
         }
 
         public IEnumerable<Dependency> DependsFrom()

@@ -56,6 +56,8 @@ namespace norlebex.Risikofaktor
 				if (!m_faktoren.TryGetValue(id, out x))
 				{
 					x = new Risikofaktor(id);
+					// its processes' parameters (their defaults) at once: the document writes them (AnyElement), which fails for one not set
+					x.Chain.Validate(x.Parameter);
 					x.PropertyChanged += RFSzenario_PropertyChanged;
 					x.TempResult = m_results;
 					m_faktoren[id] = x;
