@@ -289,14 +289,12 @@ namespace Evdavik.Elements.Chart
 			XAxis.minvalue = min;
 			XAxis.maxvalue = max;
 			XAxis.majortick = tick;
-			XAxis.fixedscale = true;
 		}
 		public void SetYScale(float min, float max, float tick)
 		{
 			YAxis.minvalue = min;
 			YAxis.maxvalue = max;
 			YAxis.majortick = tick;
-			YAxis.fixedscale = true;
 		}
 
 		/// <summary>Scales an axis to the valid values of all rows and writes a label per step.</summary>

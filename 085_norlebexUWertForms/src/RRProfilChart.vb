@@ -23,9 +23,10 @@ Public Class RRProfilChart
     CType(Me.XAxis, AxisDef).numberformat = teldarel.common.currency.percentnodigit
     CType(Me.YAxis, AxisDef).numberformat = teldarel.common.currency.percentnodigit
     ' These are only the starting scales: x from -5% to 20% and y from -10% to 30%, both in 5%
-    ' steps.
+    ' steps. setdata scales y to the point, from zero, so a single point gives a range.
     SetXScale(-0.05, 0.2, 0.05)
     SetYScale(-0.1, 0.3, 0.05)
+    CType(Me.YAxis, AxisDef).includezero = True
   End Sub
   Protected Overrides Sub DrawChart(g As System.Drawing.Graphics)
     g.FillRectangle(New System.Drawing.SolidBrush(Drawing.Color.FromArgb(247, 232, 213)), Me.chartrect)

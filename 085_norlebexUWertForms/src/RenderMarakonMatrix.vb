@@ -38,6 +38,8 @@ Public Class RMarakonChart
         Me.YAxis.witharrow = False
         SetXScale(-0.05, 0.2, 0)
         SetYScale(-0.1, 0.3, 0)
+        XAxis.fixedscale = True
+        YAxis.fixedscale = True
     End Sub
     Protected ReadOnly Property cash As Single
         Get
