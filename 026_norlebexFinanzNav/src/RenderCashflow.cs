@@ -193,7 +193,7 @@ namespace norlebex.FinanzNav
             AddTitleRow();
             PropertyTemplate template = (PropertyTemplate)m_doc.jahre[0].Template;
             AddRow1(new JAConfig.ReportLine("EBITDA", "{0}"), template, ResultType.NormalValue);
-            AddRow1(new JAConfig.ReportLine("delta_Sozialkapital_LfrRückstellungen", "{0}"), template, ResultType.NormalValue);
+            AddRow1(new JAConfig.ReportLine("delta_Sozialkapital_LfrRückstellungen", "{0}"), template, ResultType.MaxDiffValue);
             AddRow1(new JAConfig.ReportLine("Finanzergebnis", "{0}"), template, ResultType.NormalValue);
             // Taxes are negated so that they show as an outflow.
             AddRow1(new JAConfig.ReportLine("EuESteuern", "{0}"), template, ResultType.NegNormalValue);
