@@ -59,10 +59,9 @@ namespace norlebex.FinanzNav
 		/// </summary>
 		public double MittelflussGeschaeft() => MittelflussEBIT()-Diff("vorratsvermoegen") - Diff("ForderungenLuL") - Diff("ForderungenKonzern") - Diff("ForderungenSonstige") + Diff("VerbindlichkeitenLuL") + Diff("DiverseKurzfrVerbindlichkeiten");
 		/// <summary>
-		/// Only an increase of the two provision items together (the row delta_Sozialkapital_LfrRückstellungen) is added back;
-		/// a decrease is ignored here.
+		/// Only increases in the two provision items are added back; decreases are ignored here.
 		/// </summary>
-		public double MittelflussEBIT() => jahr["EBITDA"] + AbgeschnDiff("delta_Sozialkapital_LfrRückstellungen") + jahr["Finanzergebnis"] - jahr["EuESteuern"];
+		public double MittelflussEBIT() => jahr["EBITDA"] + AbgeschnDiff("Sozialkapital") + AbgeschnDiff("sonstigeLangfristigeRckstl") + jahr["Finanzergebnis"] - jahr["EuESteuern"];
 		/// <summary>
 		/// This is the balancing figure, so the three flows together match the change in WPundLiMi.
 		/// </summary>

@@ -79,7 +79,7 @@ namespace StratNav.Tests
             {
                 var ja = ist.CreateJahresabschluss();
                 ja["EBITDA"] = 300; ja["Finanzergebnis"] = -20; ja["EuESteuern"] = 40;
-                ja["delta_Sozialkapital_LfrRückstellungen"] = sozial; ja["vorratsvermoegen"] = vorrat;
+                ja["Sozialkapital"] = sozial; ja["vorratsvermoegen"] = vorrat;
                 ist.Add(ja);
             }
             // as ReportCashflowNode.SetData passes the previous and the current statement
