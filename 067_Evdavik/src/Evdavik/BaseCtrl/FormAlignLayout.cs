@@ -72,6 +72,8 @@ namespace Evdavik.BaseCtrl
 		static void Collect(Control c, List<IFormAlign> lines)
 		{
 			if (c is IFormAlign fa) lines.Add(fa);
+			// a box set to the columns' width (039 PlanReferenceControl) keeps its designer's controls in view
+			if (c is GroupBox) c.MinimumSize = new Size(c.Controls.Cast<Control>().Select(x => x.Right).DefaultIfEmpty(0).Max(), 0);
 			foreach (Control child in c.Controls) Collect(child, lines);
 		}
 	}
