@@ -585,6 +585,11 @@ namespace Evdavik.Graph
 			// The species name must exist in the template, or the indexer fails when the shape is
 			// inserted.
 			NodeObj node=new NodeObj(((ISpeciesProvider)m_manager.Template.species)[m_SpeciesName]);
+			// A member the data configuration marks DefaultCreate gets an empty value of its own, so
+			// the property pane edits the node's value rather than one it made for a null.
+			foreach(Evdavik.Properties.PropertyValueTemplate pvt in node.Template.GetTemplates())
+				if(pvt.GetAttribute<bool>(Evdavik.Algebra.Attributes.AttributeRegister<Evdavik.Properties.Prop>.IDOf<bool>("DefaultCreate")))
+					node.SetObject(pvt.Name, Activator.CreateInstance(pvt.DataType));
 
 			node.Location=rectInfo.control.ControlToDoc(start);
 			node.Size = rectInfo.control.ControlToDoc(sizeLast.Size);
