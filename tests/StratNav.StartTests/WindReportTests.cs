@@ -75,7 +75,7 @@ namespace StratNav.Tests
 			P.Select("Korrelationen");
 			var picker = P.Ui(() => P.Program.CurrentNode.control().GetType().GetField("m_tree1", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(P.Program.CurrentNode.control()));
 			var tree = (TreeView)picker.GetType().GetProperty("TreeView").GetValue(picker);
-			Assert.Contains("DCFYear", P.Ui(() => Nodes(tree.Nodes).Select(n => n.Text).ToList()));
+			Assert.Contains("DCFYear", P.Ui(() => Nodes(tree.Nodes).Select(n => n.Name).ToList()));
 		}
 
 		/// <summary>A new document's park (a cluster without turbines) is refused by the frame: the message names the frame's cause.</summary>

@@ -37,7 +37,7 @@ namespace Evdavik.Aggr.TreeHelper
 		readonly IEnumerable<PositionList.DisplayPosition> m_positions;
 		readonly bool m_expand;
 
-		/// <summary>Offers the given positions (node text = position name, tooltip = label); expand opens all groups.</summary>
+		/// <summary>Offers the given positions (node text = label, node name = position name); expand opens all groups.</summary>
 		public PositionTreeHelper(IEnumerable<PositionList.DisplayPosition> positions, bool expand) : this((IDocument)null, null)
 		{
 			m_positions = positions?.ToList();
@@ -54,8 +54,7 @@ namespace Evdavik.Aggr.TreeHelper
 		{
 			foreach (var p in positions)
 			{
-				var node = nodes.Add(p.Name, p.Name);
-				node.ToolTipText = p.Label;
+				var node = nodes.Add(p.Name, p.Label);
 				Fill(node.Nodes, p.Children);
 				if (m_expand) node.Expand();
 			}
@@ -78,16 +77,18 @@ namespace Evdavik.Aggr.TreeHelper
 			TreeView = new TreeView { Width = 260, Height = 300, HideSelection = false };
 			m_dropdown.Items.Add(new ToolStripControlHost(TreeView) { AutoSize = false, Size = TreeView.Size });
 			TreeView.NodeMouseClick += (s, e) => { if (e.Node.Nodes.Count == 0) { Choose(e.Node); m_dropdown.Close(); } };
+			m_button.Click += (s, e) => m_dropdown.Show(m_button, 0, m_button.Height);
 		}
 
-		public PositionTreeHelper Helper { get; set; }
+		PositionTreeHelper m_helper;
+		/// <summary>The positions offered; setting it empties the tree (fixed entries are added after it, before Initialize).</summary>
+		public PositionTreeHelper Helper { get { return m_helper; } set { m_helper = value; TreeView.Nodes.Clear(); } }
 		public TreeView TreeView { get; }
 
-		/// <summary>Fills the tree from the helper (after any fixed entries already added) and hooks the button.</summary>
+		/// <summary>Fills the tree from the helper (after any fixed entries already added).</summary>
 		public void Initialize()
 		{
 			Helper?.Fill(TreeView.Nodes);
-			m_button.Click += (s, e) => m_dropdown.Show(m_button, 0, m_button.Height);
 		}
 
 		public string Selected
@@ -96,7 +97,7 @@ namespace Evdavik.Aggr.TreeHelper
 			set { m_selected = value; m_button.Text = value != null ? CulturePositionLabel.GetLabel(value) : TreeView.Nodes.Count > 0 ? TreeView.Nodes[0].Text : string.Empty; }
 		}
 
-		void Choose(TreeNode node) => Selected = node.Index == 0 && node.Parent == null && node.Name.Length == 0 ? null : node.Text;
+		void Choose(TreeNode node) => Selected = node.Index == 0 && node.Parent == null && node.Name.Length == 0 ? null : node.Name;
 	}
 
 	/// <summary>The picker as used on a stand-alone button.</summary>
