@@ -384,6 +384,7 @@ namespace Evdavik.Elements.Chart
 				g.FillRectangle(b, new RectangleF(PointF.Empty, size));
 			titel.Paint(g);
 			DrawChart(g);
+			Lines?.Draw(g, Scale, XAxis.tickfont); // over the rows of any chart (a BarChart draws its bars itself)
 			YAxis.Paint(g);
 			XAxis.Paint(g);
 			Legende.Paint(g);
@@ -402,7 +403,6 @@ namespace Evdavik.Elements.Chart
 			g.SetClip(chartrect);
 			foreach (ChartRow r in rows) r.Draw(g, c);
 			g.Restore(gs);
-			Lines?.Draw(g, c, XAxis.tickfont);
 		}
 		protected virtual void DrawChartBackground(Graphics g) { }
 		protected virtual void DrawChartOnTop(Graphics g) { }

@@ -1,5 +1,6 @@
 using Evdavik.Algebra.Attributes;
 using Evdavik.Properties;
+using Evdavik.Services;
 
 namespace Evdavik.Aggr
 {
@@ -33,11 +34,13 @@ namespace Evdavik.Aggr.Tools
         public static readonly AttrID<Prop, string> FormatAttribute = new AttrID<Prop, string>("format");
         public static readonly AttrID<Prop, string> EnumAttribute = new AttrID<Prop, string>("enum");
 
-        public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute);
+        /// <summary>The "label" attribute, else the string table's text of the member's name (IZ1, IZ2); null when neither is there.</summary>
+        public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute) ?? (Central.Instance?.Translator()?[pvt.Name] is string t && t != pvt.Name ? t : null);
 
-        /// <summary>"false" keeps a member out of the positions offered as results/conditions (037 DispenserControl); others are allowed.</summary>
+        /// <summary>"false" keeps a member out of the positions offered as results/conditions (037 DispenserControl), as does a missing label
+        /// (the read-only "bezeichnung", "enddate", "stichtag", IZ3); others are allowed.</summary>
         public static readonly AttrID<Prop, string> AllowResultAttribute = new AttrID<Prop, string>("allowresult");
-        public static bool AllowResult(PropertyValueTemplate pvt) => pvt != null && !string.Equals(pvt.GetAttribute(AllowResultAttribute), "false", System.StringComparison.OrdinalIgnoreCase);
+        public static bool AllowResult(PropertyValueTemplate pvt) => pvt != null && Label(pvt) != null && !string.Equals(pvt.GetAttribute(AllowResultAttribute), "false", System.StringComparison.OrdinalIgnoreCase);
 
         /// <summary>"true" when higher values are better (results, equity), so quantile levels of results count from the lower end (040 FinanzratingResultsComponent, 037 CockpitResultsComponent); the JA configuration stores it as a flag.</summary>
         public static readonly AttrID<Prop, string> ReverseQuantilNiveauAttribute = new AttrID<Prop, string>("reverseniveau");

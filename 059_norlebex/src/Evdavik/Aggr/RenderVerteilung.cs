@@ -3,6 +3,7 @@ using System.Linq;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Render;
+using Evdavik.Services;
 using Evdavik.Sim;
 
 namespace Evdavik.Aggr.Charts
@@ -19,6 +20,8 @@ namespace Evdavik.Aggr.Charts
 		public RenderVerteilung()
 		{
 			chart = new BarChart();
+			chart.XAxis.Titel.Text = "";
+			chart.YAxis.Titel.Text = Central.Instance.Translator()["VerteilungYAchse"];
 		}
 
 		/// <summary>Number format of a result: rates and quotas in percent, amounts without decimals.</summary>
@@ -30,30 +33,35 @@ namespace Evdavik.Aggr.Charts
 		}
 
 		/// <summary>Fills the chart with the histogram of the result; an empty chart when the findings hold no histogram of it.</summary>
-		public void SetData(Findings findings)
-		{
-			chart.ClearRows();
-			var h = findings?.Result[verteilung]?.Histogram;
-			if (h?.cluster == null) return;
-			var row = chart[0];
-			row.points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
-			chart.ScaleXAxis(); chart.ScaleYAxis();
-		}
+		public void SetData(Findings findings) => SetData(findings?.Result[verteilung], null, lines);
 
 		/// <summary>heading of the chart (088 ZinsCockpit)</summary>
 		public string title;
 		/// <summary>marker lines (quantile, mean, plan value) given with the result (088 ZinsCockpit)</summary>
 		public BarChartLines lines;
 
-		/// <summary>Fills the chart with the histogram of one result and keeps its marker lines (088 ZinsCockpit).</summary>
+		/// <summary>Fills the chart with the histogram of one result under its title, the rates under the bars and the marker lines
+		/// at their values (088 ZinsCockpit); bar i fills the x range i..i+1, its cluster's limits at the ends.</summary>
 		public void SetData(Result res, object currency, BarChartLines lines)
 		{
 			chart.ClearRows();
 			this.lines = lines;
-			var h = res?.Histogram;
-			if (h?.cluster == null) return;
-			chart[0].points = h.cluster.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
+			chart.titel.Text = title;
+			var cl = res?.Histogram?.cluster ?? new Evdavik.DropZone.histogramcluster[0]; // none: an empty chart
+			chart[0].points = cl.Select(c => new DataPoint(((c.lowerlimit + c.upperlimit) / 2).ToString(NumberFormat(verteilung.Name)), c.frequence, (c.lowerlimit + c.upperlimit) / 2)).ToArray();
 			chart.ScaleXAxis(); chart.ScaleYAxis();
+			if (!chart.XAxis.fixedscale) // a fixed scale keeps its labels (024 CLImmo)
+			{
+				chart.XAxis.ticklabels.Clear();
+				for (int i = 0; i < cl.Length; i += cl.Length / 12 + 1) chart.XAxis.ticklabels.Add(i + 0.5, chart[0].points[i].label);
+			}
+			chart.Lines = lines == null ? null : new BarChartLines(lines.Select(l => new BarChartLine(l.Text, Slot(cl, l.Value)) { Color = l.Color }));
+		}
+
+		static float Slot(Evdavik.DropZone.histogramcluster[] c, float v)
+		{
+			int i = Array.FindIndex(c, x => x.lowerlimit <= v && v <= x.upperlimit);
+			return i < 0 ? float.NaN : i + (c[i].upperlimit > c[i].lowerlimit ? (v - c[i].lowerlimit) / (c[i].upperlimit - c[i].lowerlimit) : 0.5f);
 		}
 
 		void IRenderDocument.SetDocument(IDocument doc)
