@@ -34,6 +34,33 @@ namespace StratNav.Tests
 		}
 	}
 
+	/// <summary>"Umsatz festlegen" on the Plan-GuV: actual revenue 1000, material 400; a plan revenue of 2000 keeps the material quote (800).</summary>
+	[Collection("Program")]
+	public class UmsatzFestlegenTests
+	{
+		readonly ProgramFixture F;
+		public UmsatzFestlegenTests(ProgramFixture f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+
+		[Fact]
+		public void PlanGuv_UmsatzFestlegen_KeepsTheQuotes() => F.Run(GetType(), nameof(Festlegen_));
+		static void Festlegen_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() => { var ist = NavBase.Program.CurrentDocument.IstJahresabschluesse().letzter(); ist["Umsatz"] = 1000; ist["Material"] = 400; });
+			P.Select("Plan-GuV");
+			P.Rec.Reply = ConsoleResult.OK; // overwrite the plan
+			P.Ui(() =>
+			{
+				var reference = ProgramHost.All(P.Window).OfType<PlanReferenceControl>().Single(c => c.Visible);
+				reference.NeuerUmsatz.Text = "2000";
+				reference.ApplyUmsatzFestlegen.PerformClick();
+			});
+			Assert.Equal(800, P.Ui(() => NavBase.Program.CurrentDocument.PlanJahresabschluesse().letzter()["Material"]), 6);
+		}
+	}
+
 	/// <summary>Issue 40: the Kreditspiegel's "Aus Istdaten berechnen" (second configuration).</summary>
 	[Collection("Program2")]
 	public class KreditspiegelFromActualTests

@@ -81,6 +81,13 @@ namespace Evdavik.Algebra.Variables
             throw new InvalidOperationException("Cannot write value of " + m_name);
         }
 
+        /// <summary>A synonym is multiplied at the position it names (Plan-GuV "Umsatz festlegen" keeps the quotes of materialaufwand etc.).</summary>
+        public override MultiplyParticels PrepareMultiply(IReadonlyTemplate t)
+        {
+            var synonym = t.GetTemplate(formula.Trim());
+            return synonym != null && synonym != this ? synonym.PrepareMultiply(t) : null;
+        }
+
         public override void CopyValue(PropertyProvider source, PropertyProvider target)
         {
             // Computed from the other properties, nothing to copy.
