@@ -1,6 +1,9 @@
 using Evdavik.Aggr;
 using Evdavik.Documents;
+using System.Xml;
 using System.Xml.Serialization;
+using Evdavik;
+using Evdavik.BasicApp;
 using Evdavik.Infrastructure.Attributes;
 using teldarel.data;
 using norlebex.Jitter;
@@ -17,7 +20,7 @@ namespace teldarel.uprofil.data
         {
             this.AddSpecification(SimResult.AC.DefaultSpecification("ACParam", new DefaultOverwriteMerger(SimResult.AC, "Abbruchbedingung/KapInterval", null)));
             // the findings of the last run, read by the valuations (084 UWDocument) and written after a run
-            this.AddSpecification(new MemberSpecification<Evdavik.Sim.Findings>(SimResult.Findings));
+            this.AddSpecification(new FindingsSpecification());
             this.m_DisplayName = "TELDAREL AC";
         }
         /// <summary>
@@ -60,6 +63,46 @@ namespace teldarel.uprofil.data
             }
         }
 
+    }
+
+    /// <summary>
+    /// The findings are written by the document's serializer (with the file option SaveSimResults off, empty ones); their
+    /// results are read through Findings.XmlToResults, as the serializer cannot read their histograms back.
+    /// </summary>
+    class FindingsSpecification : MemberSpecification<Evdavik.Sim.Findings>
+    {
+        public FindingsSpecification() : base(SimResult.Findings) { }
+
+        public override IDocumentMember CreateMember(IWritableDocument doc)
+        {
+            if (!(doc is XMLBasedDocument xdoc))
+                return base.CreateMember(doc);
+            var m = new Item(xdoc, this);
+            xdoc.Chunks.Add(m);
+            return m;
+        }
+
+        class Item : XMLBasedDocument.XmlDocDataItem
+        {
+            public Item(XMLBasedDocument doc, IDocumentMemberSpecification spec) : base(doc, spec) { }
+
+            protected override void XmlToObject(XmlElement xml)
+            {
+                var plain = (XmlElement)xml.CloneNode(true);
+                foreach (XmlNode r in plain.SelectNodes("result"))
+                    plain.RemoveChild(r);
+                base.XmlToObject(plain);
+                (m_dataobject as Evdavik.Sim.Findings)?.XmlToResults(xml);
+            }
+
+            protected override void ObjectToXML(XmlElement xml)
+            {
+                if (Central.Instance.Get<ISettings>(Sole.Settings).Get<FileHandlingOptions>(FileHandlingOptions.DefaultSettingsName)?.SaveSimResults != false)
+                    base.ObjectToXML(xml);
+                else
+                    XmlConverter.ObjectToXML(new Evdavik.Sim.Findings(), xml);
+            }
+        }
     }
 
     [Extension("CorrelationMeasure", "Korrelationsmessung")]
