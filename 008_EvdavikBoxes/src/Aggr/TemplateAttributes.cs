@@ -35,7 +35,7 @@ namespace Evdavik.Aggr.Tools
         public static readonly AttrID<Prop, string> EnumAttribute = new AttrID<Prop, string>("enum");
 
         /// <summary>The "label" attribute, else the string table's text of the member's name (IZ1, IZ2); null when neither is there.</summary>
-        public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute) ?? (Central.Instance?.Translator()?[pvt.Name] is string t && t != pvt.Name ? t : null);
+        public static string Label(PropertyValueTemplate pvt) => pvt.GetAttribute(LabelAttribute) ?? (Central.Instance?.Translator() is GlobalRes.LocalizedStrings t && t.Contains(pvt.Name) ? t[pvt.Name] : null);
 
         /// <summary>"false" keeps a member out of the positions offered as results/conditions (037 DispenserControl), as does a missing label
         /// (the read-only "bezeichnung", "enddate", "stichtag", IZ3); others are allowed.</summary>

@@ -57,6 +57,9 @@ namespace Evdavik.GlobalRes
         [XmlIgnore]
         public Func<string, string> MissingKeyAction { get; set; }
 
+        /// <summary>Whether the table holds a text of <paramref name="key"/> (asked without the missing-key handling).</summary>
+        public bool Contains(string key) => key != null && m_texts.ContainsKey(key);
+
         public string this[string key]
         {
             get
