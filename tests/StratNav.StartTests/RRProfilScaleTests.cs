@@ -11,7 +11,7 @@ namespace StratNav.Tests
 		static void RRProfilScale_()
 		{
 			DocumentWithTwoRisks(true);
-			Assert.Null(SimulateCommand().Error);
+			Assert.Null(SimulateCommand(400).Error);
 			P.Select("Risiko-Rendite-Profil");
 			var y = P.Ui(() => PageStatements().OfType<norlebex.UWert.Forms.RenderRRProfil>().Single().chart.YAxis);
 			Assert.InRange(2.5f, y.minvalue, y.maxvalue);

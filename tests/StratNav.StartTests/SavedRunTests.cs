@@ -12,7 +12,7 @@ namespace StratNav.Tests
 		static void SavedRun_()
 		{
 			DocumentWithTwoRisks(true);
-			var mw = SimulateCommand().Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw;
+			var mw = SimulateCommand(400).Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw;
 			var page = PageText("Risikocockpit"); // the risks' simulated expected losses
 			var options = P.Ui(() => Central.Instance.Get(Sole.Settings).Get<Evdavik.BasicApp.FileHandlingOptions>(Evdavik.BasicApp.FileHandlingOptions.DefaultSettingsName));
 			void Option(bool on) => P.Ui(() => { options.SaveSimResults = on; Central.Instance.Get(Sole.Settings).Set(Evdavik.BasicApp.FileHandlingOptions.DefaultSettingsName, options); }); // as the options page "Dateien" stores it

@@ -39,10 +39,10 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Runs the command "Simulate" (the shipped configuration's frame is the valuation, UWert); returns the run once its progress form has closed.</summary>
-		internal static Evdavik.Aggr.RunSimulation SimulateCommand()
+		internal static Evdavik.Aggr.RunSimulation SimulateCommand(int runs = 4000)
 		{
 			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = runs;
 			try
 			{
 				Assert.Empty(P.Command("Simulate"));
