@@ -151,6 +151,7 @@ public class WertschoepfungsketteNode: FormNode
   Forms.WKette       form; 
   WKetteRowsetFormatter rsf;
   readonly WKList list;
+  bool shown; // ToForm has filled the form: leaving a child page (its report) saves this page too, unshown it holds no stages
 
   public WertschoepfungsketteNode(IDocument doc): base(CentralServices.Translator(Central.Instance)["WK.Node"], 23, doc)
   {
@@ -181,6 +182,7 @@ public class WertschoepfungsketteNode: FormNode
 
   public override void FromForm()
   {
+    if(!shown) return;
     // The grid is read into list first; otherwise ReplaceAll would store the values from the
     // previous ToForm.
     rsf.GetData();   
@@ -192,6 +194,7 @@ public class WertschoepfungsketteNode: FormNode
     // The form edits a copy; the document changes only when FromForm calls ReplaceAll.
     list.List = m_document.Get<Wertschoepfungskette>(UP.Wertschoepfungskette).m_list.ToArray();
     rsf.SetData();
+    shown = true;
   }
 }
 

@@ -1,0 +1,84 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Registered reports the configurations show as report viewer nodes (issue 46).</summary>
+	static class ReportViewerPages
+	{
+		static ProgramHost P => ProgramHost.Current;
+		static IEnumerable<TreeNode> All(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes)));
+
+		/// <summary>Selects the node at this path (below the root) as the user does; its page as SaveAsHTML writes it, without tags.</summary>
+		internal static string Page(string path)
+		{
+			P.Ui(() =>
+			{
+				var node = All(P.Window.TreeView1.Nodes).First(n => n.FullPath == @"Risikokompass\" + path);
+				P.Window.TreeView1.SelectedNode = node;
+				Application.DoEvents();
+				Assert.Same(node, P.Program.CurrentNode);
+			});
+			var html = Path.Combine(Path.GetTempPath(), "report-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".html");
+			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new List<Form>()));
+			Assert.Empty(P.Command("SaveAsHTML"));
+			return Regex.Replace(System.Net.WebUtility.HtmlDecode(Regex.Replace(File.ReadAllText(html), "<[^>]*>", " ")), @"\s+", " ");
+		}
+	}
+
+	[Collection("Program")]
+	public class ValueChainReportTests
+	{
+		readonly ProgramFixture F;
+		public ValueChainReportTests(ProgramFixture f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+
+		/// <summary>"Wertschöpfungskette" under its page shows the document's stages; opened directly and left, the page (left with it,
+		/// never shown) keeps them.</summary>
+		[Fact]
+		public void TheReportShowsTheStages_LeavingItKeepsThem() => F.Run(typeof(ValueChainReportTests), nameof(Stages_));
+		static void Stages_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			P.Command("FileNew");
+			const string report = @"Unternehmensanalyse\Wertschöpfungskette\Wertschöpfungskette";
+			Assert.Contains("1 Beschaffung 2 Produktion 3 Marketing und Vertrieb 4 Kundendienst", ReportViewerPages.Page(report));
+			P.Select("Risiken");
+			Assert.Equal(4, P.Ui(() => NavBase.Program.CurrentDocument.Get(UP.Wertschoepfungskette).Length));
+			Assert.Contains("4 Kundendienst", ReportViewerPages.Page(report));
+		}
+	}
+
+	[Collection("Program2")]
+	public class SaniPlanReportTests
+	{
+		readonly ProgramFixture2 F;
+		public SaniPlanReportTests(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+
+		/// <summary>"Sanierung Planung" shows the plan with the adjustments' expected value: revenue 5,500,000 with the triangle
+		/// -20 % / -10 % / +5 % (expected -8.33 %) gives 5,041,666.67.</summary>
+		[Fact]
+		public void TheReportShowsThePlanWithTheExpectedAdjustment() => F.Run(typeof(SaniPlanReportTests), nameof(Plan_));
+		static void Plan_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			P.Command("FileNew");
+			P.Ui(() =>
+			{
+				var doc = NavBase.Program.CurrentDocument;
+				doc.PlanJahresabschluesse()[0]["Umsatz"] = 5500000;
+				var a = doc.Get(Evdavik.Aggr.Basics.DREIECK)["menge"]; a.minimum = -0.2; a.normal = -0.1; a.maximum = 0.05;
+			});
+			Assert.Contains("5.500.000,00 € 5.041.666,67 €", ReportViewerPages.Page(@"Sanierung\Sanierung Planung"));
+		}
+	}
+}
