@@ -39,7 +39,12 @@ namespace Evdavik.Distribution
 			}
 			set
 			{
-				throw new System.NotSupportedException();
+				// Mono sets it last as the edit begins, after the row index has cleared the edited value (.NET never sets it):
+				// under Mono the editor takes up the current cell's text and value here, as .NET's text-box cell and CabinetCell give them.
+				if (System.Type.GetType("Mono.Runtime") == null)
+					throw new System.NotSupportedException();
+				Text = dataGridView.CurrentCell.FormattedValue as string;
+				EditedValue = new CabinetOrDouble(dataGridView.CurrentCell.Value, rowIndex);
 			}
 		}
 

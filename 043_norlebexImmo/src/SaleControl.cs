@@ -1,4 +1,6 @@
 using System;
+using System.Collections;
+using System.ComponentModel;
 using System.Windows.Forms;
 using System.Linq;
 using teldarel.common;
@@ -10,6 +12,10 @@ namespace norlebex.Immo
         public SaleControl()
         {
             InitializeComponent();
+            // Mono's combo cells ignore ValueMember and DisplayMember: there the columns take cells that map them.
+            if ( Type.GetType("Mono.Runtime") != null )
+                foreach ( var c in new[] { kindColumn, rentedreference, rentedprice, unrentedreference, unrentedprice } )
+                    c.CellTemplate = new MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
             // Read-only combo column that shows the label for each stored kind.
             kindColumn.DataSource = KindOfUse.AllKinds.ToArray();
             kindColumn.DisplayMember = "label";
@@ -62,7 +68,36 @@ namespace norlebex.Immo
                 }
                 // Bound last, so the grid sees the completed list.
                 saleBindingSource.DataSource = m_sales;
+                // Under Mono the grid's list through the source's member "Multipliers" stays empty: there it shows the list itself.
+                if ( Type.GetType("Mono.Runtime") != null )
+                {
+                    dgv1.DataMember = "";
+                    dgv1.DataSource = m_sales.Multipliers;
+                }
             }
+        }
+    }
+
+    /// <summary>
+    /// A combo cell that shows the DisplayMember of the item whose ValueMember is its value and stores the ValueMember of
+    /// the item picked, as .NET's combo cell does and Mono's does not (used under Mono only).
+    /// </summary>
+    class MonoComboCell : DataGridViewComboBoxCell
+    {
+        object Map(object value, string from, string to)
+        {
+            var item = ((IEnumerable)DataSource).Cast<object>().FirstOrDefault(x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
+            return item == null ? value : TypeDescriptor.GetProperties(item)[to].GetValue(item);
+        }
+
+        protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
+        {
+            return base.GetFormattedValue(Map(value, ValueMember, DisplayMember), rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
+        }
+
+        public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
+        {
+            return Map(base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), DisplayMember, ValueMember);
         }
     }
 }

@@ -58,7 +58,10 @@ namespace Evdavik.Distribution
 		bool m_DropImmediatly = false;
 		public override void InitializeEditingControl (Int32 rowIndex, Object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
 		{
-			base.InitializeEditingControl (rowIndex, initialFormattedValue, dataGridViewCellStyle);
+			// Mono's text-box cell puts a text box of its own in place of this cell's editor (its base cell only checks that
+			// there is one), so under Mono the base is left out; the editor takes up its text when Mono sets its formatted value.
+			if (Type.GetType ("Mono.Runtime") == null)
+				base.InitializeEditingControl (rowIndex, initialFormattedValue, dataGridViewCellStyle);
 			var ctl = this.DataGridView.EditingControl as CabinetTextGridControl;
 			ctl.NFC = NFC;
 			ctl.DropImmediatly (m_DropImmediatly);
