@@ -137,7 +137,8 @@ namespace Evdavik.Properties
 
         public override void set_Value(PropertyProvider provider, object value)
         {
-            if (value == null)
+            // An empty control's DBNull (a binding's null) is stored as null.
+            if (value == null || value is DBNull)
             {
                 provider.Storage[m_DynamicDataIndex] = null;
                 return;
