@@ -31,12 +31,13 @@ namespace norlebex.Immo
       }
     }
 
-    /// <summary>Shows the column of member as a choice of the given items.</summary>
+    /// <summary>Shows the column of member as a choice of the given items (under Mono with cells mapping their members, see MonoComboCell).</summary>
     protected void Choice(string member, object items, string display, string valuemember)
     {
-      if (items == null || !grid.Columns.Contains(member)) return;
-      var old = grid.Columns[member];
-      var col = new DataGridViewComboBoxColumn { DataPropertyName = member, Name = member, HeaderText = old.HeaderText, DataSource = items, DisplayMember = display, ValueMember = valuemember };
+      // the column made for member is named by its display name under Mono, by member under .NET
+      var old = grid.Columns.Cast<DataGridViewColumn>().FirstOrDefault(c => c.DataPropertyName == member);
+      if (items == null || old == null) return;
+      var col = new DataGridViewComboBoxColumn { CellTemplate = valuemember != null && Type.GetType("Mono.Runtime") != null ? new MonoComboCell() : new DataGridViewComboBoxCell(), DataPropertyName = member, Name = member, HeaderText = old.HeaderText, DataSource = items, DisplayMember = display, ValueMember = valuemember };
       grid.Columns.Insert(old.Index, col);
       grid.Columns.Remove(old);
     }
