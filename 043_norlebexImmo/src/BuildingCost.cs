@@ -18,7 +18,7 @@ namespace norlebex.Immo
     private string m_cid;
     #endregion
     #region Properties
-    public string cid 
+    [DisplayName("Kennung")] public string cid 
     { 
       // A missing cid is replaced by a new GUID on first read, and that GUID then stays fixed, so
       // the key is never null.
@@ -33,11 +33,11 @@ namespace norlebex.Immo
         m_cid = value;
       }
     }
-    public string label { get; set; }
-    public double UStSatz { get; set; }
+    [DisplayName("Bezeichnung")] public string label { get; set; }
+    [DisplayName("USt-Satz")] public double UStSatz { get; set; }
     public string Inflation { get; set; }
-    public BuildingReferenceScale scale { get; set; }
-    public BuildingRecurrence recurrence { get; set; }
+    [DisplayName("Bezug")] public BuildingReferenceScale scale { get; set; }
+    [DisplayName("Turnus")] public BuildingRecurrence recurrence { get; set; }
     #endregion
 
     #region Static Part

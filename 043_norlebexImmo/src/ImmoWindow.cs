@@ -247,6 +247,9 @@ namespace norlebex.Immo {
 		ImmoDoc m_doc;
 		public void SetDocument(ImmoDoc doc) {
 			m_doc = doc;
+			// the built-in building cost classes, as the document's own copies to edit ("Gebäudekosten")
+			if(doc.buildingcostdefinitions.Count == 0)
+				foreach(var d in BuildingCostDef.Definitions) doc.buildingcostdefinitions.Add(new BuildingCostDef { cid = d.cid, label = d.label, UStSatz = d.UStSatz });
 			SetLayers( doc.Layers);
 		}
 

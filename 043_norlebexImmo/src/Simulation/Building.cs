@@ -898,8 +898,9 @@ namespace norlebex.Immo.Simulation
 
         public override void StepTo(Worth worth, int month)
         {
-            // Stages must be stepped in order, without gaps before their start.
-            if (month < worth.nextmonth)
+            // Stages must be stepped in order, without gaps before their start. A purchase followed by a stage in its
+            // own month (a construction begun in the purchase month) is stepped to the month before: it books its values.
+            if (month < worth.nextmonth - 1)
                 throw new InvalidOperationException();
 
             if (worth.nextmonth < starttime)
@@ -1064,6 +1065,7 @@ namespace norlebex.Immo.Simulation
         {
             stages = new List<EstateEvent>();
             m_fi = fi;
+            PricePerQMRF = null; // a line without a plot: no growth of its (zero) land value
         }
 
         /// <summary>
