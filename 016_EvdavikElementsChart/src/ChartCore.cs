@@ -289,12 +289,14 @@ namespace Evdavik.Elements.Chart
 			XAxis.minvalue = min;
 			XAxis.maxvalue = max;
 			XAxis.majortick = tick;
+			AutoLabels(XAxis);
 		}
 		public void SetYScale(float min, float max, float tick)
 		{
 			YAxis.minvalue = min;
 			YAxis.maxvalue = max;
 			YAxis.majortick = tick;
+			AutoLabels(YAxis);
 		}
 
 		/// <summary>Scales an axis to the valid values of all rows and writes a label per step.</summary>
