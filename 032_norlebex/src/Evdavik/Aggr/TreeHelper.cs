@@ -31,7 +31,9 @@ namespace Evdavik.Aggr.TreeHelper
 			return pt == null ? Enumerable.Empty<PropertyValueTemplate>() : pt.GetTemplates().Where(m_filter);
 		}
 
-		public IEnumerable<string> Names() => Templates().Select(t => t.Name).OrderBy(n => n, StringComparer.CurrentCultureIgnoreCase);
+		/// <summary>The templates' names (Key) with their labels (Value; the name where none), by label.</summary>
+		public IEnumerable<KeyValuePair<string, string>> Names() => Templates().Select(t => new KeyValuePair<string, string>(t.Name, Tools.TemplateAttributes.Label(t) ?? t.Name))
+			.OrderBy(p => p.Value, StringComparer.CurrentCultureIgnoreCase);
 
 		// (h-mods, for 012) a picker over given result positions: the tree follows their hierarchy
 		readonly IEnumerable<PositionList.DisplayPosition> m_positions;
@@ -47,7 +49,7 @@ namespace Evdavik.Aggr.TreeHelper
 		public void Fill(TreeNodeCollection nodes)
 		{
 			if (m_positions != null) { Fill(nodes, m_positions); return; }
-			foreach (var n in Names()) nodes.Add(n, n);
+			foreach (var p in Names()) nodes.Add(p.Key, p.Value);
 		}
 
 		void Fill(TreeNodeCollection nodes, IEnumerable<PositionList.DisplayPosition> positions)
@@ -113,7 +115,7 @@ namespace Evdavik.Aggr.TreeHelper
 		{
 			Grid = grid;
 			Helper = helper;
-			if (grid.Columns[column] is GridViewComboBoxColumn c) c.DataSource = helper.Names().ToList();
+			if (grid.Columns[column] is GridViewComboBoxColumn c) { c.DisplayMember = "Value"; c.ValueMember = "Key"; c.DataSource = helper.Names().ToList(); }
 		}
 
 		public RadGridView Grid { get; }

@@ -1,0 +1,26 @@
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	public partial class StratNavCommandTests
+	{
+		/// <summary>Issue 48: "Universelle Wirkung" offers the change positions by their labels, the node names stay the positions' names.</summary>
+		[Fact]
+		public void UniversalImpact_ThePickerListsLabels() => F.Run(typeof(StratNavCommandTests), nameof(UniversalImpactPicker_));
+		static void UniversalImpactPicker_()
+		{
+			NewDocument();
+			P.Select("Universelle Wirkung");
+			var nodes = P.Ui(() =>
+			{
+				var form = ProgramHost.All(P.Window).OfType<norlebex.Risiken.FormUniversalImpact>().Single();
+				var tree = (Evdavik.Aggr.TreeHelper.TreeEditorElement)typeof(norlebex.Risiken.FormUniversalImpact).GetField("m_tree", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(form);
+				return tree.TreeView.Nodes.Cast<TreeNode>().Select(n => (n.Name, n.Text)).ToList();
+			});
+			Assert.Contains(("AbgaengeAV", "Abgänge Anlagevermögen"), nodes);
+		}
+	}
+}
