@@ -52,6 +52,28 @@ namespace StratNav.Tests
 			Assert.Equal(new[] { ("Interner Zins", "0,5:12,7%", true), ("Baldwin-Zins", "0,5:9,0%", true) }, charts); // one bar (fixed factors), the mean on it
 		}
 
+		/// <summary>A second scenario of the same weight whose cluster has three turbines without costs (internal rate 59.5 %): the rates form two bars, the mean's line
+		/// stands between them (issue 48).</summary>
+		[Fact]
+		public void Simulate_TwoScenarios_TheMeanLiesBetweenTheBars() => F.Run(typeof(ZinsChartTests), nameof(TwoScenarios_));
+		static void TwoScenarios_()
+		{
+			typeof(WindSimulationTests).GetMethod("Simulate_", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic).Invoke(null, null);
+			P.Ui(() =>
+			{
+				var park = (norlebex.Wind.Windpark)NavBase.Program.CurrentDocument["NORLEBEX.Wind"];
+				park.Szenarien.Add(new norlebex.Wind.Szenario { wkt = 1, name = "Szenario 2", InvSpread = park.Szenarien[0].InvSpread,
+					cluster = { new norlebex.Wind.Cluster { name = "Cluster 1", Inbetriebnahme = park.StartPoint, Betriebsdauer = 20, NumberOfDevices = 3 } } });
+			});
+			P.Select("Szenario 2");
+			Assert.Null(StratNavCommandTests.SimulateCommand(400).Error);
+			P.Select("Zinsergebnis");
+			var rate = P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Evdavik.Render.RenderControl>().Select(c => c.RenderInfo)
+				.OfType<Evdavik.Aggr.Charts.RenderVerteilung>().First());
+			Assert.Equal(2, P.Ui(() => rate.chart[0].points.Length));
+			Assert.True(P.Ui(() => MeanDrawn(rate)));
+		}
+
 		/// <summary>The chart drawn shows the mean's line (yellow) across the middle of its plot.</summary>
 		static bool MeanDrawn(Evdavik.Render.ChartRenderInfo r)
 		{

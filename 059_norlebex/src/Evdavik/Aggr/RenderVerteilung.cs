@@ -60,8 +60,9 @@ namespace Evdavik.Aggr.Charts
 
 		static float Slot(Evdavik.DropZone.histogramcluster[] c, float v)
 		{
-			int i = Array.FindIndex(c, x => x.lowerlimit <= v && v <= x.upperlimit);
-			return i < 0 ? float.NaN : i + (c[i].upperlimit > c[i].lowerlimit ? (v - c[i].lowerlimit) / (c[i].upperlimit - c[i].lowerlimit) : 0.5f);
+			int i = Array.FindIndex(c, x => v <= x.upperlimit); // the first cluster not below the value
+			if (i < 0 || i == 0 && v < c[0].lowerlimit) return float.NaN; // beside all bars
+			return v < c[i].lowerlimit ? i : i + (c[i].upperlimit > c[i].lowerlimit ? (v - c[i].lowerlimit) / (c[i].upperlimit - c[i].lowerlimit) : 0.5f); // between two clusters: between their bars
 		}
 
 		void IRenderDocument.SetDocument(IDocument doc)
