@@ -24,6 +24,9 @@ namespace norlebex.Immo
             // NFC is set after InitializeComponent because the designer code sets price.NFC to
             // null.
             InitializeComponent();
+            // Mono's combo cells ignore ValueMember and DisplayMember (see MonoComboCell)
+            if (Type.GetType("Mono.Runtime") != null)
+                cidDataGridViewTextBoxColumn.CellTemplate = new MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
             // Default: Currency backed by Currency with 4 digits
             price.NFC = new NumberFormatCluster(new currency[] {
                 new currency { name="currency", digits=4, text="€" },

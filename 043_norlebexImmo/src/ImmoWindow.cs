@@ -247,7 +247,9 @@ namespace norlebex.Immo {
 		ImmoDoc m_doc;
 		public void SetDocument(ImmoDoc doc) {
 			m_doc = doc;
-			// the built-in building cost classes, as the document's own copies to edit ("Gebäudekosten")
+			// the built-in cost classes of units and buildings, as the document's own copies to edit
+			if(doc.costdefinitions.Count == 0)
+				foreach(var d in CostDef.Definitions) doc.costdefinitions.Add(new CostDef { cid = d.cid, label = d.label, UStSatz = d.UStSatz, Forwardable = d.Forwardable });
 			if(doc.buildingcostdefinitions.Count == 0)
 				foreach(var d in BuildingCostDef.Definitions) doc.buildingcostdefinitions.Add(new BuildingCostDef { cid = d.cid, label = d.label, UStSatz = d.UStSatz });
 			SetLayers( doc.Layers);
