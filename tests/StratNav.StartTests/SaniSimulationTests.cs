@@ -69,10 +69,10 @@ namespace StratNav.Tests
 			// without / with restructuring; the sales 5000 fall by (-30 % + 0 + 0) / 3 on average: EBIT 4500 - 2000
 			Assert.Equal(2, f.MaxAlternatives);
 			Assert.InRange(f.Result["EBIT", 0, 1].mw, 2440, 2560);
-			// the company value with restructuring carries the investor's 300 less the 50 to the shareholders (no waivers);
-			// the investor's change in value: 40 % of it less 300
+			// the company value with restructuring carries the investor's 300 less the 50 to the shareholders (no waivers)
+			// and the sales drop, which acts on that alternative only; the investor's change in value: 40 % of it less 300
 			double ohne = f.Result["UnternehmenswertOhneSanierung", 0, 0].mw, mit = f.Result["UnternehmenswertMitSanierung", 0, 0].mw;
-			Assert.Equal(250, mit - ohne, 6);
+			Assert.True(mit - ohne < 250);
 			var investor = f.Result["WertaenderungInvestor", 0, 0].mw;
 			Assert.Equal(0.4 * mit - 300, investor, 6);
 			// the pages: the investor's row (mean return = change / 300) and the valuation of both credits

@@ -36,7 +36,7 @@ namespace norlebex.Sanierung.Kredite
 			ini.AddEffect(m_impact);
 
 			// The realisation and effect are built once and the same instances are added for every
-			// alternative and period.
+			// period; the draws only to the restructuring alternative (1), so they act there alone.
 			if (m_var == null)
 			{
 				FluctuationImpactEffect cimp = ini.FindEffect<FluctuationImpactEffect>(x => x.SetName == "SaniSchwankung")
@@ -47,7 +47,8 @@ namespace norlebex.Sanierung.Kredite
 
 			if (pr == null)
 				pr = new SaniSchwankungen(m_set, new SaniSchwankungenDoc(rdoc.doc), ini.FindEffect<FluctuationImpactEffect>());
-			ini.AddEffect(pr);
+			if (ini.Alternative == 1)
+				ini.AddEffect(pr);
 			ini.AddEffect(m_var);
 		} // CreateEffects
 	} // SaniSchwankungenComponent

@@ -87,9 +87,9 @@ namespace norlebex.UWert
             Scale(j, "materialaufwand", m.materialkostenquote);
             Scale(j, "personalaufwand", m.personalkostenquote);
             Scale(j, "sonstigeraufwand", m.sonstigekostenquote);
-            Scale(j, "sachanlagen", m.sachanlagenquote);
+            foreach (var sa in new[] { "immobileSA", "mobileSA" }) Scale(j, sa, m.sachanlagenquote);
             Scale(j, "vorratsvermoegen", m.vorratsvermoegenquote);
-            Scale(j, "forderungenlul", m.forderungenlulquote);
+            Scale(j, "forderungen", m.forderungenlulquote);
             Scale(j, "verbindlichkeitenLuL", m.verbindlichkeitenlulquote);
             double nachher = Get(j, "umsatzerloese") - Get(j, "materialaufwand") - Get(j, "personalaufwand") - Get(j, "sonstigeraufwand");
             // the result change after tax plus the equity change reduces (or adds to) the bank debt
