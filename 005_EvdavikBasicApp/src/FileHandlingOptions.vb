@@ -21,18 +21,18 @@ Imports System.Xml.Serialization
     End Sub
 
     Public ReOpenOnStart As Boolean
-    Public SaveOnExit As Boolean
+    <ComponentModel.Category("Speichern"), ComponentModel.DisplayName("Beim Beenden speichern")> Public Property SaveOnExit As Boolean
     Public SaveComputedValues As Boolean = True
-    Public SaveSimResults As Boolean = True
-    Public LockFile As Boolean = False
-    Public DefaultPath As String
-    Public OnStartup As Integer
-    Public OpenTemplateFile As String
-    Public OpenCopyNamingSchema As Integer
-    Public OpenCopySaveMode As Integer
-    Public OpenCopySaveLocation As String
-    Public OpenCopySaveOverwrite As Integer
-    <System.ComponentModel.DisplayName("Automatisch speichern (Minuten)")> Public Property AutoSave As Integer
+    <ComponentModel.Category("Speichern"), ComponentModel.DisplayName("Simulationsergebnisse speichern")> Public Property SaveSimResults As Boolean = True
+    <ComponentModel.Category("Speichern"), ComponentModel.DisplayName("Datei sperren")> Public Property LockFile As Boolean = False
+    <ComponentModel.Category("Speichern"), ComponentModel.DisplayName("Standardordner (Öffnen, Speichern)")> Public Property DefaultPath As String
+    <ComponentModel.Category("Programmstart"), ComponentModel.DisplayName("Datei öffnen"), ComponentModel.Description("0 = nichts, 1 = zuletzt geöffnete Datei, 2 = Vorlage")> Public Property OnStartup As Integer
+    <ComponentModel.Category("Programmstart"), ComponentModel.DisplayName("Vorlagendatei")> Public Property OpenTemplateFile As String
+    <ComponentModel.Category("Arbeitskopie"), ComponentModel.DisplayName("Dateiname"), ComponentModel.Description("0 = wie das Original, 1 = ""Kopie von"" davor, 2 = Datum und Uhrzeit angehängt")> Public Property OpenCopyNamingSchema As Integer
+    <ComponentModel.Category("Arbeitskopie"), ComponentModel.DisplayName("Ort"), ComponentModel.Description("0 = keine Kopie, 1 = Ordner des Originals, 2 = der angegebene Ordner")> Public Property OpenCopySaveMode As Integer
+    <ComponentModel.Category("Arbeitskopie"), ComponentModel.DisplayName("Ordner")> Public Property OpenCopySaveLocation As String
+    <ComponentModel.Category("Arbeitskopie"), ComponentModel.DisplayName("Vorhandene Datei"), ComponentModel.Description("0 = überschreiben, 1 = Nummer anhängen")> Public Property OpenCopySaveOverwrite As Integer
+    <ComponentModel.Category("Speichern"), System.ComponentModel.DisplayName("Automatisch speichern (Minuten)")> Public Property AutoSave As Integer
         Get
             Return _autosavetime
         End Get

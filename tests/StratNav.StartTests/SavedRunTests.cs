@@ -1,3 +1,6 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Services;
 using Xunit;
@@ -14,8 +17,24 @@ namespace StratNav.Tests
 			DocumentWithTwoRisks(true);
 			var mw = SimulateCommand(400).Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw;
 			var page = PageText("Risikocockpit"); // the risks' simulated expected losses
-			var options = P.Ui(() => Central.Instance.Get(Sole.Settings).Get<Evdavik.BasicApp.FileHandlingOptions>(Evdavik.BasicApp.FileHandlingOptions.DefaultSettingsName));
-			void Option(bool on) => P.Ui(() => { options.SaveSimResults = on; Central.Instance.Get(Sole.Settings).Set(Evdavik.BasicApp.FileHandlingOptions.DefaultSettingsName, options); }); // as the options page "Dateien" stores it
+			void Option(bool on) // Extras -> Einstellungen, "Dateien": the row "Simulationsergebnisse speichern", OK
+			{
+				GridItem row = null;
+				P.Answer(f =>
+				{
+					var tabs = ProgramHost.All(f).OfType<TabControl>().First();
+					tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().Single(t => t.Text == "Dateien");
+					Application.DoEvents();
+					var grid = ProgramHost.All(tabs.SelectedTab).OfType<PropertyGrid>().Single();
+					GridItem root = grid.SelectedGridItem;
+					while (root.Parent != null) root = root.Parent;
+					row = Rows(root).FirstOrDefault(r => r.Label == "Simulationsergebnisse speichern");
+					row?.PropertyDescriptor.SetValue(grid.SelectedObject, on);
+					return ProgramHost.Press(f);
+				});
+				Assert.Empty(P.Command("EditOptions"));
+				Assert.NotNull(row);
+			}
 			try
 			{
 				foreach (var save in new[] { true, false })
@@ -32,5 +51,7 @@ namespace StratNav.Tests
 			}
 			finally { Option(true); }
 		}
+
+		static IEnumerable<GridItem> Rows(GridItem item) => item.GridItems.Cast<GridItem>().SelectMany(r => new[] { r }.Concat(Rows(r)));
 	}
 }
