@@ -216,8 +216,7 @@ namespace StratNav.Tests
 					else if (!m_stray.Add(f))
 					{
 						// a dialog no test expects: recorded as an error and closed, so the command returns
-						Rec.Errors.Add(new Exception("Unexpected dialog " + f.GetType().FullName + ": " + f.Text + " " + string.Join(" | ", All(f).Select(c => c.Text).Concat(f.GetType().GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
-							.Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f))).Where(t => !string.IsNullOrEmpty(t)))));
+						Rec.Errors.Add(new Exception("Unexpected dialog " + Describe(f)));
 						f.DialogResult = DialogResult.Cancel;
 						f.Close();
 						m_seen.Add(f);
@@ -225,11 +224,25 @@ namespace StratNav.Tests
 				}
 		}
 
-		/// <summary>Runs on the UI thread; a test fails rather than hangs on a form nobody answers.</summary>
+		static string Describe(Form f) => f.GetType().FullName + ": " + f.Text + " " + string.Join(" | ", All(f).Select(c => c.Text).Concat(f.GetType().GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+			.Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f))).Where(t => !string.IsNullOrEmpty(t)));
+
+		/// <summary>Runs on the UI thread; a test fails rather than hangs on a form nobody answers: the modal forms still open are named and closed, so the next calls run.</summary>
 		public T Ui<T>(Func<T> f, int seconds = 120)
 		{
 			var ar = Window.BeginInvoke(f);
-			if (!ar.AsyncWaitHandle.WaitOne(seconds * 1000)) throw new TimeoutException("UI call did not return (an unanswered dialog?)");
+			if (!ar.AsyncWaitHandle.WaitOne(seconds * 1000))
+			{
+				var close = Window.BeginInvoke((Func<string>)(() =>
+				{
+					m_answers.Clear();
+					var open = Application.OpenForms.Cast<Form>().Where(x => x != Window && x.Modal).ToList();
+					var named = string.Join("; ", open.Select(Describe));
+					foreach (var x in open) { x.DialogResult = DialogResult.Cancel; x.Close(); }
+					return named;
+				}));
+				throw new TimeoutException("UI call did not return; open: " + (close.AsyncWaitHandle.WaitOne(10000) ? (string)Window.EndInvoke(close) : "(the UI thread does not answer)"));
+			}
 			return (T)Window.EndInvoke(ar);
 		}
 
