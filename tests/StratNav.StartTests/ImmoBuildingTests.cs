@@ -23,6 +23,7 @@ namespace StratNav.Tests
 
 		/// <summary>The result among the results of a run (Extras → Einstellungen, "Ergebnisse").</summary>
 		static void Request(string name) => P.Ui(() => Evdavik.Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName).AddDefinition(new Evdavik.Sim.QuantilDefinition(name, true, false, false, false, false, false)));
+		static void Unrequest(string name) => P.Ui(() => { var q = Evdavik.Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName); q.List.Remove(q[name]); });
 
 		/// <summary>A node drawn with the toolbar's tool, as the mouse drags its frame.</summary>
 		static NodeObj Draw(string tool, int x, int y, int size) => P.Ui(() =>
@@ -80,6 +81,7 @@ namespace StratNav.Tests
 			Request("BilanzwertGebaeude");
 			var errors = P.Rec.Errors.Count;
 			var run = StratNavCommandTests.SimulateCommand(400);
+			Unrequest("BilanzwertGebaeude");
 			Assert.Null(run.Error);
 			Assert.Empty(P.Rec.Errors.Skip(errors).Select(e => e.ToString()));
 			// the document's building (200,000) and the construction finished in the first year
@@ -89,7 +91,7 @@ namespace StratNav.Tests
 		/// <summary>
 		/// "Gebäude" pane, "Gebäudekosten": "Klasse" offers the cost classes, which the document keeps; a cost of the class
 		/// "Instandhaltung", given a month's amount per building in the document's classes (dialog "Gebäudekosten"), reaches the
-		/// run's costs: 12 × 1,000. (The row's class is set on the list: Mono's combo cell stores a picked label, not its cid.)
+		/// run's costs: 12 × 1,000. The class is picked by its label and kept by its id.
 		/// </summary>
 		[Fact]
 		public void BuildingCost_ClassOfferedKeptAndRun() => F.Run(typeof(ImmoBuildingTests), nameof(Cost_));
@@ -102,7 +104,8 @@ namespace StratNav.Tests
 			var building = P.Ui(() => Layer.NodeList.Single(n => n.SpeciesName == "Building"));
 			var offered = P.Ui(() =>
 			{
-				building.set_ItemObject("BuildingCosts", new BuildingCostList { new BuildingCost { cid = "Inst", price = new Evdavik.Distribution.Cabinet { FixedValue = 1000 } } }); // a cost of 1,000
+				var costs = new BuildingCostList { new BuildingCost { price = new Evdavik.Distribution.Cabinet { FixedValue = 1000 } } }; // a cost of 1,000
+				building.set_ItemObject("BuildingCosts", costs);
 				Layer.Select(building);
 				Application.DoEvents();
 				var pane = ProgramHost.All(P.Program.CurrentNode.control()).OfType<BuildingCostControl>().Single(c => c.Visible);
@@ -111,13 +114,16 @@ namespace StratNav.Tests
 				grid.BeginEdit(true);
 				var combo = (ComboBox)grid.EditingControl;
 				var items = combo.Items.Cast<object>().Select(o => combo.GetItemText(o)).ToList();
-				grid.CancelEdit();
-				return items;
+				combo.SelectedIndex = combo.FindStringExact("Instandhaltung");
+				grid.CurrentCell = grid.Rows[0].Cells[1]; // leaving the cell stores the pick
+				return new { items, costs[0].cid };
 			});
-			Assert.Contains("Instandhaltung", offered);
+			Assert.Contains("Instandhaltung", offered.items);
+			Assert.Equal("Inst", offered.cid);
 			var def = P.Ui(() => ((ImmoDoc)Doc["NORLEBEX.IMMO"]).buildingcostdefinitions.Single(d => d.label == "Instandhaltung"));
 			def.scale = BuildingReferenceScale.BuildingMonth; def.recurrence = BuildingRecurrence.monthly; // "Gebäudekosten": a month's amount per building
 			var after = StratNavCommandTests.SimulateCommand(400).Ergebnisse.Result["BewirtschaftungskostenOut", 0, 0].mw;
+			Unrequest("BewirtschaftungskostenOut");
 			Assert.Equal(before + 12 * 1000, after, 6);
 		}
 	}
