@@ -120,6 +120,14 @@ namespace StratNav.Tests
 			});
 			Assert.Contains("Instandhaltung", offered.items);
 			Assert.Equal("Inst", offered.cid);
+			var unitClasses = P.Ui(() => // the units' costs ("Einheiten") offer the document's unit cost classes
+			{
+				Layer.Select(Layer.NodeList.Single(n => n.SpeciesName == "Compound"));
+				Application.DoEvents();
+				var grid = ProgramHost.All(ProgramHost.All(P.Program.CurrentNode.control()).OfType<CostControl>().Single(c => c.Visible)).OfType<DataGridView>().Single();
+				return ((CostDefList)((DataGridViewComboBoxColumn)grid.Columns["cid"]).DataSource).Select(d => d.label).ToList();
+			});
+			Assert.Contains("Umlegbare Betriebskosten", unitClasses);
 			var def = P.Ui(() => ((ImmoDoc)Doc["NORLEBEX.IMMO"]).buildingcostdefinitions.Single(d => d.label == "Instandhaltung"));
 			def.scale = BuildingReferenceScale.BuildingMonth; def.recurrence = BuildingRecurrence.monthly; // "Gebäudekosten": a month's amount per building
 			var after = StratNavCommandTests.SimulateCommand(400).Ergebnisse.Result["BewirtschaftungskostenOut", 0, 0].mw;
