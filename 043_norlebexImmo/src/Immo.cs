@@ -278,7 +278,7 @@ namespace norlebex.Immo
 
     /// <summary>
     /// Price multiplier for one kind of sale, with separate reference and price settings for the
-    /// rented and unrented state. The defaults are "cold" references, "zero" prices and 0.0 fix
+    /// rented and unrented state. The defaults are "cold" references, "Zero" prices and 0.0 fix
     /// prices.
     /// </summary>
     public class SaleMultiplier : INotifyPropertyChanged
@@ -300,9 +300,9 @@ namespace norlebex.Immo
             m_rentedreference = "cold";
             m_unrentedreference = "cold";
 
-            m_rentedprice = "zero";
+            m_rentedprice = "Zero";
             m_rentedfixprice = 0.0;
-            m_unrentedprice = "zero";
+            m_unrentedprice = "Zero";
             m_unrentedfixprice = 0.0;
         }
         /// <summary>

@@ -36,6 +36,7 @@ namespace StratNav.Tests
 				var pane = ProgramHost.All(P.Program.CurrentNode.control()).OfType<SaleControl>().Single(c => c.Visible);
 				var grid = ProgramHost.All(pane).OfType<DataGridView>().Single();
 				var row = grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["kindColumn"].Value == "buero");
+				Assert.Equal("Null", row.Cells["unrentedprice"].FormattedValue); // a new row's default price is one of the choices
 				grid.CurrentCell = row.Cells["rentedprice"];
 				grid.BeginEdit(true);
 				var combo = (ComboBox)grid.EditingControl;
