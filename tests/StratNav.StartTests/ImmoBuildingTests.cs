@@ -9,7 +9,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The third configuration's property editor ("Immobilien"): a construction and a building's costs, drawn and filled as a user does.</summary>
+	/// <summary>The third configuration's property editor ("Immobilien"): the sale's grid, a construction and a building's costs, drawn and filled as a user does.</summary>
 	[Collection("Program3")]
 	public class ImmoBuildingTests
 	{
@@ -26,7 +26,7 @@ namespace StratNav.Tests
 		static void Unrequest(string name) => P.Ui(() => { var q = Evdavik.Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName); q.List.Remove(q[name]); });
 
 		/// <summary>A node drawn with the toolbar's tool, as the mouse drags its frame.</summary>
-		static NodeObj Draw(string tool, int x, int y, int size) => P.Ui(() =>
+		internal static NodeObj Draw(string tool, int x, int y, int size) => P.Ui(() =>
 		{
 			var gc = Canvas();
 			var t = gc.Manager[tool];
@@ -133,6 +133,42 @@ namespace StratNav.Tests
 			var after = StratNavCommandTests.SimulateCommand(400).Ergebnisse.Result["BewirtschaftungskostenOut", 0, 0].mw;
 			Unrequest("BewirtschaftungskostenOut");
 			Assert.Equal(before + 12 * 1000, after, 6);
+		}
+
+		/// <summary>
+		/// The document's sale, its office row valued at no price, edited on its pane as a user does: "Vertragsmiete" picked as the
+		/// rented price and 12 typed as the rent markup; the run values the two offices at twelve times a year's contract rent.
+		/// </summary>
+		[Fact]
+		public void SaleGrid_PickedPriceAndTypedMarkupReachTheRun() => F.Run(typeof(ImmoBuildingTests), nameof(Sale_));
+		static void Sale_()
+		{
+			TreeWalkTests.DocumentWithData();
+			P.Select("Immobilien");
+			P.Ui(() =>
+			{
+				var layer = ((ImmoDoc)Doc["NORLEBEX.IMMO"]).Layers[0];
+				var sell = layer.NodeList.Single(n => n.SpeciesName == "Sell");
+				sell.ItemObject<Sales>("Sales")["buero"].rentedprice = "Zero";
+				layer.Select(sell, SelectMode.replace); // its pane shows the sale
+				Application.DoEvents();
+				var pane = ProgramHost.All(P.Program.CurrentNode.control()).OfType<SaleControl>().Single(c => c.Visible);
+				var grid = ProgramHost.All(pane).OfType<DataGridView>().Single();
+				var row = grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["kindColumn"].Value == "buero");
+				Assert.Equal("Null", row.Cells["unrentedprice"].FormattedValue); // a new row's default price is one of the choices
+				grid.CurrentCell = row.Cells["rentedprice"];
+				grid.BeginEdit(true);
+				var combo = (ComboBox)grid.EditingControl;
+				combo.SelectedIndex = combo.FindStringExact("Vertragsmiete");
+				grid.CurrentCell = row.Cells["aufschlag"]; // leaving the cell stores the pick
+				grid.BeginEdit(true);
+				grid.EditingControl.Text = "12";
+				grid.EndEdit();
+			});
+			var run = StratNavCommandTests.SimulateCommand(400);
+			Assert.Null(run.Error);
+			var f = P.Ui(() => Doc.Get(Evdavik.Aggr.SimResult.Findings));
+			Assert.Equal(2 * 100 * 10 * 12 * 12, f.Result["Notverkehrswert", 0, 0].mw, 6);
 		}
 	}
 }

@@ -31,20 +31,10 @@ namespace StratNav.Tests
 			P.Select("Immobilien");
 			var start = P.Ui(() => Doc.PlanJahresabschluesse()[0].startdate);
 			var layer = P.Ui(() => ((ImmoDoc)Doc["NORLEBEX.IMMO"]).Layers[0]);
-			NodeObj Draw(string tool, int x, int y, int size) => P.Ui(() =>
-			{
-				var gc = ProgramHost.All(P.Program.CurrentNode.control()).OfType<GraphControl>().Single();
-				var t = gc.Manager[tool];
-				var info = t.BeginTool(gc, new Point(x, y)); // as the mouse drags the tool's frame
-				t.MoveTool(info, new Point(x + size, y + size));
-				t.EndTool(ref info, new Point(x + size, y + size));
-				Application.DoEvents();
-				return (NodeObj)layer.SelectedObjects.Single();
-			});
-			var buy = Draw("ToolBuy", 10, 300, 40);
-			var plot = Draw("ToolPlot", 80, 290, 120);
-			var building = Draw("ToolBuilding", 90, 300, 100);
-			var sell = Draw("ToolSell", 250, 300, 40); // its pane shows the sale
+			var buy = ImmoBuildingTests.Draw("ToolBuy", 10, 300, 40);
+			var plot = ImmoBuildingTests.Draw("ToolPlot", 80, 290, 120);
+			var building = ImmoBuildingTests.Draw("ToolBuilding", 90, 300, 100);
+			var sell = ImmoBuildingTests.Draw("ToolSell", 250, 300, 40); // its pane shows the sale
 			P.Ui(() =>
 			{
 				var pane = ProgramHost.All(P.Program.CurrentNode.control()).OfType<SaleControl>().Single(c => c.Visible);

@@ -264,9 +264,9 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Selects the tree node with this text (so it is the current node and shows its page).</summary>
-		public void Select(string text) => Ui(() =>
+		public void Select(string text) => Ui(() => // a node's text, or its path below the root ("Folder\Node")
 		{
-			var node = Nodes(Window.TreeView1.Nodes).First(n => n.Text == text);
+			var node = Nodes(Window.TreeView1.Nodes).First(n => text.Contains("\\") ? n.FullPath.EndsWith("\\" + text) : n.Text == text);
 			Window.TreeView1.SelectedNode = node;
 			Application.DoEvents();
 			Assert.Same(node, Program.CurrentNode);

@@ -1,9 +1,6 @@
 using System;
-using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
-using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Services;
 using teldarel.data;
@@ -14,24 +11,8 @@ namespace StratNav.Tests
 	/// <summary>Registered reports the configurations show as report viewer nodes (issue 46).</summary>
 	static class ReportViewerPages
 	{
-		static ProgramHost P => ProgramHost.Current;
-		static IEnumerable<TreeNode> All(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes)));
-
-		/// <summary>Selects the node at this path (below the root) as the user does; its page as SaveAsHTML writes it, without tags.</summary>
-		internal static string Page(string path)
-		{
-			P.Ui(() =>
-			{
-				var node = All(P.Window.TreeView1.Nodes).First(n => n.FullPath == @"Risikokompass\" + path);
-				P.Window.TreeView1.SelectedNode = node;
-				Application.DoEvents();
-				Assert.Same(node, P.Program.CurrentNode);
-			});
-			var html = Path.Combine(Path.GetTempPath(), "report-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".html");
-			P.Answer(ProgramHost.FileDialog(html), ProgramHost.Ok(new List<Form>()));
-			Assert.Empty(P.Command("SaveAsHTML"));
-			return Regex.Replace(System.Net.WebUtility.HtmlDecode(Regex.Replace(File.ReadAllText(html), "<[^>]*>", " ")), @"\s+", " ");
-		}
+		/// <summary>The page at this path below the root, its entities decoded and its white space collapsed.</summary>
+		internal static string Page(string path) => Regex.Replace(System.Net.WebUtility.HtmlDecode(StratNavCommandTests.PageText(path)), @"\s+", " ");
 	}
 
 	[Collection("Program")]
