@@ -187,7 +187,7 @@ namespace StratNav.Tests
 		{
 			DocumentWithTwoRisks(true);
 			s_loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 4000; // the listener waits two minutes for the run
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 400; // the listener waits two minutes for the run (seeded: the same draws each time)
 			P.Ui(() => { RemoteControl.RemoteServer.Initialize(RemotePort); RemoteControl.RemoteListener.Setup(P.Window, f => { }); });
 		}
 	}
