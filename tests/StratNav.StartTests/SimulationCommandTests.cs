@@ -179,7 +179,7 @@ namespace StratNav.Tests
 			var result = listener.Simulate();
 			F.Run(typeof(StratNavCommandTests), nameof(RemoteDone_));
 			Assert.StartsWith("OK", result.Message);
-			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 900, 1100); // 3500 - 1000 - 0.5 * 3000
+			Assert.InRange(result.Findings.Result["ErgebnisVorSteuer", 0, 0].mw, 750, 1250); // 3500 - 1000 - 0.5 * 3000, three standard errors of 400 loops (sd 1,683 / 20)
 		}
 		static int s_loops;
 		static void RemoteDone_() => Evdavik.Aggr.SimOptions.CurrentInstance.loops = s_loops;
@@ -187,7 +187,7 @@ namespace StratNav.Tests
 		{
 			DocumentWithTwoRisks(true);
 			s_loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 400; // the listener waits two minutes for the run (seeded: the same draws each time)
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 400; // the listener waits two minutes for the run
 			P.Ui(() => { RemoteControl.RemoteServer.Initialize(RemotePort); RemoteControl.RemoteListener.Setup(P.Window, f => { }); });
 		}
 	}
