@@ -50,8 +50,6 @@ namespace StratNav.Tests
 			var cwd = Environment.CurrentDirectory;
 			var options = Evdavik.Aggr.SimOptions.CurrentInstance;
 			var loops = options.loops;
-			var quantile = teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren;
-			teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = true; // the switch "Finanzrating Quantile simulieren": the overview's rating column
 			Environment.CurrentDirectory = dir;
 			options.loops = 200; // the user's simulation options: a short run
 			try
@@ -89,7 +87,7 @@ namespace StratNav.Tests
 					Assert.False(new[] { values[8], values[9], values[10], values[12] }.Any(double.IsNaN), line); // its EBIT margin, RAC, RORACE and equity coverage (a plan year)
 				}
 			}
-			finally { Environment.CurrentDirectory = cwd; options.loops = loops; teldarel.MJPlanung.FinanzratingResultsComponent.FinanzratingQuantileSimulieren = quantile; }
+			finally { Environment.CurrentDirectory = cwd; options.loops = loops; }
 		}
 
 		/// <summary>A new document (its actual and plan year: revenue 5000, costs 1000 each) with the catalogue's risks, one of them quantified (1000 at p=0.5).</summary>
