@@ -16,7 +16,8 @@ End Class
 
 ''' <summary>
 ''' Checklist of one category: each document is answered keine Antwort / vorhanden /
-''' teilweise vorhanden / nicht vorhanden; a choice is written straight into data.
+''' teilweise vorhanden / nicht vorhanden, each risk question keine Antwort or 1 (extrem riskant)
+''' .. 7 (extrem vielversprechend); a choice is written straight into data.
 ''' </summary>
 Public Class FormCLibua
     Inherits UserControl
@@ -28,9 +29,13 @@ Public Class FormCLibua
     Public Sub New(ByVal c As DocumentCategory)
         m_category = c
         Dim t As New TableLayoutPanel() With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
-        For Each d As RatingDocument In c.documents
+        For Each d As RatingDocument In c.documents.Concat(c.risks)
             Dim cb As New ComboBox() With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 160, .Tag = d.id, .Enabled = False}
-            cb.Items.AddRange(New Object() {"keine Antwort", "vorhanden", "teilweise vorhanden", "nicht vorhanden"})
+            If TypeOf d Is Risk Then
+                cb.Items.AddRange(New Object() {"keine Antwort", "extrem riskant", "riskant", "weniger riskant", "neutral", "weniger vielversprechend", "vielversprechend", "extrem vielversprechend"})
+            Else
+                cb.Items.AddRange(New Object() {"keine Antwort", "vorhanden", "teilweise vorhanden", "nicht vorhanden"})
+            End If
             AddHandler cb.SelectedIndexChanged, AddressOf AnswerChanged
             t.Controls.Add(New Label() With {.Text = d.name, .AutoSize = True})
             t.Controls.Add(cb)
@@ -68,8 +73,12 @@ Public Class CLibuaNode
     Inherits ReportCURNode
 
     Public Sub New()
+        Me.New(katalog.CUR)
+    End Sub
+
+    ''' <summary>The categories come from cur (024's real-estate checklist passes its own catalogue).</summary>
+    Protected Sub New(ByVal cur As CUR)
         MyBase.New(New DocumentCategory() With {.name = "Checkliste Informationsbedarf Unternehmensanalyse"})
-        Dim cur As CUR = katalog.CUR
         If cur IsNot Nothing Then
             For Each c As DocumentCategory In cur.categories
                 Nodes.Add(New ReportCURNode(c))

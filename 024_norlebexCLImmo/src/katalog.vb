@@ -28,3 +28,17 @@ Public Class CLImmoExtension
         AddSpecification(New MemberSpecification(Of ChecklisteUnterlagenRating)("NORLEBEX.CLIMMO"))
     End Sub
 End Class
+
+''' <summary>
+''' The real-estate checklist page (node type "CLImmo"): 009's checklist node with the CLImmo
+''' catalogue, answering into the document member NORLEBEX.CLIMMO.
+''' </summary>
+<Node("CLImmo", "Checkliste Immobilienrisiken")>
+Public Class CLImmoNode
+    Inherits CLibuaNode
+
+    Public Sub New()
+        MyBase.New(katalog.CUR)
+        member = "NORLEBEX.CLIMMO"
+    End Sub
+End Class

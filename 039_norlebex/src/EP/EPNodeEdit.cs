@@ -46,6 +46,18 @@ namespace norlebex.EP
 				Chart.Draw(e.Graphics, new Point(Chart.cellpadding, Chart.cellpadding));
 				if (ShowGridLines) e.Graphics.DrawRectangle(Pens.LightGray, 0, 0, Width - 1, Height - 1);
 			}
+
+			/// <summary>Hands a click to the clicked cell's Click (Edit.TableCell).</summary>
+			protected override void OnMouseClick(MouseEventArgs e)
+			{
+				base.OnMouseClick(e);
+				var pt = new Point(e.X - Chart.cellpadding, e.Y - Chart.cellpadding);
+				var hit = Chart.CellFromPoint(pt);
+				var cell = hit?.cell as Edit.TableCell;
+				if (cell?.Click == null) return;
+				using (var g = CreateGraphics())
+					cell.Click((pt.X - Chart.CellRect(hit.pos).X - cell.LeftPadding) / g.MeasureString(cell.text, cell.font()).Width);
+			}
 		}
 
 		protected Quickcheck definition;

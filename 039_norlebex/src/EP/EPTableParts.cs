@@ -22,6 +22,9 @@ namespace norlebex.EP.Edit
 
 		public TableCell(Evdavik.Elements.Table.TableRow row) { }
 
+		/// <summary>Takes a click on the cell: the click's x as a share of the text's width (0 at its start, 1 at its end).</summary>
+		public Action<float> Click { get; set; }
+
 		public object Content
 		{
 			get { return m_content; }

@@ -75,7 +75,9 @@ namespace norlebex.EP
                             align = ContentAlignment.MiddleLeft,
                             Content = PrintableDiagramRenderInfo.Create(
                                 probegraph(doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr))
-                                )
+                                ),
+                            // A click on a mark of the graph picks that option.
+                            Click = x => { if (x >= 0 && (int)(x * 5) < frage.options.Length) { doc.Get<Erfolgspotential>(UP.EP).set_antwort(frage.nr, (int)(x * 5)); OnSetDocument(); } }
                         });
 
                         // The third cell shows the chosen answer after the chosen weighting label:
@@ -87,7 +89,7 @@ namespace norlebex.EP
                                                          Content=new MRend.PlainText{ Text="  ○  "+ Central.Instance.Translator()["EP.Wichtung0"] + ",  " +
                                                                                                     Central.Instance.Translator()["EP.Wichtung1"] +":  " + 
                                                                                                     Central.Instance.Translator()["EP.Antwort" + 
-                                                                                                    definition.ResultToOption(frage.nr,doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())] +",   " +
+                                                                                                    doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr)] +",   " +
                                                                                                     Central.Instance.Translator()["EP.Wichtung2"], Font = this.Font, TextColor = Color.Black }
                             });
                         else if (doc.Get<Erfolgspotential>(UP.EP).get_wichtung(frage.nr) == 1)
@@ -96,7 +98,7 @@ namespace norlebex.EP
                                 align=ContentAlignment.MiddleLeft,
                                 Content=new MRend.PlainText { Text = "  ○  " + Central.Instance.Translator()["EP.Wichtung0"] + ",  " +
                                                                                 Central.Instance.Translator()["EP.Wichtung1"]+ ":  " +
-                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())]+ ",   " +
+                                                                                Central.Instance.Translator()["EP.Antwort" + doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr)]+ ",   " +
                                                                                 Central.Instance.Translator()["EP.Wichtung2"] , TextColor = Color.Black },
                             });
                         else
@@ -106,8 +108,10 @@ namespace norlebex.EP
                                 Content=new MRend.PlainText { Text = "  ○  " + Central.Instance.Translator()["EP.Wichtung0"] + ",  " + 
                                                                                 Central.Instance.Translator()["EP.Wichtung1"]+ ",   " +
                                                                                 Central.Instance.Translator()["EP.Wichtung2"]+":  " +
-                                                                                Central.Instance.Translator()["EP.Antwort" + definition.ResultToOption(frage.nr, doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr).ToString())], TextColor = Color.Black }
+                                                                                Central.Instance.Translator()["EP.Antwort" + doc.Get<Erfolgspotential>(UP.EP).get_antwort(frage.nr)], TextColor = Color.Black }
                             });
+                        // A click on the weighting takes the next one (0, 1, 2, 0, ...).
+                        ((TableCell)tr.cells[2]).Click = x => { doc.Get<Erfolgspotential>(UP.EP).set_wichtung(frage.nr, (doc.Get<Erfolgspotential>(UP.EP).get_wichtung(frage.nr) + 1) % 3); OnSetDocument(); };
                         tr.AutoSubBorder = 1;
                     }
             chartcontrol.Chart.cellpadding = 3;
