@@ -135,6 +135,32 @@ namespace StratNav.Tests
 			Assert.Equal(before + 12 * 1000, after, 6);
 		}
 
+		/// <summary>"Gebäude" pane, its edit button: the dialog "Gebäudekosten" offers "Bezug" and "Turnus" as choices of their values, both in view.</summary>
+		[Fact]
+		public void BuildingCostDialog_OffersReferenceAndRecurrence() => F.Run(typeof(ImmoBuildingTests), nameof(CostDialog_));
+		static void CostDialog_()
+		{
+			TreeWalkTests.DocumentWithData();
+			P.Select("Immobilien");
+			object[] offered = null;
+			P.Answer(f =>
+			{
+				var grid = ProgramHost.All(f).OfType<DataGridView>().Single();
+				offered = new[] { "scale", "recurrence" }.Select(m => grid.Columns.Cast<DataGridViewColumn>().Single(c => c.DataPropertyName == m))
+					.Select(c => c is DataGridViewComboBoxColumn combo && grid.GetColumnDisplayRectangle(c.Index, true).Width == c.Width ? combo.DataSource : null).ToArray();
+				f.Close();
+				return true;
+			});
+			P.Ui(() =>
+			{
+				Layer.Select(Layer.NodeList.Single(n => n.SpeciesName == "Building"));
+				Application.DoEvents();
+				((Button)ProgramHost.All(ProgramHost.All(P.Program.CurrentNode.control()).OfType<BuildingCostControl>().Single(c => c.Visible)).Single(b => b.Name == "btnEdit")).PerformClick();
+			});
+			Assert.Equal(Enum.GetValues(typeof(BuildingReferenceScale)), offered[0]);
+			Assert.Equal(Enum.GetValues(typeof(BuildingRecurrence)), offered[1]);
+		}
+
 		/// <summary>
 		/// The document's sale, its office row valued at no price, edited on its pane as a user does: "Vertragsmiete" picked as the
 		/// rented price and 12 typed as the rent markup; the run values the two offices at twelve times a year's contract rent.

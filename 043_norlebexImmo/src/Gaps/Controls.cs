@@ -94,16 +94,28 @@ namespace norlebex.Immo
   /// <summary>The sales editor when risk factors are loaded (same editor).</summary>
   public class SaleControlRF : SaleControl { }
 
+  /// <summary>The building cost definitions in a grid; "Bezug" and "Turnus" are chosen from their values.</summary>
+  public class BuildingCostDefControl : ListGridControl<BuildingCostDefList, BuildingCostDef>
+  {
+    [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+    public BuildingCostDefList Definitions
+    {
+      get => m_list;
+      set { List = value; Choice("scale", Enum.GetValues(typeof(BuildingReferenceScale)), null, null); Choice("recurrence", Enum.GetValues(typeof(BuildingRecurrence)), null, null); }
+    }
+  }
+
   /// <summary>Dialog editing the building cost definitions.</summary>
   public class FormBuildingCostDefinition : Form
   {
-    readonly DataGridView grid = new DataGridView { Dock = DockStyle.Fill, AutoGenerateColumns = true };
+    readonly BuildingCostDefControl grid = new BuildingCostDefControl { Dock = DockStyle.Fill };
     public FormBuildingCostDefinition()
     {
       Text = "Gebäudekosten";
+      ClientSize = new System.Drawing.Size(700, 300); // the six columns in view
       Controls.Add(grid);
     }
-    public BuildingCostDefList Definitions { get => (BuildingCostDefList)grid.DataSource; set => grid.DataSource = value; }
+    public BuildingCostDefList Definitions { get => grid.Definitions; set => grid.Definitions = value; }
   }
 
   /// <summary>The building cost definitions dialog when risk factors are loaded (same dialog).</summary>
