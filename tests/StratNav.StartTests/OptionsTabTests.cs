@@ -30,8 +30,7 @@ namespace StratNav.Tests
 				P.Answer(f =>
 				{
 					var box = Tab(f, "Allgemein") == null ? null : ProgramHost.All(f).OfType<CheckBox>().Single(b => b.Name == "noemptylines");
-					shown[i] = box?.Checked;
-					if (box == null) return true;
+					if ((shown[i] = box?.Checked) == null) return true;
 					box.Checked = i == 0;
 					return ProgramHost.Press(f, "OK");
 				});
@@ -59,9 +58,8 @@ namespace StratNav.Tests
 			P.Answer(f =>
 			{
 				var page = StratNavCommandTests.Tab(f, "Jahresabschluss");
-				var box = page == null ? null : ProgramHost.All(page).OfType<CheckBox>().SingleOrDefault();
-				if (box == null) { f.DialogResult = DialogResult.Cancel; return true; }
-				box.Checked = true;
+				if (page == null) return true;
+				ProgramHost.All(page).OfType<CheckBox>().Single().Checked = true;
 				return ProgramHost.Press(f, "OK");
 			});
 			Assert.Empty(P.Command("EditOptions"));

@@ -284,6 +284,7 @@ namespace norlebex.Risiken
         {
             m_relevanz = relevanz;
             m_currency = currency;
+            m_grid.Columns[1].ReadOnly = options != null && !options.relevanzeditable; // Extras, Einstellungen, "Allgemein": "Relevanz bearbeitbar"
             Fill();
         }
 
