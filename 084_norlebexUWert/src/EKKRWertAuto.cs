@@ -1,6 +1,7 @@
 namespace norlebex.UWert
 {
-	public class EKKRWertAuto
+	/// <summary>Cost of equity from a reference company (autonomous or value-oriented financing, by which of uw's data sets it is given); the equity ratio is the target ratio ZEQ or, with ZEQAnpassen, the year's ratio.</summary>
+	public class EKKRWertAuto : IEKK
 	{
 		protected readonly EKKRData ekkr;
 		protected readonly UnternehmenswertParameter uw;
@@ -22,6 +23,14 @@ namespace norlebex.UWert
 			// Closed form for value-oriented financing; also divides by zeq.
 			return ((ekkr.EKQReference) * (uw.fremdkapitalzins) * (uw.Steuersatz2) * (zeq) * (ekkr.EKKReference) + (1 - uw.fremdkapitalzins * (-1 + uw.Steuersatz2)) * (((ekkr.EKQReference) * (ekkr.EKKReference)) + ((uw.fremdkapitalzins) * ((zeq) - (ekkr.EKKReference))))) / (zeq) / (1 - ((uw.fremdkapitalzins) * (-1 + uw.Steuersatz2)) + (ekkr.EKQReference) * (uw.fremdkapitalzins) * (uw.Steuersatz2));
 		}
+
+		public double Eigenkapitalkosten(IEKKParameter param)
+		{
+			double zeq = ekkr.ZEQAnpassen ? param.eigenkapitalquote : ekkr.ZEQ;
+			return ekkr == uw.wertorientiert ? WertorientierteFinanzierung(zeq) : AutonomeFinanzierung(zeq);
+		}
+
+		EKKParameterRequested IEKK.ParameterRequested() => ParameterRequested;
 
 		public EKKParameterRequested ParameterRequested
 		{

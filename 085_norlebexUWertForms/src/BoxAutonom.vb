@@ -20,15 +20,15 @@ Public Class BoxAutonom
     Public Sub SetData()
     End Sub
     Private Sub AVG_TextChanged(ByVal newvalue As Double) Handles EKKReference.ValueChanged
-        Me.m_data.EKKReference = newvalue
+        Me.m_data.EKKReference = newvalue / 100
         RaiseEvent EKKChanged()
     End Sub
     Private Sub ZVG_TextChanged(ByVal newvalue As Double) Handles ZEQ.ValueChanged
-        Me.m_data.ZEQ = newvalue
+        Me.m_data.ZEQ = newvalue / 100
         RaiseEvent EKKChanged()
     End Sub
     Private Sub EKKA_TextChanged(ByVal newvalue As Double) Handles EKQReference.ValueChanged
-        Me.m_data.EKQReference = newvalue
+        Me.m_data.EKQReference = newvalue / 100
         RaiseEvent EKKChanged()
     End Sub
 
@@ -37,9 +37,9 @@ Public Class BoxAutonom
         ' CheckedChanged, which writes into m_data.
         Me.m_data = uw.autonom
 
-        Me.EKKReference.SetDoubleValue(Me.m_data.EKKReference)
-        Me.ZEQ.SetDoubleValue(Me.m_data.ZEQ)
-        Me.EKQReference.SetDoubleValue(Me.m_data.EKQReference)
+        Me.EKKReference.SetPercentValue(Me.m_data.EKKReference)
+        Me.ZEQ.SetPercentValue(Me.m_data.ZEQ)
+        Me.EKQReference.SetPercentValue(Me.m_data.EKQReference)
 
         Me.CheckBox1.Checked = Me.m_data.ZEQAnpassen
     End Sub

@@ -171,7 +171,7 @@ Partial Class BoxVariationskoeffizient
         '
         Me.FlowLayoutPanel1.AutoSize = True
         Me.FlowLayoutPanel1.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
-        Me.TableLayoutPanel2.SetColumnSpan(Me.FlowLayoutPanel1, 4)
+        Me.TableLayoutPanel2.SetColumnSpan(Me.FlowLayoutPanel1, 3)
         Me.FlowLayoutPanel1.Location = New System.Drawing.Point(3, 125)
         Me.FlowLayoutPanel1.Name = "FlowLayoutPanel1"
         Me.FlowLayoutPanel1.Size = New System.Drawing.Size(0, 0)

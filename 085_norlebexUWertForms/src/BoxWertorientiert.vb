@@ -38,9 +38,9 @@ Public Class BoxWertorientiert
         ' into the new data.
         m_data = uw.wertorientiert
 
-        EKKReference.SetDoubleValue(m_data.EKKReference)
-        ZEQ.SetDoubleValue(m_data.ZEQ)
-        EKQReference.SetDoubleValue(m_data.EKQReference)
+        EKKReference.SetPercentValue(m_data.EKKReference)
+        ZEQ.SetPercentValue(m_data.ZEQ)
+        EKQReference.SetPercentValue(m_data.EKQReference)
         Me.CheckBox1.Checked = m_data.ZEQAnpassen
     End Sub
 

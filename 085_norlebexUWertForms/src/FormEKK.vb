@@ -28,8 +28,8 @@ Public Class FormEKK
 #End Region
 
     Private Sub EKK_ValueValidated(ByVal newvalue As Double) Handles EKK.ValueValidated
-        ' The box shows percent and the model stores a fraction, e.g. 5.25 becomes 0.0525.
-        m_uw.eigenkapitalkosten = newvalue / 100.0R
+        ' The box's percent format (set in OnEKKChanged) parses 5,25 to the fraction 0.0525 the model stores.
+        m_uw.eigenkapitalkosten = newvalue
     End Sub
 
 #Region "Input: UnternehmenswertParameter"
@@ -79,13 +79,15 @@ Public Class FormEKK
         If Not item Is Nothing Then
             m_uw.eigenkapitalzinstyp = item.typ
             Select Case item.typ
-                Case EKZinsTyp.Wertorientiert
+                Case EKZinsTyp.Autonom
                     m_editor = New BoxAutonom
+                Case EKZinsTyp.Wertorientiert
+                    m_editor = New BoxWertorientiert
                 Case EKZinsTyp.Beta
                     m_editor = New BoxBeta
                 Case EKZinsTyp.Rating
                     m_editor = New BoxRating
-                ' Manual and autonomous have no sub-editor.
+                ' Manual has no sub-editor.
                 Case Else
             End Select
         End If

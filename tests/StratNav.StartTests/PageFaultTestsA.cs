@@ -117,9 +117,8 @@ namespace StratNav.Tests
 			});
 		}
 
-		[Fact]
-		public void Impairment_ValueInUseFromTheCompanyValue() => F.Run(GetType(), nameof(Impairment_));
-		static void Impairment_()
+		/// <summary>A new document with statements and an overdraft line, simulated by the valuation's simulation (200 loops).</summary>
+		internal static void ValuedDocument()
 		{
 			NewDocument();
 			P.Ui(() =>
@@ -141,6 +140,13 @@ namespace StratNav.Tests
 				Assert.Null(sf.Run.Error);
 			}
 			finally { options.loops = loops; }
+		}
+
+		[Fact]
+		public void Impairment_ValueInUseFromTheCompanyValue() => F.Run(GetType(), nameof(Impairment_));
+		static void Impairment_()
+		{
+			ValuedDocument();
 			P.Select("Impairment-Test");
 			P.Ui(() =>
 			{

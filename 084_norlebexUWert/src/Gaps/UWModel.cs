@@ -136,6 +136,8 @@ namespace norlebex.UWert
         {
             switch (eigenkapitalzinstyp)
             {
+                case EKZinsTyp.autonom: return new EKKRWertAuto(this, autonom);
+                case EKZinsTyp.wertorientiert: return new EKKRWertAuto(this, wertorientiert);
                 case EKZinsTyp.beta: return new EKMRBeta(this);
                 case EKZinsTyp.rating: return new ConstEKK(new EKMRBeta(this).EKKRating());
                 default: return new ConstEKK(eigenkapitalkosten);

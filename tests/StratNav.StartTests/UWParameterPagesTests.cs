@@ -1,0 +1,69 @@
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik.BaseCtrl;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The valuation's parameter pages (issue 51): what a user types there is what the valuation and its reports use.</summary>
+	public partial class StratNavCommandTests
+	{
+		static double CompanyValue() => P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert(); });
+
+		/// <summary>"Parameter DCF-Bewertung": a cost of equity typed there (manual method) is the valuation's; the company value falls with it.</summary>
+		[Fact]
+		public void ParameterDCF_TheTypedCostOfEquityValuesTheCompany() => F.Run(GetType(), nameof(ParameterDCF_));
+		static void ParameterDCF_()
+		{
+			ValuedDocument();
+			var before = CompanyValue();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() => { Enter<PercentBox>("EKK", c => c.Text = "20"); Enter<IntBox>("Dauer", c => { }); });
+			Assert.Equal(0.2, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.eigenkapitalkosten), 6);
+			Assert.True(CompanyValue() < before, before.ToString());
+		}
+
+		/// <summary>The value-oriented cost of equity shows its own box; the reference company's figures typed there give the rate (EKKRWertAuto).</summary>
+		[Fact]
+		public void ParameterDCF_ValueOrientedFinancingComputesTheRate() => F.Run(GetType(), nameof(WertorientiertEKK_));
+		static void WertorientiertEKK_()
+		{
+			NewDocument();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() =>
+			{
+				var typ = Box<ComboBox>("EKKTyp");
+				typ.SelectedItem = typ.Items.Cast<object>().Single(i => i.ToString() == "Wertorientierte Finanzierung");
+				Application.DoEvents();
+				Assert.Single(Visible.OfType<norlebex.UWert.Forms.BoxWertorientiert>());
+				foreach (var (box, text) in new[] { ("EKKReference", "10"), ("EKQReference", "40"), ("ZEQ", "30") }) Enter<PercentBox>(box, c => c.Text = text);
+				Enter<PercentBox>("EKKReference", c => { });
+			});
+			var u = P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter);
+			Assert.Equal(new[] { 0.1, 0.4, 0.3 }, new[] { u.wertorientiert.EKKReference, u.wertorientiert.EKQReference, u.wertorientiert.ZEQ });
+			// i = 5 %, s = 30 %: (0.4·i·s·0.3·0.1 + (1 + 0.7·i)(0.4·0.1 + i·(0.3 - 0.1))) / 0.3 / (1 + 0.7·i + 0.4·i·s)
+			double i = u.fremdkapitalzins, s = u.Steuersatz2, rate = (0.4 * i * s * 0.3 * 0.1 + (1 + (1 - s) * i) * (0.04 + i * 0.2)) / 0.3 / (1 + (1 - s) * i + 0.4 * i * s);
+			Assert.Equal(rate, P.Ui(() => u.EKKZ(Doc, new norlebex.UWert.EKKParamPerYear(0.5))), 9);
+			Assert.Equal(rate.ToString("0.00 %"), P.Ui(() => Box<PercentBox>("EKK").Text));
+		}
+
+		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max).</summary>
+		[Fact]
+		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
+		static void Multiplikator_()
+		{
+			NewDocument();
+			P.Select("Parameter Multiplikator");
+			P.Ui(() =>
+			{
+				foreach (var (caption, text) in new[] { ("Multiplikator min", "4"), ("Multiplikator Plan", "6"), ("Multiplikator max", "9"), ("Multiplikator min", "4") })
+				{
+					var label = Visible.OfType<Label>().First(l => l.Text == caption);
+					var box = ((TableLayoutPanel)label.Parent).GetControlFromPosition(1, ((TableLayoutPanel)label.Parent).GetRow(label));
+					box.Focus(); Application.DoEvents(); box.Text = text; Application.DoEvents();
+				}
+			});
+			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
+		}
+	}
+}
