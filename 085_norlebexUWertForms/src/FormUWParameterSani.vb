@@ -19,9 +19,10 @@ Public Class FormUWParameterSani
         ' m_uw must be set before the controls are filled, because setting Checked raises
         ' CheckedChanged, and those handlers write to m_uw.
         m_uw = uw
-        wachstumsrate2.SetDoubleValue(uw.Wachstum.WachstumsrateUmsatz2)
+        wachstumsrate2.SetPercentValue(uw.Wachstum.WachstumsrateUmsatz2)
         UsePensionskosten.Checked = m_uw.UWParameter.usepensionskosten
-        EKK.SetDoubleValue(uw.UWParameter.eigenkapitalkosten)
+        EKK.SetPercentValue(uw.UWParameter.eigenkapitalkosten)
+        Steuersatz.SetPercentValue(uw.UWParameter.Steuersatz)
         Dauer.SetIntValue(m_uw.UWParameter.Dauer)
         uw.UWParameter.eigenkapitalzinstyp = EKZinsTyp.Eigenkapitalkosten
         ' Replacing None ensures exactly one of the two radio buttons is checked after loading.
@@ -33,18 +34,20 @@ Public Class FormUWParameterSani
     End Sub
 
 
+    ' The percent boxes show percent (3 for 3 %); the document holds fractions.
     Private Sub wachstumsrate2_ValueValidated(newvalue As Double) Handles wachstumsrate2.ValueValidated
-        m_uw.Wachstum.WachstumsrateUmsatz2 = newvalue
+        m_uw.Wachstum.WachstumsrateUmsatz2 = newvalue / 100
     End Sub
 
 
     Private Sub Steuersatz_ValueValidated(newvalue As Double) Handles Steuersatz.ValueValidated
+        m_uw.UWParameter.Steuersatz = newvalue / 100
     End Sub
 
 
 
     Private Sub EKKA_ValueValidated(newvalue As Double) Handles EKK.ValueValidated
-        m_uw.UWParameter.eigenkapitalkosten = newvalue
+        m_uw.UWParameter.eigenkapitalkosten = newvalue / 100
     End Sub
 
 

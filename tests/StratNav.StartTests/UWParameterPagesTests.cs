@@ -1,6 +1,9 @@
 using System.Linq;
 using System.Windows.Forms;
+using Evdavik;
 using Evdavik.BaseCtrl;
+using Evdavik.Services;
+using teldarel.data;
 using Xunit;
 
 namespace StratNav.Tests
@@ -64,6 +67,71 @@ namespace StratNav.Tests
 				}
 			});
 			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
+		}
+
+		/// <summary>"Darstellung Unternehmenswert": the demand growth typed there is the valuation's (the Impairment-Test shows it).</summary>
+		[Fact]
+		public void Darstellung_TheDemandGrowthIsTheValuations() => F.Run(GetType(), nameof(Darstellung_));
+		static void Darstellung_()
+		{
+			NewDocument();
+			P.Select("Darstellung Unternehmenswert");
+			P.Ui(() => { Enter<DoubleBox>("Nachfragewachstumsrate", c => c.Text = "2,5"); Enter<DoubleBox>("Boersenwert", c => { }); });
+			P.Select("Impairment-Test");
+			Assert.Equal("2,5 %", P.Ui(() => Box<Label>("Nachfragewachstum").Text));
+		}
+	}
+
+	/// <summary>The second configuration's restructuring valuation parameters (issue 51).</summary>
+	[Collection("Program2")]
+	public class SaniParameterTests
+	{
+		readonly ProgramFixture2 F;
+		public SaniParameterTests(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>"Sanierung Bewertungsparameter": the phase-2 growth typed there values the restructuring; with the same seed 2 % for the default 1 % raises the company value (its terminal value, free cash flow / (WACC - growth + default rest), here about 3 % - growth: nearly doubled).</summary>
+		[Fact]
+		public void SaniParameter_ThePhase2GrowthValuesTheRestructuring() => F.Run(typeof(SaniParameterTests), nameof(SaniParameter_));
+		static void SaniParameter_()
+		{
+			TreeWalkTests.DocumentWithData();
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+				{
+					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
+					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
+				}
+			});
+			var before = Simulate();
+			P.Select("Sanierung Bewertungsparameter");
+			P.Ui(() =>
+			{
+				var boxes = ProgramHost.All(P.Program.CurrentNode.control()).OfType<TextBox>().ToDictionary(b => b.Name);
+				boxes["wachstumsrate2"].Focus(); Application.DoEvents(); boxes["wachstumsrate2"].Text = "2"; boxes["EKK"].Focus(); Application.DoEvents();
+			});
+			Assert.Equal(0.02, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz2), 9);
+			var after = Simulate();
+			Assert.True(after > 1.5 * before, $"{before} {after}");
+		}
+
+		/// <summary>The seeded restructuring run (100 loops): the mean company value with restructuring.</summary>
+		static double Simulate()
+		{
+			P.Ui(() => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = "42");
+			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 100;
+			try
+			{
+				Assert.Empty(P.Command("Simulate"));
+				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
+				Assert.True(sf.FinishedEvent.WaitOne(300000));
+				Assert.Null(sf.Run.Error);
+				return sf.Run.Ergebnisse.Result["UnternehmenswertMitSanierung", 0, 0].mw;
+			}
+			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
 		}
 	}
 }
