@@ -67,6 +67,37 @@ Public Class BoxRisikoprofil
     End Sub
 End Class
 
+''' <summary>Growth of the years after the plan (WachstumsParameter): phase 1's sales growth and length, phase 2's (terminal) growth.</summary>
+Public Class BoxWachstum
+    Inherits BoxRows
+    Protected m_w As Evdavik.Aggr.WachstumsParameter
+    Private WithEvents Rate1 As PercentBox = Row("Wachstumsrate Phase 1", New PercentBox With {.Name = "Wachstumsrate1"})
+    Private WithEvents Laenge1 As IntBox = Row("Dauer Phase 1 (Jahre)", New IntBox With {.Name = "LaengePhase1", .MinValue = 0})
+    Private WithEvents Rate2 As PercentBox = Row("Wachstumsrate Phase 2", New PercentBox With {.Name = "Wachstumsrate2"})
+
+    Public Sub New()
+        MyBase.New("Wachstum nach der Planung")
+    End Sub
+
+    Public Sub SetData(w As Evdavik.Aggr.WachstumsParameter)
+        m_w = Nothing
+        Rate1.SetPercentValue(w.WachstumsrateUmsatz1)
+        Laenge1.SetIntValue(w.LaengePhase1)
+        Rate2.SetPercentValue(w.WachstumsrateUmsatz2)
+        m_w = w
+    End Sub
+
+    Private Sub Rate1_Validated(newvalue As Double) Handles Rate1.ValueValidated
+        If m_w IsNot Nothing Then m_w.WachstumsrateUmsatz1 = newvalue / 100.0
+    End Sub
+    Private Sub Laenge1_Validated(newvalue As Double) Handles Laenge1.ValueValidated
+        If m_w IsNot Nothing Then m_w.LaengePhase1 = CInt(newvalue)
+    End Sub
+    Private Sub Rate2_Validated(newvalue As Double) Handles Rate2.ValueValidated
+        If m_w IsNot Nothing Then m_w.WachstumsrateUmsatz2 = newvalue / 100.0
+    End Sub
+End Class
+
 ''' <summary>Net bank debt and pension provisions of the last actual year; a typed value overrides it (nbvoverride, pensionsrueckstellungenoverride), an empty box goes back to the actual year.</summary>
 Public Class BoxNBV
     Inherits BoxRows

@@ -31,6 +31,7 @@ Partial Class FormUwParameterDCF
         Me.SEQ = New norlebex.UWert.Forms.FormSEQ()
         Me.BoxRisikoprofil1 = New norlebex.UWert.Forms.BoxRisikoprofil()
         Me.BoxNBV = New norlebex.UWert.Forms.BoxNBV()
+        Me.BoxWachstum1 = New norlebex.UWert.Forms.BoxWachstum()
         CType(Me.ErrorProvider1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.TableLayoutPanel1.SuspendLayout()
         Me.SuspendLayout()
@@ -52,12 +53,14 @@ Partial Class FormUwParameterDCF
         Me.TableLayoutPanel1.Controls.Add(Me.SEQ, 0, 4)
         Me.TableLayoutPanel1.Controls.Add(Me.BoxRisikoprofil1, 0, 3)
         Me.TableLayoutPanel1.Controls.Add(Me.BoxNBV, 0, 2)
+        Me.TableLayoutPanel1.Controls.Add(Me.BoxWachstum1, 0, 6)
         Me.TableLayoutPanel1.Location = New System.Drawing.Point(0, 0)
         Me.TableLayoutPanel1.Name = "TableLayoutPanel1"
-        Me.TableLayoutPanel1.RowCount = 6
+        Me.TableLayoutPanel1.RowCount = 7
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 100.0!))
+        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
         Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
@@ -125,6 +128,12 @@ Partial Class FormUwParameterDCF
         Me.BoxNBV.Size = New System.Drawing.Size(378, 88)
         Me.BoxNBV.TabIndex = 13
         '
+        'BoxWachstum1
+        '
+        Me.BoxWachstum1.Margin = New System.Windows.Forms.Padding(6)
+        Me.BoxWachstum1.Name = "BoxWachstum1"
+        Me.BoxWachstum1.TabIndex = 14
+        '
         'FormUwParameterDCF
         '
         Me.AutoScroll = True
@@ -145,4 +154,5 @@ Partial Class FormUwParameterDCF
     Friend WithEvents BoxVariation As BoxVariationskoeffizient
     Friend WithEvents BoxNBV As BoxNBV
     Friend WithEvents BoxSimulation1 As BoxSimulation
+    Friend WithEvents BoxWachstum1 As BoxWachstum
 End Class

@@ -25,6 +25,8 @@ Public Class FormUwParameterDCF
         Dim ist As data.Jahresabschluss = doc.IstJahresabschluesse.letzter
         Dim plan As data.Jahresabschluesse = doc.PlanJahresabschluesse
 
+        'growth phases (terminal value: phase 2)
+        BoxWachstum1.SetData(doc.WachstumsParameter)
         'terminal value
         WACC.SetData(doc, uwp, doc.WachstumsParameter, ist, cur, ekk, fkk)
 

@@ -13,7 +13,7 @@ namespace StratNav.Tests
 	{
 		static double CompanyValue() => P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert(); });
 
-		/// <summary>"Parameter DCF-Bewertung": a cost of equity typed there (manual method) is the valuation's; the company value falls with it.</summary>
+		/// <summary>"Parameter DCF-Bewertung": a cost of equity typed there (manual method) is the valuation's, the company value falls with it; phase 1's growth typed there is the document's.</summary>
 		[Fact]
 		public void ParameterDCF_TheTypedCostOfEquityValuesTheCompany() => F.Run(GetType(), nameof(ParameterDCF_));
 		static void ParameterDCF_()
@@ -24,6 +24,8 @@ namespace StratNav.Tests
 			P.Ui(() => { Enter<PercentBox>("EKK", c => c.Text = "20"); Enter<IntBox>("Dauer", c => { }); });
 			Assert.Equal(0.2, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.eigenkapitalkosten), 6);
 			Assert.True(CompanyValue() < before, before.ToString());
+			P.Ui(() => { Enter<PercentBox>("Wachstumsrate1", c => c.Text = "10"); Enter<IntBox>("Dauer", c => { }); }); // phase 1's growth, which the next run takes
+			Assert.Equal(0.1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz1), 9);
 		}
 
 		/// <summary>The value-oriented cost of equity shows its own box; the reference company's figures typed there give the rate (EKKRWertAuto).</summary>
