@@ -1,0 +1,139 @@
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.BaseCtrl;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The valuation's parameter pages (issue 51): what a user types there is what the valuation and its reports use.</summary>
+	public partial class StratNavCommandTests
+	{
+		static double CompanyValue() => P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert(); });
+
+		/// <summary>"Parameter DCF-Bewertung": a cost of equity typed there (manual method) is the valuation's, the company value falls with it; phase 1's growth typed there is the document's.</summary>
+		[Fact]
+		public void ParameterDCF_TheTypedCostOfEquityValuesTheCompany() => F.Run(GetType(), nameof(ParameterDCF_));
+		static void ParameterDCF_()
+		{
+			ValuedDocument();
+			var before = CompanyValue();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() => { Enter<PercentBox>("EKK", c => c.Text = "20"); Enter<IntBox>("Dauer", c => { }); });
+			Assert.Equal(0.2, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.eigenkapitalkosten), 6);
+			Assert.True(CompanyValue() < before, before.ToString());
+			P.Ui(() => { Enter<PercentBox>("Wachstumsrate1", c => c.Text = "10"); Enter<IntBox>("Dauer", c => { }); }); // phase 1's growth, which the next run takes
+			Assert.Equal(0.1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz1), 9);
+		}
+
+		/// <summary>The value-oriented cost of equity shows its own box; the reference company's figures typed there give the rate (EKKRWertAuto).</summary>
+		[Fact]
+		public void ParameterDCF_ValueOrientedFinancingComputesTheRate() => F.Run(GetType(), nameof(WertorientiertEKK_));
+		static void WertorientiertEKK_()
+		{
+			NewDocument();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() =>
+			{
+				var typ = Box<ComboBox>("EKKTyp");
+				typ.SelectedItem = typ.Items.Cast<object>().Single(i => i.ToString() == "Wertorientierte Finanzierung");
+				Application.DoEvents();
+				Assert.Single(Visible.OfType<norlebex.UWert.Forms.BoxWertorientiert>());
+				foreach (var (box, text) in new[] { ("EKKReference", "10"), ("EKQReference", "40"), ("ZEQ", "30") }) Enter<PercentBox>(box, c => c.Text = text);
+				Enter<PercentBox>("EKKReference", c => { });
+			});
+			var u = P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter);
+			Assert.Equal(new[] { 0.1, 0.4, 0.3 }, new[] { u.wertorientiert.EKKReference, u.wertorientiert.EKQReference, u.wertorientiert.ZEQ });
+			// i = 5 %, s = 30 %: (0.4·i·s·0.3·0.1 + (1 + 0.7·i)(0.4·0.1 + i·(0.3 - 0.1))) / 0.3 / (1 + 0.7·i + 0.4·i·s)
+			double i = u.fremdkapitalzins, s = u.Steuersatz2, rate = (0.4 * i * s * 0.3 * 0.1 + (1 + (1 - s) * i) * (0.04 + i * 0.2)) / 0.3 / (1 + (1 - s) * i + 0.4 * i * s);
+			Assert.Equal(rate, P.Ui(() => u.EKKZ(Doc, new norlebex.UWert.EKKParamPerYear(0.5))), 9);
+			Assert.Equal(rate.ToString("0.00 %"), P.Ui(() => Box<PercentBox>("EKK").Text));
+		}
+
+		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max).</summary>
+		[Fact]
+		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
+		static void Multiplikator_()
+		{
+			NewDocument();
+			P.Select("Parameter Multiplikator");
+			P.Ui(() =>
+			{
+				foreach (var (caption, text) in new[] { ("Multiplikator min", "4"), ("Multiplikator Plan", "6"), ("Multiplikator max", "9"), ("Multiplikator min", "4") })
+				{
+					var label = Visible.OfType<Label>().First(l => l.Text == caption);
+					var box = ((TableLayoutPanel)label.Parent).GetControlFromPosition(1, ((TableLayoutPanel)label.Parent).GetRow(label));
+					box.Focus(); Application.DoEvents(); box.Text = text; Application.DoEvents();
+				}
+			});
+			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
+		}
+
+		/// <summary>"Darstellung Unternehmenswert": the demand growth typed there is the valuation's (the Impairment-Test shows it).</summary>
+		[Fact]
+		public void Darstellung_TheDemandGrowthIsTheValuations() => F.Run(GetType(), nameof(Darstellung_));
+		static void Darstellung_()
+		{
+			NewDocument();
+			P.Select("Darstellung Unternehmenswert");
+			P.Ui(() => { Enter<DoubleBox>("Nachfragewachstumsrate", c => c.Text = "2,5"); Enter<DoubleBox>("Boersenwert", c => { }); });
+			P.Select("Impairment-Test");
+			Assert.Equal("2,5 %", P.Ui(() => Box<Label>("Nachfragewachstum").Text));
+		}
+	}
+
+	/// <summary>The second configuration's restructuring valuation parameters (issue 51).</summary>
+	[Collection("Program2")]
+	public class SaniParameterTests
+	{
+		readonly ProgramFixture2 F;
+		public SaniParameterTests(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>"Sanierung Bewertungsparameter": the phase-2 growth typed there values the restructuring; with the same seed 2 % for the default 1 % raises the company value (its terminal value, free cash flow / (WACC - growth + default rest), here about 3 % - growth: nearly doubled).</summary>
+		[Fact]
+		public void SaniParameter_ThePhase2GrowthValuesTheRestructuring() => F.Run(typeof(SaniParameterTests), nameof(SaniParameter_));
+		static void SaniParameter_()
+		{
+			TreeWalkTests.DocumentWithData();
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+				{
+					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
+					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
+				}
+			});
+			var before = Simulate();
+			P.Select("Sanierung Bewertungsparameter");
+			P.Ui(() =>
+			{
+				var boxes = ProgramHost.All(P.Program.CurrentNode.control()).OfType<TextBox>().ToDictionary(b => b.Name);
+				boxes["wachstumsrate2"].Focus(); Application.DoEvents(); boxes["wachstumsrate2"].Text = "2"; boxes["EKK"].Focus(); Application.DoEvents();
+			});
+			Assert.Equal(0.02, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz2), 9);
+			var after = Simulate();
+			Assert.True(after > 1.5 * before, $"{before} {after}");
+		}
+
+		/// <summary>The seeded restructuring run (100 loops): the mean company value with restructuring.</summary>
+		static double Simulate()
+		{
+			P.Ui(() => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = "42");
+			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
+			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 100;
+			try
+			{
+				Assert.Empty(P.Command("Simulate"));
+				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
+				Assert.True(sf.FinishedEvent.WaitOne(300000));
+				Assert.Null(sf.Run.Error);
+				return sf.Run.Ergebnisse.Result["UnternehmenswertMitSanierung", 0, 0].mw;
+			}
+			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
+		}
+	}
+}
