@@ -50,10 +50,29 @@ namespace Telerik.WinControls.UI
         public GridViewCheckBoxColumn() : base(new DataGridViewCheckBoxCell()) { }
     }
 
-    /// <summary>A drop-down column; DataSource, DisplayMember and ValueMember go to every cell.</summary>
+    /// <summary>A drop-down column; DataSource, DisplayMember and ValueMember go to every cell. Its cells show the DisplayMember of the item
+    /// whose ValueMember is their value and store the ValueMember of the item picked; Mono's combo cells ignore both, so there it takes MonoCell.</summary>
     public class GridViewComboBoxColumn : GridViewDataColumn
     {
-        public GridViewComboBoxColumn() : base(new DataGridViewComboBoxCell()) { }
+        public GridViewComboBoxColumn() : base(Type.GetType("Mono.Runtime") != null ? new MonoCell() : new DataGridViewComboBoxCell()) { }
+
+        /// <summary>A combo cell that maps value to label and back as .NET's does (as 043's MonoComboCell; used under Mono only).</summary>
+        private class MonoCell : DataGridViewComboBoxCell
+        {
+            object Map(object value, string from, string to)
+            {
+                if (!(DataSource is System.Collections.IEnumerable items) || string.IsNullOrEmpty(from) || string.IsNullOrEmpty(to)) return value;
+                var item = System.Linq.Enumerable.FirstOrDefault(System.Linq.Enumerable.Cast<object>(items), x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
+                return item == null ? value : TypeDescriptor.GetProperties(item)[to].GetValue(item);
+            }
+
+            protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
+                => base.GetFormattedValue(Map(value, ValueMember, DisplayMember), rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
+
+            public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
+                => Map(base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), DisplayMember, ValueMember);
+        }
+
         private DataGridViewComboBoxCell Template => (DataGridViewComboBoxCell)CellTemplate;
         private void Apply(Action<DataGridViewComboBoxCell> set)
         {

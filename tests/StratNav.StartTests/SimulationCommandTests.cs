@@ -117,6 +117,22 @@ namespace StratNav.Tests
 			Assert.Equal(2, picked.Count(t => t != "(keine)" && t == P.Ui(() => Central.Instance.Translator()[t])));
 		}
 
+		/// <summary>Issue 57: "Risiko-Rendite-Profil" left open while the program simulates again shows the new run: the risk's fixed loss
+		/// raised from 1000 to 2000 lowers the ROCE at 95 % from (3500 - 1000) / 1000 to (3500 - 2000) / 1000.</summary>
+		[Fact]
+		public void Simulate_AnOpenResultPageShowsTheNewRun() => F.Run(typeof(StratNavCommandTests), nameof(OpenPage_));
+		static void OpenPage_()
+		{
+			DocumentWithTwoRisks(true);
+			SimulateCommand(400);
+			P.Select("Risiko-Rendite-Profil");
+			double Roce() => P.Ui(() => ((Evdavik.Nodes.PrintableRenderedNode)P.Program.CurrentNode).Form.Report.Statements().OfType<norlebex.UWert.Forms.RenderRRProfil>().Single().chart[0].points[0].yvalue);
+			Assert.Equal(2.5, Roce(), 6);
+			P.Ui(() => Doc.Risikoinventar().Risiken[0].schaeden[0].Damage.FixedValue = 2000);
+			Assert.Null(SimulateCommand(400).Error);
+			Assert.Equal(1.5, Roce(), 6);
+		}
+
 		[Fact]
 		public void Simulate_AFailingRunReportsItsError() => F.Run(typeof(StratNavCommandTests), nameof(SimulateFails_));
 		static void SimulateFails_()

@@ -22,5 +22,21 @@ namespace StratNav.Tests
 			});
 			Assert.Contains(("AbgaengeAV", "Abgänge Anlagevermögen"), nodes);
 		}
+
+		/// <summary>Issue 57: the target grid shows only its three columns, and a new document's second target (eigenkapitalwirtschaftlichbereinigt, Less) by the labels its columns list, not by its keys.</summary>
+		[Fact]
+		public void UniversalImpact_TheTargetGridShowsLabels() => F.Run(typeof(StratNavCommandTests), nameof(UniversalImpactTargets_));
+		static void UniversalImpactTargets_()
+		{
+			NewDocument();
+			P.Select("Universelle Wirkung");
+			P.Ui(() =>
+			{
+				var grid = ProgramHost.All(P.Window).OfType<Telerik.WinControls.UI.RadGridView>().Single();
+				Assert.Equal(new[] { "Zielposition", "Verletzung", "Grenzwert" }, grid.Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText));
+				Assert.Equal("Wirtschaftliches Eigenkapital (bereinigt)", grid[0, 1].FormattedValue);
+				Assert.Equal("weniger", grid[1, 1].FormattedValue); // Unimpact.Weniger
+			});
+		}
 	}
 }

@@ -408,6 +408,7 @@ namespace norlebex.Risiken
             // 
             this.radGridView1.MasterTemplate.AddNewRowPosition = SystemRowPosition.Bottom;
             this.radGridView1.MasterTemplate.AllowColumnReorder = false;
+            this.radGridView1.MasterTemplate.AutoGenerateColumns = false;
             columnPosition.HeaderText = "Zielposition";
             columnPosition.Name = "columnPosition";
             columnPosition.Width = 300;

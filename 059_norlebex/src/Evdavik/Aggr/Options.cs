@@ -210,6 +210,7 @@ namespace Evdavik.Aggr
 			{
 				m_timer.Stop();
 				if (m_run.Error != null) Central.Instance.Console().Prompt(m_run.Error.GetBaseException().Message, ConsoleCategory.Error);
+				Central.Instance.Get(NavBase.Program.ProgramKey).CmdRefresh(); // the page shown shows this run's findings
 				Close();
 			}
 		}
