@@ -1,8 +1,10 @@
 // Stand-in for Telerik UI for WinForms RadGridView: a DataGridView with the Telerik member names
 // and event shapes the parts use (virtual mode, cell formatting, begin edit, data errors).
 using System;
+using System.Collections;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Telerik.WinControls.UI
@@ -61,8 +63,8 @@ namespace Telerik.WinControls.UI
         {
             object Map(object value, string from, string to)
             {
-                if (!(DataSource is System.Collections.IEnumerable items) || string.IsNullOrEmpty(from) || string.IsNullOrEmpty(to)) return value;
-                var item = System.Linq.Enumerable.FirstOrDefault(System.Linq.Enumerable.Cast<object>(items), x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
+                if (!(DataSource is IEnumerable items) || string.IsNullOrEmpty(from) || string.IsNullOrEmpty(to)) return value;
+                var item = items.Cast<object>().FirstOrDefault(x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
                 return item == null ? value : TypeDescriptor.GetProperties(item)[to].GetValue(item);
             }
 
