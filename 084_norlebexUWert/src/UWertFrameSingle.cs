@@ -68,8 +68,8 @@ namespace norlebex.UWert
                     // grows by one year per step.
                     jLast = new JASuccessorManager("Advance", jLast, null, 0).Successor;
                     // From the end of phase one on, total investment follows the phase-two
-                    // depreciation rate.
-                    if (step == wp.LaengePhase1) zsm.investitionsquoteGesamt = wp.Abschreibungsquote2;
+                    // depreciation rate (a quota of the fixed assets in the terminal value's years).
+                    if (step == wp.LaengePhase1) { zsm.investitionsquoteGesamt = wp.Abschreibungsquote2; zsm.TVPeriod = true; }
                     zsm.Apply(jLast, mwp);
                     j = (JASuccessorManager)jLast.JAManager;
                 }

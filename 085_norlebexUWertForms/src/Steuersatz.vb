@@ -24,15 +24,15 @@ Public Class UnternehmenswertPage
         Me.unt = unt
         ' Without a document the boxes are left empty.
         If Not unt Is Nothing AndAlso Not unt.doc Is Nothing Then
-            S0.SetDoubleValue(unt.UWParameter.steuersatz0)
-            S0b.SetDoubleValue(unt.UWParameter.steuersatz0b)
+            S0.SetPercentValue(unt.UWParameter.steuersatz0)
+            S0b.SetPercentValue(unt.UWParameter.steuersatz0b)
 
             ' The cash ratio is read from UWExtension rather than from the document's parameters,
             ' so it is shown as plain text and parsed back in OnApply.
             Me.CashLinie.Text = UWExtension.cash.ToString
 
-            Me.Zieleigenkapitalquote.SetDoubleValue(unt.UWParameter.zieleigenkapitalquote)
-            Me.Pensionskostensatz.SetDoubleValue(unt.UWParameter.pensionskostensatz)
+            Me.Zieleigenkapitalquote.SetPercentValue(unt.UWParameter.zieleigenkapitalquote)
+            Me.Pensionskostensatz.SetPercentValue(unt.UWParameter.pensionskostensatz)
         End If
     End Sub
 
@@ -50,11 +50,11 @@ Public Class UnternehmenswertPage
             End If
         End If
 
-        S0.GetDoubleValue(unt.UWParameter.steuersatz0)
-        S0b.GetDoubleValue(unt.UWParameter.steuersatz0b)
+        S0.GetPercentValue(unt.UWParameter.steuersatz0)
+        S0b.GetPercentValue(unt.UWParameter.steuersatz0b)
 
-        Zieleigenkapitalquote.GetDoubleValue(unt.UWParameter.zieleigenkapitalquote)
-        Pensionskostensatz.GetDoubleValue(unt.UWParameter.pensionskostensatz)
+        Zieleigenkapitalquote.GetPercentValue(unt.UWParameter.zieleigenkapitalquote)
+        Pensionskostensatz.GetPercentValue(unt.UWParameter.pensionskostensatz)
 
     End Sub
 

@@ -1,6 +1,7 @@
 // Growth of a statement beyond the plan years (UWertFrame.CreateSequence / UWertFrameSingle):
 // sales and costs grow, investment and depreciation follow the quotas, interest follows the bank
 // debt; the year's tax rate and distribution quota are written where the template has them.
+using System.Linq;
 using Evdavik.Aggr;
 using Evdavik.Properties;
 
@@ -16,16 +17,18 @@ namespace norlebex.UWert
         public double UmsatzWachstumsrate, KostenWachstumsrate, fkz, steuersatz, ausschuettungsquote, abschreibungsquote, investitionsquoteGesamt;
         public bool TVPeriod;
 
-        /// <summary>Whether the year's values are only assumptions (kept for the callers; the growth is the same).</summary>
-        public bool calcAssumption;
+        /// <summary>The positions Apply writes (the claim list of the run's growth); fixed assets are the kinds of Sachanlagen.</summary>
+        public static readonly string[] Positions = { "Umsatz", "Material", "Personal", "Sonstiges", "Abschreibungen", "immobileSA", "mobileSA", "andereAnlagen", "Zinsaufwand" };
+        static readonly string[] Sachanlagen = { "immobileSA", "mobileSA", "andereAnlagen" };
 
         public AdvanceYear(double investitionszeitpunkt) { Investitionszeitpunkt = investitionszeitpunkt; }
-        public AdvanceYear(double umsatzWachstumsrate, double kostenWachstumsrate, double ausschuettungsquote, double fkz, double steuersatz,
-            double abschreibungsquote, double investitionsquoteGesamt, bool calcAssumption, double investitionszeitpunkt) : this(investitionszeitpunkt)
+        /// <summary>The callers pass the growth as factors (1 + rate, ReportAdjustierung) and whether the year is of phase 2 (the terminal value's).</summary>
+        public AdvanceYear(double umsatzWachstumsfaktor, double kostenWachstumsfaktor, double ausschuettungsquote, double fkz, double steuersatz,
+            double abschreibungsquote, double investitionsquoteGesamt, bool tvPeriod, double investitionszeitpunkt) : this(investitionszeitpunkt)
         {
-            UmsatzWachstumsrate = umsatzWachstumsrate; KostenWachstumsrate = kostenWachstumsrate; this.ausschuettungsquote = ausschuettungsquote;
+            UmsatzWachstumsrate = umsatzWachstumsfaktor - 1; KostenWachstumsrate = kostenWachstumsfaktor - 1; this.ausschuettungsquote = ausschuettungsquote;
             this.fkz = fkz; this.steuersatz = steuersatz; this.abschreibungsquote = abschreibungsquote;
-            this.investitionsquoteGesamt = investitionsquoteGesamt; this.calcAssumption = calcAssumption;
+            this.investitionsquoteGesamt = investitionsquoteGesamt; TVPeriod = tvPeriod;
         }
 
         static bool Has(PropertyProvider j, string pos)
@@ -38,14 +41,18 @@ namespace norlebex.UWert
 
         public void Apply(PropertyProvider j, ModificationContext context)
         {
-            Set(j, "umsatzerloese", Get(j, "umsatzerloese") * (1 + UmsatzWachstumsrate));
-            foreach (var k in new[] { "materialaufwand", "personalaufwand", "sonstigeraufwand" })
+            Set(j, "Umsatz", Get(j, "Umsatz") * (1 + UmsatzWachstumsrate));
+            foreach (var k in new[] { "Material", "Personal", "Sonstiges" })
                 Set(j, k, Get(j, k) * (1 + KostenWachstumsrate));
-            double investition = investitionsquoteGesamt * Get(j, "umsatzerloese");
-            double abschreibung = abschreibungsquote * (Get(j, "sachanlagen") + investition * (1 - Investitionszeitpunkt));
-            Set(j, "abschreibungen", abschreibung);
-            Set(j, "sachanlagen", Get(j, "sachanlagen") + investition - abschreibung);
-            Set(j, "zinsaufwendungen", fkz * Get(j, "verbindlichkeitenBanken"));
+            double sachanlagen = Sachanlagen.Sum(k => Get(j, k));
+            // phase 2 passes the depreciation rate: the investment follows the fixed assets; phase 1's quota is of the sales
+            double investition = investitionsquoteGesamt * (TVPeriod ? sachanlagen : Get(j, "Umsatz"));
+            double abschreibung = abschreibungsquote * (sachanlagen + investition * (1 - Investitionszeitpunkt));
+            Set(j, "Abschreibungen", abschreibung);
+            // each kind of fixed assets takes its share of investment - depreciation (without fixed assets, mobileSA all)
+            foreach (var k in Sachanlagen)
+                Set(j, k, Get(j, k) + (investition - abschreibung) * (sachanlagen != 0 ? Get(j, k) / sachanlagen : k == "mobileSA" ? 1 : 0));
+            Set(j, "Zinsaufwand", fkz * Get(j, "verbindlichkeitenBanken"));
             Set(j, "steuersatz", steuersatz);
             Set(j, "ausschuettungsquote", ausschuettungsquote);
         }
@@ -57,7 +64,7 @@ namespace norlebex.UWert
     {
         /// <summary>Total investment quota of phase 1 (as UWertFrameSingle uses it).</summary>
         public static double investitionsquoteGesamt1(this WachstumsParameter w) => w.Investitionsquote1;
-        /// <summary>Phase 2 (stationary): investment follows the depreciation rate (UWertFrameSingle).</summary>
+        /// <summary>Phase 2 (stationary): investment follows the depreciation rate, a quota of the fixed assets (Apply with TVPeriod, UWertFrameSingle).</summary>
         public static double investitionsquoteGesamt2(this WachstumsParameter w) => w.Abschreibungsquote2;
     }
 }

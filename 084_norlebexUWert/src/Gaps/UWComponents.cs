@@ -40,10 +40,9 @@ namespace norlebex.UWert
 
         sealed class WachstumEffect : Effect
         {
-            static readonly string[] s_positions = { "umsatzerloese", "materialaufwand", "personalaufwand", "sonstigeraufwand", "abschreibungen", "sachanlagen", "zinsaufwendungen" };
             readonly AdvanceYear m_ay;
             public WachstumEffect(AdvanceYear ay) { m_ay = ay; Name = "Wachstum"; }
-            public override void Claim(EffectedPositions ep) => ep.Add(s_positions, op.write);
+            public override void Claim(EffectedPositions ep) => ep.Add(AdvanceYear.Positions, op.write);
             public override IAction CreateStagedAction(ActionCreateParam param) => param.stage == StageID.aborted ? null : new Act(param.CreateCompetence(), m_ay);
             sealed class Act : IAction
             {

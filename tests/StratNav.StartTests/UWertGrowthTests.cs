@@ -1,0 +1,57 @@
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The valuation's years after the plan and its options tab (issue 52).</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>The first year after the plan grows the sales at phase 1's rate and depreciates the fixed assets and the investment (a quota of the sales) made at mid-year; the interest is the rate (5 % by default) of the bank debt.</summary>
+		[Fact]
+		public void UWert_TheFirstYearAfterThePlanGrowsAndDepreciates() => F.Run(typeof(StratNavCommandTests), nameof(UWertGrowth_));
+		static void UWertGrowth_()
+		{
+			NewDocument();
+			P.Ui(() =>
+			{
+				var plan = Doc.PlanJahresabschluesse().letzter();
+				foreach (var (k, v) in new[] { ("Umsatz", 1200000.0), ("Material", 480000.0), ("immobileSA", 300000.0), ("mobileSA", 240000.0), ("verbindlichkeitenBanken", 300000.0) }) plan[k] = v;
+				var w = new norlebex.UWert.UWDocument(Doc).Wachstum;
+				w.LaengePhase1 = 3; w.WachstumsrateUmsatz1 = 0.05; w.Abschreibungsquote1 = 0.1; w.Investitionsquote1 = 0.06; w.Investitionszeitpunkt1 = 0.5;
+				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate();
+			});
+			var run = SimulateCommand(400);
+			Assert.Null(run.Error);
+			int y = P.Ui(() => Doc.PlanJahresabschluesse().Count()); // the first year after the plan
+			Assert.Equal(1260000, run.Ergebnisse.Result["Umsatz", y, 0].mw, 0);
+			// the pre-tax result: sales - material 504,000 - depreciation 57,780 (0.1 * (540,000 + 0.06 * 1,260,000 * 0.5)) - interest 15,000 (5 % of the bank debt)
+			Assert.Equal(683220, run.Ergebnisse.Result["ErgebnisVorSteuer", y, 0].mw, 0);
+		}
+
+		/// <summary>The options tab "Unternehmensbewertung" shows its fractions in percent and stores typed percent as fractions.</summary>
+		[Fact]
+		public void UWert_TheOptionsTabShowsAndStoresPercent() => F.Run(typeof(StratNavCommandTests), nameof(UWertPercent_));
+		static void UWertPercent_()
+		{
+			NewDocument();
+			string shown = null;
+			P.Answer(f =>
+			{
+				var page = ProgramHost.All(f).OfType<TabPage>().First(t => t.Text == "Unternehmensbewertung");
+				((TabControl)page.Parent).SelectedTab = page;
+				var box = ProgramHost.All(page).OfType<Evdavik.BaseCtrl.PercentBox>().Single(b => b.Name == "Zieleigenkapitalquote");
+				shown = box.Text;
+				box.Text = "50";
+				f.ValidateChildren();
+				return ProgramHost.Press(f, "OK") || ProgramHost.Press(f);
+			});
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.Equal("30 %", shown); // the default target equity ratio 0.3
+			Assert.Equal(0.5, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.zieleigenkapitalquote), 6);
+		}
+	}
+}
