@@ -55,8 +55,8 @@ Public Class UWertFormsTests
 			form.AddPage(CType(entry.CreateInstance(), IOptionsCreator))
 			form.Show()
 			Dim quote = Box(Of Evdavik.BaseCtrl.DoubleBox)(form, "Zieleigenkapitalquote")
-			Assert.Equal(0.25, quote.DoubleValue, 6)
-			quote.Text = (0.4).ToString(Globalization.CultureInfo.CurrentCulture)
+			Assert.Equal(25, quote.DoubleValue, 6) ' the box shows percent of the fraction
+			quote.Text = "40"
 			form.OKbutton.PerformClick()
 		End Using
 		Assert.Equal(0.4, doc.Get(VC.UWPARAMETER).zieleigenkapitalquote, 6)
