@@ -1,6 +1,7 @@
 // Stand-in for Telerik UI for WinForms RadDiagram (Telerik.WinControls.UI, Telerik.Windows.Diagrams.Core)
 // and the list-view visual items: a panel that draws shapes as boxes and connections as arrows.
 // A shape dragged onto another shape is handed to the registered IDraggingService (CompleteDrag).
+// A click selects an item (SelectionChanged); the settings pane (its pages) opens beside the selected item.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -113,6 +114,13 @@ namespace Telerik.WinControls.UI
         public IEnumerable<RadDiagramShape> Shapes => items.OfType<RadDiagramShape>();
         public IEnumerable<RadDiagramConnection> Connections => items.OfType<RadDiagramConnection>();
         internal event Action Changed;
+        private IDiagramItem m_selected;
+        public event EventHandler SelectionChanged;
+        public IDiagramItem SelectedItem
+        {
+            get => m_selected;
+            set { if (value == m_selected) return; m_selected = value; SelectionChanged?.Invoke(this, EventArgs.Empty); }
+        }
 
         internal void Add(IDiagramItem item)
         {
@@ -132,6 +140,7 @@ namespace Telerik.WinControls.UI
             ItemsChanging?.Invoke(this, args);
             if (args.Cancel) return;
             foreach (var i in all) items.Remove(i);
+            if (all.Contains(SelectedItem)) SelectedItem = null;
             ItemsChanged?.Invoke(this, new DiagramItemsChangedEventArgs(NotifyCollectionChangedAction.Remove, all, null));
             Changed?.Invoke();
         }
@@ -147,7 +156,6 @@ namespace Telerik.WinControls.UI
     /// <summary>Draws shapes and connections; Delete removes the selected item.</summary>
     public class RadDiagram : Panel, ISupportInitialize
     {
-        private object m_selected;
         private RadDiagramShape m_drag;
         private System.Drawing.Point m_dragStart;
 
@@ -155,6 +163,10 @@ namespace Telerik.WinControls.UI
         {
             DoubleBuffered = true; BackColor = Color.White; TabStop = true;
             DiagramElement.Changed += Invalidate;
+            // the settings pane opens at the selected item
+            var pane = DiagramElement.SettingsPane.RadPageView;
+            pane.Size = new Size(320, 240); pane.Visible = false; Controls.Add(pane);
+            DiagramElement.SelectionChanged += (s, e) => { pane.Visible = DiagramElement.SelectedItem != null; Invalidate(); };
         }
 
         public RadDiagramElement DiagramElement { get; } = new RadDiagramElement();
@@ -188,8 +200,9 @@ namespace Telerik.WinControls.UI
         {
             base.OnMouseDown(e); Focus();
             m_drag = ShapeAt(e.Location); m_dragStart = e.Location;
-            m_selected = (object)m_drag ?? Connections.FirstOrDefault(c => Near(c, e.Location));
-            Invalidate();
+            var pane = DiagramElement.SettingsPane.RadPageView;
+            pane.Location = new System.Drawing.Point(Math.Max(0, Math.Min(e.X, Width - pane.Width)), Math.Max(0, Math.Min(e.Y + 10, Height - pane.Height)));
+            DiagramElement.SelectedItem = (IDiagramItem)m_drag ?? Connections.FirstOrDefault(c => Near(c, e.Location));
         }
 
         protected override void OnMouseUp(MouseEventArgs e)
@@ -204,7 +217,7 @@ namespace Telerik.WinControls.UI
         protected override void OnKeyDown(KeyEventArgs e)
         {
             base.OnKeyDown(e);
-            if (e.KeyCode == Keys.Delete && m_selected is IDiagramItem item) { RemoveItem(item); m_selected = null; }
+            if (e.KeyCode == Keys.Delete && DiagramElement.SelectedItem is IDiagramItem item) RemoveItem(item);
         }
 
         private static PointF Center(IShape s) => s is RadDiagramShape d ? new PointF(d.Bounds.X + d.Bounds.Width / 2, d.Bounds.Y + d.Bounds.Height / 2) : PointF.Empty;
@@ -224,13 +237,13 @@ namespace Telerik.WinControls.UI
             base.OnPaint(e);
             var g = e.Graphics; g.SmoothingMode = SmoothingMode.AntiAlias;
             foreach (var c in Connections.Where(c => c.Source != null && c.Target != null))
-                using (var pen = new Pen(c == m_selected ? Color.Red : Color.DimGray, 2) { CustomEndCap = c.TargetCapType == CapType.None ? null : new AdjustableArrowCap(4, 4) })
+                using (var pen = new Pen(c == DiagramElement.SelectedItem ? Color.Red : Color.DimGray, 2) { CustomEndCap = c.TargetCapType == CapType.None ? null : new AdjustableArrowCap(4, 4) })
                     g.DrawLine(pen, Center(c.Source), Center(c.Target));
             foreach (var s in Shapes)
             {
                 var el = s.DiagramShapeElement;
                 using (var b = new SolidBrush(el.BackColor.IsEmpty ? Color.LightSteelBlue : el.BackColor)) g.FillRectangle(b, s.Bounds);
-                g.DrawRectangle(s == m_selected ? Pens.Red : Pens.Gray, s.Bounds.X, s.Bounds.Y, s.Bounds.Width, s.Bounds.Height);
+                g.DrawRectangle(s == DiagramElement.SelectedItem ? Pens.Red : Pens.Gray, s.Bounds.X, s.Bounds.Y, s.Bounds.Width, s.Bounds.Height);
                 TextRenderer.DrawText(g, s.Text, Font, Rectangle.Round(s.Bounds), el.ForeColor.IsEmpty ? ForeColor : el.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter | TextFormatFlags.WordBreak);
             }
         }

@@ -42,7 +42,20 @@ namespace Telerik.WinControls.RadDiagramUILibrary.UI
 	/// <summary>The tools page of the diagram's settings pane.</summary>
 	public class MyPageViewPage : RadPageViewPage
 	{
-		public MyPageViewPage(RadDiagramElement graph) : base("Tools") { Graph = graph; }
+		// edits the elasticity of the selected arrow (hidden while no arrow is selected)
+		private readonly norlebex.Risikofaktor.FormWirkung.ConnectionPropertiesControl m_connection = new norlebex.Risikofaktor.FormWirkung.ConnectionPropertiesControl() { Dock = DockStyle.Fill, Connection = null };
+
+		public MyPageViewPage(RadDiagramElement graph) : base("Tools")
+		{
+			Graph = graph;
+			Controls.Add(m_connection);
+			graph.SelectionChanged += (s, e) =>
+			{
+				m_connection.Connection = graph.SelectedItem as RadDiagramConnection;
+				m_connection.Elasticity = m_connection.Connection?.Content as norlebex.Jitter.RFElast;
+			};
+		}
+
 		public RadDiagramElement Graph { get; }
 	}
 

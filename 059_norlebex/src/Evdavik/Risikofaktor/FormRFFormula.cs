@@ -40,6 +40,8 @@ namespace Evdavik.Risikofaktor
             }
          }
       public double Niveau { get; set; } = 0.95;
+      // Mono has no MS Chart (NotImplementedException): there the form goes without its chart
+      static readonly bool NoChart = Type.GetType("Mono.Runtime") != null;
 
       public FormRFFormula()
          {
@@ -47,11 +49,14 @@ namespace Evdavik.Risikofaktor
          m_controls = new RFGridLines();
          m_processes = new RFProcessChain();
          m_cf = new RangeChartFormatter();
-         m_cf.Axis(chart1.ChartAreas[0]);
-         chart1.ChartAreas[0].AxisY.LabelStyle.Format = "#,##0.###";
-         chart1.Legends.Clear();
-         chart1.Series.Clear();
-         m_cf.CreateSeries(chart1, FormRFProcess.T, Color.Blue, false, 0.95, 0.99, DateTime.Now);
+         if (!NoChart)
+            {
+            m_cf.Axis(chart1.ChartAreas[0]);
+            chart1.ChartAreas[0].AxisY.LabelStyle.Format = "#,##0.###";
+            chart1.Legends.Clear();
+            chart1.Series.Clear();
+            m_cf.CreateSeries(chart1, FormRFProcess.T, Color.Blue, false, 0.95, 0.99, DateTime.Now);
+            }
          ResourceCulture.Handle(this);
          }
 
@@ -80,7 +85,7 @@ namespace Evdavik.Risikofaktor
          // set.
          if ((m_faktor != null) && (!m_set))
             {
-            m_cf.UpdateData(chart1, m_faktor.Sim);
+            if (!NoChart) m_cf.UpdateData(chart1, m_faktor.Sim);
             m_controls.SetSimResult(m_faktor.Sim);
             }
          }
@@ -274,7 +279,7 @@ namespace Evdavik.Risikofaktor
          this.dataGridViewTextBoxColumn1 = new DataGridViewTextBoxColumn();
          this.bindingSource1 = new BindingSource();
          this.tableLayoutPanel3.SuspendLayout();
-         ((System.ComponentModel.ISupportInitialize)(this.chart1)).BeginInit();
+         if (!NoChart) ((System.ComponentModel.ISupportInitialize)(this.chart1)).BeginInit();
          this.panel1.SuspendLayout();
          ((System.ComponentModel.ISupportInitialize)(this.dataGridView1)).BeginInit();
          ((System.ComponentModel.ISupportInitialize)(this.bindingSource1)).BeginInit();
@@ -299,7 +304,7 @@ namespace Evdavik.Risikofaktor
          this.tableLayoutPanel3.ColumnStyles.Add(new ColumnStyle());
          this.tableLayoutPanel3.ColumnStyles.Add(new ColumnStyle(SizeType.Percent, 100F));
          this.tableLayoutPanel3.ColumnStyles.Add(new ColumnStyle());
-         this.tableLayoutPanel3.Controls.Add(this.chart1, 2, 0);
+         if (!NoChart) this.tableLayoutPanel3.Controls.Add(this.chart1, 2, 0);
          this.tableLayoutPanel3.Controls.Add(this.label1, 0, 0);
          this.tableLayoutPanel3.Controls.Add(this.panel1, 1, 0);
          this.tableLayoutPanel3.Location = new Point(3, 28);
@@ -312,15 +317,15 @@ namespace Evdavik.Risikofaktor
          // chart1
          // 
          chartArea1.Name = "ChartArea1";
-         this.chart1.ChartAreas.Add(chartArea1);
+         if (!NoChart) this.chart1.ChartAreas.Add(chartArea1);
          legend1.Name = "Legend1";
-         this.chart1.Legends.Add(legend1);
+         if (!NoChart) this.chart1.Legends.Add(legend1);
          this.chart1.Location = new Point(344, 3);
          this.chart1.Name = "chart1";
          series1.ChartArea = "ChartArea1";
          series1.Legend = "Legend1";
          series1.Name = "Series1";
-         this.chart1.Series.Add(series1);
+         if (!NoChart) this.chart1.Series.Add(series1);
          this.chart1.Size = new Size(300, 144);
          this.chart1.TabIndex = 9;
          this.chart1.Text = "chart1";
@@ -422,7 +427,7 @@ namespace Evdavik.Risikofaktor
          this.Size = new Size(653, 184);
          this.tableLayoutPanel3.ResumeLayout(false);
          this.tableLayoutPanel3.PerformLayout();
-         ((System.ComponentModel.ISupportInitialize)(this.chart1)).EndInit();
+         if (!NoChart) ((System.ComponentModel.ISupportInitialize)(this.chart1)).EndInit();
          this.panel1.ResumeLayout(false);
          this.panel1.PerformLayout();
          ((System.ComponentModel.ISupportInitialize)(this.dataGridView1)).EndInit();

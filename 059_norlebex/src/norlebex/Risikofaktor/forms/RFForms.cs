@@ -129,10 +129,12 @@ namespace norlebex.Risikofaktor
 		}
 	}
 
-	/// <summary>Editor of the user-defined risk factor definitions (id, label, group, bounds).</summary>
+	/// <summary>Editor of the user-defined risk factor definitions (id, label, group, bounds); below it the formula of the
+	/// selected factor (FormRFFormula).</summary>
 	public class RFUserDefined : UserControl
 	{
 		private readonly DataGridView m_grid;
+		private readonly Evdavik.Risikofaktor.FormRFFormula m_formula = new Evdavik.Risikofaktor.FormRFFormula { Dock = DockStyle.Bottom };
 		private BindingList<RFDef> m_udfaktoren;
 
 		public RFUserDefined()
@@ -145,6 +147,8 @@ namespace norlebex.Risikofaktor
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "MaxValue", HeaderText = "Max" });
 			m_grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells; // after the columns: Mono sizes the new row's cells while a column is added
 			Controls.Add(m_grid);
+			Controls.Add(m_formula);
+			m_grid.SelectionChanged += (s, e) => { if (Inventar != null && m_grid.CurrentRow?.DataBoundItem is RFDef def && !string.IsNullOrEmpty(def.ID)) m_formula.SetRF(new TSWithDef(def, Inventar.CurrentSzenario[def.ID]), Inventar.NonDisabledFaktorDefinitions(RFSetup.CurrentDefinitions.All)); };
 		}
 
 		public Faktoreninventar Inventar { get; set; }

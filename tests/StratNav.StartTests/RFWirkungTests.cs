@@ -1,0 +1,77 @@
+using System.ComponentModel;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik.Services;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	public partial class StratNavCommandTests
+	{
+		/// <summary>Issue 53: "Risikofaktoren-Wirkung" edits the selected arrow's elasticity on the diagram's "Tools" page. An arrow from
+		/// USD (a random walk, sigma 10 %) to the fluctuation "Umsatz" leaves the simulated Umsatz fixed with its drawn elasticity 0 and spreads it with 1.</summary>
+		[Fact]
+		public void RFWirkung_AnArrowsElasticityMovesItsTargetInARun() => F.Run(typeof(StratNavCommandTests), nameof(RFWirkung_));
+		static void RFWirkung_()
+		{
+			DocumentWithTwoRisks(true);
+			var elast = new norlebex.Jitter.RFElast { Risikofaktor = "USD" }; // as drawing the arrow makes it
+			P.Ui(() =>
+			{
+				var fi = Doc.Get(norlebex.Risikofaktor.RF.RFI);
+				var usd = fi.CurrentSzenario["USD"];
+				usd.Chain.Validate(usd.Parameter);
+				usd.Parameter["sigma"] = 0.1;
+				usd.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 1.0; // its start value, the plan assumption
+				fi.Wirkungen = new BindingList<norlebex.Jitter.RFWirkung> { new norlebex.Jitter.RFWirkung { Target = Evdavik.Properties.StringID<norlebex.Jitter.Fluct>.Create("Umsatz") } };
+				fi.Wirkungen[0].Elasticities.Add(elast);
+			});
+			P.Select("Risikofaktoren-Wirkung");
+			Assert.Equal(0, SimulateCommand(400).Ergebnisse.Result["Umsatz", 0, 0].mabw, 6);
+			P.Ui(() =>
+			{
+				var page = ProgramHost.All(P.Program.CurrentNode.control()).OfType<Telerik.WinControls.RadDiagramUILibrary.UI.MyPageViewPage>().Single();
+				page.Graph.SelectedItem = page.Graph.Connections.Single(); // a click on the arrow
+				ProgramHost.All(page).OfType<Evdavik.BaseCtrl.DoubleBox>().Single().Text = "1";
+				P.Window.ValidateChildren();
+			});
+			Assert.Equal(1, elast.Param);
+			// Umsatz 5500 times USD over its plan assumption 1: the mean stays, the spread is USD's (400 loops, a standard error of about 15)
+			var umsatz = SimulateCommand(400).Ergebnisse.Result["Umsatz", 0, 0];
+			Assert.InRange(umsatz.mw, 5400, 5600);
+			Assert.InRange(umsatz.mabw, 100, 1000);
+		}
+	
+		/// <summary>Issue 53: "Anwenderdefinierte Risikofaktoren" edits the selected factor's formula below its grid; a factor F = 2 · Zinssatz
+		/// (the rate a random walk, sigma 10 %, from 3 %) draws twice the rate's values.</summary>
+		[Fact]
+		public void RFFormula_AFormulaFactorFollowsItsSource() => F.Run(typeof(StratNavCommandTests), nameof(RFFormula_));
+		static void RFFormula_()
+		{
+			NewDocument();
+			var fi = P.Ui(() => Doc.Get(norlebex.Risikofaktor.RF.RFI));
+			P.Ui(() =>
+			{
+				var zins = fi.CurrentSzenario["Zins"];
+				zins.Chain.Validate(zins.Parameter);
+				zins.Parameter["sigma"] = 0.1;
+				zins.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 0.03;
+				Doc.RFUserdefined().udfaktoren.Add(new Evdavik.TimeSeries.RFDef { ID = "F", label = "Formel" }); // a new row of the page's grid
+			});
+			P.Select("Anwenderdefinierte Risikofaktoren");
+			P.Ui(() =>
+			{
+				var page = P.Program.CurrentNode.control();
+				var grid = ProgramHost.All(page).OfType<DataGridView>().First();
+				grid.CurrentCell = grid.Rows[0].Cells[0];
+				var editor = ProgramHost.All(page).OfType<Evdavik.Risikofaktor.FormRFFormula>().Single();
+				ProgramHost.All(editor).OfType<TextBox>().Single().Text = "2*Zinssatz";
+				ProgramHost.All(editor).OfType<Button>().Single(b => b.Text == "Test").PerformClick();
+			});
+			// the factors' expected values of the plan years (the overview's figures), drawn together: F's are twice the rate's
+			var ew = P.Ui(() => new[] { "F", "Zins" }.Select(id => Enumerable.Range(0, 3).Select(y => fi.CurrentSzenario[id].Erwartungswert(y)).ToArray()).ToArray());
+			Assert.InRange(ew[1][2], 0.02, 0.04); // 3 % and its noise (10000 loops: a standard error under 0.002)
+			for (int y = 0; y < 3; y++) Assert.Equal(2 * ew[1][y], ew[0][y], 9);
+		}
+	}
+}
