@@ -649,7 +649,7 @@ namespace StratNav
 			// the risk factor processes of the loaded modules ([YProcess], [EpsProcess], [XProcess])
 			Evdavik.TimeSeries.TSSetup.RegisterProcesses(Central.Instance.Get(Evdavik.AppComposition.Markup.AppSetup.LoadedModules));
 			// and the formula stage that a factor with a formula asks for (Risikofaktor.Chain)
-			if (Evdavik.TimeSeries.RFProcess.GetOtherProcess("FormulaProcess") == null) Evdavik.TimeSeries.RFProcess.RegisterOther(new norlebex.Risikofaktor.RFFormulaProcess());
+			Evdavik.TimeSeries.RFProcess.RegisterOther(new norlebex.Risikofaktor.RFFormulaProcess());
 
 			var dist = (Evdavik.Distribution.Distributions)Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
 			// Older element names in the distribution specifications are mapped to their current
