@@ -132,12 +132,12 @@ namespace Telerik.WinControls.UI
             Changed?.Invoke();
         }
 
-        /// <summary>Removes the items (with the connections of removed shapes) unless a handler cancels.</summary>
-        internal void Remove(IList<IDiagramItem> remove)
+        /// <summary>Removes the items (with the connections of removed shapes) unless a handler cancels; Clear can't be cancelled.</summary>
+        internal void Remove(IList<IDiagramItem> remove, bool cancellable = true)
         {
             var all = remove.Concat(items.OfType<RadDiagramConnection>().Where(c => remove.Contains(c.Source) || remove.Contains(c.Target))).Distinct().ToList();
             var args = new DiagramItemsChangingEventArgs(NotifyCollectionChangedAction.Remove, all, null);
-            ItemsChanging?.Invoke(this, args);
+            if (cancellable) ItemsChanging?.Invoke(this, args);
             if (args.Cancel) return;
             foreach (var i in all) items.Remove(i);
             if (all.Contains(SelectedItem)) SelectedItem = null;
@@ -188,8 +188,8 @@ namespace Telerik.WinControls.UI
         public void AddConnection(RadDiagramConnection connection) => DiagramElement.Add(connection);
         public void RemoveItem(IDiagramItem item) => DiagramElement.Remove(new[] { item });
 
-        /// <summary>Removes every item, raising the change events once.</summary>
-        public void Clear() => DiagramElement.Remove(DiagramElement.items.ToList());
+        /// <summary>Removes every item, raising ItemsChanged once.</summary>
+        public void Clear() => DiagramElement.Remove(DiagramElement.items.ToList(), false);
 
         public void BeginInit() { }
         public void EndInit() { }

@@ -110,10 +110,10 @@ namespace StratNav.Tests
 		[Fact]
 		public void UncertaintyFactorChangesRevenueAsItsElasticitySays()
 		{
-			// additive: 1000 * (1 + 0.1 * 2)
-			Assert.Equal(1200, Revenue(Document(0.1, (RFElastStyle.Diff, 2, Mix.Mix31))), 6);
-			// multiplicative: 1000 * 1.1^2
-			Assert.Equal(1210, Revenue(Document(1.1, (RFElastStyle.Quot, 2, Mix.Mix31))), 6);
+			// the arrow editor's "Multiplikativ": 1000 * (1 + 0.1 * 2)
+			Assert.Equal(1200, Revenue(Document(0.1, (RFElastStyle.Constant, 2, Mix.Mix31))), 6);
+			// its "Exponentiell": 1000 * 1.1^2
+			Assert.Equal(1210, Revenue(Document(1.1, (RFElastStyle.Cumulative, 2, Mix.Mix31))), 6);
 		}
 
 		[Fact]

@@ -21,8 +21,8 @@ namespace Evdavik.Fluctuation{
     {
         Mul = 0,
         Exp = 2,
-        // names the risk factor effects (050, 059) use: Quot/Constant = multiplicative, Diff = additive, Cumulative = exponential
-        Quot = Mul, Constant = Mul, Diff = 1, Cumulative = Exp
+        // names the risk factor effects (050, 059) use: Diff/Constant = multiplicative, Quot/Cumulative = exponential
+        Diff = Mul, Constant = Mul, Quot = Exp, Cumulative = Exp
     }  
     public interface IJitterSourceProvider
     {
