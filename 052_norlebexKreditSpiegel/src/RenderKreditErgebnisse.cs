@@ -46,7 +46,7 @@ namespace norlebex.KreditSpiegel
             var curr = Evdavik.Aggr.Allg.CURRENCY.Wrap(kd.doc).Content;
             if (sim != null)
             {
-                ZinsParam zp = kd.ZinsParam(sim.MaxPeriods);
+                ZinsParam zp = sim.MaxPeriods > 0 ? kd.ZinsParam(sim.MaxPeriods) : kd.ZinsParam();
                 // A Dispo loan shows the weight of its first phase and then its simulated drawdown
                 // per period. Other loans show residual debt at each balance interval end.
                 if (kredit.IsDispo)
