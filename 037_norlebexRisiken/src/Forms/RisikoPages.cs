@@ -224,13 +224,27 @@ namespace norlebex.Risiken.Forms
         }
     }
 
-    /// <summary>The measures of a risk (preventive, then reactive); the selected one is kept by the node.</summary>
+    /// <summary>The measures of a risk: the list of its preventive measures with their editor (the selected one is kept by the node), below all measures (preventive, then reactive).</summary>
     public class RisikoMassnahme : RisikoPage
     {
         protected Versicherungen m_versicherungen;
         protected INumberConvertible<double> m_currency;
+        public readonly MassnahmeListe Liste = new MassnahmeListe { Dock = DockStyle.Left };
+        public readonly PraeventiveMassnahme Editor = new PraeventiveMassnahme();
 
-        public RisikoMassnahme() { m_grid.AllowUserToAddRows = false; m_grid.ReadOnly = true; m_grid.SelectionMode = DataGridViewSelectionMode.FullRowSelect; }
+        public RisikoMassnahme()
+        {
+            m_grid.AllowUserToAddRows = false; m_grid.ReadOnly = true; m_grid.SelectionMode = DataGridViewSelectionMode.FullRowSelect;
+            m_grid.Dock = DockStyle.Bottom; m_grid.Height = 120;
+            var editor = new Panel { Dock = DockStyle.Fill, AutoScroll = true };
+            editor.Controls.Add(Editor);
+            Controls.Add(editor);
+            Controls.Add(Liste);
+            editor.BringToFront();
+            Liste.Editor = Editor;
+        }
+
+        public override void SetDocument(IDocument doc) { base.SetDocument(doc); Editor.SetDocument(doc); }
 
         public void SetRisiko(Risiko risiko, INumberConvertible<double> currency, Versicherungen versicherungen)
         {
@@ -247,13 +261,16 @@ namespace norlebex.Risiken.Forms
             }).ToList();
             m_grid.AutoGenerateColumns = true;
             m_grid.DataSource = rows;
+            Editor.Versicherungen = versicherungen;
+            Liste.Massnahmen = risiko.praeventiv;
+            Liste.Vorschlaege(risiko);
         }
 
-        /// <summary>Index of the selected measure; -1 when none.</summary>
+        /// <summary>Index of the selected preventive measure; -1 when none.</summary>
         public int SelectedMassnahme
         {
-            get => m_grid.CurrentRow?.Index ?? -1;
-            set { if (value >= 0 && value < m_grid.Rows.Count) m_grid.CurrentCell = m_grid.Rows[value].Cells[0]; }
+            get => Liste.SelectedMassnahme;
+            set => Liste.SelectedMassnahme = value;
         }
     }
 }
