@@ -32,7 +32,10 @@ namespace norlebex.Risiken
 		
 		#region GUI Overlays
 		protected LocalTabStrip m_Tab;
+		protected RisikoMatrix.RisikomatrixFilterControl m_Filter;
 		#endregion
+		/// <summary>The user's filter (category, field, relevance, owner); all rows when null.</summary>
+		protected System.Func<teldarel.data.RisikoLegende, bool> m_filter;
 
 		protected ColumnDefinition[] AvailableColumns
 		{
@@ -83,6 +86,11 @@ namespace norlebex.Risiken
             // Wiring on Activate and unwiring on Deactivate keeps at most one OptionsOK
             // subscription per active node.
             WireReportSettingsUpdates();
+            // The filter offers the risks as they are now and starts with all of them.
+            var vm = new RisikoMatrix.RisikoMatrixFilterViewModel(new Legende(data).legende, Evdavik.Services._RIServicesExtension.RisikoKategorien(Evdavik.Services._CentralServices.Catalog(Evdavik.Central.Instance)));
+            m_Filter.SetData(vm);
+            m_filter = null;
+            RisikoMatrix.RisikoMatrixFilter.Wire(vm, f => { m_filter = f; Form.render(); });
         }
 
 		public override void Deactivate()
@@ -187,6 +195,8 @@ namespace norlebex.Risiken
 			}
 
 			this.Form.AddOverlay(Tab, 0);
+			m_Filter = new RisikoMatrix.RisikomatrixFilterControl { Location = new Point(Tab.Left + Tab.PreferredSize.Width + 5, 5), BackColor = Tab.BackColor };
+			this.Form.AddOverlay(m_Filter, 0);
 		}
 
 		protected override void OnSetDocument()
@@ -211,6 +221,13 @@ namespace norlebex.Risiken
 		public override void SetData(Paragraph ri)
 		{
 			((RenderRisikoBericht)ri[0]).SetData(data, this.m_user);
+			SetFilter((RenderRisikoBericht)ri[0]);
+		}
+
+		/// <summary>Gives the report the user's filter unless the report fixes its own.</summary>
+		protected void SetFilter(RenderRisikoBericht rb)
+		{
+			if (!rb.LockFilter) rb.Filter = m_filter;
 		}
 
 		public override Paragraph CreateRenderInfo(bool printing)

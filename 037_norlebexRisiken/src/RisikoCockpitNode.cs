@@ -96,6 +96,7 @@ namespace norlebex.Risiken
 			((LabelRenderNoCopy)ri[0]).text = Evdavik.Central.Instance.Translator()["RisikoCockpit"]+" "+data.planungen[Year].jahrgang;
 			((CockpitRenderInfo)ri[1]).setdata(data);
 			((RenderRisikoBericht)ri[2]).SetData(data,m_user);
+			SetFilter((RenderRisikoBericht)ri[2]);
 		}
 		
 		protected override string SettingsName

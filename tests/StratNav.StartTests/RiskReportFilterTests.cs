@@ -1,0 +1,29 @@
+using System.Linq;
+using System.Windows.Forms;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The risk reports' filter (037 RisikomatrixFilterControl, wired by RisikoMatrixFilter.Wire).</summary>
+	public partial class StratNavCommandTests
+	{
+		[Fact]
+		public void RiskInventoryReport_FilterByCategoryNarrowsIt() => F.Run(typeof(StratNavCommandTests), nameof(CategoryFilter_));
+		static void CategoryFilter_()
+		{
+			NewDocumentWithRisks(); // the inventory report on screen
+			var (inside, outside) = P.Ui(() =>
+			{
+				var box = (CheckedListBox)typeof(norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl).GetField("_kategorieListbox", Hidden)
+					.GetValue(Find<norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl>(((norlebex.Risiken.ReportRisikoInventarBase)P.Program.CurrentNode).Form));
+				var k = box.Items[1].ToString(); // the first category after "(alle)"
+				box.SetItemChecked(1, true);
+				var risks = new norlebex.Risiken.Legende(new Evdavik.Aggr.RDoc(Doc)).legende;
+				return (risks.Where(r => r.kategorie?.bezeichnung == k).Select(r => r.risk.bezeichnung()).ToList(), risks.Where(r => r.kategorie?.bezeichnung != k).Select(r => r.risk.bezeichnung()).ToList());
+			});
+			var text = PageText("Risikoinventar");
+			Assert.All(inside, t => Assert.Contains(t, text));
+			Assert.DoesNotContain(outside.First(t => !inside.Any(i => i.Contains(t))), text);
+		}
+	}
+}
