@@ -12,18 +12,19 @@ namespace StratNav.Tests
 		static void CategoryFilter_()
 		{
 			NewDocumentWithRisks(); // the inventory report on screen
-			var (inside, outside) = P.Ui(() =>
+			var (kept, dropped) = P.Ui(() =>
 			{
 				var box = (CheckedListBox)typeof(norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl).GetField("_kategorieListbox", Hidden)
 					.GetValue(Find<norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl>(((norlebex.Risiken.ReportRisikoInventarBase)P.Program.CurrentNode).Form));
-				var k = box.Items[1].ToString(); // the first category after "(alle)"
-				box.SetItemChecked(1, true);
+				var k = box.Items[1].ToString(); // the first category after "(alle)": all are ticked at first, the user unticks it
+				box.SetItemChecked(1, false);
 				var risks = new norlebex.Risiken.Legende(new Evdavik.Aggr.RDoc(Doc)).legende;
-				return (risks.Where(r => r.kategorie?.bezeichnung == k).Select(r => r.risk.bezeichnung()).ToList(), risks.Where(r => r.kategorie?.bezeichnung != k).Select(r => r.risk.bezeichnung()).ToList());
+				return (risks.Where(r => r.kategorie?.bezeichnung != k).Select(r => r.risk.bezeichnung()).ToList(), risks.Where(r => r.kategorie?.bezeichnung == k).Select(r => r.risk.bezeichnung()).ToList());
 			});
-			var text = PageText("Risikoinventar");
-			Assert.All(inside, t => Assert.Contains(t, text));
-			Assert.DoesNotContain(outside.First(t => !inside.Any(i => i.Contains(t))), text);
+			var text = System.Net.WebUtility.HtmlDecode(PageText("Risikoinventar"));
+			Assert.NotEmpty(kept);
+			Assert.All(kept, t => Assert.Contains(t, text));
+			Assert.All(dropped, t => Assert.DoesNotContain(t, text));
 		}
 	}
 }
