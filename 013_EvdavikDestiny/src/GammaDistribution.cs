@@ -5,11 +5,12 @@ namespace Evdavik.Destiny
     /// <summary>
     /// Gamma distribution with shape Alpha and scale Theta, drawn from the given generator
     /// (Marsaglia-Tsang; shapes below 1 through the boost x·U^(1/alpha)). BetaDistribution uses two
-    /// of them with Theta = 1.
+    /// of them with Theta = 1. As a scenario's loss (037 factory "Power") its quantiles come from the
+    /// Wilson-Hilferty approximation.
     /// </summary>
-    public class GammaDistribution
+    public class GammaDistribution : IDistribution
     {
-        private readonly Generator m_generator;
+        private Generator m_generator;
 
         public GammaDistribution(Generator generator)
         {
@@ -18,6 +19,19 @@ namespace Evdavik.Destiny
 
         public double Alpha { get; set; } = 1;
         public double Theta { get; set; } = 1;
+
+        public Generator Generator { get => m_generator; set => m_generator = value; }
+
+        public double Draw() => NextDouble();
+
+        public double DrawLocked() { lock (m_generator) return NextDouble(); }
+
+        /// <summary>The quantile at the level: Alpha·Theta·(1 - 1/(9·Alpha) + z/(3·√Alpha))³ with z the standard normal quantile, at least 0.</summary>
+        public double Draw(double niveau)
+        {
+            double c = 1 - 1 / (9 * Alpha) + norm.qnorm(niveau) / (3 * Math.Sqrt(Alpha));
+            return Math.Max(0, Alpha * Theta * c * c * c);
+        }
 
         public double NextDouble()
         {
