@@ -44,6 +44,12 @@ namespace norlebex.Risiken
 
         public ICentralServiceProvider Services { get; set; } = Evdavik.Central.Instance;
 
+        /// <summary>
+        /// MS Chart is not implemented under Mono (Chart.BeginInit throws NotImplementedException): there the
+        /// chart is neither built nor drawn, and the control shows the mean and the maximum loss only.
+        /// </summary>
+        static readonly bool Mono = Type.GetType("Mono.Runtime") != null;
+
         public MikroSimulationControl()
         {
 		    InitializeComponent();
@@ -147,9 +153,12 @@ namespace norlebex.Risiken
         {
             // The chart is emptied first, so after a failed run it stays empty instead of showing
             // stale results.
-            chart1.Series.Clear();
-            chart1.Annotations.Clear();
-            chart1.Legends.Clear();
+            if (!Mono)
+            {
+                chart1.Series.Clear();
+                chart1.Annotations.Clear();
+                chart1.Legends.Clear();
+            }
             
             // Maximalschaden aktualisieren
             IRisikoOptions opt = Evdavik.Aggr.SimOptions.RisikoOptions();
@@ -189,7 +198,7 @@ namespace norlebex.Risiken
                 }
 
 
-                if (m_histogramm)
+                if (m_histogramm && !Mono)
                 {
                     var ca = chart1.ChartAreas[0];
                     ca.AxisY.LabelStyle.Enabled = true;
@@ -234,6 +243,7 @@ namespace norlebex.Risiken
             }
 
             // Rescaling runs on both paths, after the series have been replaced or cleared.
+            if (Mono) return;
             chart1.ChartAreas[0].RecalculateAxesScale();
             chart1.Invalidate();
         }
@@ -266,7 +276,7 @@ namespace norlebex.Risiken
             this.LMW = new System.Windows.Forms.Label();
             this.LHSW = new System.Windows.Forms.Label();
             this.BoxAggregation.SuspendLayout();
-            ((System.ComponentModel.ISupportInitialize)(this.chart1)).BeginInit();
+            if (!Mono) ((System.ComponentModel.ISupportInitialize)(this.chart1)).BeginInit();
             this.tableLayoutPanel1.SuspendLayout();
             this.SuspendLayout();
             // 
@@ -274,7 +284,7 @@ namespace norlebex.Risiken
             // 
             this.BoxAggregation.AutoSize = true;
             this.BoxAggregation.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink;
-            this.BoxAggregation.Controls.Add(this.chart1);
+            if (!Mono) this.BoxAggregation.Controls.Add(this.chart1);
             this.BoxAggregation.Controls.Add(this.tableLayoutPanel1);
             this.BoxAggregation.Dock = System.Windows.Forms.DockStyle.Fill;
             this.BoxAggregation.Location = new System.Drawing.Point(0, 0);
@@ -286,6 +296,7 @@ namespace norlebex.Risiken
             // 
             // chart1
             // 
+            if (!Mono) {
             this.chart1.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
             | System.Windows.Forms.AnchorStyles.Right)));
@@ -305,6 +316,7 @@ namespace norlebex.Risiken
             this.chart1.SuppressExceptions = true;
             this.chart1.TabIndex = 8;
             this.chart1.Text = "chart1";
+            }
             // 
             // tableLayoutPanel1
             // 
@@ -409,7 +421,7 @@ namespace norlebex.Risiken
             this.Size = new System.Drawing.Size(420, 255);
             this.BoxAggregation.ResumeLayout(false);
             this.BoxAggregation.PerformLayout();
-            ((System.ComponentModel.ISupportInitialize)(this.chart1)).EndInit();
+            if (!Mono) ((System.ComponentModel.ISupportInitialize)(this.chart1)).EndInit();
             this.tableLayoutPanel1.ResumeLayout(false);
             this.tableLayoutPanel1.PerformLayout();
             this.ResumeLayout(false);

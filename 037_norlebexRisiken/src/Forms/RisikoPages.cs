@@ -106,12 +106,15 @@ namespace norlebex.Risiken.Forms
         protected IRisikoRelevanz m_bewertung;
         /// <summary>The loss distribution of the current scenario: a fixed amount is typed in, any distribution set on its button's drop-down.</summary>
         protected readonly Evdavik.Distribution.CabinetTextControl m_damage = new Evdavik.Distribution.CabinetTextControl { Dock = DockStyle.Bottom };
+        /// <summary>The risk's simulated losses: mean, maximum loss at the level and histogram.</summary>
+        public readonly MikroSimulationControl Mikro = new MikroSimulationControl { Dock = DockStyle.Right };
 
         public RisikoBewertung()
         {
             m_grid.CellEndEdit += OnCellEndEdit;
             m_grid.CellFormatting += OnCellFormatting;
             Controls.Add(m_damage);
+            Controls.Add(Mikro);
             m_grid.CurrentCellChanged += (s, e) => SetDamage((m_grid.CurrentRow?.DataBoundItem as Schaden)?.Damage);
         }
 
@@ -146,6 +149,7 @@ namespace norlebex.Risiken.Forms
             // CellFormatting, taken as fixed amount in CellEndEdit.
             m_grid.Columns.Add(new DataGridViewTextBoxColumn { Name = "Damage", HeaderText = "Schaden" });
             ShowKennzahlen();
+            Mikro.SetRisiko(risiko, currency);
         }
 
         private void OnCellFormatting(object sender, DataGridViewCellFormattingEventArgs e)
