@@ -16,7 +16,7 @@ namespace StratNav.Tests
 			{
 				var box = (CheckedListBox)typeof(norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl).GetField("_kategorieListbox", Hidden)
 					.GetValue(Find<norlebex.Risiken.RisikoMatrix.RisikomatrixFilterControl>(((norlebex.Risiken.ReportRisikoInventarBase)P.Program.CurrentNode).Form));
-				var k = box.Items[1].ToString(); // the first category after "(alle)": all are ticked at first, the user unticks it
+				var k = ((norlebex.Risiken.RisikoMatrix.RisikoKategorieViewModel)box.Items[1]).Label; // the first category after "(alle)": all are ticked at first, the user unticks it
 				box.SetItemChecked(1, false);
 				var risks = new norlebex.Risiken.Legende(new Evdavik.Aggr.RDoc(Doc)).legende;
 				return (risks.Where(r => r.kategorie?.bezeichnung != k).Select(r => r.risk.bezeichnung()).ToList(), risks.Where(r => r.kategorie?.bezeichnung == k).Select(r => r.risk.bezeichnung()).ToList());

@@ -246,6 +246,9 @@ namespace norlebex.Risiken.Forms
             Controls.Add(Liste);
             editor.BringToFront();
             Liste.Editor = Editor;
+            // The editor binds its fields through a context of its own: under Mono the one inherited from the
+            // window was found missing (after another page's grid refused an entry), and nothing typed reached the measure.
+            Editor.BindingContext = new BindingContext();
         }
 
         public override void SetDocument(IDocument doc) { base.SetDocument(doc); Editor.SetDocument(doc); }
