@@ -49,7 +49,8 @@ namespace norlebex.Risiken.Forms
 				{
 					foreach( var m in m_Massnahmen.list )
 					{
-						ListBoxMassnahmen.Items.Add(m.bezeichnung);
+						// A measure without a name (as the catalogue's risks bring them) is listed as an empty entry: the list takes no null.
+						ListBoxMassnahmen.Items.Add(m.bezeichnung ?? "");
 						m.PropertyChanged += OnMassnahmePropertyChanged;
 					}
 				}

@@ -106,15 +106,14 @@ namespace norlebex.Risiken.Forms
         protected IRisikoRelevanz m_bewertung;
         /// <summary>The loss distribution of the current scenario: a fixed amount is typed in, any distribution set on its button's drop-down.</summary>
         protected readonly Evdavik.Distribution.CabinetTextControl m_damage = new Evdavik.Distribution.CabinetTextControl { Dock = DockStyle.Bottom };
-        /// <summary>The risk's simulated losses: mean, maximum loss at the level and histogram.</summary>
-        public readonly MikroSimulationControl Mikro = new MikroSimulationControl { Dock = DockStyle.Right };
+        /// <summary>The risk's simulated losses: mean, maximum loss at the level and histogram (given with the document's currency).</summary>
+        public MikroSimulationControl Mikro { get; private set; }
 
         public RisikoBewertung()
         {
             m_grid.CellEndEdit += OnCellEndEdit;
             m_grid.CellFormatting += OnCellFormatting;
             Controls.Add(m_damage);
-            Controls.Add(Mikro);
             m_grid.CurrentCellChanged += (s, e) => SetDamage((m_grid.CurrentRow?.DataBoundItem as Schaden)?.Damage);
         }
 
@@ -149,6 +148,8 @@ namespace norlebex.Risiken.Forms
             // CellFormatting, taken as fixed amount in CellEndEdit.
             m_grid.Columns.Add(new DataGridViewTextBoxColumn { Name = "Damage", HeaderText = "Schaden" });
             ShowKennzahlen();
+            if (currency == null) return;
+            if (Mikro == null) Controls.Add(Mikro = new MikroSimulationControl { Dock = DockStyle.Right });
             Mikro.SetRisiko(risiko, currency);
         }
 
