@@ -153,7 +153,7 @@ namespace Telerik.WinControls.UI
         public T GetService<T>() where T : class => m_services.TryGetValue(typeof(T), out var s) ? s as T : null;
     }
 
-    /// <summary>Draws shapes and connections; Delete removes the selected item.</summary>
+    /// <summary>Draws shapes and connections, scrolled; Delete removes the selected item.</summary>
     public class RadDiagram : Panel, ISupportInitialize
     {
         private RadDiagramShape m_drag;
@@ -163,6 +163,9 @@ namespace Telerik.WinControls.UI
         {
             DoubleBuffered = true; BackColor = Color.White; TabStop = true;
             DiagramElement.Changed += Invalidate;
+            // the real diagram pans (IsPanEnabled): the stand-in scrolls to every item
+            AutoScroll = true;
+            DiagramElement.Changed += () => AutoScrollMinSize = new Size((int)Shapes.Select(s => s.Bounds.Right).DefaultIfEmpty().Max(), (int)Shapes.Select(s => s.Bounds.Bottom).DefaultIfEmpty().Max());
             // the settings pane opens at the selected item
             var pane = DiagramElement.SettingsPane.RadPageView;
             pane.Size = new Size(320, 240); pane.Visible = false; Controls.Add(pane);
@@ -195,20 +198,21 @@ namespace Telerik.WinControls.UI
         public void EndInit() { }
 
         private RadDiagramShape ShapeAt(System.Drawing.Point p) => Shapes.LastOrDefault(s => s.Bounds.Contains(p));
+        private System.Drawing.Point Unscrolled(MouseEventArgs e) => new System.Drawing.Point(e.X - AutoScrollPosition.X, e.Y - AutoScrollPosition.Y);
 
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e); Focus();
-            m_drag = ShapeAt(e.Location); m_dragStart = e.Location;
+            m_drag = ShapeAt(Unscrolled(e)); m_dragStart = e.Location;
             var pane = DiagramElement.SettingsPane.RadPageView;
             pane.Location = new System.Drawing.Point(Math.Max(0, Math.Min(e.X, Width - pane.Width)), Math.Max(0, Math.Min(e.Y + 10, Height - pane.Height)));
-            DiagramElement.SelectedItem = (IDiagramItem)m_drag ?? Connections.FirstOrDefault(c => Near(c, e.Location));
+            DiagramElement.SelectedItem = (IDiagramItem)m_drag ?? Connections.FirstOrDefault(c => Near(c, Unscrolled(e)));
         }
 
         protected override void OnMouseUp(MouseEventArgs e)
         {
             base.OnMouseUp(e);
-            var target = ShapeAt(e.Location);
+            var target = ShapeAt(Unscrolled(e));
             if (m_drag != null && target != null && target != m_drag)
                 ServiceLocator.GetService<IDraggingService>()?.CompleteDrag(m_drag, target);
             m_drag = null;
@@ -235,7 +239,7 @@ namespace Telerik.WinControls.UI
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
-            var g = e.Graphics; g.SmoothingMode = SmoothingMode.AntiAlias;
+            var g = e.Graphics; g.SmoothingMode = SmoothingMode.AntiAlias; g.TranslateTransform(AutoScrollPosition.X, AutoScrollPosition.Y);
             foreach (var c in Connections.Where(c => c.Source != null && c.Target != null))
                 using (var pen = new Pen(c == DiagramElement.SelectedItem ? Color.Red : Color.DimGray, 2) { CustomEndCap = c.TargetCapType == CapType.None ? null : new AdjustableArrowCap(4, 4) })
                     g.DrawLine(pen, Center(c.Source), Center(c.Target));

@@ -73,5 +73,35 @@ namespace StratNav.Tests
 			Assert.InRange(ew[1][2], 0.02, 0.04); // 3 % and its noise (10000 loops: a standard error under 0.002)
 			for (int y = 0; y < 3; y++) Assert.Equal(2 * ew[1][y], ew[0][y], 9);
 		}
+
+		/// <summary>Task 53b: an ID typed into the new row of "Anwenderdefinierte Risikofaktoren" and left (Tab) adds that factor (Mono's grid threw);
+		/// leaving the page keeps it alone.</summary>
+		[Fact]
+		public void RFUserDefined_AnIDTypedIntoTheNewRowAddsAFactor() => F.Run(typeof(StratNavCommandTests), nameof(RFUserDefinedNewRow_));
+		static void RFUserDefinedNewRow_()
+		{
+			NewDocument();
+			P.Select("Anwenderdefinierte Risikofaktoren");
+			P.Ui(() =>
+			{
+				var grid = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().First();
+				grid.CurrentCell = grid.Rows[grid.NewRowIndex].Cells[0];
+				grid.BeginEdit(true);
+				grid.EditingControl.Text = "F";
+				grid.CurrentCell = grid.Rows[0].Cells[1]; // Tab
+			});
+			P.Select("Risikofaktoren-Wirkung");
+			Assert.Equal(new[] { "F" }, P.Ui(() => Doc.RFUserdefined().udfaktoren.Select(d => d.ID).ToArray()));
+		}
+
+		/// <summary>Task 53b: "Risikofaktoren-Wirkung" of a new document lists its factors before "Risikofaktoren-Definition" has been shown.</summary>
+		[Fact]
+		public void RFWirkung_ListsTheFactorsOfANewDocument() => F.Run(typeof(StratNavCommandTests), nameof(RFWirkungFactors_));
+		static void RFWirkungFactors_()
+		{
+			NewDocument();
+			P.Select("Risikofaktoren-Wirkung");
+			Assert.NotEqual(0, P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Telerik.WinControls.UI.RadListControl>().Single(l => l.Name == "listRF").Items.Count));
+		}
 	}
 }

@@ -199,7 +199,7 @@ namespace norlebex.Risikofaktor
             var translator = new Translator<double>()
             {
                 Vars = _vars,
-                Voc = new TranslatorVoc(_vars.CreateVocabulary(true, _vars.Select(x => dict.TryGetValue(x.VariableName, out RFVarLabels name) ? name.label : x.VariableName)), _vars.CreateVocabulary()),
+                Voc = new TranslatorVoc(_vars.CreateVocabulary(true, _vars.Select(x => dict.TryGetValue(x.VariableName, out RFVarLabels name) ? name.label ?? x.VariableName : x.VariableName)), _vars.CreateVocabulary()), // a factor without a label by its ID (as RFVariable.RFLabel)
             };
             return translator;
         }

@@ -137,7 +137,7 @@ namespace norlebex.Risikofaktor
 			// document holds the UDF member, so All keeps that order.
 			var enumerable = TSSetup.SysDefinitions.All;
 			if (doc.Member.ContainsKey(RF.UDF.ID))
-				enumerable = enumerable.Concat(doc.RFUserdefined().udfaktoren);
+				enumerable = enumerable.Concat(doc.RFUserdefined().udfaktoren.Where(x => !string.IsNullOrEmpty(x.ID))); // a new row without an ID is no factor yet
 			m_orderedlist = enumerable.ToList();
 			// IDs are case-insensitive. An ID occurring twice, in any case, throws in
 			// ToDictionary.

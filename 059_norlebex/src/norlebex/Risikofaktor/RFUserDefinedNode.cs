@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Windows.Forms;
 
 using norlebex.Risikofaktor;
@@ -39,6 +40,18 @@ namespace norlebex.Risikofaktor
             // The form receives the inventory before the user-defined factors.
             Form.Inventar = Evdavik.Services._RFExtensionMember.RisikofaktorenInventar(m_document);
             Form.udfaktoren = Evdavik.Services._RFExtensionMember.RFUserdefined(m_document).udfaktoren;
+        }
+
+        /// <summary>Leaving the page ends its new row: the grid is unbound (Mono's bound grid adds a factor whenever its current
+        /// cell lands on the last row) and the factors left without an ID are dropped.</summary>
+        public override void Deactivate()
+        {
+            base.Deactivate();
+            if (m_form?.udfaktoren is System.ComponentModel.BindingList<RFDef> list)
+            {
+                m_form.udfaktoren = null;
+                foreach (var d in list.Where(d => string.IsNullOrEmpty(d.ID)).ToList()) list.Remove(d);
+            }
         }
     }
 }

@@ -294,7 +294,9 @@ namespace norlebex.Risikofaktor
         public override void ToForm()
         {
             base.ToForm();
-            var ats = new Evdavik.TimeSeries.Assortment(new RFDefinitions(m_document));
+            var defs = new RFDefinitions(m_document);
+            m_document.RisikofaktorenInventar().CurrentSzenario.EnsureCreation(defs.All); // the defined factors, as the definition page makes them
+            var ats = new Evdavik.TimeSeries.Assortment(defs);
             Form.SetData(ats.Select(x => x.Def), Central.Instance.Catalog().JAConfig().Wirkungsdefinition.schwankungen, AlternativeNamingDefault.Instance(m_document), m_document.RisikofaktorenInventar());
         }
         public RFWirkungNode()

@@ -139,7 +139,7 @@ namespace norlebex.Risikofaktor
 
 		public RFUserDefined()
 		{
-			m_grid = new DataGridView() { Dock = DockStyle.Fill, AutoGenerateColumns = false };
+			m_grid = new UDGrid() { Dock = DockStyle.Fill, AutoGenerateColumns = false };
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "ID", HeaderText = "ID" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "label", HeaderText = "Bezeichnung" });
 			m_grid.Columns.Add(new DataGridViewTextBoxColumn() { DataPropertyName = "group", HeaderText = "Gruppe" });
@@ -148,7 +148,23 @@ namespace norlebex.Risikofaktor
 			m_grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells; // after the columns: Mono sizes the new row's cells while a column is added
 			Controls.Add(m_grid);
 			Controls.Add(m_formula);
+			// A typed cell ends the adding of the new row's factor (Mono's grid, moving on to its next new row, cancels a factor still being added).
+			m_grid.CellEndEdit += (s, e) => ((CurrencyManager)m_grid.BindingContext[m_grid.DataSource]).EndCurrentEdit();
 			m_grid.SelectionChanged += (s, e) => { if (Inventar != null && m_grid.CurrentRow?.DataBoundItem is RFDef def && !string.IsNullOrEmpty(def.ID)) m_formula.SetRF(new TSWithDef(def, Inventar.CurrentSzenario[def.ID]), Inventar.NonDisabledFaktorDefinitions(RFSetup.CurrentDefinitions.All)); };
+		}
+
+		/// <summary>The grid adds one new row's factor at a time: Mono's grid, while it adds the item of the row the user entered,
+		/// takes the added row for its new row and would add a second one.</summary>
+		class UDGrid : DataGridView
+		{
+			bool m_adding;
+			protected override void OnUserAddedRow(DataGridViewRowEventArgs e)
+			{
+				if (m_adding) return;
+				m_adding = true;
+				try { base.OnUserAddedRow(e); }
+				finally { m_adding = false; }
+			}
 		}
 
 		public Faktoreninventar Inventar { get; set; }
