@@ -1,3 +1,4 @@
+using System;
 using System.Linq;
 using System.Windows.Forms;
 
@@ -31,11 +32,24 @@ namespace Evdavik.TimeSeries
 			m_eps.SelectedIndexChanged += (s, e) => SetProcess(1, (RFProcess)m_eps.SelectedItem);
 		}
 
-		static DataGridView Grid(DockStyle dock) => new DataGridView
+		static DataGridView Grid(DockStyle dock) => new ParamGrid
 		{
 			Dock = dock, Width = 260, AllowUserToAddRows = false, AllowUserToDeleteRows = false, RowHeadersWidth = 90,
 			ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
 		};
+
+		/// <summary>Return in the grid's last row ends and validates the edit there (which writes the parameter), as on .NET: Mono's grid
+		/// moves below its last row and throws, leaving the entry uncommitted (showing the factor again dropped it).</summary>
+		class ParamGrid : DataGridView
+		{
+			static readonly bool Mono = Type.GetType("Mono.Runtime") != null;
+			protected override bool ProcessDataGridViewKey(KeyEventArgs e)
+			{
+				if (!Mono || e.KeyData != Keys.Return || CurrentCellAddress.Y != RowCount - 1) return base.ProcessDataGridViewKey(e);
+				if (EndEdit()) OnCellValidated(new DataGridViewCellEventArgs(CurrentCellAddress.X, CurrentCellAddress.Y));
+				return true;
+			}
+		}
 
 		/// <summary>Shows the factor's processes and parameters; their edits go to the factor.</summary>
 		public void SetFaktor(Risikofaktor faktor)

@@ -103,5 +103,37 @@ namespace StratNav.Tests
 			P.Select("Risikofaktoren-Wirkung");
 			Assert.NotEqual(0, P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Telerik.WinControls.UI.RadListControl>().Single(l => l.Name == "listRF").Items.Count));
 		}
+
+		/// <summary>Task 53c: the interest rate's sigma and start value typed into "Risikofaktoren-Definition"'s parameter grids (sigma ended with Return in
+		/// its grid's only row: Mono's grid threw and showing the factor again dropped it) are its parameters; a random walk from 5 expects 5.</summary>
+		[Fact]
+		public void RFDefinition_TypedParametersSetTheFactor() => F.Run(typeof(StratNavCommandTests), nameof(RFDefinition_));
+		static void RFDefinition_()
+		{
+			NewDocument();
+			P.Select("Risikofaktoren-Definition");
+			P.Ui(() =>
+			{
+				var grids = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().ToList();
+				grids[0].CurrentCell = grids[0].Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == "Zins").Cells[0];
+				foreach (var (g, value) in new[] { (grids.Single(x => x.Columns.Contains("Y-1")), "5"), (grids.Single(x => x.Columns.Contains("Wert")), "1") })
+				{
+					g.CurrentCell = g[0, 0];
+					g.BeginEdit(true);
+					g.EditingControl.Text = value;
+					if (g.RowCount > 1) g.CurrentCell = g[1, 0]; // the start value: leaving the cell
+					else
+					{
+						var m = Message.Create(g.EditingControl.Handle, 0x100, (System.IntPtr)System.Windows.Forms.Keys.Return, System.IntPtr.Zero); // sigma: Return (WM_KEYDOWN)
+						g.EditingControl.PreProcessMessage(ref m);
+					}
+				}
+				grids[0].CurrentCell = grids[0][0, 1]; // another factor and back
+				grids[0].CurrentCell = grids[0][0, 0];
+			});
+			var zins = P.Ui(() => Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["Zins"]);
+			Assert.Equal(new[] { 1.0, 5.0 }, P.Ui(() => new[] { zins.Parameter["sigma"], (double)zins.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] }));
+			Assert.InRange(P.Ui(() => zins.Erwartungswert(2)), 4.9, 5.1); // sigma 1 over three years: a standard error under 0.02
+		}
 	}
 }
