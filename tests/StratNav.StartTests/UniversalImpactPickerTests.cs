@@ -34,6 +34,7 @@ namespace StratNav.Tests
 			{
 				var grid = ProgramHost.All(P.Window).OfType<Telerik.WinControls.UI.RadGridView>().Single();
 				Assert.Equal(new[] { "Zielposition", "Verletzung", "Grenzwert" }, grid.Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText));
+				Assert.Equal("Finanzrating (Ratingklasse)", grid[0, 0].FormattedValue);
 				Assert.Equal("Wirtschaftliches Eigenkapital (bereinigt)", grid[0, 1].FormattedValue);
 				Assert.Equal("weniger", grid[1, 1].FormattedValue); // Unimpact.Weniger
 			});

@@ -25,7 +25,7 @@ namespace norlebex.Risiken
             // through __Zielposition.
             zielposition = new BindingList<Zielposition>
             {
-                new Zielposition { Name = "finanzrating", Grenze = 4.5, Verletzung  = Zielverletzung.More},
+                new Zielposition { Name = "Finanzrating", Grenze = 4.5, Verletzung  = Zielverletzung.More},
                 new Zielposition { Name = "eigenkapitalwirtschaftlichbereinigt", Grenze = 0, Verletzung =  Zielverletzung.Less }
             };
         }
