@@ -123,17 +123,9 @@ namespace StratNav.Tests
 		static double Simulate()
 		{
 			P.Ui(() => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = "42");
-			var loops = Evdavik.Aggr.SimOptions.CurrentInstance.loops;
-			Evdavik.Aggr.SimOptions.CurrentInstance.loops = 100;
-			try
-			{
-				Assert.Empty(P.Command("Simulate"));
-				var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
-				Assert.True(sf.FinishedEvent.WaitOne(300000));
-				Assert.Null(sf.Run.Error);
-				return sf.Run.Ergebnisse.Result["UnternehmenswertMitSanierung", 0, 0].mw;
-			}
-			finally { Evdavik.Aggr.SimOptions.CurrentInstance.loops = loops; }
+			var run = StratNavCommandTests.SimulateCommand(100);
+			Assert.Null(run.Error);
+			return run.Ergebnisse.Result["UnternehmenswertMitSanierung", 0, 0].mw;
 		}
 	}
 }
