@@ -90,6 +90,7 @@ namespace StratNav.Tests
 		public MainWindow Window;
 		public string Dir, Dat;
 		Thread m_ui;
+		Exception m_ended;
 		readonly List<Func<Form, bool>> m_answers = new List<Func<Form, bool>>();
 		readonly HashSet<Form> m_seen = new HashSet<Form>(), m_stray = new HashSet<Form>();
 
@@ -108,8 +109,10 @@ namespace StratNav.Tests
 				try { StartProgram(); }
 				catch (Exception ex) { failed = ex; ready.Set(); return; }
 				Window.Shown += (s, e) => { Application.DoEvents(); StartErrors = Rec.Errors.ToList(); ready.Set(); };
-				Application.Run(Window);
+				try { Application.Run(Window); }
+				catch (Exception ex) { m_ended = ex; } // under Mono an exception in a timer's tick ends the loop
 			});
+			m_ui.Name = "UI " + AppDomain.CurrentDomain.GetData("dat"); // as the thread dump names it
 			m_ui.SetApartmentState(ApartmentState.STA);
 			m_ui.IsBackground = true;
 			m_ui.Start();
@@ -241,12 +244,38 @@ namespace StratNav.Tests
 					foreach (var x in open) { x.DialogResult = DialogResult.Cancel; x.Close(); }
 					return named;
 				}));
-				throw new TimeoutException("UI call did not return; open: " + (close.AsyncWaitHandle.WaitOne(10000) ? (string)Window.EndInvoke(close) : "(the UI thread does not answer)"));
+				throw new TimeoutException("UI call did not return; open: " + (close.AsyncWaitHandle.WaitOne(10000) ? (string)Window.EndInvoke(close) : "(the UI thread does not answer)" + (m_ended != null ? "; it ended on " + m_ended : UiStack())));
 			}
 			return (T)Window.EndInvoke(ar);
 		}
 
 		public void Ui(Action a, int seconds = 120) => Ui(() => { a(); return 0; }, seconds);
+
+		[System.Runtime.InteropServices.DllImport("libc")] static extern int dup(int fd);
+		[System.Runtime.InteropServices.DllImport("libc")] static extern int dup2(int fd, int fd2);
+		[System.Runtime.InteropServices.DllImport("libc")] static extern int close(int fd);
+
+		/// <summary>Where the UI thread stands, from the thread dump Mono writes to standard output on SIGQUIT (here into a file).</summary>
+		string UiStack()
+		{
+			try
+			{
+				var file = Path.GetTempFileName();
+				using (var fs = new FileStream(file, FileMode.Append))
+				{
+					int saved = dup(1);
+					dup2((int)fs.SafeFileHandle.DangerousGetHandle(), 1);
+					System.Diagnostics.Process.Start("kill", "-QUIT " + System.Diagnostics.Process.GetCurrentProcess().Id).WaitForExit();
+					Thread.Sleep(2000);
+					dup2(saved, 1);
+					close(saved);
+				}
+				var dump = File.ReadAllText(file);
+				int at = dump.IndexOf("\"" + m_ui.Name + "\""), end = at < 0 ? -1 : dump.IndexOf("\n\n", at);
+				return at < 0 ? "" : "\n" + dump.Substring(at, (end < 0 ? dump.Length : end) - at);
+			}
+			catch (Exception ex) { return " (no stack: " + ex.Message + ")"; }
+		}
 
 		/// <summary>Runs a command as its menu item does (the item's click calls the command's handler); returns the errors it reported.</summary>
 		public List<Exception> Command(string name, int seconds = 120)

@@ -210,7 +210,8 @@ namespace Evdavik.Aggr
 			{
 				m_timer.Stop();
 				if (m_run.Error != null) Central.Instance.Console().Prompt(m_run.Error.GetBaseException().Message, ConsoleCategory.Error);
-				Central.Instance.Get(NavBase.Program.ProgramKey).CmdRefresh(); // the page shown shows this run's findings
+				var program = Central.Instance.Get(NavBase.Program.ProgramKey);
+				if (program.CurrentNode is Evdavik.Render.IRendering) program.CmdRefresh(); // the report shown shows this run's findings
 				Close();
 			}
 		}
