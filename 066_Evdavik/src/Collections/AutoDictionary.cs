@@ -5,6 +5,7 @@ namespace Evdavik.Collections
 {
 	/// <summary>
 	/// Dictionary whose indexer creates a missing value with the given function and stores it.
+	/// The indexer locks the dictionary, so threads that share it can read and fill it at once.
 	/// </summary>
 	public class AutoDictionary<TKey, TValue> : Dictionary<TKey, TValue>
 	{
@@ -20,14 +21,17 @@ namespace Evdavik.Collections
 		{
 			get
 			{
-				if (!TryGetValue(key, out TValue value))
+				lock (this)
 				{
-					value = m_create(key);
-					base[key] = value;
+					if (!TryGetValue(key, out TValue value))
+					{
+						value = m_create(key);
+						base[key] = value;
+					}
+					return value;
 				}
-				return value;
 			}
-			set { base[key] = value; }
+			set { lock (this) base[key] = value; }
 		}
 	}
 

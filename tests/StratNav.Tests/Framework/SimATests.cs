@@ -322,6 +322,24 @@ namespace StratNav.Tests
 			Assert.InRange(down.mabw, 16.5, 18.6);
 		}
 
+		/// <summary>The analysis threads of a run share one level cache: several threads asking it for the same new
+		/// periods at once all get one time-adjusted cache per period, and none throws.</summary>
+		[Fact]
+		public void LevelCacheIsFilledByParallelThreads()
+		{
+			var cache = new NiveauCache(new[] { 0.05, 0.5, 0.95 });
+			var start = new System.Threading.Barrier(8);
+			// Each task runs on a thread of its own, and a task's exception fails the test at Result.
+			var got = Enumerable.Range(0, 8).Select(t => System.Threading.Tasks.Task.Factory.StartNew(() =>
+			{
+				start.SignalAndWait();
+				return Enumerable.Range(0, 300).Select(cache.IncludeTimeAdjusted).ToArray();
+			}, System.Threading.Tasks.TaskCreationOptions.LongRunning)).ToArray().Select(t => t.Result).ToArray();
+			for (int period = 0; period < 300; period++)
+				Assert.All(got, g => Assert.Same(got[0][period], g[period]));
+			Assert.Equal(5, cache.IncludeTimeAdjusted(7).Length);
+		}
+
 		#endregion
 }
 }
