@@ -26,10 +26,10 @@ Public Class JAPlanungSanierung
 
         ' Each modification may be absent from the document. The checks below decide which
         ' versions get built.
-        Dim zinsmod As Aggr.IPeriodModification = Document("MN.MASSNAHMEN.ZINSSATZ")
-        Dim userModEK As Aggr.IPeriodModification = Document("MN.MASSNAHMEN.MODIFIKATION")
-        Dim userModKonsolidierung As Aggr.IPeriodModification = Document("MN.MASSNAHMEN.RESTKOSTEN")
-        Dim modnorm As Aggr.IPeriodModification = Document("MN.MASSNAHMEN.NORMALIZER")
+        Dim zinsmod As Aggr.IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name)
+        Dim userModEK As Aggr.IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name)
+        Dim userModKonsolidierung As Aggr.IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name)
+        Dim modnorm As Aggr.IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name)
         Dim expectedValueStatic As Aggr.IPeriodModification = Document("VC.DREIECK.ERWARTUNGSWERT")
         Dim expectedValueDynamic As Aggr.IPeriodModification
         expectedValueDynamic = Document("TELDAREL.RI.ERWARTUNGSWERT")

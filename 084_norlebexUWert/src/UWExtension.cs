@@ -35,6 +35,7 @@ namespace norlebex.UWert
             AddSpecification( new CachedComputedMemberSpecification<PropertyProvider,Massnahmensumme>(MN.MASSNAHMENSUMME));
             AddSpecification( new CachedComputedMemberSpecification<IPeriodModification,MassnahmenModifikationMember>(MN.MASSNAHMENMODIFIKATION));
             AddSpecification( new CachedComputedMemberSpecification<IPeriodModification,MassnahmenRestkostenMember>(MN.MASSNAHMENRESTKOSTEN));
+            AddSpecification( new CachedComputedMemberSpecification<IPeriodModification,MassnahmenZinssatzMember>(MN.MASSNAHMENZINSSATZ));
           
             // The definition is added only when the setting has no value yet, so a value already
             // stored in the workspace is kept and the default of 1 is not applied over it.
@@ -48,6 +49,17 @@ namespace norlebex.UWert
             (Central.Instance).Get(ResultLabelRegistry.Key).Add((doc,owner)=>new EndwertPreisNamer(owner),false);
 
 
+        }
+
+        /// <summary>
+        /// The measures' normalizer is registered only where no other extension of the
+        /// configuration (FNNormalizer) registers its own under that name.
+        /// </summary>
+        public override void CheckInitialConfig()
+        {
+            base.CheckInitialConfig();
+            if (!DocTemplate.HasMember(MN.MASSNAHMENNORMALIZER.Name))
+                AddSpecification( new CachedComputedMemberSpecification<IPeriodModification,MassnahmenNormalizerMember>(MN.MASSNAHMENNORMALIZER));
         }
       
         /// <summary>

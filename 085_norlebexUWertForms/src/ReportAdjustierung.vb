@@ -144,10 +144,10 @@ Public Class ReportAdjustierung
         gens.ClearVersions()
 
         ' alle anderen Schichten erzeugen
-        Dim zinssatz As IPeriodModification = Document("MN.MASSNAHMEN.ZINSSATZ")
-        Dim placement As IPeriodModification = Document("MN.MASSNAHMEN.MODIFIKATION")
-        Dim fremdgeld As IPeriodModification = Document("MN.MASSNAHMEN.RESTKOSTEN")
-        Dim normalizer As IPeriodModification = Document("MN.MASSNAHMEN.NORMALIZER")
+        Dim zinssatz As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name)
+        Dim placement As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name)
+        Dim fremdgeld As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name)
+        Dim normalizer As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name)
         Dim mndreieck As IPeriodModification = Document("VC.DREIECK.ERWARTUNGSWERT")
         Dim ricorr As IPeriodModification = Document("TELDAREL.RI.ERWARTUNGSWERT")
         Dim ekrendite As IPeriodModification = Document("VC.EKMODIFIKATION")

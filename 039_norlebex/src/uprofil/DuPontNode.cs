@@ -79,13 +79,13 @@ namespace norlebex.uprofil
 
       var additive = new ReportJahresabschlussKonfiguration ();
 
-      var ze = doc["VC.MASSNAHMEN.ZINSSATZ"] as IPeriodModification;
+      var ze = doc[norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name] as IPeriodModification;
 
-      var zm = doc["VC.MASSNAHMEN.MODIFIKATION"] as IPeriodModification;
+      var zm = doc[norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name] as IPeriodModification;
 
-      var rk = doc["VC.MASSNAHMEN.RESTKOSTEN"] as IPeriodModification;
+      var rk = doc[norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name] as IPeriodModification;
 
-      var na = doc["VC.MASSNAHMEN.NORMALIZER"] as IPeriodModification;
+      var na = doc[norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name] as IPeriodModification;
 
       var ri = doc.AoRisikenErwartungswert ();
 

@@ -101,12 +101,11 @@ namespace norlebex.uprofil
 		{
 			this.plan				= JA.PLANJAHRESABSCHLUESSE.Wrap(doc);
 			// CreateIfPresent can leave these fields null, which is why the ?. checks are used
-			// above. These keys use the VC. prefix, while JAReport reads MN. keys for the same
-			// kinds of modification.
-			this.zinssatz		= FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.ZINSSATZ");
-			this.massnahmen		= FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.MODIFIKATION");
-			this.restwerte 		= FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.RESTKOSTEN");
-			this.normalizer		= FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.NORMALIZER");
+			// above.
+			this.zinssatz		= FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name);
+			this.massnahmen		= FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name);
+			this.restwerte 		= FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name);
+			this.normalizer		= FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name);
 		}
 
 		MehrjahresFinanzrating IComputedMember<MehrjahresFinanzrating>.Compute()

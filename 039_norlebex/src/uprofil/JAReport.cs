@@ -39,10 +39,10 @@ namespace norlebex.uprofil
 		{
 			var report = new ReportJahresabschlussKonfiguration();
 
-			var zinssatz			= (IPeriodModification) Document["MN.MASSNAHMEN.ZINSSATZ"];
-			var statischemassnahmen	= (IPeriodModification) Document["MN.MASSNAHMEN.MODIFIKATION"];
-			var restkosten			= (IPeriodModification) Document["MN.MASSNAHMEN.RESTKOSTEN"];
-			var normalizer			= (IPeriodModification) Document["MN.MASSNAHMEN.NORMALIZER"];
+			var zinssatz			= (IPeriodModification) Document[norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name];
+			var statischemassnahmen	= (IPeriodModification) Document[norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name];
+			var restkosten			= (IPeriodModification) Document[norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name];
+			var normalizer			= (IPeriodModification) Document[norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name];
 
 			var erwartungmassnahmen	= (IPeriodModification) Document["VC.DREIECK.ERWARTUNGSWERT"];
 			var erwartungrm			= (IPeriodModification) Document["TELDAREL.RI.ERWARTUNGSWERT"];

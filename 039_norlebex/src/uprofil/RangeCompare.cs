@@ -15,10 +15,10 @@ namespace norlebex.uprofil
 		public static ModificationList MitMassnahmen(IDocument doc)
 		{
 			var ml = new ModificationList(Central.Instance.Translator()["Alle Massnahmen"]);
-			var zinssatz = FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.ZINSSATZ")?.Content;
-			var massnahmen = FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.MODIFIKATION")?.Content;
-			var restwerte = FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.RESTKOSTEN")?.Content;
-			var normalizer = FastWrap<IPeriodModification>.CreateIfPresent(doc, "VC.MASSNAHMEN.NORMALIZER")?.Content;
+			var zinssatz = FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENZINSSATZ.Name)?.Content;
+			var massnahmen = FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENMODIFIKATION.Name)?.Content;
+			var restwerte = FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name)?.Content;
+			var normalizer = FastWrap<IPeriodModification>.CreateIfPresent(doc, norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name)?.Content;
 			if (zinssatz != null) ml.Add(zinssatz);
 			if (massnahmen != null) ml.Add(massnahmen);
 			if (restwerte != null) ml.Add(restwerte, 0, 0);
