@@ -81,6 +81,20 @@ namespace StratNav.Tests
 			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 
+		/// <summary>"Jahresabschlüsse und Planung" adds the version "Statische Massnahmen" (issue 63): material at the measures' quota 0.9 is 360,
+		/// the result's gain (40 less 30 % tax, 28) repays bank debt at the valuation's debt rate of 5 %, 1.40 less interest.</summary>
+		[Fact]
+		public void JAReport_ShowsThePlanWithTheStaticMeasures() => F.Run(GetType(), nameof(JAReportMeasures_));
+		static void JAReportMeasures_()
+		{
+			Statement();
+			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.materialkostenquote = 0.9);
+			var text = Page("Jahresabschlüsse und Planung");
+			foreach (var (label, values) in new[] { ("Materialaufwand", "400,00 €\\s+400,00 €\\s+360,00 €"), ("Zinsaufwand", "20,00 €\\s+20,00 €\\s+18,60 €"),
+				("Ergebnis vor Steuern", "280,00 €\\s+280,00 €\\s+321,40 €") })
+				Assert.Matches(label + "\\s+" + values, text);
+		}
+
 		[Fact]
 		public void JAUebersicht_ShowsThePlanYears() => F.Run(GetType(), nameof(JAUebersicht_));
 		static void JAUebersicht_()
