@@ -24,7 +24,7 @@ namespace norlebex.GFAnalyse
 
 		public override Paragraph CreateRenderInfo(bool printing)
 		{
-			Paragraph ri = new Paragraph(new RenderInfo[] { new RenderErfolgspotentiale(), new StatusQuoChart(printing) }, this);
+			Paragraph ri = new Paragraph(new RenderInfo[] { new RenderErfolgspotentiale(), new StatusQuoChart(printing), new RenderMarktportfolio(printing), new RenderFVMatrix(printing) }, this);
 			return ri;
 		}
 
@@ -87,6 +87,8 @@ namespace norlebex.GFAnalyse
 			for (; i < diagrammDaten.Length; i++) diagrammDaten[i].yvalue = diagrammDaten[i].yvalue - 2.0;
 
 			((StatusQuoChart)ri[1]).SetData(ref diagrammDaten);
+			((RenderMarktportfolio)ri[2]).setdata(ref m_document);
+			((RenderFVMatrix)ri[3]).setdata(ref sGF);
 		}
 	}
 

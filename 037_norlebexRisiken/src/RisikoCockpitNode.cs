@@ -14,6 +14,7 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.BaseCtrl;
 using Evdavik.Sim;
 using Evdavik.Services;
+using Evdavik.Formatting;
 
 namespace norlebex.Risiken
 {
@@ -40,9 +41,9 @@ namespace norlebex.Risiken
 			ri1.InnerPadding.Top = 0;
 			ri1.InnerPadding.Right = 0;
 			ri1.verteilung = new Evdavik.Sim.ResultName("ErgebnisVorSteuer",Year,Alternative);
-			// The order here is fixed: 0 is the title, 1 is the cockpit and 2 is the table.
+			// The order here is fixed: 0 is the title, 1 is the cockpit, 2 is the table and 3 the risk matrix (risk map).
 			// PreRender and SetData look these up by index, so reordering this array breaks both.
-			RenderInfo[] ris = new RenderInfo[]{ri0,new CockpitRenderInfo(new RenderInfo[]{new RenderRisikoKennzahlenCockpit{Alternative=Alternative},ri1}),tri};
+			RenderInfo[] ris = new RenderInfo[]{ri0,new CockpitRenderInfo(new RenderInfo[]{new RenderRisikoKennzahlenCockpit{Alternative=Alternative},ri1}),tri,new RenderRisikomatrix()};
 			// Every part is laid out in landscape. Year and Alternative are passed only to parts
 			// that implement the matching child interface.
 			foreach (RenderInfo ri in ris)
@@ -97,6 +98,7 @@ namespace norlebex.Risiken
 			((CockpitRenderInfo)ri[1]).setdata(data);
 			((RenderRisikoBericht)ri[2]).SetData(data,m_user);
 			SetFilter((RenderRisikoBericht)ri[2]);
+			((RenderRisikomatrix)ri[3]).setdata(new Legende(data), data.doc.Risikorelevanz(), data.currency.text());
 		}
 		
 		protected override string SettingsName

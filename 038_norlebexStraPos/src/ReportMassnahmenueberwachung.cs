@@ -15,6 +15,7 @@ namespace norlebex.StraPos
   /// Report node for measure monitoring; reads the strategy inventory of the document for the
   /// configured catalogue.
   /// </summary>
+  [In2.Node("Massnahmenueberwachung","Maßnahmenüberwachung")]
   public class ReportMassnahmenueberwachung : cn.PrintableRenderedNode
   {
     private string m_configfile = "NORLEBEX.Strategien";

@@ -35,7 +35,7 @@ namespace norlebex.StraPos
     private Documents.FastWrap<Strategieinventar> si;
 
     //========================================================================
-    public override cd.Paragraph CreateRenderInfo(bool printing) => new cd.Paragraph(new RenderSollIst(), this);
+    public override cd.Paragraph CreateRenderInfo(bool printing) => new cd.Paragraph(new cd.RenderInfo[] { new RenderSollIst(), new RenderSteuerungsbedarf() }, this);
 
     //========================================================================
     protected override void OnSetDocument()
@@ -48,6 +48,8 @@ namespace norlebex.StraPos
     public override void SetData(cd.Paragraph ri)
     {
       (ri[0] as RenderSollIst).SetData(si.Content[ConfigFile], Config);
+      // the revenue of the latest actual year, against which the measures' costs are shown
+      (ri[1] as RenderSteuerungsbedarf).SetData(si.Content[ConfigFile], Config, m_document.Get(teldarel.data.JA.ISTJAHRESABSCHLUESSE).letzter()["umsatz"]);
     }
   }
 }

@@ -97,6 +97,7 @@ namespace norlebex.StraPos
 	}
 
 
+	[NodeAttribute("Ueberwachung", "Überwachungsstatus")]
 	public class ReportUeberwachung : PrintableRenderedNode
 	{
 		private FastWrap<Strategieinventar> si;

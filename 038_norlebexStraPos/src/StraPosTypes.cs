@@ -42,8 +42,9 @@ namespace norlebex.StraPos
 		public int Art, Status;
 
 		static readonly string[] ArtTexte = { "VC.Vermeiden", "VC.Vermindern", "VC.Ueberwaelzen", "VC.Versichern", "VC.Tragen" };
-		static readonly string[] StatusTexte = { "VC.Geplant", "VC.Freigegeben", "VC.InDurchfuehrung", "VC.Abgeschlossen" };
-		static string Text(string[] keys, int i) => i >= 0 && i < keys.Length ? Central.Instance.Translator()[keys[i]] : string.Empty;
+		// Status 1..4 as the measure's page sets it (RisikoPraeventiveMassnahme: vorhanden, in Einführung, konkrete Planung, angedacht)
+		static readonly string[] StatusTexte = { null, "Massnahme.vorhanden", "Massnahme.InEinführung", "Massnahme.konkretePlanung", "Massnahme.angedacht" };
+		static string Text(string[] keys, int i) => i >= 0 && i < keys.Length && keys[i] != null ? Central.Instance.Translator()[keys[i]] : string.Empty;
 		public string arttext() => Text(ArtTexte, Art);
 		public string statustext() => Text(StatusTexte, Status);
 		public static string statustext(int status) => Text(StatusTexte, status);

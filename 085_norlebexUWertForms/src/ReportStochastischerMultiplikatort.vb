@@ -8,13 +8,14 @@ Public Class ReportStochastischerMultiplikatort
 	Inherits Paragraph
 
 	''' <summary>
-	''' The order of Add fixes the indexes 0 to 3 cast in SetData. Change both together.
+	''' The order of Add fixes the indexes 0 to 4 cast in SetData. Change both together.
 	''' </summary>
 	Public Sub New()
 		Add(New RIstochMultInputParam())
 		Add(New RIstochMultSimErg())
 		Add(New RIstochMultUntRisk())
 		Add(New RIstochMultWertBerechnung())
+		Add(New ReportPEBewertung())
 
 	End Sub
 
@@ -25,6 +26,7 @@ Public Class ReportStochastischerMultiplikatort
         CType(ri(1), RIstochMultSimErg).setdata(doc, doc.UWParameter.Endwert)
         CType(ri(2), RIstochMultUntRisk).setdata(doc, doc.UWParameter.Endwert)
         CType(ri(3), RIstochMultWertBerechnung).setdata(doc, doc.UWParameter.Endwert)
+        CType(ri(4), ReportPEBewertung).SetData(doc, UWertAlternative.OhneMassnahmen)
     End Sub
 
 End Class
