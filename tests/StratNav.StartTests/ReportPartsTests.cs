@@ -27,13 +27,13 @@ namespace StratNav.Tests
 
 		/// <summary>"Status-Quo" shows the market portfolio and the value matrix of the business fields, each with its legend of the fields.</summary>
 		[Fact]
-		public void StatusQuo_ShowsThePortfolioAndTheValueMatrix() => F.Run(GetType(), nameof(StatusQuo_));
-		static void StatusQuo_()
+		public void StatusQuo_ShowsThePortfolioAndTheValueMatrix() => F.Run(GetType(), nameof(Portfolio_));
+		static void Portfolio_()
 		{
 			NewDocument();
 			P.Ui(() => Doc.Get(norlebex.GFAnalyse.GFExtension.SGF)._items.First().lang = "Feld A");
 			P.Select(@"Geschäftsfelder\Status-Quo");
-			var parts = P.Ui(() => PageStatements().OfType<Evdavik.Elements.Chart.ChartRenderInfo>().Where(c => c is norlebex.GFAnalyse.RenderMarktportfolio || c is norlebex.GFAnalyse.RenderFVMatrix)
+			var parts = P.Ui(() => PageStatements().OfType<Evdavik.Render.ChartRenderInfo>().Where(c => c is norlebex.GFAnalyse.RenderMarktportfolio || c is norlebex.GFAnalyse.RenderFVMatrix)
 				.Select(c => c.chart.Legende.Table.TextString('|')).ToList());
 			Assert.Equal(2, parts.Count);
 			Assert.All(parts, legend => Assert.StartsWith("|Feld A", legend));
