@@ -24,9 +24,9 @@ Public Class BoxSimulation
         Me.m_setting = True
         Try
             Me.uw = uw
-            Me.RLZ.SetDoubleValue(uw.rlz)
-            Me.RMarktportfolio.SetDoubleValue(uw.RenditeMarktportfolio)
-            Me.DevMR.SetDoubleValue(uw.DevMR)
+            Me.RLZ.SetPercentValue(uw.rlz)
+            Me.RMarktportfolio.SetPercentValue(uw.RenditeMarktportfolio)
+            Me.DevMR.SetPercentValue(uw.DevMR)
 
 
             Dim niveausMsg = Evdavik.Services._Framework.NiveausRequested(Evdavik.Central.Instance)
@@ -84,11 +84,11 @@ Public Class BoxSimulation
     End Sub
 
     Private Sub RLZ_ValueValidated(newvalue As Double) Handles RLZ.ValueValidated
-        uw.rlz = newvalue
+        uw.rlz = newvalue / 100.0
     End Sub
 
     Private Sub RMarktportfolio_ValueValidated(newvalue As Double) Handles RMarktportfolio.ValueValidated
-        uw.RenditeMarktportfolio = newvalue
+        uw.RenditeMarktportfolio = newvalue / 100.0
     End Sub
 
     Private Sub Niveau_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles Niveau.SelectedIndexChanged

@@ -85,7 +85,7 @@ Public Class BoxWACC : Inherits UserControl : Implements Evdavik.ICultureChanged
         Dauer.SetIntValue(m_u.Dauer)
         FormFKK1.setdata(m_u)
         FormEKK1.setdata(m_u, doc)
-        Zinskorrektur.SetDoubleValue(m_u.ZinskorrekturWACC)
+        Zinskorrektur.SetPercentValue(m_u.ZinskorrekturWACC)
         UsePensionskosten.Checked = m_u.usepensionskosten
 
         ' Setting the index raises SelectedIndexChanged, which writes the type back, sets the

@@ -22,8 +22,8 @@ Public Class FormFKK
     End Sub
 
     Private Overloads Sub EKK_ValueValidated(ByVal newvalue As Double) Handles FKK.ValueValidated
-        ' The box shows percent and the parameter holds a fraction, so 5.5 entered becomes 0.055.
-        m_uw.fremdkapitalzins = newvalue / 100.0
+        ' The box's percent format (set in OnFKKChanged) parses 5,5 to the fraction 0.055 the model stores.
+        m_uw.fremdkapitalzins = newvalue
     End Sub
 
     Private m_uw As UnternehmenswertParameter

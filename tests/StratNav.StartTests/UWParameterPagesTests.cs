@@ -28,6 +28,22 @@ namespace StratNav.Tests
 			Assert.Equal(0.1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz1), 9);
 		}
 
+		/// <summary>"Parameter DCF-Bewertung" shows the document's rates (fractions) in percent and stores typed percent as fractions: the risk-free rate and the cost of debt (its own percent format).</summary>
+		[Fact]
+		public void ParameterDCF_RatesInPercent() => F.Run(GetType(), nameof(DCFRates_));
+		static void DCFRates_()
+		{
+			NewDocument();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() =>
+			{
+				Assert.Equal(new[] { "3 %", "5,00 %" }, new[] { Box<PercentBox>("RLZ").Text, Box<PercentBox>("FKK").Text });
+				Enter<PercentBox>("RLZ", c => c.Text = "4"); Enter<PercentBox>("FKK", c => c.Text = "6"); Enter<PercentBox>("RLZ", c => { });
+			});
+			var u = P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter);
+			Assert.Equal(new[] { 0.04, 0.06 }, new[] { u.rlz, u.fremdkapitalzins });
+		}
+
 		/// <summary>The value-oriented cost of equity shows its own box; the reference company's figures typed there give the rate (EKKRWertAuto).</summary>
 		[Fact]
 		public void ParameterDCF_ValueOrientedFinancingComputesTheRate() => F.Run(GetType(), nameof(WertorientiertEKK_));
