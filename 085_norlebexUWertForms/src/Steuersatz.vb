@@ -50,11 +50,13 @@ Public Class UnternehmenswertPage
             End If
         End If
 
-        S0.GetPercentValue(unt.UWParameter.steuersatz0)
-        S0b.GetPercentValue(unt.UWParameter.steuersatz0b)
+        ' A refused entry (marked on its box) leaves the stored value as it was.
+        Dim v As Double
+        If S0.GetPercentValue(v) Then unt.UWParameter.steuersatz0 = v
+        If S0b.GetPercentValue(v) Then unt.UWParameter.steuersatz0b = v
 
-        Zieleigenkapitalquote.GetPercentValue(unt.UWParameter.zieleigenkapitalquote)
-        Pensionskostensatz.GetPercentValue(unt.UWParameter.pensionskostensatz)
+        If Zieleigenkapitalquote.GetPercentValue(v) Then unt.UWParameter.zieleigenkapitalquote = v
+        If Pensionskostensatz.GetPercentValue(v) Then unt.UWParameter.pensionskostensatz = v
 
     End Sub
 

@@ -39,6 +39,23 @@ namespace StratNav.Tests
 			}
 			Assert.Equal(new bool?[] { false, true }, shown);
 		}
+
+		/// <summary>Tab "Unternehmensbewertung": a letter in S0 is refused and OK leaves the stored weighting of the tax rate as it was.</summary>
+		[Fact]
+		public void UWertTab_ARefusedEntryKeepsTheValue() => F.Run(typeof(StratNavCommandTests), nameof(UWertRefused_));
+		static void UWertRefused_()
+		{
+			NewDocument();
+			P.Answer(f =>
+			{
+				var box = ProgramHost.All(Tab(f, "Unternehmensbewertung")).OfType<Evdavik.BaseCtrl.PercentBox>().Single(b => b.Name == "S0");
+				box.Text = "abc";
+				f.ValidateChildren();
+				return ProgramHost.Press(f, "OK");
+			});
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.Equal(1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.steuersatz0));
+		}
 	}
 
 	/// <summary>The second configuration's options dialog (StratNav2.dat).</summary>
