@@ -3,10 +3,11 @@
 Imports Evdavik.BaseCtrl
 Imports norlebex.UWert
 
-''' <summary>Base: a two-column table (caption, editor) that grows with its rows.</summary>
+''' <summary>Base: a two-column table (caption, editor) that grows with its rows; a refused entry is marked on its box, as in the designer-made boxes.</summary>
 Public MustInherit Class BoxRows
     Inherits UserControl
-    Protected ReadOnly Table As New TableLayoutPanel With {.ColumnCount = 2, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Dock = DockStyle.Fill}
+    Protected ReadOnly Table As New TableLayoutPanel With {.ColumnCount = 2, .RowCount = 1, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Dock = DockStyle.Fill}
+    Private ReadOnly Errors As New ErrorProvider
     Protected Sub New(title As String)
         AutoSize = True
         AutoSizeMode = AutoSizeMode.GrowAndShrink
@@ -20,6 +21,7 @@ Public MustInherit Class BoxRows
         Table.RowCount = r + 1
         Table.Controls.Add(New Label With {.Text = caption, .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, r)
         Table.Controls.Add(editor, 1, r)
+        If TypeOf editor Is DoubleBox Then CType(CObj(editor), DoubleBox).ErrorProvider = Errors
         Return editor
     End Function
 End Class
@@ -67,13 +69,20 @@ Public Class BoxRisikoprofil
     End Sub
 End Class
 
-''' <summary>Growth of the years after the plan (WachstumsParameter): phase 1's sales growth and length, phase 2's (terminal) growth.</summary>
+''' <summary>Growth of the years after the plan (WachstumsParameter): phase 1's sales growth and length, phase 2's (terminal) growth,
+''' and the quotas by which those years depreciate, invest and pay out (in percent; phase 2 invests at its depreciation quota).</summary>
 Public Class BoxWachstum
     Inherits BoxRows
     Protected m_w As Evdavik.Aggr.WachstumsParameter
     Private WithEvents Rate1 As PercentBox = Row("Wachstumsrate Phase 1", New PercentBox With {.Name = "Wachstumsrate1"})
     Private WithEvents Laenge1 As IntBox = Row("Dauer Phase 1 (Jahre)", New IntBox With {.Name = "LaengePhase1", .MinValue = 0})
+    Private WithEvents Abschreibung1 As PercentBox = Row("Abschreibungsquote Phase 1 (der Sachanlagen)", New PercentBox With {.Name = "Abschreibungsquote1"})
+    Private WithEvents Investition1 As PercentBox = Row("Investitionsquote Phase 1 (vom Umsatz)", New PercentBox With {.Name = "Investitionsquote1"})
+    Private WithEvents Zeitpunkt1 As PercentBox = Row("Investitionszeitpunkt (Anteil am Jahr)", New PercentBox With {.Name = "Investitionszeitpunkt1"})
+    Private WithEvents Ausschuettung1 As PercentBox = Row("Ausschüttungsquote Phase 1", New PercentBox With {.Name = "Ausschuettungsquote1"})
     Private WithEvents Rate2 As PercentBox = Row("Wachstumsrate Phase 2", New PercentBox With {.Name = "Wachstumsrate2"})
+    Private WithEvents Abschreibung2 As PercentBox = Row("Abschreibungsquote Phase 2 (der Sachanlagen)", New PercentBox With {.Name = "Abschreibungsquote2"})
+    Private WithEvents Ausschuettung2 As PercentBox = Row("Ausschüttungsquote Phase 2", New PercentBox With {.Name = "Ausschuettungsquote2"})
 
     Public Sub New()
         MyBase.New("Wachstum nach der Planung")
@@ -84,6 +93,12 @@ Public Class BoxWachstum
         Rate1.SetPercentValue(w.WachstumsrateUmsatz1)
         Laenge1.SetIntValue(w.LaengePhase1)
         Rate2.SetPercentValue(w.WachstumsrateUmsatz2)
+        Abschreibung1.SetPercentValue(w.Abschreibungsquote1)
+        Investition1.SetPercentValue(w.Investitionsquote1)
+        Zeitpunkt1.SetPercentValue(w.Investitionszeitpunkt1)
+        Ausschuettung1.SetPercentValue(w.Ausschuettungsquote1)
+        Abschreibung2.SetPercentValue(w.Abschreibungsquote2)
+        Ausschuettung2.SetPercentValue(w.Ausschuettungsquote2)
         m_w = w
     End Sub
 
@@ -95,6 +110,24 @@ Public Class BoxWachstum
     End Sub
     Private Sub Rate2_Validated(newvalue As Double) Handles Rate2.ValueValidated
         If m_w IsNot Nothing Then m_w.WachstumsrateUmsatz2 = newvalue / 100.0
+    End Sub
+    Private Sub Abschreibung1_Validated(newvalue As Double) Handles Abschreibung1.ValueValidated
+        If m_w IsNot Nothing Then m_w.Abschreibungsquote1 = newvalue / 100.0
+    End Sub
+    Private Sub Investition1_Validated(newvalue As Double) Handles Investition1.ValueValidated
+        If m_w IsNot Nothing Then m_w.Investitionsquote1 = newvalue / 100.0
+    End Sub
+    Private Sub Zeitpunkt1_Validated(newvalue As Double) Handles Zeitpunkt1.ValueValidated
+        If m_w IsNot Nothing Then m_w.Investitionszeitpunkt1 = newvalue / 100.0
+    End Sub
+    Private Sub Ausschuettung1_Validated(newvalue As Double) Handles Ausschuettung1.ValueValidated
+        If m_w IsNot Nothing Then m_w.Ausschuettungsquote1 = newvalue / 100.0
+    End Sub
+    Private Sub Abschreibung2_Validated(newvalue As Double) Handles Abschreibung2.ValueValidated
+        If m_w IsNot Nothing Then m_w.Abschreibungsquote2 = newvalue / 100.0
+    End Sub
+    Private Sub Ausschuettung2_Validated(newvalue As Double) Handles Ausschuettung2.ValueValidated
+        If m_w IsNot Nothing Then m_w.Ausschuettungsquote2 = newvalue / 100.0
     End Sub
 End Class
 

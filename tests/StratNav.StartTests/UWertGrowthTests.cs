@@ -10,7 +10,8 @@ namespace StratNav.Tests
 	/// <summary>The valuation's years after the plan and its options tab (issue 52).</summary>
 	public partial class StratNavCommandTests
 	{
-		/// <summary>The first year after the plan grows the sales at phase 1's rate and depreciates the fixed assets and the investment (a quota of the sales) made at mid-year; the interest is the rate (5 % by default) of the bank debt.</summary>
+		/// <summary>The first year after the plan grows the sales at phase 1's rate and depreciates the fixed assets and the investment (a quota of the sales) made at mid-year; the interest is the rate (5 % by default) of the bank debt.
+		/// The depreciation quota is typed in percent on "Parameter DCF-Bewertung" (growth box, in the row of its caption; a letter is refused and marked).</summary>
 		[Fact]
 		public void UWert_TheFirstYearAfterThePlanGrowsAndDepreciates() => F.Run(typeof(StratNavCommandTests), nameof(UWertGrowth_));
 		static void UWertGrowth_()
@@ -21,8 +22,18 @@ namespace StratNav.Tests
 				var plan = Doc.PlanJahresabschluesse().letzter();
 				foreach (var (k, v) in new[] { ("Umsatz", 1200000.0), ("Material", 480000.0), ("immobileSA", 300000.0), ("mobileSA", 240000.0), ("verbindlichkeitenBanken", 300000.0) }) plan[k] = v;
 				var w = new norlebex.UWert.UWDocument(Doc).Wachstum;
-				w.LaengePhase1 = 3; w.WachstumsrateUmsatz1 = 0.05; w.Abschreibungsquote1 = 0.1; w.Investitionsquote1 = 0.06; w.Investitionszeitpunkt1 = 0.5;
+				w.LaengePhase1 = 3; w.WachstumsrateUmsatz1 = 0.05; w.Investitionsquote1 = 0.06; w.Investitionszeitpunkt1 = 0.5;
 				var kr = norlebex.KreditSpiegel.KSSetup.CreateDispo(); Doc.Get(norlebex.KreditSpiegel.KS.Kredite).AddKredit(kr); kr.OnActivate();
+			});
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() =>
+			{
+				var label = Visible.OfType<Label>().First(l => l.Text.StartsWith("Abschreibungsquote Phase 1"));
+				var box = (Evdavik.BaseCtrl.PercentBox)((TableLayoutPanel)label.Parent).GetControlFromPosition(1, ((TableLayoutPanel)label.Parent).GetRow(label));
+				Assert.Equal("Abschreibungsquote1", box.Name);
+				Enter<Evdavik.BaseCtrl.PercentBox>(box.Name, c => c.Text = "x"); Enter<Evdavik.BaseCtrl.PercentBox>("Wachstumsrate1", c => { });
+				Assert.NotEmpty(box.ErrorProvider.GetError(box));
+				Enter<Evdavik.BaseCtrl.PercentBox>(box.Name, c => c.Text = "10"); Enter<Evdavik.BaseCtrl.PercentBox>("Wachstumsrate1", c => { });
 			});
 			var run = SimulateCommand(400);
 			Assert.Null(run.Error);
