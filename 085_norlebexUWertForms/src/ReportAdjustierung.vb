@@ -123,8 +123,8 @@ Public Class ReportAdjustierung
             manager = Nothing
             For i As Integer = 0 To pfad - 1
                 ' Phase 1 tax, distribution and depreciation rates apply while i <
-                ' LaengePhase1 − 1. With a phase 1 of 3 years, i = 0 and 1 use them.
-                Dim pf1 As Boolean = i < w.LaengePhase1 - 1
+                ' LaengePhase1, as its investment quota and the run's (UWertFrame). With a phase 1 of 3 years, i = 0, 1 and 2 use them.
+                Dim pf1 As Boolean = i < w.LaengePhase1
                 Dim steuersatz As Double = If(pf1, upara.Steuersatz1, upara.Steuersatz2)
                 Dim ausschuettung As Double = If(pf1, w.Ausschuettungsquote1, w.Ausschuettungsquote2)
                 Dim abschreibung As Double = If(pf1, w.Abschreibungsquote1, w.Abschreibungsquote2)
@@ -139,9 +139,8 @@ Public Class ReportAdjustierung
 
         ' ----------------------------------------- ' 
         ' Modifikationen sammeln
+        ' Without the versions below the table shows the original plan (its base version) over the extended years.
         Dim gens As New ReportJahresabschlussKonfiguration()
-        ' Only the versions added below end up in the generated table.
-        gens.ClearVersions()
 
         ' alle anderen Schichten erzeugen
         Dim zinssatz As IPeriodModification = Document("MN.MASSNAHMEN.ZINSSATZ")
@@ -155,6 +154,8 @@ Public Class ReportAdjustierung
         ' The Erwartungswerte version holds the same layers as Adjustiert but without this
         ' class, so the two versions differ only by the adjustment in Apply.
         If placement IsNot Nothing Then
+            ' the expected values take the original plan's place as the base Adjustiert is compared with
+            gens.ClearVersions()
             Dim si As New ModificationList("Erwartungswerte")
             If zinssatz IsNot Nothing Then si.Add(zinssatz)
             If placement IsNot Nothing Then si.Add(placement)

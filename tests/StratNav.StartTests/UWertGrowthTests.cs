@@ -43,6 +43,16 @@ namespace StratNav.Tests
 			Assert.Equal(683220, run.Ergebnisse.Result["ErgebnisVorSteuer", y, 0].mw, 0);
 		}
 
+		/// <summary>"Adjustierte Planung" shows the actual year, the plan year and the years after the plan (sales: phase 1 grows 2 % a year for 5 years, phase 2 1 %).</summary>
+		[Fact]
+		public void Adjustierung_ShowsTheYearsAfterThePlan() => F.Run(typeof(StratNavCommandTests), nameof(Adjustierung_));
+		static void Adjustierung_()
+		{
+			NewDocument();
+			P.Ui(() => { foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) ja["Umsatz"] = 5000; });
+			Assert.Contains("Umsatzerlöse 5.000,00 € 5.000,00 € 5.100,00 € 5.202,00 € 5.306,04 € 5.412,16 € 5.520,40 € 5.575,61 €", ReportViewerPages.Page("Adjustierte Planung"));
+		}
+
 		/// <summary>The options tab "Unternehmensbewertung" shows its fractions in percent and stores typed percent as fractions.</summary>
 		[Fact]
 		public void UWert_TheOptionsTabShowsAndStoresPercent() => F.Run(typeof(StratNavCommandTests), nameof(UWertPercent_));
