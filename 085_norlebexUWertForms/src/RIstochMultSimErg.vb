@@ -8,8 +8,9 @@ Imports Evdavik.Documents
 Imports Evdavik.Services
 
 ''' <summary>
-''' Simulation results for year t in two columns. Only the labels use data (m_uw.Year), so SetData
-''' must run before RenderTable, and the second column holds empty cells.
+''' Simulation results for year t in two columns: the run's expected values (mix 0) of the position, the
+''' multiple, the net book value and the exit price in year t (m_uw.Year); empty before a run. SetData must
+''' run before RenderTable.
 ''' </summary>
 Public Class RIstochMultSimErg
 	Inherits Render.TableRenderInfo
@@ -65,7 +66,7 @@ Public Class RIstochMultSimErg
 			' The translated text is a format string, and {0} receives m_uw.Year. A translation
 			' with an index above {0} throws FormatException, and one without {0} drops the year.
 			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatBeachtetePositionJahrT"),m_uw.Year))
-			.AddCell(String.Empty)
+			.AddCell(Text(Mw(m_uw.Position)))
 		End With
 
 		With table.AddRow()
@@ -77,7 +78,7 @@ Public Class RIstochMultSimErg
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(Central.Instance.Translator()("VC.Multiplikator"))
-			.AddCell(String.Empty)
+			.AddCell(Text(Mw(Positionen.EndwertPreis) / Mw(m_uw.Position)))
 		End With
 
 		With table.AddRow()
@@ -89,7 +90,7 @@ Public Class RIstochMultSimErg
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatNBVJahrT"),m_uw.Year))
-			.AddCell(String.Empty)
+			.AddCell(Text(Mw("nettobankverbindlichkeiten")))
 		End With
 
 		With table.AddRow()
@@ -101,7 +102,7 @@ Public Class RIstochMultSimErg
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(String.Format(Central.Instance.Translator()("VC.FormatUnsichererExitPreis"),m_uw.Year))
-			.AddCell(String.Empty)
+			.AddCell(Text(Mw(Positionen.EndwertPreis)))
 		End With
 
                 TableStyles.DefaultTableFrame(table)
@@ -118,4 +119,15 @@ Public Class RIstochMultSimErg
 		m_doc = doc
 		m_uw = uw
 	End Sub
+
+	''' <summary>The run's expected value of a result in year t, NaN without it.</summary>
+	Private Function Mw(name As String) As Double
+		Dim r = m_doc.SimResultAlternative(0).Result(name, m_uw.Year)
+		Return If(r Is Nothing, Double.NaN, r.mw)
+	End Function
+
+	''' <summary>A value cell's text: empty for NaN (not simulated).</summary>
+	Friend Shared Function Text(v As Double) As String
+		Return If(Double.IsNaN(v), String.Empty, v.ToString("N2"))
+	End Function
 End Class

@@ -9,8 +9,9 @@ Imports Evdavik.Services
 
 ''' <summary>
 ''' Value calculation for t=0 in four columns: label, formula, calculation, result. Light-gray bold
-''' rows open the sections exit price, distributions, equity endowment and company value. Regular
-''' rows below them carry the details.
+''' rows open the sections exit price, distributions, equity endowment and company value; their result
+''' is the run's value in t=0 (UWEndwert, mix 0), the company value the sum of the three, empty before a
+''' run. Regular rows below them carry the details.
 ''' </summary>
 Public Class RIstochMultWertBerechnung
 	Inherits Render.TableRenderInfo
@@ -36,6 +37,11 @@ Public Class RIstochMultWertBerechnung
 		table = New TableDef()
 		table.align = ContentAlignment.MiddleRight
 		table.Columns(0).maxwidth = 300
+		Dim w() As Double = {Double.NaN, Double.NaN, Double.NaN, Double.NaN}
+		If m_doc.SimResultAlternative(0).Simulated Then
+			Dim e As New UWEndwert(m_doc, 0)
+			w = {e.UWEndwertGrundwert(), e.UWEndwertAusschuettung(), e.UWEndwertAusstattung(), e.Unternehmenswert()}
+		End If
 
 		'-- Titel --'
 		With table.AddRow()
@@ -87,7 +93,7 @@ Public Class RIstochMultWertBerechnung
 			' when filling or adding rows.
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(0)))
 		End With
 
 		With table.AddRow()
@@ -118,7 +124,7 @@ Public Class RIstochMultWertBerechnung
 			End With
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(1)))
 		End With
 
 		With table.AddRow()
@@ -163,7 +169,7 @@ Public Class RIstochMultWertBerechnung
 			End With
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(2)))
 		End With
 
 		With table.AddRow()
@@ -194,7 +200,7 @@ Public Class RIstochMultWertBerechnung
 			End With
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(3)))
 		End With
 
                 TableStyles.DefaultTableFrame(table)

@@ -68,12 +68,13 @@ namespace StratNav.Tests
 			Assert.Equal(rate.ToString("0.00 %"), P.Ui(() => Box<PercentBox>("EKK").Text));
 		}
 
-		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max).</summary>
+		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max);
+		/// after a run the report shows the exit year's findings (EBIT 3,000 times the plan multiple 6) and the value in t=0 the valuation (UWEndwert) takes.</summary>
 		[Fact]
 		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
 		static void Multiplikator_()
 		{
-			NewDocument();
+			ValuedDocument();
 			P.Select("Parameter Multiplikator");
 			P.Ui(() =>
 			{
@@ -85,6 +86,11 @@ namespace StratNav.Tests
 				}
 			});
 			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
+			Assert.Null(SimulateCommand(200).Error);
+			var value = P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return new norlebex.UWert.UWEndwert(uw, 0).Unternehmenswert(); });
+			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
+			Assert.Contains("t=0 3.000,00 Multiplikator 6,00 Net Book Value im Jahr t=0 0,00 Unsicherer Exitpreis im Jahr t=0 18.000,00", page);
+			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
 		}
 
 		/// <summary>"Darstellung Unternehmenswert": the demand growth typed there is the valuation's (the Impairment-Test shows it).</summary>

@@ -55,7 +55,7 @@ namespace norlebex.UWert
         }
     }
 
-    /// <summary>The terminal price: plan multiple times the terminal position, as result "EndwertPreis" of the terminal year.</summary>
+    /// <summary>The exit price: plan multiple times the position, as result "EndwertPreis" of the exit year (Endwert.Year, where UWEndwert and UWDCF read it).</summary>
     public class EndwertComponent : SimComponent
     {
         int m_year;
@@ -64,7 +64,7 @@ namespace norlebex.UWert
         {
             var d = new UWDocument(setup.Context.Get<IDocument>(Ctx.Document));
             m_e = d.UWParameter?.Endwert;
-            m_year = Math.Min(setup.MaxPeriods - 1, m_e != null && m_e.Year > 0 ? m_e.Year : d.TVPeriod);
+            m_year = Math.Min(setup.MaxPeriods - 1, m_e?.Year ?? d.TVPeriod);
         }
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
         {
