@@ -28,6 +28,22 @@ namespace StratNav.Tests
 			Assert.Equal(0.1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).Wachstum.WachstumsrateUmsatz1), 9);
 		}
 
+		/// <summary>"Parameter DCF-Bewertung" shows the document's rates (fractions) in percent and stores typed percent as fractions: the risk-free rate and the cost of debt (its own percent format).</summary>
+		[Fact]
+		public void ParameterDCF_RatesInPercent() => F.Run(GetType(), nameof(DCFRates_));
+		static void DCFRates_()
+		{
+			NewDocument();
+			P.Select("Parameter DCF-Bewertung");
+			P.Ui(() =>
+			{
+				Assert.Equal(new[] { "3 %", "5,00 %" }, new[] { Box<PercentBox>("RLZ").Text, Box<PercentBox>("FKK").Text });
+				Enter<PercentBox>("RLZ", c => c.Text = "4"); Enter<PercentBox>("FKK", c => c.Text = "6"); Enter<PercentBox>("RLZ", c => { });
+			});
+			var u = P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter);
+			Assert.Equal(new[] { 0.04, 0.06 }, new[] { u.rlz, u.fremdkapitalzins });
+		}
+
 		/// <summary>The value-oriented cost of equity shows its own box; the reference company's figures typed there give the rate (EKKRWertAuto).</summary>
 		[Fact]
 		public void ParameterDCF_ValueOrientedFinancingComputesTheRate() => F.Run(GetType(), nameof(WertorientiertEKK_));
@@ -52,12 +68,13 @@ namespace StratNav.Tests
 			Assert.Equal(rate.ToString("0.00 %"), P.Ui(() => Box<PercentBox>("EKK").Text));
 		}
 
-		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max).</summary>
+		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max);
+		/// after a run the report shows the exit year's findings (EBIT 3,000 times the plan multiple 6) and the value in t=0 the valuation (UWEndwert) takes.</summary>
 		[Fact]
 		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
 		static void Multiplikator_()
 		{
-			NewDocument();
+			ValuedDocument();
 			P.Select("Parameter Multiplikator");
 			P.Ui(() =>
 			{
@@ -69,6 +86,11 @@ namespace StratNav.Tests
 				}
 			});
 			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
+			Assert.Null(SimulateCommand(200).Error);
+			var value = P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return new norlebex.UWert.UWEndwert(uw, 0).Unternehmenswert(); });
+			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
+			Assert.Contains("t=0 3.000,00 Multiplikator 6,00 Net Book Value im Jahr t=0 0,00 Unsicherer Exitpreis im Jahr t=0 18.000,00", page);
+			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
 		}
 
 		/// <summary>"Darstellung Unternehmenswert": the demand growth typed there is the valuation's (the Impairment-Test shows it).</summary>
