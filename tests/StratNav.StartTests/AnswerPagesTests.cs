@@ -35,6 +35,33 @@ namespace StratNav.Tests
 			Assert.Contains("Gesamt 2 mittel", Regex.Replace(PageText("Survey Auswertung"), @"\s+", " "));
 		}
 
+		/// <summary>"hoch" (3) picked in Kundennähe's "Bedeutung" is stored and shows again; the report weighs by it: Markt (Kundennähe "gut" 3
+		/// weighed 3, Kaufkraft "schlecht" 1 weighed 1) 2.5, Infrastruktur (Verkehr "mittel") 2 give 2.25.</summary>
+		[Fact]
+		public void Survey_ASignificancePickedIsStoredAndWeighsInTheReport() => F.Run(typeof(StratNavCommandTests), nameof(Significance_));
+		static void Significance_()
+		{
+			NewDocument();
+			P.Select("Standortanalyse");
+			DataGridView grid = null;
+			DataGridViewCell Cell(string id, string column) => grid.Rows.Cast<DataGridViewRow>().Single(r => id.Equals(r.Cells["qid"].Value)).Cells[column];
+			P.Ui(() =>
+			{
+				grid = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().Single();
+				var click = typeof(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic | BindingFlags.Instance);
+				foreach (var (id, choice) in new[] { ("Kundennaehe", "X2"), ("Kaufkraft", "X0"), ("Verkehr", "X1") })
+					click.Invoke(grid, new object[] { new DataGridViewCellEventArgs(grid.Columns[choice].Index, Cell(id, choice).RowIndex) });
+				grid.CurrentCell = Cell("Kundennaehe", "significance");
+				Assert.True(grid.BeginEdit(true));
+				((ComboBox)grid.EditingControl).SelectedIndex = 2;
+				Assert.True(grid.EndEdit());
+			});
+			Assert.Equal(3, P.Ui(() => ((Evdavik.Survey.SurveyResults)Doc["NORLEBEX.Survey"]).objects.Single().answers.answers["Kundennaehe"].significance));
+			Assert.Matches("Gesamt 2[,.]3 mittel", Regex.Replace(PageText("Survey Auswertung"), @"\s+", " "));
+			P.Select("Standortanalyse");
+			Assert.Equal("hoch", P.Ui(() => Cell("Kundennaehe", "significance").FormattedValue));
+		}
+
 		/// <summary>Lage: Makrolage "riskant" (2), Mikrolage "vielversprechend" (6): REPCLIMMO's sum is their mean 4, the histogram has a half at 2 and at 6.</summary>
 		[Fact]
 		public void CLImmo_TwoAnswersShowInTheReportAndTheHistogram() => F.Run(typeof(StratNavCommandTests), nameof(CLImmo_));
