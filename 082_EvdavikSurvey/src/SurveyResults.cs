@@ -34,19 +34,24 @@ namespace Evdavik.Survey
 
 	/// <summary>
 	/// The survey results of a document (member "NORLEBEX.Survey"): the answered surveys; Total is
-	/// their score weighted by the survey weights, e.g. weights 2 and 1 with scores 6 and 3 give 5.
+	/// their score weighted by the survey weights (weights 2 and 1 with scores 6 and 3 give 5) on the
+	/// points 9..155 that the qualitative rating (032 QualitativesRating) maps onto its 1 (best) .. 5.
 	/// </summary>
 	public class SurveyResults
 	{
 		[XmlElement("object")] public List<SurveyObject> objects { get; set; } = new List<SurveyObject>();
 
-		/// <summary>0 without surveys; NaN when all weights are 0. Scores against def, default the catalogue.</summary>
+		/// <summary>
+		/// NaN without surveys (no rating, as for a survey without answers) and when all weights are 0. Scores against
+		/// def, default the catalogue; the best choice's value gives 9, the worst's 155 (choices 1..3: score 3 gives 9, 2 gives 82).
+		/// </summary>
 		public double Total(SurveyDefinition def = null)
 		{
-			if (objects == null || objects.Count == 0) return 0;
+			if (objects == null || objects.Count == 0) return double.NaN;
 			def = def ?? SurveyExtension.Katalog;
 			var weights = objects.Sum(o => o.Weight);
-			return objects.Sum(o => o.Weight / weights * o.Score(def));
+			double best = def.choices.Max(c => c.value), worst = def.choices.Min(c => c.value);
+			return 9 + 146 * (best - objects.Sum(o => o.Weight / weights * o.Score(def))) / (best - worst);
 		}
 	}
 }

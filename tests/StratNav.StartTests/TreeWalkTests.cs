@@ -240,4 +240,21 @@ namespace StratNav.Tests
 		[Fact]
 		public void EveryNodeOfTheSixthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
 	}
+
+	/// <summary>The program started with the seventh shipped configuration (StratNav7.dat, packed from 079_StratNav/config7).</summary>
+	public class ProgramFixture7 : ProgramFixture { public ProgramFixture7() : base("StratNav7.dat") { } }
+
+	[CollectionDefinition("Program7")]
+	public class ProgramCollection7 : ICollectionFixture<ProgramFixture7> { }
+
+	/// <summary>The seventh shipped configuration's tree (the survey with the project rating).</summary>
+	[Collection("Program7")]
+	public class TreeWalkTests7
+	{
+		readonly ProgramFixture7 F;
+		public TreeWalkTests7(ProgramFixture7 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheSeventhTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
+	}
 }

@@ -14,9 +14,9 @@ namespace norlebex.gesamtrating {
 	public class RatingOptionsPage: OptionsPageDefinition {
 		public RatingOptionsPage() : base("GesamtratingProjekt", "Gesamtrating") {}
 		/// <summary>
-		/// The page edits the future-potential data stored under this key, which differs from the
-		/// key the extension registers.
+		/// The page edits the document's internal future-potential weights (the member the extension
+		/// creates as a copy of the constants) and its external ones.
 		/// </summary>
-		public override UserControl CreatePage(IFormOptions form, IDocument doc) =>new RatingPage((FormOptions)form, rconstants.ZukunftspotentialIntern, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content);
+		public override UserControl CreatePage(IFormOptions form, IDocument doc) =>new RatingPage((FormOptions)form, new SafeWrap<Zukunftspotential>(doc, GR.Zukunftspotential).Content, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content);
 	}
 }

@@ -30,9 +30,10 @@ namespace StratNav.Tests
 			results.objects.Add(obj);
 
 			// Lage: (2*8 + 1*2)/3 = 6, Markt: 2; folder weights 1:3 give 0.25*6 + 0.75*2 = 3
-			double total = results.Total(def);
-			Assert.Equal(3, total, 9);
-			Assert.Equal("rot", def.scales[0].Classify(total).rating);
+			Assert.Equal(3, obj.Score(def), 9);
+			Assert.Equal("rot", def.scales[0].Classify(obj.Score(def)).rating);
+			// on the qualitative rating's points, the best choice (8) 9, the worst (2) 155: 9 + 146*(8-3)/6
+			Assert.Equal(9 + 146 * 5 / 6.0, results.Total(def), 9);
 		}
 	}
 }
