@@ -261,8 +261,14 @@ Public Class UwertMixErgebnisse
 			lastrow.AddCell(culture("VC.WACC"), False).align = ContentAlignment.MiddleLeft
 			If Not SingleMix Then lastrow.AddCell(MixName(alt), False).align = ContentAlignment.MiddleLeft
 			For n As Integer = 0 To NumJahre - 1
-				' WACC is printed with one decimal, unlike the amount rows, which use none.
-				lastrow.AddCell(teldarel.common.numberformat.format(uw.WACC(n), numberstyle._1, m_currency, -1, False), False)
+				' WACC is printed with one decimal, unlike the amount rows, which use none. The run
+				' simulates years past the valuation's phases, for which the model has no WACC (NaN):
+				' those get an empty cell, as in LQBedarf.
+				If Double.IsNaN(uw.WACC(n)) Then
+					lastrow.AddCell()
+				Else
+					lastrow.AddCell(teldarel.common.numberformat.format(uw.WACC(n), numberstyle._1, m_currency, -1, False), False)
+				End If
 			Next
 		Next
 		If Not lastrow Is Nothing Then lastrow.BottomFrame = New Pen(Drawing.Color.DarkBlue, 1.5F)
