@@ -32,10 +32,12 @@ namespace StratNav.Tests
 		static void GesamtFinanzrating_()
 		{
 			NewDocument();
+			P.Ui(() => { var ist = Doc.IstJahresabschluesse().letzter(); ist["Eigenkapital"] = 2000000; ist["Liquiditaet"] = 1000000; });
+			P.Select("Plan-Bilanz"); // the plan's bank liabilities, typed on its page
 			P.Ui(() =>
 			{
-				var ist = Doc.IstJahresabschluesse().letzter(); ist["Eigenkapital"] = 2000000; ist["Liquiditaet"] = 1000000;
-				Doc.PlanJahresabschluesse().letzter()["verbindlichkeitenBanken"] = 1000000;
+				var box = ProgramHost.All(P.Window).OfType<norlebex.uprofil.PlanInputControl>().Single(c => c.Name == "verbindlichkeitenBanken" && c.Visible).InputControl;
+				box.Focus(); box.Text = "1000000"; System.Windows.Forms.Application.DoEvents();
 			});
 			var page = ReportViewerPages.Page("Gesamt-Finanzrating + Ratingprognose");
 			var r = Regex.Matches(page, @"Finanzrating (\d,\d)").Cast<Match>().Select(m => double.Parse(m.Groups[1].Value, CultureInfo.GetCultureInfo("de-DE"))).ToArray();
