@@ -45,8 +45,9 @@ namespace StratNav.Tests
 		public SaniPlanReportTests(ProgramFixture2 f) { F = f; }
 		static ProgramHost P => ProgramHost.Current;
 
-		/// <summary>"Sanierung Planung" shows the plan with the adjustments' expected value: revenue 5,500,000 with the triangle
-		/// -20 % / -10 % / +5 % (expected -8.33 %) gives 5,041,666.67, on the line labelled as the report definition's position.</summary>
+		/// <summary>"Sanierung Planung" shows the plan, its static measures (none here) and the plan with the adjustments' expected value:
+		/// revenue 5,500,000 with the triangle -20 % / -10 % / +5 % (expected -8.33 %) gives 5,041,666.67, on the line labelled as the
+		/// report definition's position.</summary>
 		[Fact]
 		public void TheReportShowsThePlanWithTheExpectedAdjustment() => F.Run(typeof(SaniPlanReportTests), nameof(Plan_));
 		static void Plan_()
@@ -59,7 +60,7 @@ namespace StratNav.Tests
 				doc.PlanJahresabschluesse()[0]["Umsatz"] = 5500000;
 				var a = doc.Get(Evdavik.Aggr.Basics.DREIECK)["menge"]; a.minimum = -0.2; a.normal = -0.1; a.maximum = 0.05;
 			});
-			Assert.Contains("Umsatzerlöse 0,00 € 5.500.000,00 € 5.041.666,67 €", ReportViewerPages.Page(@"Sanierung\Sanierung Planung"));
+			Assert.Contains("Umsatzerlöse 0,00 € 5.500.000,00 € 5.500.000,00 € 5.041.666,67 €", ReportViewerPages.Page(@"Sanierung\Sanierung Planung"));
 		}
 	}
 }
