@@ -48,14 +48,14 @@ namespace norlebex.Holding
             m_affiliateid.Add(0);
 
             var faktoreninventar = new Dictionary<int, Assortment>() {
-                { 0, new Assortment(new RFDefinitions(doc)) }
+                { 0, Faktoren(doc) }
             };
             for (var i = 0; i < m_data.affiliates.Count; i++)
             {
                 // Load is called once per affiliate here; its result is indexed in the same order
                 // as the affiliates list.
                 var a = m_data.Load()[i];
-                faktoreninventar[m_data.affiliates[i].id] = new Assortment(new RFDefinitions(a));
+                faktoreninventar[m_data.affiliates[i].id] = Faktoren(a);
             }
 
             m_effect = SimRisikoFaktoren(faktoreninventar, m_years, out Assortment faktoren);
@@ -65,13 +65,22 @@ namespace norlebex.Holding
             setup.Context.Set(RF.Code, scenariocode);
         }
 
+        /// <summary>The document's factors, each defined one created in its scenario first (as 059's RFComponent does).</summary>
+        static Assortment Faktoren(IDocument doc)
+        {
+            var defs = new RFDefinitions(doc);
+            doc.RisikofaktorenInventar().CurrentSzenario.EnsureCreation(defs.All);
+            return new Assortment(defs);
+        }
+
         public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
         {
             var doc = setup.Context.Get<IDocument>(Ctx.Document);
             var planjahre = doc.PlanJahresabschluesse();
             ini.AddEffect(m_effect);
-            // Period 0 is rejected, so this component only supports starting from a later period.
-            if (ini.Period == 0)
+            // Period 0 is where 059's RFComponent adds the factors' impacts to the plan fluctuations; per
+            // alternative that is not implemented, so only a document (subsidiary or group) with impacts is refused.
+            if (ini.Period == 0 && ((IDocument)setup.Context["doc" + ini.Alternative]).RisikofaktorenInventar().Wirkungen?.Any() == true)
                 throw new NotSupportedException("fluctuation per alternative not implemented");
             if (ini.Alternative == 0)
                 ini.AddEffect(new DestinyEffect() { Rank = 0 });

@@ -86,8 +86,8 @@ namespace Evdavik.TimeSeries
             var disp = m_composer.RegisterA(allocator, drawing, m_rfid + "_" + name);
             m_composer.SetBuffer(disp, sbp);
             // Definitions builds a new definitions object on each call. A risk factor with no
-            // definition falls back to its rfid as the label.
-            var def = TSSetup.Definitions[m_rfid];
+            // definition (042's renamed copies of the subsidiaries' factors) falls back to its rfid as the label.
+            var def = System.Linq.Enumerable.FirstOrDefault(TSSetup.Definitions.All, d => string.Equals(d.ID, m_rfid, StringComparison.OrdinalIgnoreCase));
             var rf_label = def?.label ?? m_rfid;
 
             // The dispenser named "X" is the risk factor's main entry and goes into the shared

@@ -1,0 +1,41 @@
+using System.Linq;
+using Evdavik;
+using Evdavik.Services;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>The holding's consolidated run ("Konzern-Simulation", 042 HoldingFrame) of the eighth configuration.</summary>
+	[Collection("Program8")]
+	public class HoldingSimulationTests
+	{
+		readonly ProgramFixture8 F;
+		public HoldingSimulationTests(ProgramFixture8 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>Two saved subsidiaries (turnover 5000 and 9000, material 1000) taken on "Tochterunternehmen", the second at multiplier 0.5:
+		/// each year of the run's last alternative, the group, has the pre-tax result of the first plus half that of the second.</summary>
+		[Fact]
+		public void Simulate_TheGroupIsTheWeightedSumOfItsSubsidiaries() => F.Run(typeof(HoldingSimulationTests), nameof(Simulate_));
+		static void Simulate_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			var files = new[] { 5000, 9000 }.Select(umsatz =>
+			{
+				Assert.Empty(P.Command("FileNew"));
+				P.Ui(() => { foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) { ja["Umsatz"] = umsatz; ja["Material"] = ja["Eigenkapital"] = ja["Liquiditaet"] = 1000; } });
+				return HoldingCommandTests.SaveAs();
+			}).ToList();
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() => { var hd = (norlebex.Holding.HoldingData)Doc["VC.Holding"]; hd.affiliates.AddNew().Filename = files[0]; var b = hd.affiliates.AddNew(); b.Filename = files[1]; b.Multiplier = 0.5; });
+			var run = StratNavCommandTests.SimulateCommand(100);
+			Assert.Null(run.Error);
+			var r = run.Ergebnisse.Result;
+			Assert.Equal(4000 + 0.5 * 8000, r["ErgebnisVorSteuer", 0, 2].mw, 6);
+			for (int year = 0; year < 3; year++)
+				Assert.Equal(r["ErgebnisVorSteuer", year, 0].mw + 0.5 * r["ErgebnisVorSteuer", year, 1].mw, r["ErgebnisVorSteuer", year, 2].mw, 6);
+		}
+	}
+}
