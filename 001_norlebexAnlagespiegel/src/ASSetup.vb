@@ -98,7 +98,15 @@ Public Class AnlagenInventarNode
 		Me.ImageIndex = 7
 		' The inventory form is built once per document, from the asset inventory and the plan
 		' statements.
-		m_form = New FormKredite(m_ai.Content, m_pl.Content)
+		' With ShowLeasing the page also lists and adds the plain leasing contracts, each a child node.
+		Dim li As LeasingInventar = If(ShowLeasing, AnlageDoc.Leasinginventar.Wrap(m_document).Content, Nothing)
+		m_form = New FormKredite(m_ai.Content, m_pl.Content, li)
+		If li IsNot Nothing Then
+			For Each l As NormalLeasing In li.leasing
+				Me.Nodes.Add(New NormalLeasingNode(l, li, m_document))
+			Next
+			AddHandler m_form.LeasingAdded, Sub(l As NormalLeasing) Nodes.Add(New NormalLeasingNode(l, li, m_document))
+		End If
 
 		m_ShowLeasing = ShowLeasing
 		Dim anl As Anlage
@@ -323,5 +331,64 @@ Public Class AnlagenodeGeneric
 		MyBase.FromForm()
 
 		anlage = form.anlage
+	End Sub
+End Class
+
+''' <summary>
+''' Tree entry and edit form (FormNormalLeasing) for one plain leasing contract of the leasing inventory.
+''' </summary>
+Public Class NormalLeasingNode
+	Inherits Evdavik.Nodes.FormNode
+
+	Protected leasing As NormalLeasing
+	Protected form As New FormNormalLeasing()
+	Protected m_li As LeasingInventar
+	Protected m_planungen As Evdavik.Documents.FastWrap(Of teldarel.data.Jahresabschluesse)
+
+	Public Sub New(ByVal leasing As NormalLeasing, ByVal li As LeasingInventar, ByVal doc As Evdavik.Documents.IDocument)
+		MyBase.New(leasing.bezeichnung, 0, doc)
+		Me.leasing = leasing
+		m_li = li
+		ImageIndex = 7
+		AddHandler leasing.Activate, AddressOf OnSelfActivate
+		AddHandler leasing.DeleteRequested, AddressOf OnDelete
+	End Sub
+
+	Protected Overrides Sub OnSetDocument()
+		MyBase.OnSetDocument()
+		m_planungen = teldarel.data.JA.PLANJAHRESABSCHLUESSE.Wrap(m_document)
+	End Sub
+
+	Protected Sub OnSelfActivate()
+		If TreeView IsNot Nothing Then
+			TreeView.SelectedNode = Me
+		End If
+	End Sub
+
+	''' <summary>The form's delete button: the contract leaves the inventory and the tree.</summary>
+	Protected Sub OnDelete(ByVal l As NormalLeasing)
+		RemoveHandler leasing.Activate, AddressOf OnSelfActivate
+		RemoveHandler leasing.DeleteRequested, AddressOf OnDelete
+		m_li.leasing.Remove(leasing)
+		If Parent IsNot Nothing Then
+			Parent.Nodes.Remove(Me)
+		End If
+	End Sub
+
+	Public Overrides Function control() As System.Windows.Forms.Control
+		Return form
+	End Function
+
+	Public Overrides Sub ToForm()
+		MyBase.ToForm()
+		' The periods before the contract: FormNormalLeasing's table needs them first.
+		form.AnlageIntervalle = New AnlageIntervalle(m_planungen.Content.ItemArray, 0)
+		form.Leasing = leasing
+	End Sub
+
+	Public Overrides Sub FromForm()
+		MyBase.FromForm()
+		leasing = form.Leasing
+		Rename(leasing.bezeichnung)
 	End Sub
 End Class

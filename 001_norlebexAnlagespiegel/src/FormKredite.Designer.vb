@@ -15,6 +15,7 @@ Partial Class FormKredite
 	Friend WithEvents MenuTilgungFix As System.Windows.Forms.MenuItem
 	Friend WithEvents MenuEndzahlungFix As System.Windows.Forms.MenuItem
     Friend WithEvents ButtonNew As Evdavik.BaseCtrl.FlatButton
+    Friend WithEvents ButtonNewLeasing As Evdavik.BaseCtrl.FlatButton
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
@@ -23,6 +24,7 @@ Partial Class FormKredite
         Me.MenuTilgungFix = New System.Windows.Forms.MenuItem
         Me.MenuEndzahlungFix = New System.Windows.Forms.MenuItem
         Me.ButtonNew = New Evdavik.BaseCtrl.FlatButton
+        Me.ButtonNewLeasing = New Evdavik.BaseCtrl.FlatButton
         Me.SuspendLayout()
         '
         'MenuTilgungFix
@@ -47,10 +49,20 @@ Partial Class FormKredite
         Me.ButtonNew.TabIndex = 2
         Me.ButtonNew.Text = "Neue Anlage"
         '
+        'ButtonNewLeasing
+        '
+        Me.ButtonNewLeasing.BackColor = System.Drawing.Color.White
+        Me.ButtonNewLeasing.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.ButtonNewLeasing.Location = New System.Drawing.Point(118, 6)
+        Me.ButtonNewLeasing.Name = "ButtonNewLeasing"
+        Me.ButtonNewLeasing.Size = New System.Drawing.Size(94, 23)
+        Me.ButtonNewLeasing.TabIndex = 3
+        Me.ButtonNewLeasing.Text = "Neues Leasing"
+        '
         'FormKredite
         '
         Me.AutoScroll = True
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.ButtonNew})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.ButtonNew, Me.ButtonNewLeasing})
         Me.Name = "FormKredite"
         Me.Size = New System.Drawing.Size(502, 168)
         Me.ResumeLayout(False)

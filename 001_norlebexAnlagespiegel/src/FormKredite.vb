@@ -7,20 +7,26 @@ Public Class FormKredite
 
     Protected m_ki As norlebex.Anlagespiegel.Anlageinventar
     Protected m_pl As teldarel.data.Jahresabschluesse
+    ''' <summary>The plain leasing contracts the page lists and adds to, or Nothing where leasing is not shown.</summary>
+    Protected m_li As norlebex.Anlagespiegel.LeasingInventar
+
+    Public Event LeasingAdded(ByVal l As norlebex.Anlagespiegel.NormalLeasing)
 
     ''' <summary>
     ''' m_ki must be set before the first render at 272, because rendering calls back SetData, which
     ''' reads m_ki.
     ''' </summary>
-    Public Sub New(ByVal ki As norlebex.Anlagespiegel.Anlageinventar, ByVal pl As teldarel.data.Jahresabschluesse)
+    Public Sub New(ByVal ki As norlebex.Anlagespiegel.Anlageinventar, ByVal pl As teldarel.data.Jahresabschluesse, Optional ByVal li As norlebex.Anlagespiegel.LeasingInventar = Nothing)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        Me.m_rc = New Evdavik.Render.Paragraph(CreateRI(), Me)
+        Me.m_rc = New Evdavik.Render.Paragraph(CreateRI(li IsNot Nothing), Me)
         Me.m_ki = ki
         Me.m_pl = pl
+        Me.m_li = li
+        Me.ButtonNewLeasing.Visible = li IsNot Nothing
 
         Dim rf As New Evdavik.Render.RenderedForm(New Evdavik.Render.Report(Me.m_rc))
         rf.Location = New Point(16, 40)
@@ -42,13 +48,16 @@ Public Class FormKredite
 
     Public Sub SetData(ByVal r As Evdavik.Render.Paragraph) Implements Evdavik.Render.IRendering.SetData
         FormKredite.SetDataRI(r, Me.m_ki)
+        If Me.m_li IsNot Nothing Then CType(r(1), norlebex.Anlagespiegel.RenderNL).SetData(Me.m_li)
     End Sub
 
     Public Sub Render()
         Me.m_form.render()
     End Sub
 
-    Public Shared Function CreateRI() As Evdavik.Render.RenderInfo()
+    ''' <summary>The assets' table, and with leasing the plain leasing contracts' table (RenderNL) after it.</summary>
+    Public Shared Function CreateRI(Optional ByVal leasing As Boolean = False) As Evdavik.Render.RenderInfo()
+        If leasing Then Return New Evdavik.Render.RenderInfo() {New RenderKredite, New RenderNL}
         Return New Evdavik.Render.RenderInfo() {New RenderKredite}
     End Function
 
@@ -91,6 +100,17 @@ Public Class FormKredite
         Me.m_ki.AddAnlage(newAnlage)
         newAnlage.OnActivate()
 
+    End Sub
+
+    ''' <summary>A new plain leasing contract from the plan's start; the node that edits it is added through LeasingAdded.</summary>
+    Private Sub ButtonNewLeasing_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonNewLeasing.Click
+        Dim l As New norlebex.Anlagespiegel.NormalLeasing
+        l.LeasingBeginn = Me.m_pl(0).startdate
+        If Me.m_li.leasing.Count > 0 Then l.bezeichnung = String.Format("Leasing({0})", Me.m_li.leasing.Count)
+        Me.m_li.leasing.Add(l)
+        Me.m_form.render()
+        RaiseEvent LeasingAdded(l)
+        l.OnActivate()
     End Sub
 
 #Region " PaintToImage "

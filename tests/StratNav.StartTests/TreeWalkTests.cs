@@ -241,3 +241,40 @@ namespace StratNav.Tests
 		public void EveryNodeOfTheSixthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
 	}
 }
+
+namespace StratNav.Tests
+{
+	/// <summary>The program started with the eighth shipped configuration (StratNav8.dat, packed from 079_StratNav/config8).</summary>
+	public class ProgramFixture8 : ProgramFixture { public ProgramFixture8() : base("StratNav8.dat") { } }
+
+	[CollectionDefinition("Program8")]
+	public class ProgramCollection8 : ICollectionFixture<ProgramFixture8> { }
+
+	/// <summary>The eighth shipped configuration's tree (the holding's consolidated run).</summary>
+	[Collection("Program8")]
+	public class TreeWalkTests8
+	{
+		readonly ProgramFixture8 F;
+		public TreeWalkTests8(ProgramFixture8 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheEighthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests2), "Walk_");
+	}
+
+	/// <summary>The program started with the ninth shipped configuration (StratNav9.dat, packed from 079_StratNav/config9).</summary>
+	public class ProgramFixture9 : ProgramFixture { public ProgramFixture9() : base("StratNav9.dat") { } }
+
+	[CollectionDefinition("Program9")]
+	public class ProgramCollection9 : ICollectionFixture<ProgramFixture9> { }
+
+	/// <summary>The ninth shipped configuration's tree (the financial navigator's run of the bundles).</summary>
+	[Collection("Program9")]
+	public class TreeWalkTests9
+	{
+		readonly ProgramFixture9 F;
+		public TreeWalkTests9(ProgramFixture9 f) { F = f; }
+
+		[Fact]
+		public void EveryNodeOfTheNinthTreeShowsItsPage() => F.Run(typeof(TreeWalkTests4), nameof(TreeWalkTests4.Walk_));
+	}
+}
