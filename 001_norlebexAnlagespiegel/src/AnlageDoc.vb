@@ -98,7 +98,8 @@ Public Class EffectAnlagespiegel
 			p("liquideMittel") += u.liquideMittel
 			p("sonstigeAufwaende") += u.sonstigeAufwaende
 			p("sonstigeErtraege") += u.sonstigeErtraege
-			p("sonstigerAufwandLeasing") = u.sonstigeraufwandLeasing
+			' the plain leasing contracts' expense (EffectLeasing, added before this in 026 RFFrame) stays beside the assets'
+			p("sonstigerAufwandLeasing") += u.sonstigeraufwandLeasing
 			p("abschreibungenIM") = u.abschreibungenIM
 			p("abschreibungenUV") = u.abschreibungenUV
 			p("geleisteteAnzahlungenSA") = u.geleisteteAnzahlungenSA

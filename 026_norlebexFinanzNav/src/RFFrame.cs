@@ -133,6 +133,9 @@ namespace norlebex.FinanzNav
 		{
 			RDoc rdoc = new RDoc(doc);
 			SimSetup setup		= base.CreateSetup(opt);
+            // the simulated statements use the simulation template of the JA configuration (as the other frames)
+            var sim = Evdavik.Central.Instance.GlobalTemplates().simtemplate;
+            setup.SetTemplate(sim, sim);
             // Periods are checked before the previous-period sequence is built from the
             // statements.
             CheckPeriods(doc);

@@ -53,7 +53,8 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Two leasing contracts (yearly rates 1000 and 3000 from the plan's start), one in each of the bundles "Mix 1" and "Mix 2":
-		/// the run simulates the reference and one alternative a bundle, each with its contract's rate as leasing expense.</summary>
+		/// the run simulates the reference and one alternative a bundle, each with its contract's rate as leasing expense (a result requested
+		/// as on the options page "Simulationsergebnisse").</summary>
 		[Fact]
 		public void Simulate_OneAlternativeABundle() => F.Run(typeof(FNavSimulationTests), nameof(Simulate_));
 		static void Simulate_()
@@ -73,7 +74,11 @@ namespace StratNav.Tests
 			var run = StratNavCommandTests.SimulateCommand(100);
 			Assert.Null(run.Error);
 			var r = run.Ergebnisse.Result;
-			Assert.Equal(new[] { 0.0, 1000, 3000 }, Enumerable.Range(0, 3).Select(a => r["sonstigerAufwandLeasing", 0, a].mw));
+			// each alternative's first plan year: its bundle's rate times the year's length in years (365 / 365.25)
+			var aufwand = Enumerable.Range(0, 3).Select(a => r["sonstigerAufwandLeasing", 0, a].mw).ToArray();
+			Assert.Equal(0, aufwand[0]);
+			Assert.InRange(aufwand[1], 999, 1000);
+			Assert.Equal(3 * aufwand[1], aufwand[2], 6);
 			Assert.Null(r["sonstigerAufwandLeasing", 0, 3]);
 		}
 	}

@@ -167,9 +167,10 @@ namespace Evdavik.Sim
             // per alternative with the drop zone; and the names effects test for in each phase
             LinkStart = Unique, first = Unique, GetCapabilities = Unique, Register = Unique, Register1 = Unique,
             random = Unique, collect = Unique, Permutation = Unique, SystemPlaces = Unique, MakeAdder = Unique,
-            LinkEnd = Unique2, second = Unique2, Destiny = Unique2, StaticPlaces = Unique2, DefaultParam = Unique2,
+            LinkEnd = Unique2, second = Unique2, Destiny = Unique2, StaticPlaces = Unique2,
             add = Unique2, unknown = Unique2,
-            LinkLate = PerAlternativeBeforeCompile, Claim = PerAlternativeBeforeCompile, CalculateName = PerAlternativeBeforeCompile,
+            // DefaultParam reads an alternative's periods (059 EffectFremdwaehrung: alternative 0, period 0)
+            LinkLate = PerAlternativeBeforeCompile, DefaultParam = PerAlternativeBeforeCompile, Claim = PerAlternativeBeforeCompile, CalculateName = PerAlternativeBeforeCompile,
             SetVariableValue = PerAlternativeBeforeCompile, LastAlternative = PerAlternativeBeforeCompile,
             PostInit = PerAlternative, Final = PerAlternative, Staged = PerAlternative, output = PerAlternative,
             Conditions = PerAlternative, AllInitialized = PerAlternative,

@@ -56,7 +56,9 @@ namespace Evdavik.Aggr
 
 		/// <summary>
 		/// The bundles of the first 'count' alternatives, leaving out empty ones and those equal
-		/// to an earlier one (their numbers are appended to 'names', one line each).
+		/// to an earlier one (their numbers are appended to 'names', one line each). Mix 0, the
+		/// reference (its column is fixed on the bundle pages), stays first even when empty, so a
+		/// bundle's position is its alternative (026 RFFrame, 052 DerivateComponent).
 		/// </summary>
 		public InstrumentenBuendel NichtLeereNichtDoppelteBuendel(IReadonlyDoc doc, int count, StringBuilder names)
 		{
@@ -64,7 +66,7 @@ namespace Evdavik.Aggr
 			for (int i = 0; i < count; i++)
 			{
 				var mix = InstrumenteToMix(i, doc);
-				if (mix.Length == 0 || result.Any(m => m.SameMembers(mix)))
+				if (i > 0 && (mix.Length == 0 || result.Any(m => m.SameMembers(mix))))
 				{
 					names?.AppendLine(string.Format("Bündel {0} ist leer oder gleich einem anderen und wird nicht simuliert", i + 1));
 					continue;
