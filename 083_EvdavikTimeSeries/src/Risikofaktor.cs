@@ -204,8 +204,9 @@ namespace Evdavik.TimeSeries
         public XmlElement[] AnyElement
         {
             // Only parameters the current chain declares are written. Yearly parameters are
-            // written only when some periods are editable, and other periodicities are skipped. An
-            // unsupported type throws NotSupportedException.
+            // written only when some periods are editable, and other periodicities are skipped.
+            // Non-public parameters (a formula's target Z) are not written; an unsupported type
+            // throws NotSupportedException.
             get
             {
                 var chain = Chain;
@@ -232,6 +233,8 @@ namespace Evdavik.TimeSeries
                             case ParamType.Cabinet:
                                 ParameterConverter.ToXml(elem, (Cabinet)Parameter[param.name, param.paramtype]);
                                 break;
+                            case ParamType.NonPublic:
+                                continue;
                             default:
                                 throw new NotSupportedException();
                         }

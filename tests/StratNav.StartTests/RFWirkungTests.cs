@@ -1,4 +1,5 @@
 using System.ComponentModel;
+using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using Evdavik.Services;
@@ -72,6 +73,35 @@ namespace StratNav.Tests
 			var ew = P.Ui(() => new[] { "F", "Zins" }.Select(id => Enumerable.Range(0, 3).Select(y => fi.CurrentSzenario[id].Erwartungswert(y)).ToArray()).ToArray());
 			Assert.InRange(ew[1][2], 0.02, 0.04); // 3 % and its noise (10000 loops: a standard error under 0.002)
 			for (int y = 0; y < 3; y++) Assert.Equal(2 * ew[1][y], ew[0][y], 9);
+		}
+
+		/// <summary>Issue 61: a document with the formula factor F = 2 · Zinssatz and an arrow from F saves (the formula's target Z, a non-public
+		/// parameter, is not written) and opens with F's formula, the rate's start value (F's values twice the rate's) and the arrow.</summary>
+		[Fact]
+		public void RFFormula_ADocumentWithAFormulaFactorIsSavedAndOpened() => F.Run(typeof(StratNavCommandTests), nameof(RFFormulaSave_));
+		static void RFFormulaSave_()
+		{
+			RFFormula_();
+			var file = Path.Combine(NewDir(), "f.riko");
+			string Formula() => P.Ui(() => (string)Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["F"].Parameter["Formula", Evdavik.TimeSeries.ParamType.String]);
+			var formula = Formula();
+			P.Ui(() =>
+			{
+				var w = new norlebex.Jitter.RFWirkung { Target = Evdavik.Properties.StringID<norlebex.Jitter.Fluct>.Create("Umsatz") };
+				w.Elasticities.Add(new norlebex.Jitter.RFElast { Risikofaktor = "F" });
+				Doc.Get(norlebex.Risikofaktor.RF.RFI).Wirkungen = new BindingList<norlebex.Jitter.RFWirkung> { w };
+				Current.CurrentFileInfo = new FileInfo(file);
+			});
+			Assert.Empty(P.Command("FileSave"));
+			NewDocument();
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileOpen"));
+			var fi = P.Ui(() => Doc.Get(norlebex.Risikofaktor.RF.RFI));
+			Assert.Equal("F", P.Ui(() => fi.Wirkungen.Single().Elasticities.Single().Risikofaktor));
+			Assert.Equal(formula, Formula());
+			var ew = P.Ui(() => new[] { "F", "Zins" }.Select(id => fi.CurrentSzenario[id].Erwartungswert(2)).ToArray());
+			Assert.InRange(ew[1], 0.02, 0.04);
+			Assert.Equal(2 * ew[1], ew[0], 9);
 		}
 
 		/// <summary>Task 53b: an ID typed into the new row of "Anwenderdefinierte Risikofaktoren" and left (Tab) adds that factor (Mono's grid threw);
