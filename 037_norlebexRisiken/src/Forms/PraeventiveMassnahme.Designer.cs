@@ -95,7 +95,7 @@ namespace norlebex.Risiken.Forms
             // Wirkung1
             // 
             this.Wirkung1.AutoSize = true;
-            this.Wirkung1.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "vermeiden", true ) );
+            this.Wirkung1.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "vermeiden", true, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged ) );
             this.Wirkung1.Location = new System.Drawing.Point( 6, 2 );
             this.Wirkung1.Margin = new System.Windows.Forms.Padding( 6, 2, 6, 2 );
             this.Wirkung1.Name = "Wirkung1";
@@ -110,7 +110,7 @@ namespace norlebex.Risiken.Forms
             // Wirkung2
             // 
             this.Wirkung2.AutoSize = true;
-            this.Wirkung2.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "reduzieren", true ) );
+            this.Wirkung2.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "reduzieren", true, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged ) );
             this.Wirkung2.Location = new System.Drawing.Point( 6, 35 );
             this.Wirkung2.Margin = new System.Windows.Forms.Padding( 6, 2, 6, 2 );
             this.Wirkung2.Name = "Wirkung2";
@@ -121,7 +121,7 @@ namespace norlebex.Risiken.Forms
             // Wirkung3
             // 
             this.Wirkung3.AutoSize = true;
-            this.Wirkung3.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "begrenzen", true ) );
+            this.Wirkung3.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "begrenzen", true, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged ) );
             this.Wirkung3.Location = new System.Drawing.Point( 6, 68 );
             this.Wirkung3.Margin = new System.Windows.Forms.Padding( 6, 2, 6, 2 );
             this.Wirkung3.Name = "Wirkung3";
@@ -132,7 +132,7 @@ namespace norlebex.Risiken.Forms
             // Wirkung4
             // 
             this.Wirkung4.AutoSize = true;
-            this.Wirkung4.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "ueberwaelzen", true ) );
+            this.Wirkung4.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "ueberwaelzen", true, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged ) );
             this.Wirkung4.Location = new System.Drawing.Point( 6, 101 );
             this.Wirkung4.Margin = new System.Windows.Forms.Padding( 6, 2, 6, 2 );
             this.Wirkung4.Name = "Wirkung4";
@@ -143,7 +143,7 @@ namespace norlebex.Risiken.Forms
             // Wirkung5
             // 
             this.Wirkung5.AutoSize = true;
-            this.Wirkung5.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "nichtabsicherbar", true ) );
+            this.Wirkung5.DataBindings.Add( new System.Windows.Forms.Binding( "Checked", this.praeventiveMassnahmeBindingSource, "nichtabsicherbar", true, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged ) );
             this.Wirkung5.Location = new System.Drawing.Point( 6, 134 );
             this.Wirkung5.Margin = new System.Windows.Forms.Padding( 6, 2, 6, 2 );
             this.Wirkung5.Name = "Wirkung5";

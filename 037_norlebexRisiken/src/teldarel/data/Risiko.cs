@@ -227,6 +227,12 @@ namespace teldarel.data
         public int Status { get; set; }
         /// <summary>0 none, 1 on frequency, 2 on loss amount, 3 on both.</summary>
         public int Wirkungsweise { get; set; }
+        /// <summary>The ways the measure works, ticked in its editor (vermeiden, reduzieren, begrenzen, überwälzen, nicht absicherbar).</summary>
+        public bool vermeiden { get; set; }
+        public bool reduzieren { get; set; }
+        public bool begrenzen { get; set; }
+        public bool ueberwaelzen { get; set; }
+        public bool nichtabsicherbar { get; set; }
         /// <summary>Id (vid) of the insurance when Art is insurance.</summary>
         public int versicherung { get; set; }
         public AttList Attachments { get; set; } = new AttList();
