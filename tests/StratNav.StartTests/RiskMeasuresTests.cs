@@ -6,7 +6,8 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>A risk's measures page (037 RisikoMassnahme with MassnahmeListe and PraeventiveMassnahme).</summary>
+	/// <summary>A risk's measures page (037 RisikoMassnahme with MassnahmeListe and PraeventiveMassnahme): a new measure's name, its ticked
+	/// "Wirkungsweise" and its typed cost (issue 61: written as typed, so a click on the tree keeps it under Mono) are kept after save and open.</summary>
 	public partial class StratNavCommandTests
 	{
 		[Fact]
@@ -21,13 +22,16 @@ namespace StratNav.Tests
 				var page = norlebex.Risiken.RisikoMassnahmeNode.Form;
 				Find<Button>(page, "ButtonNew").PerformClick();
 				Find<TextBox>(page, "Bezeichnung").Text = "Sprinkleranlage";
+				Find<CheckBox>(page, "Wirkung2").Checked = true; // reduzieren
+				Find<TextBox>(Find<norlebex.Risiken.Forms.MassnahmeDetails>(page)).Text = "25000"; // Einführungskosten
 				Current.CurrentFileInfo = new FileInfo(file);
 			});
+			RiskPage(1);
 			Assert.Empty(P.Command("FileSave"));
 			NewDocument();
 			P.Answer(ProgramHost.FileDialog(file));
 			Assert.Empty(P.Command("FileOpen"));
-			Assert.Equal(new[] { "Sprinkleranlage" }, P.Ui(() => Doc.Risikoinventar().Risiken[0].praeventiv.Select(m => m.bezeichnung).ToArray()));
+			Assert.Equal(new[] { "Sprinkleranlage|False|True|25000" }, P.Ui(() => Doc.Risikoinventar().Risiken[0].praeventiv.Select(m => $"{m.bezeichnung}|{m.vermeiden}|{m.reduzieren}|{m.Einfuehrungskosten}").ToArray()));
 		}
 	}
 }

@@ -524,6 +524,8 @@ namespace norlebex.Risiken.Forms
         };
         protected readonly TableLayoutPanel m_panel = new TableLayoutPanel { Dock = DockStyle.Fill, ColumnCount = 2, AutoSize = true };
         private readonly Control[] m_edits;
+        /// <summary>The fields are bound once, to this source, which gets each measure shown (Mono keeps a binding removed from a box writing to its measure).</summary>
+        private readonly BindingSource m_source = new BindingSource { DataSource = typeof(Massnahme) };
         private Massnahme m_massnahme;
         protected IDocument m_document;
 
@@ -535,6 +537,8 @@ namespace norlebex.Risiken.Forms
             {
                 m_panel.Controls.Add(new Label { Text = Felder[i].label, AutoSize = true }, 0, i);
                 m_panel.Controls.Add(m_edits[i], 1, i);
+                // Written as typed, as the measure's name is: under Mono a click on the tree may not validate the box.
+                m_edits[i].DataBindings.Add("Text", m_source, Felder[i].member, true, DataSourceUpdateMode.OnPropertyChanged);
             }
             Controls.Add(m_panel);
             AutoSize = true;
@@ -548,12 +552,7 @@ namespace norlebex.Risiken.Forms
             set
             {
                 m_massnahme = value;
-                for (int i = 0; i < Felder.Length; i++)
-                {
-                    m_edits[i].DataBindings.Clear();
-                    if (value != null)
-                        m_edits[i].DataBindings.Add("Text", value, Felder[i].member, true, DataSourceUpdateMode.OnValidation);
-                }
+                m_source.DataSource = (object)value ?? typeof(Massnahme);
             }
         }
     }
