@@ -124,11 +124,13 @@ namespace norlebex.Risiken.Forms
             if (damage != null) damage.PropertyChanged += OnDamageChanged;
         }
 
-        /// <summary>Figures are drawn from the distribution only when its parameters are valid (a triangle being typed in may not yet be).</summary>
+        /// <summary>Figures and the micro-simulation are drawn from the distribution only when its parameters are valid (a triangle being typed in may not yet be).</summary>
         private void OnDamageChanged(object sender, System.ComponentModel.PropertyChangedEventArgs e)
         {
             m_grid.Invalidate();
-            if (string.IsNullOrEmpty(((Evdavik.Distribution.Cabinet)sender).PickedIllustration.Validate())) ShowKennzahlen();
+            if (!string.IsNullOrEmpty(((Evdavik.Distribution.Cabinet)sender).PickedIllustration.Validate())) return;
+            ShowKennzahlen();
+            Mikro?.SetRisiko(m_risiko, m_currency);
         }
 
         /// <summary>Shows the positions the risk acts on.</summary>
