@@ -26,7 +26,7 @@ namespace norlebex.Immo
             InitializeComponent();
             // Mono's combo cells ignore ValueMember and DisplayMember (see MonoComboCell)
             if (Type.GetType("Mono.Runtime") != null)
-                cidDataGridViewTextBoxColumn.CellTemplate = new MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
+                cidDataGridViewTextBoxColumn.CellTemplate = new Evdavik.BaseCtrl.MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
             // Default: Currency backed by Currency with 4 digits
             price.NFC = new NumberFormatCluster(new currency[] {
                 new currency { name="currency", digits=4, text="€" },

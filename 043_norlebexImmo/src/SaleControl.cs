@@ -15,7 +15,7 @@ namespace norlebex.Immo
             // Mono's combo cells ignore ValueMember and DisplayMember: there the columns take cells that map them.
             if ( Type.GetType("Mono.Runtime") != null )
                 foreach ( var c in new[] { kindColumn, rentedreference, rentedprice, unrentedreference, unrentedprice } )
-                    c.CellTemplate = new MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
+                    c.CellTemplate = new Evdavik.BaseCtrl.MonoComboCell() { DisplayStyleForCurrentCellOnly = true };
             // Read-only combo column that shows the label for each stored kind.
             kindColumn.DataSource = KindOfUse.AllKinds.ToArray();
             kindColumn.DisplayMember = "label";
@@ -75,29 +75,6 @@ namespace norlebex.Immo
                     dgv1.DataSource = m_sales.Multipliers;
                 }
             }
-        }
-    }
-
-    /// <summary>
-    /// A combo cell that shows the DisplayMember of the item whose ValueMember is its value and stores the ValueMember of
-    /// the item picked, as .NET's combo cell does and Mono's does not (used under Mono only).
-    /// </summary>
-    class MonoComboCell : DataGridViewComboBoxCell
-    {
-        object Map(object value, string from, string to)
-        {
-            var item = ((IEnumerable)DataSource).Cast<object>().FirstOrDefault(x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
-            return item == null ? value : TypeDescriptor.GetProperties(item)[to].GetValue(item);
-        }
-
-        protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
-        {
-            return base.GetFormattedValue(Map(value, ValueMember, DisplayMember), rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
-        }
-
-        public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
-        {
-            return Map(base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), DisplayMember, ValueMember);
         }
     }
 }

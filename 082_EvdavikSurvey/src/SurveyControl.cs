@@ -189,7 +189,7 @@ namespace Evdavik.Survey
             // grid, whose rebinding ends the edit: under Mono the grid has one of its own.
             if (Type.GetType("Mono.Runtime") != null)
             {
-                cb.CellTemplate = new MonoComboCell();
+                cb.CellTemplate = new Evdavik.BaseCtrl.MonoComboCell();
                 treeGridView1.BindingContext = new BindingContext();
             }
             cb.DisplayMember = "label";
@@ -599,31 +599,6 @@ namespace Evdavik.Survey
                 .Cast<DataGridViewRow>()
                 .Where(x => qid.Equals(x.Cells["qid"].Value))
                 .FirstOrDefault();
-        }
-
-        /// <summary>
-        /// A combo cell that shows the DisplayMember of the item whose ValueMember is its value (nothing for a value that is no
-        /// item's, such as a significance not given) and stores the ValueMember of the item picked, as .NET's combo cell does
-        /// and Mono's does not (used under Mono only).
-        /// </summary>
-        class MonoComboCell : DataGridViewComboBoxCell
-        {
-            object Map(object value, string from, string to)
-            {
-                var item = ((System.Collections.IEnumerable)DataSource).Cast<object>().FirstOrDefault(x => Equals(TypeDescriptor.GetProperties(x)[from].GetValue(x), value));
-                return item == null ? value : TypeDescriptor.GetProperties(item)[to].GetValue(item);
-            }
-
-            protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
-            {
-                var label = Map(value, ValueMember, DisplayMember);
-                return base.GetFormattedValue(label == value ? null : label, rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
-            }
-
-            public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
-            {
-                return Map(base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), DisplayMember, ValueMember);
-            }
         }
 
         protected override void Dispose(bool disposing)

@@ -58,7 +58,7 @@ namespace Telerik.WinControls.UI
     {
         public GridViewComboBoxColumn() : base(Type.GetType("Mono.Runtime") != null ? new MonoCell() : new DataGridViewComboBoxCell()) { }
 
-        /// <summary>A combo cell that maps value to label and back as .NET's does (as 043's MonoComboCell; used under Mono only).</summary>
+        /// <summary>A combo cell that maps value to label and back as .NET's does (as Evdavik.BaseCtrl.MonoComboCell; used under Mono only).</summary>
         private class MonoCell : DataGridViewComboBoxCell
         {
             object Map(object value, string from, string to)

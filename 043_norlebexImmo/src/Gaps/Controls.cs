@@ -37,7 +37,7 @@ namespace norlebex.Immo
       // the column made for member is named by its display name under Mono, by member under .NET
       var old = grid.Columns.Cast<DataGridViewColumn>().FirstOrDefault(c => c.DataPropertyName == member);
       if (items == null || old == null) return;
-      var col = new DataGridViewComboBoxColumn { CellTemplate = valuemember != null && Type.GetType("Mono.Runtime") != null ? new MonoComboCell() : new DataGridViewComboBoxCell(), DataPropertyName = member, Name = member, HeaderText = old.HeaderText, DataSource = items, DisplayMember = display, ValueMember = valuemember };
+      var col = new DataGridViewComboBoxColumn { CellTemplate = valuemember != null && Type.GetType("Mono.Runtime") != null ? new Evdavik.BaseCtrl.MonoComboCell() : new DataGridViewComboBoxCell(), DataPropertyName = member, Name = member, HeaderText = old.HeaderText, DataSource = items, DisplayMember = display, ValueMember = valuemember };
       grid.Columns.Insert(old.Index, col);
       grid.Columns.Remove(old);
     }

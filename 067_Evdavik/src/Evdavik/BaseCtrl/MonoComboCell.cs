@@ -1,0 +1,31 @@
+using System.Collections;
+using System.ComponentModel;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace Evdavik.BaseCtrl
+{
+	/// <summary>
+	/// A combo cell that shows the DisplayMember of the item whose ValueMember is its value (nothing for a value that is no
+	/// item's) and stores the ValueMember of the item picked, as .NET's combo cell does and Mono's does not (used under Mono
+	/// only, by the grids of 043 and 082).
+	/// </summary>
+	public class MonoComboCell : DataGridViewComboBoxCell
+	{
+		object Item(object value, string member) => ((IEnumerable)DataSource).Cast<object>().FirstOrDefault(x => Equals(Member(x, member), value));
+		static object Member(object item, string member) => TypeDescriptor.GetProperties(item)[member].GetValue(item);
+
+		protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
+		{
+			var item = Item(value, ValueMember);
+			return base.GetFormattedValue(item == null ? null : Member(item, DisplayMember), rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
+		}
+
+		public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
+		{
+			var value = base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter);
+			var item = Item(value, DisplayMember);
+			return item == null ? value : Member(item, ValueMember);
+		}
+	}
+}
