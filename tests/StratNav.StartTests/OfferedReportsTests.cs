@@ -70,5 +70,21 @@ namespace StratNav.Tests
 			Assert.Contains("2 1% bis 4% 20.000 bis 80.000 mittel 3 4% bis 10% 80.000 bis 200.000 bedeutend", page);
 			Assert.Contains("5 >20% >400.000 bestandsgefährdend", page);
 		}
+
+		/// <summary>The base typed on the page "Relevanzskala" (issue 72: no page set it) gives the page's and the report's amounts and a risk's
+		/// class: a loss of 150,000 on the base 2,000,000 lies between 5% and 10%, class 3.</summary>
+		[Fact]
+		public void Relevanzskala_TypedBaseGivesTheAmountsAndTheRisksClass() => F.Run(GetType(), nameof(RelevanzBasis_));
+		static void RelevanzBasis_()
+		{
+			NewDocumentWithRisks();
+			P.Ui(() => { var s = Doc.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 150000; });
+			P.Select(@"Risikoanalyse\Relevanzskala");
+			P.Ui(() => { foreach (var (box, text) in new[] { ("Basisgroesse", "Umsatz"), ("Basiswert", "2000000") }) { var b = Find<System.Windows.Forms.TextBox>(Page(), box); b.Focus(); b.Text = text; } });
+			Assert.Equal("20.000,00 €", P.Ui(() => Find<System.Windows.Forms.DataGridView>(Page()).Rows[0].Cells[2].Value));
+			Assert.Contains("Basisgröße Umsatz 2.000.000,00 € ", ReportViewerPages.Page(@"Relevanzskala\Relevanzskala"));
+			RiskPage(1);
+			Assert.EndsWith("Relevanz 3", P.Ui(() => ProgramHost.All(norlebex.Risiken.RisikoBewertungNode.Form).OfType<System.Windows.Forms.Label>().First(l => l.Text.StartsWith("Erwartungswert")).Text));
+		}
 	}
 }

@@ -33,5 +33,18 @@ namespace StratNav.Tests
 			Assert.Empty(P.Command("FileOpen"));
 			Assert.Equal(new[] { "Sprinkleranlage|False|True|25000" }, P.Ui(() => Doc.Risikoinventar().Risiken[0].praeventiv.Select(m => $"{m.bezeichnung}|{m.vermeiden}|{m.reduzieren}|{m.Einfuehrungskosten}").ToArray()));
 		}
+
+		/// <summary>The summary grid below calls a preventive measure "präventiv" (issue 72: it tested the editor's type and called every measure "reaktiv").</summary>
+		[Fact]
+		public void RiskMeasures_SummaryCallsAPreventiveMeasurePreventive() => F.Run(typeof(StratNavCommandTests), nameof(MeasureKind_));
+		static void MeasureKind_()
+		{
+			NewDocumentWithRisks();
+			RiskPage(2);
+			P.Ui(() => Find<Button>(norlebex.Risiken.RisikoMassnahmeNode.Form, "ButtonNew").PerformClick());
+			RiskPage(1);
+			RiskPage(2);
+			Assert.Equal(new[] { "präventiv" }, P.Ui(() => norlebex.Risiken.RisikoMassnahmeNode.Form.Grid.Rows.Cast<DataGridViewRow>().Select(r => (string)r.Cells["Art"].Value).ToArray()));
+		}
 	}
 }

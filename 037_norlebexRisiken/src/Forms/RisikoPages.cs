@@ -263,7 +263,7 @@ namespace norlebex.Risiken.Forms
             m_versicherungen = versicherungen;
             var rows = risiko.praeventiv.Cast<Massnahme>().Concat(risiko.reaktiv).Select(m => new
             {
-                Art = m is PraeventiveMassnahme ? "präventiv" : "reaktiv",
+                Art = m is teldarel.data.PraeventiveMassnahme ? "präventiv" : "reaktiv",
                 Bezeichnung = m.bezeichnung,
                 Zielsetzung = m.zielsetzung,
                 Versicherung = m.Art == Massnahme.ArtVersicherung ? versicherungen?.ByID(m.versicherung)?.MixMemberName : "",
@@ -288,14 +288,17 @@ namespace norlebex.Risiken.Forms
 namespace norlebex.Risiken
 {
     /// <summary>
-    /// The relevance scale of the document: the basis value and the upper limits of the five
-    /// relevance classes as shares of it and as amounts.
+    /// The relevance scale of the document: the basis value (its name and amount, typed in) and the upper limits of the five
+    /// relevance classes as shares of it and as amounts (of the base the risks are classified against: without a typed one, the computed default).
     /// </summary>
     public class RelevanzSkala : UserControl
     {
         protected readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
+        protected readonly TextBox m_basis = new TextBox { Name = "Basisgroesse", Width = 150 };
+        protected readonly TextBox m_wert = new TextBox { Name = "Basiswert", Width = 150 };
         protected RisikoRelevanz m_relevanz;
         protected INumberConvertible<double> m_currency;
+        protected IDocument m_document;
 
         public RelevanzSkala()
         {
@@ -304,15 +307,31 @@ namespace norlebex.Risiken
             m_grid.Columns.Add("Betrag", "Obergrenze");
             m_grid.Columns[0].ReadOnly = m_grid.Columns[2].ReadOnly = true;
             m_grid.CellEndEdit += OnCellEndEdit;
+            var kopf = new FlowLayoutPanel { Dock = DockStyle.Top, AutoSize = true };
+            kopf.Controls.AddRange(new Control[] { new Label { Text = "Basisgröße", AutoSize = true }, m_basis, new Label { Text = "Basiswert", AutoSize = true }, m_wert });
+            // Both are written as typed (RI.Risikorelevanz's basis and wert: the report and the risks' classes read them); text that is no amount is not taken.
+            m_basis.TextChanged += (s, e) => { if (m_relevanz != null) m_relevanz.basis = m_basis.Text; };
+            m_wert.TextChanged += (s, e) => { if (m_relevanz != null && TryParse(m_wert.Text, out double v)) { m_relevanz.wert = v; Fill(); } };
             Controls.Add(m_grid);
+            Controls.Add(kopf);
         }
 
         public void SetRelevanz(RisikoRelevanz relevanz, INumberConvertible<double> currency, Evdavik.Aggr.GeneralOptions options = null, IDocument doc = null)
         {
-            m_relevanz = relevanz;
+            m_relevanz = null; // the boxes are filled, not typed in
             m_currency = currency;
+            m_document = doc;
+            m_basis.Text = relevanz?.basis;
+            m_wert.Text = relevanz == null ? "" : currency?.Format(relevanz.wert) ?? relevanz.wert.ToString("N0");
+            m_relevanz = relevanz;
             m_grid.Columns[1].ReadOnly = options != null && !options.relevanzeditable; // Extras, Einstellungen, "Allgemein": "Relevanz bearbeitbar"
             Fill();
+        }
+
+        private bool TryParse(string text, out double v)
+        {
+            if (m_currency == null) return double.TryParse(text, out v);
+            try { v = m_currency.Parse(text, true); return true; } catch (Exception) { v = 0; return false; }
         }
 
         protected static readonly string[] Limits = { "limit12", "limit23", "limit34", "limit45" };
@@ -321,10 +340,11 @@ namespace norlebex.Risiken
         {
             m_grid.Rows.Clear();
             if (m_relevanz == null) return;
+            double basis = m_document == null ? m_relevanz.wert : new data.RisikoRelevanzService(m_document, m_relevanz, new RisikoRelevanzSkala(m_relevanz), false).BasisWert;
             for (int i = 0; i < Limits.Length; i++)
             {
                 float limit = (float)typeof(RisikoRelevanz).GetField(Limits[i]).GetValue(m_relevanz);
-                double betrag = limit * m_relevanz.wert;
+                double betrag = limit * basis;
                 m_grid.Rows.Add((i + 1).ToString(), (limit * 100).ToString("0.##"), m_currency?.Format(betrag) ?? betrag.ToString("N0"));
             }
         }
