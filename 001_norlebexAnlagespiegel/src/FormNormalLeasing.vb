@@ -135,8 +135,10 @@ Implements Evdavik.ICultureChanged
   End Sub
 
   Private Sub Zinssatz_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Zinssatz.TextChanged
-    ' The table is rebuilt only when GetDoubleValue returns True.
-    If Zinssatz.GetDoubleValue(m_leasing.zinssatz.Festzins) Then
+    ' The table is rebuilt only when GetDoubleValue returns True; a refused entry leaves the stored value as it was.
+    Dim v As Double
+    If Zinssatz.GetDoubleValue(v) Then
+      m_leasing.zinssatz.Festzins = v
       UpdateZahlungsreihe()
     End If
   End Sub
@@ -151,7 +153,9 @@ Implements Evdavik.ICultureChanged
   End Sub
 
   Private Sub Leasingrate_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Leasingrate.TextChanged
-    If Leasingrate.GetDoubleValue(m_leasing.LeasingRateProJahr) Then
+    Dim v As Double
+    If Leasingrate.GetDoubleValue(v) Then
+      m_leasing.LeasingRateProJahr = v
       UpdateZahlungsreihe()
     End If
   End Sub

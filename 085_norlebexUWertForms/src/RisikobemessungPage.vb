@@ -96,15 +96,15 @@ Public Class RisikobemessungPage
 
     Public Sub OnApply(ByVal bok As Boolean)
 
-        Dim diversifikationsfaktor As Double
-        alpha1.GetDoubleValue(diversifikationsfaktor)
-        unt.UWParameter.Diversifikationsfaktor = 1.0 - diversifikationsfaktor
-        R0.GetDoubleValue(unt.UWParameter.KorrR0)
+        ' A refused entry (marked on its box) leaves the stored value as it was.
+        Dim v As Double
+        If alpha1.GetDoubleValue(v) Then unt.UWParameter.Diversifikationsfaktor = 1.0 - v
+        If R0.GetDoubleValue(v) Then unt.UWParameter.KorrR0 = v
         unt.UWParameter.ergebnisbezug = CStr(Ergebnisbezug.SelectedValue)
         unt.UWParameter.risikobezug = CStr(Risikobezug.SelectedValue)
         unt.UWParameter.Risikomass = CType(BoxRisikomass.SelectedIndex + 1, RisikomassTyp)
         unt.UWParameter.KorrMehrjaehrig = mehrjaehrig.Checked
-        Kaufpreis.GetDoubleValue(unt.UWParameter.kaufpreis)
+        If Kaufpreis.GetDoubleValue(v) Then unt.UWParameter.kaufpreis = v
         ' No selection (-1) is stored as False.
         unt.UWParameter.blockweise = blockweise.SelectedIndex = 1
 

@@ -20,7 +20,7 @@ namespace StratNav.Tests
 		static LeasingInventar Leasing => Doc.Get(AnlageDoc.Leasinginventar);
 
 		/// <summary>"Neues Leasing" on "Anlageinventar" adds a contract from the plan's start and opens its page; a rate of 1200 typed there
-		/// is the first plan year's row of its payments and the page's report lists it; its delete button takes it out again.</summary>
+		/// is the first plan year's row of its payments and the page's report lists it ("abc" after it is refused and keeps it); its delete button takes it out again.</summary>
 		[Fact]
 		public void NewLeasing_IsEditedOnItsPageAndListedInTheReport() => F.Run(typeof(FNavSimulationTests), nameof(NewLeasing_));
 		static void NewLeasing_()
@@ -41,6 +41,8 @@ namespace StratNav.Tests
 			Assert.InRange(rows[0], 1199, 1200); // the rate times the plan year's length in years (365 / 365.25)
 			var l = P.Ui(() => Leasing.leasing.Single());
 			Assert.Equal((1200.0, P.Ui(() => Doc.PlanJahresabschluesse()[0].startdate)), (l.LeasingRateProJahr, l.LeasingBeginn));
+			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).First(c => c.Name == "Leasingrate").Text = "abc");
+			Assert.Equal(1200.0, P.Ui(() => l.LeasingRateProJahr));
 			// the page's report lists it (RenderNL after the assets)
 			P.Select("Anlageinventar");
 			var report = P.Ui(() => (Evdavik.Render.Paragraph)typeof(FormKredite).GetField("m_rc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(P.Program.CurrentNode.control()));
@@ -54,7 +56,7 @@ namespace StratNav.Tests
 
 		/// <summary>Two leasing contracts (yearly rates 1000 and 3000 from the plan's start), one in each of the bundles "Mix 1" and "Mix 2":
 		/// the run simulates the reference and one alternative a bundle, each with its contract's rate as leasing expense (a result requested
-		/// as on the options page "Simulationsergebnisse").</summary>
+		/// as on the options page "Simulationsergebnisse"), which lowers its pre-tax result (5000 - 1000 in the reference).</summary>
 		[Fact]
 		public void Simulate_OneAlternativeABundle() => F.Run(typeof(FNavSimulationTests), nameof(Simulate_));
 		static void Simulate_()
@@ -80,6 +82,18 @@ namespace StratNav.Tests
 			Assert.InRange(aufwand[1], 999, 1000);
 			Assert.Equal(3 * aufwand[1], aufwand[2], 6);
 			Assert.Null(r["sonstigerAufwandLeasing", 0, 3]);
+			for (int a = 0; a < 3; a++) Assert.Equal(4000 - aufwand[a], r["ErgebnisVorSteuer", 0, a].mw, 6);
+		}
+
+		/// <summary>After the run "3D-Histogramm" offers the reference and each bundle's alternative.</summary>
+		[Fact]
+		public void Simulate_TheResultPageOffersEachBundle() => F.Run(typeof(FNavSimulationTests), nameof(ResultPage_));
+		static void ResultPage_()
+		{
+			Simulate_();
+			P.Select("3D-Histogramm");
+			var box = P.Ui(() => (ComboBox)P.Program.CurrentNode.control().GetType().GetField("BoxAlternative1", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(P.Program.CurrentNode.control()));
+			Assert.Equal(3, P.Ui(() => box.Items.Count));
 		}
 	}
 }

@@ -37,5 +37,17 @@ namespace StratNav.Tests
 			for (int year = 0; year < 3; year++)
 				Assert.Equal(r["ErgebnisVorSteuer", year, 0].mw + 0.5 * r["ErgebnisVorSteuer", year, 1].mw, r["ErgebnisVorSteuer", year, 2].mw, 6);
 		}
+
+		/// <summary>After the run "Korrelationen" offers the subsidiaries and the group.</summary>
+		[Fact]
+		public void Simulate_TheResultPageOffersTheSubsidiariesAndTheGroup() => F.Run(typeof(HoldingSimulationTests), nameof(ResultPage_));
+		static void ResultPage_()
+		{
+			Simulate_();
+			P.Select("Korrelationen");
+			var box = P.Ui(() => (System.Windows.Forms.ComboBox)P.Program.CurrentNode.control().GetType().GetField("BoxAlternative1", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(P.Program.CurrentNode.control()));
+			var names = P.Ui(() => box.Items.Cast<string>().ToArray());
+			Assert.Equal(new[] { "tochter-", "tochter-", "Konzern" }, names.Select(n => n.StartsWith("tochter-") ? "tochter-" : n)); // the saved files' names
+		}
 	}
 }

@@ -56,6 +56,24 @@ namespace StratNav.Tests
 			Assert.Empty(P.Command("EditOptions"));
 			Assert.Equal(1, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.steuersatz0));
 		}
+
+		/// <summary>Tab "Risikobemessung": "x" in Diversifikationsfaktor is refused and OK leaves the stored factor as it was.</summary>
+		[Fact]
+		public void RisikobemessungTab_ARefusedEntryKeepsTheValue() => F.Run(typeof(StratNavCommandTests), nameof(RisikobemessungRefused_));
+		static void RisikobemessungRefused_()
+		{
+			NewDocument();
+			var before = P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.Diversifikationsfaktor);
+			P.Answer(f =>
+			{
+				var box = ProgramHost.All(Tab(f, "Risikobemessung")).OfType<Evdavik.BaseCtrl.DoubleBox>().Single(b => b.Name == "alpha1");
+				box.Text = "x";
+				f.ValidateChildren();
+				return ProgramHost.Press(f, "OK");
+			});
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.Equal(before, P.Ui(() => new norlebex.UWert.UWDocument(Doc).UWParameter.Diversifikationsfaktor));
+		}
 	}
 
 	/// <summary>The second configuration's options dialog (StratNav2.dat).</summary>

@@ -330,7 +330,7 @@ namespace StratNav.Tests
             var b = new norlebex.Risiken.Versicherung.VersicherungsBuendelManager().NichtLeereNichtDoppelteBuendel(doc, 4, dup);
             Assert.Equal(3, b.MixCount);
             Assert.Equal(new[] { "Feuer", "Haftpflicht" }, b[1].Instrumente.Cast<Versicherung>().Select(v => v.police));
-            Assert.Contains("3", dup.ToString());
+            Assert.Contains("Bündel 2 ", dup.ToString());
         }
 
         [Fact]

@@ -68,7 +68,7 @@ namespace Evdavik.Aggr
 				var mix = InstrumenteToMix(i, doc);
 				if (i > 0 && (mix.Length == 0 || result.Any(m => m.SameMembers(mix))))
 				{
-					names?.AppendLine(string.Format("Bündel {0} ist leer oder gleich einem anderen und wird nicht simuliert", i + 1));
+					names?.AppendLine(string.Format("Bündel {0} ist leer oder gleich einem anderen und wird nicht simuliert", i));
 					continue;
 				}
 				result.Add(mix);
