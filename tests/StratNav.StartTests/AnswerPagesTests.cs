@@ -62,6 +62,40 @@ namespace StratNav.Tests
 			Assert.Equal("hoch", P.Ui(() => Cell("Kundennaehe", "significance").FormattedValue));
 		}
 
+		/// <summary>Kundennähe's "Bedeutung" changed from "hoch" to "mittel", and "gering" picked for Kaufkraft, answered before the page was
+		/// selected again (its cell then holds 0), are stored (under Mono the cell parsed the label as a number and refused it).</summary>
+		[Fact]
+		public void Survey_ASignificanceChangedOrPickedAfterReopeningIsStored() => F.Run(typeof(StratNavCommandTests), nameof(SignificanceAgain_));
+		static void SignificanceAgain_()
+		{
+			NewDocument();
+			DataGridView grid = null;
+			DataGridViewCell Cell(string id, string column) => grid.Rows.Cast<DataGridViewRow>().Single(r => id.Equals(r.Cells["qid"].Value)).Cells[column];
+			void Pick(string id, int index) => P.Ui(() =>
+			{
+				grid = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().Single();
+				grid.CurrentCell = Cell(id, "significance");
+				Assert.True(grid.BeginEdit(true));
+				((ComboBox)grid.EditingControl).SelectedIndex = index;
+				grid.EndEdit();
+			});
+			P.Select("Standortanalyse");
+			P.Ui(() =>
+			{
+				grid = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().Single();
+				var click = typeof(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic | BindingFlags.Instance);
+				foreach (var (id, choice) in new[] { ("Kundennaehe", "X2"), ("Kaufkraft", "X0") })
+					click.Invoke(grid, new object[] { new DataGridViewCellEventArgs(grid.Columns[choice].Index, Cell(id, choice).RowIndex) });
+			});
+			Pick("Kundennaehe", 2);
+			Pick("Kundennaehe", 1);
+			P.Select("Survey Auswertung");
+			P.Select("Standortanalyse");
+			Pick("Kaufkraft", 0);
+			var answers = P.Ui(() => ((Evdavik.Survey.SurveyResults)Doc["NORLEBEX.Survey"]).objects.Single().answers.answers);
+			Assert.Equal((2.0, 1.0), (answers["Kundennaehe"].significance, answers["Kaufkraft"].significance));
+		}
+
 		/// <summary>Lage: Makrolage "riskant" (2), Mikrolage "vielversprechend" (6): REPCLIMMO's sum is their mean 4, the histogram has a half at 2 and at 6.</summary>
 		[Fact]
 		public void CLImmo_TwoAnswersShowInTheReportAndTheHistogram() => F.Run(typeof(StratNavCommandTests), nameof(CLImmo_));

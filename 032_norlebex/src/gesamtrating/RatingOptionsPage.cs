@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Windows.Forms;
 using Evdavik.Aggr;
 using Evdavik.Documents;
@@ -14,9 +15,12 @@ namespace norlebex.gesamtrating {
 	public class RatingOptionsPage: OptionsPageDefinition {
 		public RatingOptionsPage() : base("GesamtratingProjekt", "Gesamtrating") {}
 		/// <summary>
-		/// The page edits the document's internal future-potential weights (the member the extension
-		/// creates as a copy of the constants) and its external ones.
+		/// The page edits the document's external future-potential weights of the parts that the report
+		/// (ReportGesamtrating) weighs by them, under the parts' ids; the report reads no internal ones.
 		/// </summary>
-		public override UserControl CreatePage(IFormOptions form, IDocument doc) =>new RatingPage((FormOptions)form, new SafeWrap<Zukunftspotential>(doc, GR.Zukunftspotential).Content, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content);
+		public override UserControl CreatePage(IFormOptions form, IDocument doc) {
+			var parts = new IRatingPart[] { new QualitativesRating(doc), new FinanzratingMW(doc) };
+			return new RatingPage((FormOptions)form, null, new SafeWrap<Zukunftspotential>(doc, "TELDAREL.ZPE").Content, parts.Select(p => p.id).ToArray(), parts.Select(p => p.Label).ToArray());
+		}
 	}
 }

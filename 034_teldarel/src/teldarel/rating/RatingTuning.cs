@@ -47,18 +47,24 @@ namespace teldarel.rating
     }
 
     /// <summary>
-    /// Options page "Gesamtrating": the weights of the four part ratings for the internal (ZPI)
-    /// and external (ZPE) future potential; written back on OK/Apply.
+    /// Options page "Gesamtrating": the weights of the four part ratings (or of the parts given) for the
+    /// internal (ZPI) and external (ZPE) future potential; written back on OK/Apply.
     /// </summary>
     public class RatingPage : UserControl
     {
-        static readonly string[] keys = { "banken", "branchen", "erfolgspotentiale", "finanzen" };
-        static readonly string[] labels = { "Rating.Bankenrating", "Rating.Branchenrating", "Rating.Erfolgspotentiale", "Rating.Finanzrating" };
+        static readonly string[] parts = { "banken", "branchen", "erfolgspotentiale", "finanzen" };
+        static readonly string[] partlabels = { "Rating.Bankenrating", "Rating.Branchenrating", "Rating.Erfolgspotentiale", "Rating.Finanzrating" };
+        readonly string[] keys;
         readonly Zukunftspotential m_zpi, m_zpe;
-        readonly NumericUpDown[,] m_boxes = new NumericUpDown[keys.Length, 2];
+        readonly NumericUpDown[,] m_boxes;
 
-        public RatingPage(FormOptions form, Zukunftspotential zpi, Zukunftspotential zpe)
+        public RatingPage(FormOptions form, Zukunftspotential zpi, Zukunftspotential zpe) : this(form, zpi, zpe, parts, partlabels) { }
+
+        /// <summary>The weights under keys, each shown with its label (a text's key or the text); a column without its weights is disabled.</summary>
+        public RatingPage(FormOptions form, Zukunftspotential zpi, Zukunftspotential zpe, string[] keys, string[] labels)
         {
+            this.keys = keys;
+            m_boxes = new NumericUpDown[keys.Length, 2];
             m_zpi = zpi;
             m_zpe = zpe;
             var loc = _CentralServices.Translator(Evdavik.Central.Instance);

@@ -23,9 +23,10 @@ namespace Evdavik.BaseCtrl
 
 		public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
 		{
-			var value = base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter);
-			var item = Item(value, DisplayMember);
-			return item == null ? value : Member(item, ValueMember);
+			// the label maps to its item's value first: Mono's own parse converts it to the type of the value the cell holds (a number's
+			// label is no number)
+			var item = Item(formattedValue, DisplayMember);
+			return item == null ? base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter) : Member(item, ValueMember);
 		}
 	}
 }
