@@ -140,15 +140,23 @@ namespace norlebex.Risiken
 
                     // UpdateData may still be rebuilding the "J" columns. Wait briefly, request
                     // the fill again and go back to waiting so the pass retries once the columns
-                    // exist.
-                    if (!treeGridView1.Columns.Contains("J" + i))
+                    // exist. A rebuild while this thread looks them up (a column gone, the list
+                    // changed under its enumeration) leaves the pass: UpdateData requests a new one.
+                    try
                     {
-                        Thread.Sleep(100);
-                        m_startfill.Set();
+                        if (!treeGridView1.Columns.Contains("J" + i))
+                        {
+                            Thread.Sleep(100);
+                            m_startfill.Set();
+                            break;
+                        }
+
+                        FillColumn(m_Jahre[i], "J" + i);
+                    }
+                    catch (System.Exception)
+                    {
                         break;
                     }
-
-                    FillColumn(m_Jahre[i], "J" + i);
                 }
             }
         }

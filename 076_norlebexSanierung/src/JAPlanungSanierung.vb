@@ -32,7 +32,7 @@ Public Class JAPlanungSanierung
         Dim modnorm As Aggr.IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name)
         Dim expectedValueStatic As Aggr.IPeriodModification = Document("VC.DREIECK.ERWARTUNGSWERT")
         Dim expectedValueDynamic As Aggr.IPeriodModification
-        expectedValueDynamic = Document("TELDAREL.RI.ERWARTUNGSWERT")
+        expectedValueDynamic = Evdavik.Services._RIServicesExtension.AoRisikenErwartungswert(Document)
 
         Dim ekmod As Aggr.IPeriodModification = Document.Get(Of Aggr.IPeriodModification)(UWert.VC.EKMODIFIKATION)
 

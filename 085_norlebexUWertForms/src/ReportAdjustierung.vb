@@ -148,7 +148,7 @@ Public Class ReportAdjustierung
         Dim fremdgeld As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENRESTKOSTEN.Name)
         Dim normalizer As IPeriodModification = Document(norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name)
         Dim mndreieck As IPeriodModification = Document("VC.DREIECK.ERWARTUNGSWERT")
-        Dim ricorr As IPeriodModification = Document("TELDAREL.RI.ERWARTUNGSWERT")
+        Dim ricorr As IPeriodModification = Evdavik.Services._RIServicesExtension.AoRisikenErwartungswert(Document)
         Dim ekrendite As IPeriodModification = Document("VC.EKMODIFIKATION")
 
         ' The Erwartungswerte version holds the same layers as Adjustiert but without this

@@ -82,7 +82,8 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>"Jahresabschlüsse und Planung" adds the version "Statische Massnahmen" (issue 63): material at the measures' quota 0.9 is 360,
-		/// the result's gain (40 less 30 % tax, 28) repays bank debt at the valuation's debt rate of 5 %, 1.40 less interest.</summary>
+		/// the result's gain (40 less 30 % tax, 28) repays bank debt at the valuation's debt rate of 5 %, 1.40 less interest.
+		/// Its heading row names each column: the actual year, the plan year's date with each version (issue 70).</summary>
 		[Fact]
 		public void JAReport_ShowsThePlanWithTheStaticMeasures() => F.Run(GetType(), nameof(JAReportMeasures_));
 		static void JAReportMeasures_()
@@ -90,9 +91,56 @@ namespace StratNav.Tests
 			Statement();
 			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.materialkostenquote = 0.9);
 			var text = Page("Jahresabschlüsse und Planung");
+			var (ist, plan) = P.Ui(() => (Doc.IstJahresabschluesse().letzter().jahrgang, Doc.PlanJahresabschluesse().letzter().enddate.ToString("d")));
+			Assert.Matches(ist + "\\s+" + plan + "\\s+Originalplanung\\s+" + plan + "\\s+Statische Maßnahmen\\s+Umsatzerlöse", text);
 			foreach (var (label, values) in new[] { ("Materialaufwand", "400,00 €\\s+400,00 €\\s+360,00 €"), ("Zinsaufwand", "20,00 €\\s+20,00 €\\s+18,60 €"),
 				("Ergebnis vor Steuern", "280,00 €\\s+280,00 €\\s+321,40 €") })
 				Assert.Matches(label + "\\s+" + values, text);
+		}
+
+		/// <summary>A plan year's DuPont shows the plan with the measures (issue 70): the measures' quota 0.9 gives the pre-tax result 321.40
+		/// (as "Jahresabschlüsse und Planung"), its return on sales 321.40 / 1000.</summary>
+		[Fact]
+		public void DuPont_APlanYearWithTheMeasures() => F.Run(GetType(), nameof(DuPontPlan_));
+		static void DuPontPlan_()
+		{
+			Statement();
+			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.materialkostenquote = 0.9);
+			var text = Page("Planjahre\\" + P.Ui(() => Doc.PlanJahresabschluesse().letzter().jahrgang) + "\\DuPont");
+			Assert.Matches("Umsatzrendite\\s+32,1%", text);
+		}
+
+		/// <summary>A risk's expected loss (probability 1, loss 100) enters "Adjustierte Planung"'s version "Erwartungswerte" (issue 70): the plan
+		/// year's pre-tax result 280 less 100.</summary>
+		[Fact]
+		public void Adjustierung_TheRisksExpectedLoss() => F.Run(GetType(), nameof(AdjustierungRisk_));
+		static void AdjustierungRisk_()
+		{
+			Statement();
+			Assert.Empty(P.Command("FileGenerateRisk"));
+			P.Ui(() =>
+			{
+				var risks = Doc.Risikoinventar().Risiken;
+				foreach (var r in risks) r.ResetSchaeden();
+				var s = risks[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 100;
+			});
+			Assert.Matches("Ergebnis vor Steuern\\s+280,00 €\\s+180,00 €", Page("Adjustierte Planung"));
+		}
+
+		/// <summary>The JA-Editor fills its year columns on a thread of its own; rebuilding them meanwhile (each showing of the page does, ten
+		/// years here) must not end the fill thread or the program (issue 70): the columns end filled.</summary>
+		[Fact]
+		public void JAEditor_ColumnsRebuiltWhileTheyFill() => F.Run(GetType(), nameof(JAEditor_));
+		static void JAEditor_()
+		{
+			Statement();
+			P.Ui(() => { var plan = Doc.PlanJahresabschluesse(); for (int i = 0; i < 8; i++) { var j = plan.CreateJahresabschluss(); j.enddate = plan.letzter().enddate.AddYears(1); plan.Add(j); } });
+			P.Select("JA-Editor");
+			var node = P.Ui(() => (Evdavik.Nodes.FormNode)P.Program.CurrentNode);
+			var grid = P.Ui(() => Visible.OfType<Evdavik.TGV.TreeGridView>().Single());
+			P.Ui(() => { for (var end = DateTime.Now.AddSeconds(3); DateTime.Now < end;) node.ToForm(); });
+			for (int i = 0; i < 50 && !(P.Ui(() => grid.Rows[0].Cells["J1"].Value) is double); i++) System.Threading.Thread.Sleep(100);
+			Assert.Equal(1000.0, P.Ui(() => grid.Rows[0].Cells["J1"].Value));
 		}
 
 		[Fact]

@@ -45,7 +45,7 @@ namespace norlebex.uprofil
 			var normalizer			= (IPeriodModification) Document[norlebex.Massnahmen.MN.MASSNAHMENNORMALIZER.Name];
 
 			var erwartungmassnahmen	= (IPeriodModification) Document["VC.DREIECK.ERWARTUNGSWERT"];
-			var erwartungrm			= (IPeriodModification) Document["TELDAREL.RI.ERWARTUNGSWERT"];
+			var erwartungrm			= Document.AoRisikenErwartungswert();
 
 			var t					= Central.Instance.Translator();
 			

@@ -109,7 +109,9 @@ namespace norlebex.uprofil
 
 		protected override void CreateContent ()
 		{
-			// the table and its span (one label column, one per statement, a delta column when WithDelta is set) come from RenderTable
+			// the table and its span (one label column, one per statement, a delta column when WithDelta is set) come from RenderTable;
+			// the first row names each statement's column (its bezeichnung: the year, or the date and version)
+			AddTitleRow (new JAConfig.ReportLine (null, " "), (PropertyTemplate)Central.Instance.GlobalTemplates ().isttemplate.SourceTemplate);
 			RenderReport ();
 			AdditionalRows (table);
 		}
