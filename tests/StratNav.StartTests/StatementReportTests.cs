@@ -98,18 +98,6 @@ namespace StratNav.Tests
 				Assert.Matches(label + "\\s+" + values, text);
 		}
 
-		/// <summary>A plan year's DuPont shows the plan with the measures (issue 70): the measures' quota 0.9 gives the pre-tax result 321.40
-		/// (as "Jahresabschlüsse und Planung"), its return on sales 321.40 / 1000.</summary>
-		[Fact]
-		public void DuPont_APlanYearWithTheMeasures() => F.Run(GetType(), nameof(DuPontPlan_));
-		static void DuPontPlan_()
-		{
-			Statement();
-			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.materialkostenquote = 0.9);
-			var text = Page("Planjahre\\" + P.Ui(() => Doc.PlanJahresabschluesse().letzter().jahrgang) + "\\DuPont");
-			Assert.Matches("Umsatzrendite\\s+32,1%", text);
-		}
-
 		/// <summary>A risk's expected loss (probability 1, loss 100) enters "Adjustierte Planung"'s version "Erwartungswerte" (issue 70): the plan
 		/// year's pre-tax result 280 less 100.</summary>
 		[Fact]

@@ -60,9 +60,8 @@ namespace norlebex.uprofil
 
     /// <summary>
     /// Applies the interest, modification, remaining-cost, expected-value, risk and normalizer
-    /// changes to a plan year and returns the adjusted year (the expected value of the restructuring
-    /// adjustments where their extension registers it). The input year is returned unchanged if it
-    /// is not a plan.
+    /// changes to a plan year and returns the adjusted year. The input year is returned unchanged
+    /// if it is not a plan or the expected-value entry is missing.
     /// </summary>
     public static Jahresabschluss ApplyMassnahme (Jahresabschluss j, IDocument doc)
     {
@@ -74,6 +73,9 @@ namespace norlebex.uprofil
         return j;
 
       var unzugezogen = doc["VC.DREIECK.ERWARTUNGSWERT"] as IPeriodModification;
+
+      if (unzugezogen == null)
+        return j;
 
       var additive = new ReportJahresabschlussKonfiguration ();
 
