@@ -650,7 +650,7 @@ namespace norlebex.Holding
 					Jahresabschluss[] nwerb=new JASuccessorManager("Holding", (Jahresabschluss)(w.prevperiods.Last()), (Evdavik.Properties.IPropertyProviderCreator)t, setup.MaxPeriods).Successors;
 					l=nwerb;
 
-					RDoc rdoc=(RDoc)context["doc"];
+					IRDoc rdoc=context.Get<IRDoc>(Ctx.RDoc);
 					foreach (PropertyValueTemplate pvt in t.SourceTemplate.GetTemplates())
 					{
 						// Writable double fields that are excluded from summing are taken directly
