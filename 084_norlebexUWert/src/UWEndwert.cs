@@ -80,11 +80,14 @@ namespace norlebex.UWert
             return UWEndwertGrundwert() + UWEndwertAusstattung() + UWEndwertAusschuettung();
         }
 
-        public double UWEndwertAusschuettung()
+        public double UWEndwertAusschuettung() => UWEndwertAusschuettung(out _, out _);
+
+        /// <summary>The payouts' value with its two parts: sicher the fixed payouts', unsicher the uncertain ones' (NaN when a year's result is missing).</summary>
+        public double UWEndwertAusschuettung(out double sicher, out double unsicher)
         {
+            sicher = unsicher = 0;
             if (!m_sra.Simulated)
-                return double.NaN;
-            double sumdi = 0;
+                return sicher = unsicher = double.NaN;
             double ausch0 = 0;
             double ln;
             // The fixed payout is discounted at the risk-free rate only; the uncertain payout uses
@@ -113,21 +116,21 @@ namespace norlebex.UWert
                 // not discounted at all.
                 dic.StepTo(t);
                 // den risikolosen Anteil bis jetzt
-                sumdi += dic.Diskont(ausch0 * ln);
+                sicher += dic.Diskont(ausch0 * ln);
                 Result r = m_sra.Result(Positionen.unsichereAusschuettung, t);
                 // A single missing year result makes the whole payout value NaN rather than a
                 // partial sum.
                 if (r == null)
-                    return double.NaN;
+                    return unsicher = double.NaN;
                 // A fresh discounter is created each year and stepped to t+1, so uncertain payouts
                 // are discounted one period further than fixed ones.
                 IDiskont di = DiskontEKK.CreateDiskont(u.EKK(), m_sra, u.rlz);
                 di.StepTo(t + 1);
                 // die Anteile jeder einzelnen Jahres
                 // betrachten
-                sumdi += di.Diskont(r.mw);
+                unsicher += di.Diskont(r.mw);
             }
-            return sumdi;
+            return sicher + unsicher;
         }
         public double UWEndwertAusstattung()
         {

@@ -94,7 +94,8 @@ namespace norlebex.UWert
 
         public double PERatingStatisch(UnternehmenswertParameter uw)
         {
-            return m_planungen[Mult.Year]["FinanzratingPD"];
+            // the default probability of the year's financial rating (the options' factor and power)
+            return RatingPod.R15_To_P((float)m_planungen[Mult.Year]["Finanzrating"]);
         }
 
         public override double Unternehmenswert()

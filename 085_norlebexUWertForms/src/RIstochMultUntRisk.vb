@@ -8,8 +8,9 @@ Imports Evdavik.Documents
 Imports Evdavik.Services
 
 ''' <summary>
-''' Company risks: sale price risk and equity need. RenderTable reads neither m_doc nor m_uw, so the
-''' output does not depend on SetData.
+''' Company risks after a run (mix 0): the sale price risk (the exit price's risk amount as the certainty
+''' equivalent takes it, SAQRisikoprofil.Verlust) and the equity need (the one-year risk amount in t=0 that
+''' UWEndwert's equity endowment takes); empty before a run. SetData must run before RenderTable.
 ''' </summary>
 Public Class RIstochMultUntRisk
 	Inherits Render.TableRenderInfo
@@ -35,6 +36,11 @@ Public Class RIstochMultUntRisk
 		table = New TableDef()
 		table.align = ContentAlignment.MiddleRight
 		table.Columns(0).maxwidth = 300
+		Dim w() As Double = {Double.NaN, Double.NaN}
+		If m_doc.SimResultAlternative(0).Simulated Then
+			Dim e As New UWEndwert(m_doc, 0)
+			w = {New SAQRisikoprofil(e.u, m_doc.doc).Verlust(m_doc.SimResultAlternative(0).Result(Positionen.EndwertPreis, m_uw.Year)), e.EKB.EinjahresRisikomenge(0)}
+		End If
 
 		'-- Titel-'
 		With table.AddRow()
@@ -63,7 +69,7 @@ Public Class RIstochMultUntRisk
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(Central.Instance.Translator()("VC.Verkaufspreisrisiko"))
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(0)))
 		End With
 
 		With table.AddRow()
@@ -75,7 +81,7 @@ Public Class RIstochMultUntRisk
 			.align = ContentAlignment.MiddleCenter
 			.endheader = True
 			.AddCell(Central.Instance.Translator()("VC.Eigenkapitalbedarf"))
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(1)))
 		End With
 
 
@@ -90,7 +96,7 @@ Public Class RIstochMultUntRisk
 	End Sub
 
 	''' <summary>
-	''' Only stores the references, and nothing in this class reads them.
+	''' Only stores the references.
 	''' </summary>
 	Public Sub SetData(doc As UWDocument, uw As EndwertMethode)
 		m_doc = doc

@@ -11,7 +11,7 @@ Imports Evdavik.Services
 ''' Value calculation for t=0 in four columns: label, formula, calculation, result. Light-gray bold
 ''' rows open the sections exit price, distributions, equity endowment and company value; their result
 ''' is the run's value in t=0 (UWEndwert, mix 0), the company value the sum of the three, empty before a
-''' run. Regular rows below them carry the details.
+''' run. Regular rows below them carry the details: the distributions' uncertain and certain parts.
 ''' </summary>
 Public Class RIstochMultWertBerechnung
 	Inherits Render.TableRenderInfo
@@ -37,10 +37,11 @@ Public Class RIstochMultWertBerechnung
 		table = New TableDef()
 		table.align = ContentAlignment.MiddleRight
 		table.Columns(0).maxwidth = 300
-		Dim w() As Double = {Double.NaN, Double.NaN, Double.NaN, Double.NaN}
+		Dim w() As Double = {Double.NaN, Double.NaN, Double.NaN, Double.NaN, Double.NaN, Double.NaN}
 		If m_doc.SimResultAlternative(0).Simulated Then
 			Dim e As New UWEndwert(m_doc, 0)
-			w = {e.UWEndwertGrundwert(), e.UWEndwertAusschuettung(), e.UWEndwertAusstattung(), e.Unternehmenswert()}
+			Dim sicher, unsicher As Double
+			w = {e.UWEndwertGrundwert(), e.UWEndwertAusschuettung(sicher, unsicher), e.UWEndwertAusstattung(), e.Unternehmenswert(), unsicher, sicher}
 		End If
 
 		'-- Titel --'
@@ -138,7 +139,7 @@ Public Class RIstochMultWertBerechnung
 			.AddCell(Central.Instance.Translator()("VC.WertUnsichererAusschüttungen"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(4)))
 		End With
 
 		With table.AddRow()
@@ -152,7 +153,7 @@ Public Class RIstochMultWertBerechnung
 			.AddCell(Central.Instance.Translator()("VC.WertSichererAusschüttungen"))
 			.AddCell(String.Empty)
 			.AddCell(String.Empty)
-			.AddCell(String.Empty)
+			.AddCell(RIstochMultSimErg.Text(w(5)))
 		End With
 
 		With table.AddRow()
@@ -214,7 +215,7 @@ Public Class RIstochMultWertBerechnung
 	End Sub
 
 	''' <summary>
-	''' Only stores the references. RenderTable here reads neither field.
+	''' Only stores the references.
 	''' </summary>
 	Public Sub SetData(doc As UWDocument, uw As EndwertMethode)
 		m_doc = doc

@@ -69,7 +69,8 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max);
-		/// after a run the report shows the exit year's findings (EBIT 3,000 times the plan multiple 6) and the value in t=0 the valuation (UWEndwert) takes.</summary>
+		/// after a run the report shows the exit year's findings (EBIT 3,000 times the plan multiple 6) and the value in t=0 the valuation (UWEndwert) takes;
+		/// without risks the sale price and the equity need bear none (issue 69).</summary>
 		[Fact]
 		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
 		static void Multiplikator_()
@@ -90,6 +91,30 @@ namespace StratNav.Tests
 			var value = P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return new norlebex.UWert.UWEndwert(uw, 0).Unternehmenswert(); });
 			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
 			Assert.Contains("t=0 3.000,00 Multiplikator 6,00 Net Book Value im Jahr t=0 0,00 Unsicherer Exitpreis im Jahr t=0 18.000,00", page);
+			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
+			Assert.Contains("Verkaufspreisrisiko 0,00 Eigenkapitalbedarf 0,00", page);
+		}
+
+		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks (issue 69): the report shows the payouts, certain
+		/// (the plan's fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (200 at the cost of equity over t+1 years, 200 / 1.08²), the company value,
+		/// and the risks: the sale price's and the equity need, each the loss at the low 5 % end of its figure (exit price in t=1, profit in t=0).</summary>
+		[Fact]
+		public void StochasticMultiplier_ExitYear2027_PayoutsRisksAndValue() => F.Run(GetType(), nameof(ExitYear2027_));
+		static void ExitYear2027_()
+		{
+			DocumentWithTwoRisks(true);
+			P.Ui(() =>
+			{
+				var plan = Doc.PlanJahresabschluesse().letzter(); plan["FesteAusschuettung"] = 100; plan["unsichereAusschuettung"] = 200;
+				var e = new norlebex.UWert.UWDocument(Doc).UWParameter.Endwert; e.Year = 1; e.FaktorPlan = 5;
+			});
+			var run = SimulateCommand(200);
+			Assert.Null(run.Error);
+			double Loss(string name, int year) => System.Math.Max(0, -run.Ergebnisse.Result[name, year, 0].Quantilwert(0.95));
+			var value = P.Ui(() => new norlebex.UWert.UWEndwert(new norlebex.UWert.UWDocument(Doc), 0).Unternehmenswert());
+			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
+			Assert.Contains($"Verkaufspreisrisiko {Loss("EndwertPreis", 1):N2} Eigenkapitalbedarf {Loss("Gewinn", 0):N2}", page);
+			Assert.Contains($"Ausschüttungen {100 / 1.03 + 200 / 1.08 / 1.08:N2} Wert unsicherer Ausschüttungen {200 / 1.08 / 1.08:N2} Wert sicherer Ausschüttungen {100 / 1.03:N2}", page);
 			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
 		}
 

@@ -71,7 +71,7 @@ namespace norlebex.UWert
             if (m_e == null || ini.Period != m_year) return;
             ini.ResultInitializer.AddResult(new ResultRequest(Positionen.EndwertPreis, ini)
             {
-                Field = { MitMittelwert = true, MitQuantilen = true, MitVerteilung = true },
+                Field = { MitMittelwert = true, MitQuantilen = true, MitVerteilung = true, ReverseNiveau = true }, // its risk is a low price (Result.VaR), as RisikoprofilResult's
                 Source = new PreisSource(m_e.Position, m_e.FaktorPlan)
             });
         }
@@ -88,10 +88,10 @@ namespace norlebex.UWert
         }
     }
 
-    /// <summary>Requests the per-year results the valuation methods read: the payment base, the risk base, sales and interest, and the capital the WACC weighs (WACCParamPerSimYear, UWDCF).</summary>
+    /// <summary>Requests the per-year results the valuation methods read: the payment base, the risk base, sales and interest, the capital the WACC weighs (WACCParamPerSimYear, UWDCF) and the uncertain payout (UWEndwert).</summary>
     public class UWComponent : SimComponent
     {
-        static readonly string[] Kapital = { "eigenkapital", "verzinslicheVerbindlichkeiten", "pensionsrueckstellungen", "fremdkapital", "nettobankverbindlichkeiten", "eigenkapitalquote", "ImpliziterZinssatz", "betriebsnotwendigesVermoegenCE", "EBIT", "Bilanzgewinn" };
+        static readonly string[] Kapital = { "eigenkapital", "verzinslicheVerbindlichkeiten", "pensionsrueckstellungen", "fremdkapital", "nettobankverbindlichkeiten", "eigenkapitalquote", "ImpliziterZinssatz", "betriebsnotwendigesVermoegenCE", "EBIT", "Bilanzgewinn", "unsichereAusschuettung" };
         readonly IResultFrame m_frame;
         string[] m_names;
         public UWComponent(IResultFrame frame) { m_frame = frame; }
@@ -105,9 +105,9 @@ namespace norlebex.UWert
             foreach (var n in m_names)
                 if (!string.IsNullOrEmpty(n) && setup.PrepareTemplate.SimTemplate.HasTemplate(n))
                 {
-                    // the risk measures need the distribution, so a plainer request of the same name is replaced
+                    // the risk measures need the distribution, so a plainer request of the same name is replaced; the risk is the lower end (Result.VaR), as RisikoprofilResult's
                     ini.ResultInitializer.RemoveResult(n);
-                    ini.ResultInitializer.AddResult(new ResultRequest(n, ini) { Field = { MitMittelwert = true, MitQuantilen = true, MitVerteilung = true } });
+                    ini.ResultInitializer.AddResult(new ResultRequest(n, ini) { Field = { MitMittelwert = true, MitQuantilen = true, MitVerteilung = true, ReverseNiveau = true } });
                 }
             foreach (var n in Kapital)
                 if (setup.PrepareTemplate.SimTemplate.HasTemplate(n))
