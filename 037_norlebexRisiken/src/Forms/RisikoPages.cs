@@ -296,6 +296,7 @@ namespace norlebex.Risiken
         protected readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
         protected readonly TextBox m_basis = new TextBox { Name = "Basisgroesse", Width = 150 };
         protected readonly TextBox m_wert = new TextBox { Name = "Basiswert", Width = 150 };
+        protected readonly ErrorProvider m_fehler = new ErrorProvider();
         protected RisikoRelevanz m_relevanz;
         protected INumberConvertible<double> m_currency;
         protected IDocument m_document;
@@ -309,9 +310,14 @@ namespace norlebex.Risiken
             m_grid.CellEndEdit += OnCellEndEdit;
             var kopf = new FlowLayoutPanel { Dock = DockStyle.Top, AutoSize = true };
             kopf.Controls.AddRange(new Control[] { new Label { Text = "Basisgröße", AutoSize = true }, m_basis, new Label { Text = "Basiswert", AutoSize = true }, m_wert });
-            // Both are written as typed (RI.Risikorelevanz's basis and wert: the report and the risks' classes read them); text that is no amount is not taken.
+            // Both are written as typed (RI.Risikorelevanz's basis and wert: the report and the risks' classes read them); text that is no amount is not taken, and is marked.
             m_basis.TextChanged += (s, e) => { if (m_relevanz != null) m_relevanz.basis = m_basis.Text; };
-            m_wert.TextChanged += (s, e) => { if (m_relevanz != null && TryParse(m_wert.Text, out double v)) { m_relevanz.wert = v; Fill(); } };
+            m_wert.TextChanged += (s, e) =>
+            {
+                bool ok = TryParse(m_wert.Text, out double v);
+                m_fehler.SetError(m_wert, ok ? "" : "\"" + m_wert.Text + "\" ist kein Betrag");
+                if (ok && m_relevanz != null) { m_relevanz.wert = v; Fill(); }
+            };
             Controls.Add(m_grid);
             Controls.Add(kopf);
         }
