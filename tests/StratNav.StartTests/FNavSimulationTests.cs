@@ -85,7 +85,8 @@ namespace StratNav.Tests
 			for (int a = 0; a < 3; a++) Assert.Equal(4000 - aufwand[a], r["ErgebnisVorSteuer", 0, a].mw, 6);
 		}
 
-		/// <summary>After the run "3D-Histogramm" offers the reference and each bundle's alternative.</summary>
+		/// <summary>After the run "3D-Histogramm" offers the reference and each bundle's alternative, named as the run makes them
+		/// (not as the real-estate run names its alternatives).</summary>
 		[Fact]
 		public void Simulate_TheResultPageOffersEachBundle() => F.Run(typeof(FNavSimulationTests), nameof(ResultPage_));
 		static void ResultPage_()
@@ -93,7 +94,7 @@ namespace StratNav.Tests
 			Simulate_();
 			P.Select("3D-Histogramm");
 			var box = P.Ui(() => (ComboBox)P.Program.CurrentNode.control().GetType().GetField("BoxAlternative1", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(P.Program.CurrentNode.control()));
-			Assert.Equal(3, P.Ui(() => box.Items.Count));
+			Assert.Equal(new[] { "Basis", "Alternative 1", "Alternative 2" }, P.Ui(() => box.Items.Cast<string>().ToArray()));
 		}
 	}
 }
