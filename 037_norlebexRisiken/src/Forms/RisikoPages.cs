@@ -296,7 +296,7 @@ namespace norlebex.Risiken
         protected readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
         protected readonly TextBox m_basis = new TextBox { Name = "Basisgroesse", Width = 150 };
         protected readonly TextBox m_wert = new TextBox { Name = "Basiswert", Width = 150 };
-        protected readonly ErrorProvider m_fehler = new ErrorProvider();
+        protected readonly ErrorProvider m_fehler = new ErrorProvider { BlinkStyle = ErrorBlinkStyle.NeverBlink };
         protected RisikoRelevanz m_relevanz;
         protected INumberConvertible<double> m_currency;
         protected IDocument m_document;
