@@ -40,10 +40,12 @@ namespace Evdavik.Distribution
 			set
 			{
 				// Mono sets it last as the edit begins, after the row index has cleared the edited value (.NET never sets it):
-				// under Mono the editor takes up the current cell's text and value here, as .NET's text-box cell and CabinetCell give them.
+				// under Mono the editor takes up the current cell's text and value here, as .NET's text-box cell and CabinetCell give them;
+				// the text is selected, so that typing replaces it, as it does on .NET.
 				if (System.Type.GetType("Mono.Runtime") == null)
 					throw new System.NotSupportedException();
 				Text = dataGridView.CurrentCell.FormattedValue as string;
+				SelectAll();
 				EditedValue = new CabinetOrDouble(dataGridView.CurrentCell.Value, rowIndex);
 			}
 		}

@@ -310,9 +310,10 @@ namespace norlebex.Risiken
             m_grid.CellEndEdit += OnCellEndEdit;
             var kopf = new FlowLayoutPanel { Dock = DockStyle.Top, AutoSize = true };
             kopf.Controls.AddRange(new Control[] { new Label { Text = "Basisgröße", AutoSize = true }, m_basis, new Label { Text = "Basiswert", AutoSize = true }, m_wert });
-            // Both are written as typed (RI.Risikorelevanz's basis and wert: the report and the risks' classes read them); text that is no amount is not taken, and is marked.
+            // Both are written (RI.Risikorelevanz's basis and wert: the report and the risks' classes read them), the name as typed, the value
+            // when its entry is done, as the other amount boxes take theirs; text that is no amount is not taken, and is marked.
             m_basis.TextChanged += (s, e) => { if (m_relevanz != null) m_relevanz.basis = m_basis.Text; };
-            m_wert.TextChanged += (s, e) =>
+            m_wert.Validated += (s, e) =>
             {
                 bool ok = TryParse(m_wert.Text, out double v);
                 m_fehler.SetError(m_wert, ok ? "" : "\"" + m_wert.Text + "\" ist kein Betrag");

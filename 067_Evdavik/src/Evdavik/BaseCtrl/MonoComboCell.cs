@@ -21,6 +21,17 @@ namespace Evdavik.BaseCtrl
 			return base.GetFormattedValue(item == null ? null : Member(item, DisplayMember), rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
 		}
 
+		public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
+		{
+			base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+			// the editor opens on the cell's item (none for a value that is no item's): Mono's selects nothing for a data source, so its
+			// list stood where the last edit left it; none is set twice, as the first moves the list's position to its start, selecting its first item
+			var editor = (ComboBox)DataGridView.EditingControl;
+			var item = Item(GetValue(rowIndex), ValueMember);
+			editor.SelectedItem = item;
+			if (item == null) editor.SelectedIndex = -1;
+		}
+
 		public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
 		{
 			// the label maps to its item's value first: Mono's own parse converts it to the type of the value the cell holds (a number's
