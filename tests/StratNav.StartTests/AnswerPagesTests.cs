@@ -96,6 +96,32 @@ namespace StratNav.Tests
 			Assert.Equal((2.0, 1.0), (answers["Kundennaehe"].significance, answers["Kaufkraft"].significance));
 		}
 
+		/// <summary>"Bedeutung" changed with the keyboard (issue 76): Kundennähe "hoch" and Kaufkraft "gering" picked by their letters, then Up on
+		/// Kundennähe's stores "mittel", the item above its own (the editor stood where the last edit left its list: Up from "gering" kept "gering");
+		/// Verkehr's, which has none, opens on none.</summary>
+		[Fact]
+		public void Survey_ASignificanceChangedWithTheKeyboardStartsFromTheCellsOwn() => F.Run(typeof(StratNavCommandTests), nameof(SignificanceKeys_));
+		static void SignificanceKeys_()
+		{
+			NewDocument();
+			P.Select("Standortanalyse");
+			DataGridView grid = null;
+			void Edit(string id, params object[] keys) => P.Ui(() =>
+			{
+				grid = ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().Single();
+				grid.CurrentCell = grid.Rows.Cast<DataGridViewRow>().Single(r => id.Equals(r.Cells["qid"].Value)).Cells["significance"];
+				grid.Focus();
+				ProgramHost.TypeKeys(new object[] { System.Windows.Forms.Keys.F2 }.Concat(keys).ToArray());
+			});
+			Edit("Kundennaehe", "h", System.Windows.Forms.Keys.Return);
+			Edit("Kaufkraft", "g", System.Windows.Forms.Keys.Return);
+			Edit("Kundennaehe", System.Windows.Forms.Keys.Up);
+			var answers = P.Ui(() => ((Evdavik.Survey.SurveyResults)Doc["NORLEBEX.Survey"]).objects.Single().answers.answers);
+			Assert.Equal((2.0, 1.0), (answers["Kundennaehe"].significance, answers["Kaufkraft"].significance));
+			Edit("Verkehr");
+			Assert.Equal("", P.Ui(() => grid.EditingControl.Text));
+		}
+
 		/// <summary>Lage: Makrolage "riskant" (2), Mikrolage "vielversprechend" (6): REPCLIMMO's sum is their mean 4, the histogram has a half at 2 and at 6.</summary>
 		[Fact]
 		public void CLImmo_TwoAnswersShowInTheReportAndTheHistogram() => F.Run(typeof(StratNavCommandTests), nameof(CLImmo_));

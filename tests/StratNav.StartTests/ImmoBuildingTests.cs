@@ -135,6 +135,29 @@ namespace StratNav.Tests
 			Assert.Equal(before + 12 * 1000, after, 6);
 		}
 
+		/// <summary>"Gebäude" pane, "Gebäudekosten": 1000 typed into a new cost's "Höhe" (the row a click on the grid's last row adds) is stored
+		/// as 1,000 (issue 76: under Mono the digits went before the cell's "0,0000 €", storing 10,000).</summary>
+		[Fact]
+		public void BuildingCost_PriceTypedIntoANewRowIsStoredAsTyped() => F.Run(typeof(ImmoBuildingTests), nameof(CostTyped_));
+		static void CostTyped_()
+		{
+			TreeWalkTests.DocumentWithData();
+			P.Select("Immobilien");
+			var costs = new BuildingCostList { new BuildingCost() };
+			P.Ui(() =>
+			{
+				var building = Layer.NodeList.Single(n => n.SpeciesName == "Building");
+				building.set_ItemObject("BuildingCosts", costs);
+				Layer.Select(building);
+				Application.DoEvents();
+				var grid = ProgramHost.All(ProgramHost.All(P.Program.CurrentNode.control()).OfType<BuildingCostControl>().Single(c => c.Visible)).OfType<DataGridView>().Single();
+				grid.CurrentCell = grid.Rows[0].Cells["price"];
+				grid.Focus();
+				ProgramHost.TypeKeys("1000", Keys.Tab);
+			});
+			Assert.Equal(1000, P.Ui(() => costs.Single().price.FixedValue));
+		}
+
 		/// <summary>"Gebäude" pane, its edit button: the dialog "Gebäudekosten" offers "Bezug" and "Turnus" as choices of their values, both in view.</summary>
 		[Fact]
 		public void BuildingCostDialog_OffersReferenceAndRecurrence() => F.Run(typeof(ImmoBuildingTests), nameof(CostDialog_));

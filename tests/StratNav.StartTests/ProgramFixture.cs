@@ -322,6 +322,26 @@ namespace StratNav.Tests
 
 		public static IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
 
+		/// <summary>Keys as the message loop hands them to the control in focus: key down, its character (a letter's or digit's), key up.</summary>
+		public static void TypeKeys(params object[] keys)
+		{
+			var wndProc = typeof(Control).GetMethod("WndProc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+			void Send(int msg, int w)
+			{
+				var c = All(Current.Window).First(x => x.Focused);
+				var m = System.Windows.Forms.Message.Create(c.Handle, msg, (IntPtr)w, IntPtr.Zero);
+				if (c.PreProcessControlMessage(ref m) != PreProcessControlState.MessageProcessed) wndProc.Invoke(c, new object[] { m });
+			}
+			foreach (var k in keys.SelectMany(k => k is string t ? t.Cast<object>() : new[] { k }))
+			{
+				int code = k is char ch ? char.ToUpperInvariant(ch) : (int)k;
+				Send(0x100, code);
+				if (k is char) Send(0x102, (char)k);
+				Send(0x101, code);
+				Application.DoEvents();
+			}
+		}
+
 		/// <summary>Mono's file dialogs are forms: types the file name into its name box and presses Open/Save.</summary>
 		public static Func<Form, bool> FileDialog(string file) => f =>
 		{
