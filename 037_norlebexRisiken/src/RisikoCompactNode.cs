@@ -280,6 +280,13 @@ namespace norlebex.Risiken
 			Form.SetDocument(m_document, m_risiko);
 			Form.SetTabItems(m_tabitems, m_cursel);
 		}
+
+		/// <summary>The last review's date reaches the risk when its picker is validated: leaving the page or saving validates it.</summary>
+		public override void FromForm()
+		{
+			base.FromForm();
+			m_form?.ValidateChildren();
+		}
 	}
 
 

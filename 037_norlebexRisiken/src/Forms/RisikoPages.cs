@@ -220,15 +220,33 @@ namespace norlebex.Risiken.Forms
     /// <summary>Monitoring of a risk: review cycle, measure and its history of reviews.</summary>
     public class RisikoUeberwachung : RisikoPage
     {
+        /// <summary>The review cycle (days) and the last review: the risk's zyklus and last, written as the control reports them.</summary>
+        public readonly MonitoringCycle Zyklus = new MonitoringCycle { Dock = DockStyle.Top };
+
+        public RisikoUeberwachung()
+        {
+            Controls.Add(Zyklus);
+            Controls.SetChildIndex(Zyklus, 1); // below the tabs and the info line, above the grid
+            Zyklus.PropertyChanged += (s, e) =>
+            {
+                if (m_risiko == null) return;
+                if (e.PropertyName == nameof(MonitoringCycle.Zyklus)) m_risiko.zyklus = Zyklus.Zyklus; else m_risiko.last = Zyklus.Date;
+                ShowInfo();
+            };
+        }
+
         public void SetDocument(IDocument doc, Risiko risiko)
         {
             SetDocument(doc);
             m_risiko = risiko;
             if (risiko != null && risiko.histories == null) risiko.histories = new System.ComponentModel.BindingList<RisikoHistorie>();
-            m_info.Text = risiko == null ? "" : string.Format("Messgröße: {0}    Prüfung: {1}    Zyklus: {2}", risiko.messgroesse, risiko.pruefung, risiko.ZyklusText());
+            ShowInfo();
+            if (risiko != null) { Zyklus.Zyklus = risiko.zyklus; Zyklus.Date = risiko.last; }
             m_grid.AutoGenerateColumns = true;
             m_grid.DataSource = risiko?.histories;
         }
+
+        void ShowInfo() => m_info.Text = m_risiko == null ? "" : string.Format("Messgröße: {0}    Prüfung: {1}    Zyklus: {2}", m_risiko.messgroesse, m_risiko.pruefung, m_risiko.ZyklusText());
     }
 
     /// <summary>The measures of a risk: the list of its preventive measures with their editor (the selected one is kept by the node), below all measures (preventive, then reactive).</summary>

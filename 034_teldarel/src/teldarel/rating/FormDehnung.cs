@@ -29,7 +29,6 @@ namespace teldarel.rating
             if (tuning != null)
             {
                 form.ApplyClicked += OnApply;
-                ResourceCulture.Handle(this);
                 FullTableMatrix fullTableMatrix = new FullTableMatrix(4, 4, typeof(float));
                 fullTableMatrix.Column[0].width = 100f;
                 fullTableMatrix.Column[1].width = 100f;
@@ -47,6 +46,7 @@ namespace teldarel.rating
                     }
                 }
                 FileTable.matrix = fullTableMatrix;
+                ResourceCulture.Handle(this); // names the matrix's rows and columns
                 FileTable.RowHeader.Width = 120;
                 FileTable.ColumnHeader.Height = 22;
             }

@@ -410,6 +410,18 @@ namespace teldarel.rating {
 		}
 	}
 
+	/// <summary>The document's rating fine-tuning (TELDAREL.RTuning), Ctrl+Alt+P.</summary>
+	[OptionsPage("RatingTuning","Rating-Feineinstellung")]
+	public class RatingTuningPage: OptionsPageDefinition {
+		public RatingTuningPage(): base("RatingTuning","RatingTuning") {
+
+		}
+
+		public override UserControl CreatePage(IFormOptions form,IDocument doc) {
+			return new FormDehnung(form,(RatingTuning)doc["TELDAREL.RTuning"]);
+		}
+	}
+
 	[OptionsPage("Gesamtrating","Gesamtrating")]
 	public class RatingOptionsPage: OptionsPageDefinition {
 		public RatingOptionsPage(): base("Gesamtrating","Rating") {

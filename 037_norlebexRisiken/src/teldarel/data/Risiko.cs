@@ -32,7 +32,7 @@ namespace teldarel.data
         public string RisikoIndividuelleBeschreibung { get; set; }
         public string RisikoWechselwirkungen { get; set; }
         public string bewertung, pruefung, messgroesse, dokumentation;
-        /// <summary>Monitoring cycle in months; 0 means none.</summary>
+        /// <summary>Monitoring cycle in days as MonitoringCycle writes it (720, 360, 180, 90, 30, 7, 1; -1 as needed); 0 means none picked.</summary>
         public int zyklus;
         public bool DoNotUse;
         /// <summary>Dravonix import (055): process/risk ids, responsible department, occurrence probability, measure.</summary>
@@ -105,7 +105,8 @@ namespace teldarel.data
 
         public string HandhabungsText() => string.Join(", ", praeventiv.Select(m => m.bezeichnung).Concat(reaktiv.Select(m => m.bezeichnung)).Where(s => !string.IsNullOrEmpty(s)));
 
-        public string ZyklusText() => zyklus <= 0 ? "" : zyklus == 1 ? "monatlich" : zyklus == 3 ? "quartalsweise" : zyklus == 12 ? "jährlich" : $"alle {zyklus} Monate";
+        /// <summary>The cycle as MonitoringCycle's button names it (string table "Risiko.Zyklus" and the days, -1 "Risiko.Zyklus0"); other values have no text.</summary>
+        public string ZyklusText() => zyklus == -1 || new[] { 720, 360, 180, 90, 30, 7, 1 }.Contains(zyklus) ? Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)["Risiko.Zyklus" + Math.Max(zyklus, 0)] : "";
 
         /// <summary>Asks the views of this risk to show the given page.</summary>
         public void OnActivate(int page) => Activate?.Invoke(page);
