@@ -95,8 +95,9 @@ namespace StratNav.Tests
 			Assert.Contains("Verkaufspreisrisiko 0,00 Eigenkapitalbedarf 0,00", page);
 		}
 
-		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks (issue 69): the report shows the payouts, certain
-		/// (the plan's fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (200 at the cost of equity over t+1 years, 200 / 1.08²), the company value,
+		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks (issue 69): the report shows the payouts typed on
+		/// the plan year's page (issue 82), certain (the fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (the payout ratio 0.5 of the run's annual
+		/// surplus at the cost of equity over t+1 years, / 1.08²), the company value,
 		/// and the risks: the sale price's and the equity need, each the loss at the low 5 % end of its figure (exit price in t=1, profit in t=0).</summary>
 		[Fact]
 		public void StochasticMultiplier_ExitYear2027_PayoutsRisksAndValue() => F.Run(GetType(), nameof(ExitYear2027_));
@@ -105,16 +106,30 @@ namespace StratNav.Tests
 			DocumentWithTwoRisks(true);
 			P.Ui(() =>
 			{
-				var plan = Doc.PlanJahresabschluesse().letzter(); plan["FesteAusschuettung"] = 100; plan["unsichereAusschuettung"] = 200;
 				var e = new norlebex.UWert.UWDocument(Doc).UWParameter.Endwert; e.Year = 1; e.FaktorPlan = 5;
 			});
+			P.Select("Plan-Bilanz");
+			P.Ui(() =>
+			{
+				var boxes = ProgramHost.All(P.Window).OfType<norlebex.uprofil.PlanInputControl>().Where(c => c.Visible).ToList();
+				foreach (var (line, text) in new[] { ("FesteAusschuettung", "100"), ("ausschuettungsquote", "0,5") })
+				{
+					boxes.Single(c => c.Name == line).InputControl.Focus(); Application.DoEvents();
+					boxes.Single(c => c.Name == line).InputControl.Text = text;
+					boxes.First(c => c.Name != line).InputControl.Focus(); Application.DoEvents();
+				}
+			});
+			P.Select("Risiken"); // leaving the page writes it back
+			Assert.Equal(new[] { 100, 0.5 }, P.Ui(() => new[] { "FesteAusschuettung", "ausschuettungsquote" }.Select(n => Doc.PlanJahresabschluesse().letzter()[n])));
 			var run = SimulateCommand(200);
 			Assert.Null(run.Error);
+			var unsicher = run.Ergebnisse.Result["unsichereAusschuettung", 0, 0].mw;
+			Assert.True(unsicher > 0, unsicher.ToString());
 			double Loss(string name, int year) => System.Math.Max(0, -run.Ergebnisse.Result[name, year, 0].Quantilwert(0.95));
 			var value = P.Ui(() => new norlebex.UWert.UWEndwert(new norlebex.UWert.UWDocument(Doc), 0).Unternehmenswert());
 			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
 			Assert.Contains($"Verkaufspreisrisiko {Loss("EndwertPreis", 1):N2} Eigenkapitalbedarf {Loss("Gewinn", 0):N2}", page);
-			Assert.Contains($"Ausschüttungen {100 / 1.03 + 200 / 1.08 / 1.08:N2} Wert unsicherer Ausschüttungen {200 / 1.08 / 1.08:N2} Wert sicherer Ausschüttungen {100 / 1.03:N2}", page);
+			Assert.Contains($"Ausschüttungen {100 / 1.03 + unsicher / 1.08 / 1.08:N2} Wert unsicherer Ausschüttungen {unsicher / 1.08 / 1.08:N2} Wert sicherer Ausschüttungen {100 / 1.03:N2}", page);
 			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
 		}
 
