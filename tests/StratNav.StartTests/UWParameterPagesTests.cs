@@ -97,7 +97,7 @@ namespace StratNav.Tests
 
 		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks (issue 69): the report shows the payouts typed on
 		/// the plan year's page (issue 82), certain (the fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (the payout ratio 0.5 of the run's annual
-		/// surplus at the cost of equity over t+1 years, / 1.08²), the company value,
+		/// surplus, typed as 50 %, at the cost of equity over t+1 years, / 1.08²), the company value,
 		/// and the risks: the sale price's and the equity need, each the loss at the low 5 % end of its figure (exit price in t=1, profit in t=0).</summary>
 		[Fact]
 		public void StochasticMultiplier_ExitYear2027_PayoutsRisksAndValue() => F.Run(GetType(), nameof(ExitYear2027_));
@@ -112,7 +112,7 @@ namespace StratNav.Tests
 			P.Ui(() =>
 			{
 				var boxes = ProgramHost.All(P.Window).OfType<norlebex.uprofil.PlanInputControl>().Where(c => c.Visible).ToList();
-				foreach (var (line, text) in new[] { ("FesteAusschuettung", "100"), ("ausschuettungsquote", "0,5") })
+				foreach (var (line, text) in new[] { ("FesteAusschuettung", "100"), ("ausschuettungsquote", "50") })
 				{
 					boxes.Single(c => c.Name == line).InputControl.Focus(); Application.DoEvents();
 					boxes.Single(c => c.Name == line).InputControl.Text = text;
