@@ -321,6 +321,7 @@ namespace norlebex.Risiken
       this.grid.Size = new System.Drawing.Size(636, 384);
       this.grid.TabIndex = 0;
       this.grid.CellValidated += new System.Windows.Forms.DataGridViewCellEventHandler(this.grid_CellValidated);
+      this.grid.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.grid_CellValidated); // Mono validates before it sets the cell's value
       this.grid.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.grid_DataError);
       // 
       // splitContainer1

@@ -25,7 +25,9 @@ namespace Evdavik.TimeSeries
         /// </summary>
         public override void Validated(DataGridViewCellEventArgs e)
         {
-            object v = DataGridView.Rows[e.RowIndex].Cells[e.ColumnIndex].Value;
+            var cell = DataGridView.Rows[e.RowIndex].Cells[e.ColumnIndex];
+            // Mono raises CellValidated before it sets the cell's value: the edited text is read as the commit parses it.
+            object v = cell.IsInEditMode ? cell.ParseFormattedValue(cell.EditedFormattedValue, cell.InheritedStyle, null, null) : cell.Value;
             if (v is double)
                 m_paramset[m_param.name] = (double)v;
             else

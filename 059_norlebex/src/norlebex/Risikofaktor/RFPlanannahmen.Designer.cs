@@ -65,6 +65,7 @@ namespace norlebex.Risikofaktor
             this.dataGridView1.Size = new System.Drawing.Size(639, 215);
             this.dataGridView1.TabIndex = 51;
             this.dataGridView1.CellValidated += new System.Windows.Forms.DataGridViewCellEventHandler(this.dataGridView1_CellValidated);
+            this.dataGridView1.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.dataGridView1_CellValidated); // Mono validates before it sets the cell's value
             // 
             // Help1
             // 
