@@ -320,8 +320,7 @@ namespace norlebex.Risiken
       this.grid.RowHeadersVisible = false;
       this.grid.Size = new System.Drawing.Size(636, 384);
       this.grid.TabIndex = 0;
-      this.grid.CellValidated += new System.Windows.Forms.DataGridViewCellEventHandler(this.grid_CellValidated);
-      this.grid.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.grid_CellValidated); // Mono validates before it sets the cell's value
+      this.grid.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.grid_CellValidated); // after the cell holds the typed value (Mono raises CellValidated before it sets it)
       this.grid.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.grid_DataError);
       // 
       // splitContainer1

@@ -43,8 +43,7 @@ namespace norlebex.Risiken
             this.treeGridView1.CellEnter += new System.Windows.Forms.DataGridViewCellEventHandler(this.treeGridView1_CellEnter);
             this.treeGridView1.CellFormatting += new System.Windows.Forms.DataGridViewCellFormattingEventHandler(this.treeGridView1_CellFormatting);
             this.treeGridView1.CellParsing += new System.Windows.Forms.DataGridViewCellParsingEventHandler(this.treeGridView1_CellParsing);
-            this.treeGridView1.CellValidated += new System.Windows.Forms.DataGridViewCellEventHandler(this.treeGridView1_CellValidated);
-            this.treeGridView1.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.treeGridView1_CellValidated); // Mono validates before it sets the cell's value
+            this.treeGridView1.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.treeGridView1_CellValidated); // after the cell holds the typed value (Mono raises CellValidated before it sets it)
             this.treeGridView1.CellValidating += new System.Windows.Forms.DataGridViewCellValidatingEventHandler(this.treeGridView1_CellValidating);
             this.treeGridView1.RowsAdded += new System.Windows.Forms.DataGridViewRowsAddedEventHandler(this.treeGridView1_RowsAdded);
             // 
