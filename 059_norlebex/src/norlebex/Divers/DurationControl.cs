@@ -214,9 +214,14 @@ namespace norlebex.Divers
             }
          }
 
-      /// <summary>The box's value with the text typed into it, as .NET's NumericUpDown.Value gives it (Mono's parses the text only on
-      /// Return or when focus is lost, not on Tab).</summary>
-      static decimal Typed(NumericUpDown box) => decimal.TryParse(box.Text, out var v) ? Math.Min(box.Maximum, Math.Max(box.Minimum, v)) : box.Value;
+      /// <summary>The box's value after the text typed into it, as .NET's NumericUpDown.Value takes the text when read (Mono's takes it
+      /// only on Return or a click elsewhere, not on Tab).</summary>
+      static decimal Typed(NumericUpDown box)
+         {
+         if (decimal.TryParse(box.Text, out var v))
+            box.Value = Math.Min(box.Maximum, Math.Max(box.Minimum, v));
+         return box.Value;
+         }
 
       [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
       public DaySpan Span
