@@ -36,10 +36,13 @@ namespace norlebex.Divers
          SetStyle(ControlStyles.SupportsTransparentBackColor, true);
          BackColor = System.Drawing.Color.Transparent;
 
+         Tage.TextChanged += Take;
          Tage.TextChanged += new System.EventHandler(Tage_ValueChanged);
          Tage.ValueChanged += new System.EventHandler(Tage_ValueChanged);
+         Monate.TextChanged += Take;
          Monate.TextChanged += new System.EventHandler(Monate_ValueChanged);
          Monate.ValueChanged += new System.EventHandler(Monate_ValueChanged);
+         Jahre.TextChanged += Take;
          Jahre.TextChanged += new System.EventHandler(Jahre_ValueChanged);
          Jahre.ValueChanged += new System.EventHandler(Jahre_ValueChanged);
 
@@ -165,6 +168,15 @@ namespace norlebex.Divers
       internal System.Windows.Forms.NumericUpDown Monate;
       internal System.Windows.Forms.NumericUpDown Tage;
 
+      /// <summary>Takes the text typed into a box into its value, as .NET's NumericUpDown.Value does when the handlers read it (Mono's
+      /// takes it only on Return or a click elsewhere, not on Tab).</summary>
+      static void Take(object sender, EventArgs e)
+         {
+         var box = (NumericUpDown)sender;
+         if (decimal.TryParse(box.Text, out var v))
+            box.Value = Math.Min(box.Maximum, Math.Max(box.Minimum, v));
+         }
+
       private void Jahre_ValueChanged(object sender, EventArgs e)
          {
          // The Span setter raises DurationChanged once itself, so the per-box events are ignored
@@ -214,14 +226,9 @@ namespace norlebex.Divers
             }
          }
 
-      /// <summary>The box's value after the text typed into it, as .NET's NumericUpDown.Value takes the text when read (Mono's takes it
-      /// only on Return or a click elsewhere, not on Tab).</summary>
-      static decimal Typed(NumericUpDown box)
-         {
-         if (decimal.TryParse(box.Text, out var v))
-            box.Value = Math.Min(box.Maximum, Math.Max(box.Minimum, v));
-         return box.Value;
-         }
+      /// <summary>The box's value with the text typed into it, as .NET's NumericUpDown.Value gives it (Mono's parses the text only on
+      /// Return or when focus is lost, not on Tab).</summary>
+      static decimal Typed(NumericUpDown box) => decimal.TryParse(box.Text, out var v) ? Math.Min(box.Maximum, Math.Max(box.Minimum, v)) : box.Value;
 
       [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
       public DaySpan Span
