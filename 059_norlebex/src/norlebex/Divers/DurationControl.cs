@@ -226,18 +226,14 @@ namespace norlebex.Divers
             }
          }
 
-      /// <summary>The box's value with the text typed into it, as .NET's NumericUpDown.Value gives it (Mono's parses the text only on
-      /// Return or when focus is lost, not on Tab).</summary>
-      static decimal Typed(NumericUpDown box) => decimal.TryParse(box.Text, out var v) ? Math.Min(box.Maximum, Math.Max(box.Minimum, v)) : box.Value;
-
       [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
       public DaySpan Span
          {
          get
             {
-            var years = Convert.ToInt32(Typed(Jahre));
-            var months = Convert.ToInt32(Typed(Monate));
-            var days = Convert.ToInt32(Typed(Tage));
+            var years = Convert.ToInt32(Jahre.Value);
+            var months = Convert.ToInt32(Monate.Value);
+            var days = Convert.ToInt32(Tage.Value);
             return new DaySpan(years, months, days);
             }
          set
