@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using Xunit;
 using Evdavik.Services;
 using teldarel.data;
+using K = System.Windows.Forms.Keys; // the class has a method Keys
 
 namespace StratNav.Tests
 {
@@ -11,7 +12,7 @@ namespace StratNav.Tests
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A key pressed in the control (WM_KEYDOWN, as the keyboard gives it).</summary>
-		static void Press(Control c, System.Windows.Forms.Keys key)
+		static void Press(Control c, K key)
 		{
 			var m = Message.Create(c.Handle, 0x100, (IntPtr)key, IntPtr.Zero);
 			c.PreProcessMessage(ref m);
@@ -19,13 +20,13 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>Types the text into the grid's cell and leaves it with the key, or with a click on the tree (Keys.None).</summary>
-		static void TypeInto(DataGridView grid, DataGridViewCell cell, string text, System.Windows.Forms.Keys key)
+		static void TypeInto(DataGridView grid, DataGridViewCell cell, string text, K key)
 		{
 			grid.Focus();
 			grid.CurrentCell = cell;
 			grid.BeginEdit(true);
 			grid.EditingControl.Text = text;
-			if (key != System.Windows.Forms.Keys.None) Press(grid.EditingControl, key);
+			if (key != K.None) Press(grid.EditingControl, key);
 			else { P.Window.TreeView1.Focus(); Application.DoEvents(); }
 		}
 
@@ -39,7 +40,7 @@ namespace StratNav.Tests
 			P.Select("JA-Editor");
 			var grid = P.Ui(() => ProgramHost.All(P.Window).OfType<Evdavik.TGV.TreeGridView>().Single(g => g.Visible));
 			for (int i = 0; i < 50 && !(P.Ui(() => grid.Rows[0].Cells["J1"].Value) is double); i++) System.Threading.Thread.Sleep(100); // filled on its own thread
-			var lines = new[] { ("Umsatz", 3333.0, System.Windows.Forms.Keys.Return), ("Material", 1234.0, System.Windows.Forms.Keys.Tab), ("Personal", 222.0, System.Windows.Forms.Keys.None) };
+			var lines = new[] { ("Umsatz", 3333.0, K.Return), ("Material", 1234.0, K.Tab), ("Personal", 222.0, K.None) };
 			P.Ui(() =>
 			{
 				foreach (var (line, value, key) in lines)
@@ -57,7 +58,7 @@ namespace StratNav.Tests
 			NewDocument();
 			P.Select("Planannahmen der Risikofaktoren");
 			DataGridView Grid() => ProgramHost.All(P.Window).OfType<DataGridView>().Single(g => g.Visible);
-			var values = new[] { (1.5, System.Windows.Forms.Keys.Return), (2.25, System.Windows.Forms.Keys.Tab), (0.75, System.Windows.Forms.Keys.None) };
+			var values = new[] { (1.5, K.Return), (2.25, K.Tab), (0.75, K.None) };
 			P.Ui(() =>
 			{
 				var grid = Grid();
@@ -75,7 +76,7 @@ namespace StratNav.Tests
 		{
 			NewDocument();
 			P.Select("Risikofaktoren-Definition");
-			foreach (var (sigma, key) in new[] { (0.35, System.Windows.Forms.Keys.Tab), (0.45, System.Windows.Forms.Keys.None) })
+			foreach (var (sigma, key) in new[] { (0.35, K.Tab), (0.45, K.None) })
 			{
 				P.Ui(() =>
 				{
@@ -108,7 +109,7 @@ namespace StratNav.Tests
 				years.Focus();
 				text.SelectAll();
 				text.Text = "4";
-				Press(text, System.Windows.Forms.Keys.Tab);
+				Press(text, K.Tab);
 				var grid = (DataGrid)ProgramHost.All(page).Single(x => x.Name == "DataGrid1");
 				return (duration.StartReference, ProgramHost.All(duration).OfType<DateTimePicker>().Single().Value, ((System.Data.DataView)grid.DataSource).Count);
 			});
