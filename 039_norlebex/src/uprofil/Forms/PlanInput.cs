@@ -104,6 +104,8 @@ namespace norlebex.uprofil.Forms {
                                     numberstyle = NumberStyle,
                                     JAMemberExtra = il.member2, MinValue = il.MinValue, MaxValue = il.MaxValue
                                 };
+                                // A computed main member (the tax from its rate) is shown only, as on a sum line.
+                                if (!prop.Writeable) { ((PlanSteuerControl)control).InputControl.ReadOnly = true; ((PlanSteuerControl)control).ApplyButton.Visible = false; }
                                 if (extraprop != null) {
                                     ((PlanSteuerControl)control).extranumberstyle = extranumberstyle;
                                     ((PlanSteuerControl)control).extrareadonly = !extraprop.Writeable;
@@ -331,8 +333,8 @@ namespace norlebex.uprofil.Forms {
                 PlanInputControl c = o as PlanInputControl;
                 if (c != null) {
                     // Percentage-styled input lines are left alone, so a global change does not
-                    // scale ratios; sum lines follow their inputs.
-                    if (c.numberstyle != Evdavik.Formatting.numberstyle.Prozent && !(c is PlanSummeControl)) {
+                    // scale ratios; read-only lines (sums, a computed tax) follow their inputs.
+                    if (c.numberstyle != Evdavik.Formatting.numberstyle.Prozent && !c.InputControl.ReadOnly) {
                         c.ProzentControl.Text = prozente;
                         c.UpdateResult();
                     }
