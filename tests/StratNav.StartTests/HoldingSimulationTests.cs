@@ -17,7 +17,7 @@ namespace StratNav.Tests
 
 		/// <summary>Two saved subsidiaries (turnover 5000 and 9000, material 1000) taken on "Tochterunternehmen", the second at multiplier 0.5:
 		/// each year of the run's last alternative, the group, has the pre-tax result of the first plus half that of the second, and its
-		/// annual surplus is that less the tax at the group's own plan rate (25 %; a sum of the subsidiaries' rates taxed it at 0 and 45 %).</summary>
+		/// annual surplus is that less the tax at the group's own plan rate (25 % typed on its Plan-GuV; a sum of the subsidiaries' rates taxed it at 0 and 45 %).</summary>
 		[Fact]
 		public void Simulate_TheGroupIsTheWeightedSumOfItsSubsidiaries() => F.Run(typeof(HoldingSimulationTests), nameof(Simulate_));
 		static void Simulate_()
@@ -30,7 +30,9 @@ namespace StratNav.Tests
 				return HoldingCommandTests.SaveAs();
 			}).ToList();
 			Assert.Empty(P.Command("FileNew"));
-			P.Ui(() => { var hd = (norlebex.Holding.HoldingData)Doc["VC.Holding"]; hd.affiliates.AddNew().Filename = files[0]; var b = hd.affiliates.AddNew(); b.Filename = files[1]; b.Multiplier = 0.5; Doc.PlanJahresabschluesse().letzter()["steuersatz"] = 0.25; });
+			P.Select("Plan-GuV"); // the group's rate is typed beside its plan year's tax (issue 78)
+			PlanYearInputTests.TypeRate("25");
+			P.Ui(() => { var hd = (norlebex.Holding.HoldingData)Doc["VC.Holding"]; hd.affiliates.AddNew().Filename = files[0]; var b = hd.affiliates.AddNew(); b.Filename = files[1]; b.Multiplier = 0.5; });
 			var results = P.Ui(() => Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName));
 			P.Ui(() => results.AddDefinition(new Evdavik.Sim.QuantilDefinition("Jahresueberschuss", true, false, false, false, false, false)));
 			var run = StratNavCommandTests.SimulateCommand(100);

@@ -88,6 +88,39 @@ namespace StratNav.Tests
 			Assert.Matches("Fondsveränderungen\\s+60,00 €", text);
 		}
 
+		/// <summary>The Plan-GuV's tax line (issue 78): the rate typed beside the tax, 30 %, taxes the pre-tax result 3,900 (sales 5,500 less
+		/// material 1,100 and other 500) at 1,170 and leaves the annual surplus 2,730; the document saved and opened keeps the rate.</summary>
+		[Fact]
+		public void PlanGuv_TheTypedTaxRate_TaxesThePlanYear_KeptAfterSaveAndOpen() => F.Run(GetType(), nameof(TaxRate_));
+		static void TaxRate_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Select("Plan-GuV");
+			Type("Umsatz", 5500); Type("Material", 1100); Type("Sonstiges", 500);
+			TypeRate("30");
+			Assert.Equal(new[] { 3900.0, 1170.0, 2730.0 }, P.Ui(() => new[] { "ErgebnisVorSteuer", "EuESteuern", "Jahresueberschuss" }.Select(n => Math.Round(Doc.PlanJahresabschluesse()[0][n], 2)).ToArray()));
+			var file = Path.Combine(Path.GetTempPath(), "steuer-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".riko");
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileSaveAs"));
+			Assert.Empty(P.Command("FileNew"));
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileOpen"));
+			P.Select("Plan-GuV");
+			Assert.Equal("30,0", P.Ui(() => ProgramHost.All(P.Window).OfType<PlanSteuerControl>().Single(c => c.Visible).ExtraControl.Text.Trim()));
+			Assert.Equal(2730.0, P.Ui(() => Math.Round(Doc.PlanJahresabschluesse()[0]["Jahresueberschuss"], 2)));
+		}
+
+		/// <summary>Types the rate into the box beside the tax on the Plan-GuV shown and leaves the box.</summary>
+		internal static void TypeRate(string rate) => P.Ui(() =>
+		{
+			var line = ProgramHost.All(P.Window).OfType<PlanSteuerControl>().Single(c => c.Visible && c.Name == "EuESteuern");
+			line.ExtraControl.Focus();
+			line.ExtraControl.Text = rate;
+			ProgramHost.All(P.Window).OfType<PlanInputControl>().First(c => c.Visible && c != line).InputControl.Focus();
+			Application.DoEvents();
+		});
+
 		/// <summary>"Prozente ändern" +10 % on the Plan-GuV scales each input line from the actual year (sales 1000 to 1100, ...) and the sum line follows.</summary>
 		[Fact]
 		public void ProzenteAendern_ScalesTheInputLines_TheSumFollows() => F.Run(GetType(), nameof(ProzenteAendern_));

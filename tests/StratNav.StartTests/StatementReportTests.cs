@@ -99,7 +99,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A risk's expected loss (probability 1, loss 100) enters "Adjustierte Planung"'s version "Erwartungswerte" (issue 70): the plan
-		/// year's pre-tax result 280 less 100.</summary>
+		/// year's pre-tax result 280 less 100, its line "Schäden aus Risiken" listed before the result (issue 78).</summary>
 		[Fact]
 		public void Adjustierung_TheRisksExpectedLoss() => F.Run(GetType(), nameof(AdjustierungRisk_));
 		static void AdjustierungRisk_()
@@ -112,7 +112,7 @@ namespace StratNav.Tests
 				foreach (var r in risks) r.ResetSchaeden();
 				var s = risks[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 100;
 			});
-			Assert.Matches("Ergebnis vor Steuern\\s+280,00 €\\s+180,00 €", Page("Adjustierte Planung"));
+			Assert.Matches("Zinsaufwand\\s+20,00 €\\s+20,00 €[\\d.,€\\s]*Schäden aus Risiken\\s+0,00 €\\s+100,00 €[\\d.,€\\s]*Ergebnis vor Steuern\\s+280,00 €\\s+180,00 €", Page("Adjustierte Planung"));
 		}
 
 		/// <summary>The JA-Editor fills its year columns on a thread of its own; rebuilding them meanwhile (each showing of the page does, ten
