@@ -111,10 +111,11 @@ namespace StratNav.Tests
 			Assert.Equal(2730.0, P.Ui(() => Math.Round(Doc.PlanJahresabschluesse()[0]["Jahresueberschuss"], 2)));
 		}
 
-		/// <summary>Types the rate into the box beside the tax on the Plan-GuV shown and leaves the box.</summary>
+		/// <summary>Types the rate into the box beside the tax on the Plan-GuV shown (in the line's view) and leaves the box.</summary>
 		internal static void TypeRate(string rate) => P.Ui(() =>
 		{
 			var line = ProgramHost.All(P.Window).OfType<PlanSteuerControl>().Single(c => c.Visible && c.Name == "EuESteuern");
+			Assert.True(line.ClientRectangle.Contains(line.ExtraControl.Bounds), line.ExtraControl.Bounds + " outside " + line.ClientRectangle);
 			line.ExtraControl.Focus();
 			line.ExtraControl.Text = rate;
 			ProgramHost.All(P.Window).OfType<PlanInputControl>().First(c => c.Visible && c != line).InputControl.Focus();

@@ -32,7 +32,7 @@ namespace norlebex.uprofil
 	/// Plan line with a second member (JAMemberExtra) edited next to the main one, e.g. a tax
 	/// rate next to the tax; the extra field is read-only when the member is not writeable.
 	/// </summary>
-	public class PlanSteuerControl : PlanInputControl
+	public class PlanSteuerControl : PlanInputControl, Evdavik.BaseCtrl.IFormAlign
 	{
 		public readonly Label LabelExtra = new Label { AutoSize = true };
 		public readonly TextBox ExtraControl = new TextBox { Width = 70, TextAlign = HorizontalAlignment.Right };
@@ -53,6 +53,21 @@ namespace norlebex.uprofil
 		{
 			get { return ExtraControl.ReadOnly; }
 			set { ExtraControl.ReadOnly = value; }
+		}
+
+		/// <summary>The second member stands in a column of its own after the quote lines' (4), so the line's width keeps it in view.</summary>
+		public new void GetFormAlign(Evdavik.BaseCtrl.FormAlignLayout pfl)
+		{
+			base.GetFormAlign(pfl);
+			pfl[5].InnerMinimum(ExtraControl.Right - LabelExtra.Left);
+		}
+
+		public new void SetFormAlign(Evdavik.BaseCtrl.FormAlignLayout pfl)
+		{
+			var dif = pfl[5].InnerLeft - LabelExtra.Left;
+			LabelExtra.Left += dif;
+			ExtraControl.Left += dif;
+			base.SetFormAlign(pfl);
 		}
 
 		public TransferItem CreateExtraTransfer(object container)
