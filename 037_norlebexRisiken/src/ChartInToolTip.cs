@@ -22,7 +22,6 @@ namespace norlebex.Risiken
 			OwnerDraw = true;
 			Popup += ChartInToolTip_Popup;
 			Draw += ChartInToolTip_Draw;
-			this.BackColor = Color.Transparent;
 		}
 
 		private static Brush myBorderBrush = Brushes.LightGray;

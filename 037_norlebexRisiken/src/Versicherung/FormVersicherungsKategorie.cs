@@ -49,7 +49,7 @@ namespace norlebex.Risiken.Versicherung
     {
       // Lines grow first, so the new entry already has a line when VInsert is raised.
       length++;
-      var v = new teldarel.data.Versicherung() { kategorie = kategorie };
+      var v = new teldarel.data.Versicherung() { kategorie = kategorie, beginn = DateTime.Today, ende = DateTime.Today.AddYears(1) };
       vv.Add(v);
       if (VInsert != null) VInsert(length - 1, v);
       if (m_cur != null) lines[length - 1].SetCurrency(m_cur);

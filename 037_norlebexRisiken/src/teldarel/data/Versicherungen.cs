@@ -15,11 +15,19 @@ namespace teldarel.data
         public int vid;
         /// <summary>Index of the insurance category.</summary>
         public int kategorie;
-        public string police, scheinnr, gesellschaft, besonderheiten;
+        // Properties, not fields: the policy's page binds them (LineVersicherung).
+        public string police { get; set; }
+        public string scheinnr { get; set; }
+        public string gesellschaft { get; set; }
+        public string besonderheiten { get; set; }
         /// <summary>Premium as entered (text); praemieSng is the amount.</summary>
         public string praemie;
-        public double praemieSng, DeckungssummeSng, SelbstbehaltSng, HoechstentschaedigungSng;
-        public DateTime beginn, ende;
+        public double praemieSng { get; set; }
+        public double DeckungssummeSng { get; set; }
+        public double SelbstbehaltSng { get; set; }
+        public double HoechstentschaedigungSng { get; set; }
+        public DateTime beginn { get; set; }
+        public DateTime ende { get; set; }
         public AttList att = new AttList();
         /// <summary>Bit i set: the insurance belongs to insurance mix (alternative) i.</summary>
         public int mix = -1;
