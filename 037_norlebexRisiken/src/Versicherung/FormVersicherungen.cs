@@ -23,12 +23,12 @@ namespace norlebex.Risiken.Versicherung
         const int indent = 150;
 
         /// <summary>
-        /// The sender must be a DataButton&lt;object&gt; whose data holds a boxed int; anything
-        /// else throws InvalidCastException.
+        /// The sender must be a FlatButton whose data holds a boxed int (the category's place, see
+        /// SetData); anything else throws InvalidCastException.
         /// </summary>
         public void OnKategorieClick(object sender, EventArgs e)
         {
-            if (KategorieClick != null) KategorieClick((int)((DataButton<object>)sender).data);
+            if (KategorieClick != null) KategorieClick((int)((FlatButton)sender).data);
         }
         
         /// <summary>

@@ -36,6 +36,8 @@ namespace norlebex.Risiken.Versicherung
             this.index = index;
 
             //Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
+            // A binding context of its own: Mono gives a binding no manager when the line's page has none yet, and does not give it one later.
+            BindingContext = new BindingContext();
             Delete.Click += Delete_Click;
 
             ILocalizeString ils = Central.Instance.Translator();

@@ -8,15 +8,15 @@ using Evdavik.TimeSeries;
 
 namespace norlebex.Risikofaktor
 {
-	/// <summary>Kinds of currency hedges (codes stored with the hedge).</summary>
+	/// <summary>Kinds of currency hedges (codes stored with the hedge, as the hedge's page stores them: FormWaehrungsabsicherung).</summary>
 	public enum WAType
 	{
 		Future = 0,
-		FutureLong = 1,
-		CallLong = 2,
-		CallShort = 3,
-		PutLong = 4,
-		PutShort = 5,
+		CallLong = 1,
+		CallShort = 2,
+		PutLong = 3,
+		PutShort = 4,
+		FutureLong = 5,
 		/// <summary>Credit commitment in the foreign currency (amount held over its term).</summary>
 		KZusage = 6,
 		/// <summary>Credit commitment, short side.</summary>

@@ -1,0 +1,127 @@
+using System;
+using System.ComponentModel;
+using System.Linq;
+using System.Windows.Forms;
+using Evdavik;
+using Evdavik.Services;
+using norlebex.KreditSpiegel;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Issue 80: the pages of the first commit the tree now opens: insurances, currency hedges, plan uncertainties.</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>The user leaves a field: its bindings take its text (Validating, as a focus change raises it).</summary>
+		internal static void Leave(Control c) => typeof(Control).GetMethod("OnValidating", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(c, new object[] { new CancelEventArgs() });
+
+		static Control Field(string name) => ProgramHost.All(P.Program.CurrentNode.control()).First(c => c.Name == name);
+
+		static string[] GridNames() => P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<DataGridView>().Single().Rows.Cast<DataGridViewRow>().Select(r => ((string)r.Cells[0].Value).Trim()).ToArray());
+
+		/// <summary>"Versicherungen" (Risikoanalyse): the category's button opens its page, "Neu" there adds a policy (dated from today), whose
+		/// insurer and cover typed in are kept after save and open, listed by the report "Versicherungen" and offered in "Bündelmanager (Versicherungen)".</summary>
+		[Fact]
+		public void Versicherungen_AnInsuranceAddedAndEdited_IsKeptAndListed() => F.Run(typeof(StratNavCommandTests), nameof(Insurance_));
+		static void Insurance_()
+		{
+			NewDocument();
+			var errors = P.Rec.Errors.Count;
+			P.Select(@"Risikoanalyse\Versicherungen");
+			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Evdavik.BaseCtrl.FlatButton>().Single(b => b.Text == "Sachversicherung").PerformClick());
+			Assert.Equal("Sachversicherung", P.Ui(() => P.Program.CurrentNode.Text));
+			P.Ui(() =>
+			{
+				ProgramHost.All(P.Program.CurrentNode.control()).OfType<Evdavik.BaseCtrl.FlatButton<object>>().Single().PerformClick();
+				foreach (var (name, text) in new[] { ("Police", "Feuer"), ("gesellschaft", "Allianz"), ("Deckungssumme", "50000") })
+				{
+					Field(name).Text = text;
+					Leave(Field(name));
+				}
+			});
+			Assert.Empty(P.Rec.Errors.Skip(errors));
+			var file = HoldingCommandTests.SaveAs();
+			NewDocument();
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileOpen"));
+			var v = P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).items.Single());
+			Assert.Equal((1, "Feuer", "Allianz", 50000.0, DateTime.Today), (v.kategorie, v.police, v.gesellschaft, v.DeckungssummeSng, v.beginn));
+			var report = PageText(@"Berichte\Versicherungen");
+			Assert.Contains("Allianz", report);
+			Assert.Contains("50.000", report);
+			P.Select("Bündelmanager (Versicherungen)");
+			Assert.Contains("Feuer", GridNames());
+		}
+
+		/// <summary>"Währungsabsicherungen" (Finanzen und Rating): "Neue Absicherung" adds a hedge, its link in the list opens its page; the
+		/// name, nominal and rate typed there are kept after save and open, and "Bündelmanager (Unternehmenswert)" offers it.</summary>
+		[Fact]
+		public void Waehrungsabsicherungen_AHedgeAdded_IsKeptAndOfferedInTheBundles() => F.Run(typeof(StratNavCommandTests), nameof(Hedge_));
+		static void Hedge_()
+		{
+			NewDocument();
+			var errors = P.Rec.Errors.Count;
+			P.Select(@"Finanzen und Rating\Währungsabsicherungen");
+			var list = P.Program.CurrentNode;
+			P.Ui(() => ProgramHost.All(list.control()).OfType<Button>().Single(b => b.Text == "Neue Absicherung").PerformClick());
+			Assert.Equal(1, P.Ui(() => list.Nodes.Count));
+			TypeHedge("USD-Future", 0); // Future-Short
+			P.Select(@"Finanzen und Rating\Kreditspiegel");
+			Assert.Equal("USD-Future", P.Ui(() => list.Nodes[0].Text));
+			var file = HoldingCommandTests.SaveAs();
+			NewDocument();
+			P.Answer(ProgramHost.FileDialog(file));
+			Assert.Empty(P.Command("FileOpen"));
+			var wa = P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen.Single());
+			Assert.Equal(("USD-Future", 1000.0, 1.2, 0), (wa.bezeichnung, wa.nominal, wa.kurs, wa.type));
+			P.Select("Bündelmanager (Unternehmenswert)");
+			Assert.Contains("USD-Future", GridNames());
+			Assert.Empty(P.Rec.Errors.Skip(errors));
+		}
+
+		/// <summary>Opens the first hedge's page by its link in the list (RenderWA) and types a hedge of 1000 USD at 1,2 over the first plan year.</summary>
+		internal static void TypeHedge(string name, int type)
+		{
+			P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].OnActivate());
+			Assert.IsType<Waehrungsabsicherungnode>(P.Ui(() => P.Program.CurrentNode));
+			P.Ui(() =>
+			{
+				var plan = Doc.PlanJahresabschluesse()[0];
+				Field("Bezeichnung").Text = name;
+				Field("Nominal").Text = "1000";
+				Field("KursBox").Text = "1,2";
+				((ComboBox)Field("TypBox")).SelectedValue = type;
+				((DateTimePicker)Field("AnfangBox")).Value = ((DateTimePicker)Field("EffektivBox")).Value = plan.startdate;
+				((DateTimePicker)Field("EndeBox")).Value = plan.startdate.AddMonths(6);
+			});
+		}
+
+		/// <summary>"Planungsunsicherheiten" (beside "Planjahre"): a normal uncertainty of 10 % typed for "Umsatzerlöse" is kept when the page
+		/// is left and draws the sales in a run, so the pre-tax result (sales 5500 less costs) spreads by 10 % of 5500; without it, not at all.</summary>
+		[Fact]
+		public void Planungsunsicherheiten_AnUncertaintyTypedWidensTheSpreadInARun() => F.Run(typeof(StratNavCommandTests), nameof(Uncertainty_));
+		static void Uncertainty_()
+		{
+			DocumentWithTwoRisks(true);
+			P.Ui(() => { foreach (var r in Doc.Risikoinventar().Risiken) r.ResetSchaeden(); });
+			double Spread() => SimulateCommand(2000).Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mabw;
+			Assert.Equal(0, Spread(), 6);
+			P.Select("Planungsunsicherheiten");
+			var errors = P.Rec.Errors.Count;
+			P.Ui(() =>
+			{
+				var page = P.Program.CurrentNode.control();
+				var label = ProgramHost.All(page).Single(c => c is Label && c.Text == "Umsatzerlöse");
+				var sales = (TableLayoutPanel)label.Parent;
+				var box = sales.Controls.Cast<Control>().OfType<Evdavik.BaseCtrl.DoubleBox>().First(c => sales.GetRow(c) == sales.GetRow(label));
+				box.Text = "10";
+				typeof(Control).GetMethod("OnValidated", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { EventArgs.Empty });
+			});
+			P.Select("Planjahre");
+			Assert.Empty(P.Rec.Errors.Skip(errors));
+			Assert.Equal(0.1, P.Ui(() => Doc.PlanParameter().Planungsunsicherheiten.Single(u => u.name == "Umsatz").Normal ?? 0), 6);
+			Assert.InRange(Spread(), 550 * 0.9, 550 * 1.1);
+		}
+	}
+}
