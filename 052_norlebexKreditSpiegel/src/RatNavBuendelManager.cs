@@ -12,18 +12,13 @@ namespace norlebex.KreditSpiegel
 	{
 		public override InstrumentenBuendel.Mix InstrumenteToMix(int mix, IReadonlyDoc doc)
 		{
+			// The base holds the mix's credit instruments and currency hedges.
 			InstrumentenBuendel.Mix ret = base.InstrumenteToMix(mix, doc);
 			// Optional credits for the mix come from a separate credit schedule.
 			Kreditinventar kinv = new SafeWrap<Kreditinventar>(doc, "RatNav.Kreditspiegel").Content;
 			foreach (BaseKredit k in kinv.kredite)
 				if (k.IsIndexInMix(mix))
 					ret.Add(kinv, k);
-
-			Waehrungsabsicherungen va = doc.Get<Waehrungsabsicherungen>(KS.Waehrungsabsicherungen);
-			// Currency hedges assigned to the same mix index are added too.
-			foreach (Waehrungsabsicherung wa in va.absicherungen)
-				if (wa.IsIndexInMix(mix))
-					ret.Add(va, wa);
 
 			return ret;
 		}

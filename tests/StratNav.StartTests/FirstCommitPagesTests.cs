@@ -66,7 +66,7 @@ namespace StratNav.Tests
 			var list = P.Program.CurrentNode;
 			P.Ui(() => ProgramHost.All(list.control()).OfType<Button>().Single(b => b.Text == "Neue Absicherung").PerformClick());
 			Assert.Equal(1, P.Ui(() => list.Nodes.Count));
-			TypeHedge("USD-Future", 0); // Future-Short
+			TypeHedge("USD-Future", 0, "1,2"); // Future-Short
 			P.Select(@"Finanzen und Rating\Kreditspiegel");
 			Assert.Equal("USD-Future", P.Ui(() => list.Nodes[0].Text));
 			var file = HoldingCommandTests.SaveAs();
@@ -80,8 +80,9 @@ namespace StratNav.Tests
 			Assert.Empty(P.Rec.Errors.Skip(errors));
 		}
 
-		/// <summary>Opens the first hedge's page by its link in the list (RenderWA) and types a hedge of 1000 USD at 1,2 over the first plan year.</summary>
-		internal static void TypeHedge(string name, int type)
+		/// <summary>Opens the first hedge's page by its link in the list (RenderWA) and types a hedge of 1000 USD at the rate (EUR per USD) and price
+		/// over the first plan year.</summary>
+		internal static void TypeHedge(string name, int type, string kurs, string preis = "")
 		{
 			P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].OnActivate());
 			Assert.IsType<Waehrungsabsicherungnode>(P.Ui(() => P.Program.CurrentNode));
@@ -90,7 +91,8 @@ namespace StratNav.Tests
 				var plan = Doc.PlanJahresabschluesse()[0];
 				Field("Bezeichnung").Text = name;
 				Field("Nominal").Text = "1000";
-				Field("KursBox").Text = "1,2";
+				Field("KursBox").Text = kurs;
+				Field("PreisBox").Text = preis;
 				((ComboBox)Field("TypBox")).SelectedValue = type;
 				((DateTimePicker)Field("AnfangBox")).Value = ((DateTimePicker)Field("EffektivBox")).Value = plan.startdate;
 				((DateTimePicker)Field("EndeBox")).Value = plan.startdate.AddMonths(6);
@@ -122,6 +124,48 @@ namespace StratNav.Tests
 			Assert.Empty(P.Rec.Errors.Skip(errors));
 			Assert.Equal(0.1, P.Ui(() => Doc.PlanParameter().Planungsunsicherheiten.Single(u => u.name == "Umsatz").Normal ?? 0), 6);
 			Assert.InRange(Spread(), 550 * 0.9, 550 * 1.1);
+		}
+	}
+}
+
+namespace StratNav.Tests
+{
+	/// <summary>Issue 80: a currency hedge in the ninth configuration's run (026 RFFrame, whose statements book its result).</summary>
+	[Collection("Program9")]
+	public class HedgeRunTests
+	{
+		readonly ProgramFixture9 F;
+		public HedgeRunTests(ProgramFixture9 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>A hedge added on "Währungsabsicherungen", typed as a put bought (1000 USD at 0,1 EUR, price 250, in the first plan year) and put into
+		/// "Mix 1": the run's alternative of that bundle books its result, the price paid for a put out of the money, as extraordinary expense; the reference none.</summary>
+		[Fact]
+		public void Waehrungsabsicherungen_AHedgeInABundle_ChangesItsAlternativesResult() => F.Run(typeof(HedgeRunTests), nameof(Run_));
+		static void Run_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) { ja["Umsatz"] = 5000; ja["Material"] = ja["Eigenkapital"] = ja["Liquiditaet"] = 1000; }
+				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo()); // the overdraft the run's normalizer needs
+				var usd = Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["USD"]; // 1,25 USD per EUR
+				usd.Chain.Validate(usd.Parameter); usd.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 1.25;
+				Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName).AddDefinition(new Evdavik.Sim.QuantilDefinition("aoaufwendungen", true, false, false, false, false, false));
+			});
+			P.Select("Währungsabsicherungen");
+			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<Button>().Single(b => b.Text == "Neue Absicherung").PerformClick());
+			StratNavCommandTests.TypeHedge("USD-Put", 3, "0,1", "250"); // Put-Long
+			P.Select("Kreditspiegel");
+			P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].Mixe = Mix.Mix1); // as "Bündelmanager (Finanzierung)" sets it
+			var run = StratNavCommandTests.SimulateCommand(100);
+			Assert.Null(run.Error);
+			var r = run.Ergebnisse.Result;
+			// the put is out of the money (the rate 1,25 USD per EUR is 0,8 EUR per USD, above 0,1), so the bundle's alternative pays its price
+			Assert.Equal(0, r["aoaufwendungen", 0, 0].mw);
+			Assert.Equal(250, r["aoaufwendungen", 0, 1].mw, 6);
 		}
 	}
 }

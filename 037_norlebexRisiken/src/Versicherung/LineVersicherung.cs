@@ -38,6 +38,9 @@ namespace norlebex.Risiken.Versicherung
             //Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
             // A binding context of its own: Mono gives a binding no manager when the line's page has none yet, and does not give it one later.
             BindingContext = new BindingContext();
+            // A policy without dates (0 ticks, as generated or imported; the report leaves them blank) shows today: the pickers take none before 1753.
+            Begin.DataBindings[0].Format += NoDate;
+            Ende.DataBindings[0].Format += NoDate;
             Delete.Click += Delete_Click;
 
             ILocalizeString ils = Central.Instance.Translator();
@@ -54,6 +57,11 @@ namespace norlebex.Risiken.Versicherung
             boxRisiken.Text = ils["Vers.Risiken"];
 
             linkRisiken.LinkClicked += LinkClicked;
+        }
+
+        static void NoDate(object sender, ConvertEventArgs e)
+        {
+            if (e.Value is DateTime d && d.Ticks == 0) e.Value = DateTime.Today;
         }
 
         /// <summary>
