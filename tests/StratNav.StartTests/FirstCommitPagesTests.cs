@@ -85,7 +85,7 @@ namespace StratNav.Tests
 		internal static void TypeHedge(string name, int type, string kurs, string preis = "")
 		{
 			P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].OnActivate());
-			Assert.IsType<Waehrungsabsicherungnode>(P.Ui(() => P.Program.CurrentNode));
+			Assert.IsType<FormWaehrungsabsicherung>(P.Ui(() => P.Program.CurrentNode.control()));
 			P.Ui(() =>
 			{
 				var plan = Doc.PlanJahresabschluesse()[0];
