@@ -86,7 +86,7 @@ namespace norlebex.Risiken
             this.dataGridView1.RowHeadersVisible = false;
             this.dataGridView1.Size = new System.Drawing.Size(639, 188);
             this.dataGridView1.TabIndex = 51;
-            this.dataGridView1.CellValidated += new System.Windows.Forms.DataGridViewCellEventHandler(this.dataGridView1_CellValidated);
+            this.dataGridView1.CellEndEdit += new System.Windows.Forms.DataGridViewCellEventHandler(this.dataGridView1_CellValidated); // after the cell holds the typed value (Mono raises CellValidated before it sets it)
             // 
             // Help2
             // 
