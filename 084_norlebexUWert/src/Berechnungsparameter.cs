@@ -248,6 +248,9 @@ namespace norlebex.UWert
 			m_sim = sra;
 		}
 
+		/// <summary>The same results of the first year (the cost of debt "Zinsen" without "Zeitverlauf anpassen").</summary>
+		public WACCParamPerSimYear FirstYear => m_year == 0 ? this : new WACCParamPerSimYear(m_sim, m_ekb, 0);
+
 		/// <summary>
 		/// Gives NaN when no simulation is attached or the item or year has no result, so a missing
 		/// item shows up as NaN in the results rather than as an exception.

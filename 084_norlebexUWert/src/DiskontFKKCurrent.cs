@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using Investigator;
 using Evdavik.Properties;
@@ -32,7 +33,7 @@ namespace norlebex.UWert
 		{
 			// Going back in time resets, because the product can't be undone.
 			if (year < m_year) Reset();
-			while (m_year < year) m_diskount *= (1 + m_FKK.Fremdkapitalkosten(new FKKResult(jahr[++m_year])));
+			while (m_year < year) m_diskount *= (1 + m_FKK.Fremdkapitalkosten(new FKKResult(jahr[Math.Min(++m_year, jahr.Length - 1)])));
 		}
 
 		public double Diskont(double zahlung)
@@ -42,8 +43,8 @@ namespace norlebex.UWert
 
 		public double EinzelDiskontFaktor(double zahlung, int year)
 		{
-			// Returns the plain rate for the year, without adding 1.
-			return m_FKK.Fremdkapitalkosten(new FKKResult(jahr[year]));
+			// Returns the plain rate for the year, without adding 1; the years after the plan take the last plan year's.
+			return m_FKK.Fremdkapitalkosten(new FKKResult(jahr[Math.Min(year, jahr.Length - 1)]));
 		}
 
 		public double CurrentDiskontFaktor(double zahlung)

@@ -83,8 +83,8 @@ namespace norlebex.UWert
                 case UWMethod.Exitpreis:
                     UWEndwert puwEndWert = new UWEndwert(m_doc, m_uw.ms.Alternative);
                     uwert = puwEndWert.Unternehmenswert();
-                    // FaktorPlan counts twice in this three-value average.
-                    mult = string.Format("{0:#,##0.##}", (m_uw.u.Endwert.FaktorMin + m_uw.u.Endwert.FaktorPlan + m_uw.u.Endwert.FaktorPlan) / 3);
+                    // the mean of the multiple's triangle (min, plan, max), from which the run draws it
+                    mult = string.Format("{0:#,##0.##}", (m_uw.u.Endwert.FaktorMin + m_uw.u.Endwert.FaktorPlan + m_uw.u.Endwert.FaktorMax) / 3);
                     m_tv = "---------";
                     break;
             }

@@ -249,4 +249,41 @@ namespace teldarel.MJPlanung
 
         public bool IsIndependent => false;
     }
+    /// <summary>The default probability of the year's financial rating (function="FinanzratingPD"): the options' rfaktor times the rating to the power rpotenz (BaseRatingData.R15_To_P).</summary>
+    public class FinanzratingPDFunction : InitializedExternalFunction
+    {
+        IPropertyAccessor<double> m_rating;
+
+        double InitializedExternalFunction.ExternalFunction(PropertyProvider j)
+        {
+            return teldarel.rating.BaseRatingData.R15_To_P((float)m_rating[j]);
+        }
+
+        void InitializedExternalFunction.Initialize(ProviderTemplate t)
+        {
+            m_rating = t.SafeAccessorOf<double>("Finanzrating");
+        }
+
+        InitializedExternalFunction InitializedExternalFunction.Clone()
+        {
+            return new FinanzratingPDFunction();
+        }
+
+        public Dependency[] DependsFrom()
+        {
+            return new[] { new Dependency("Finanzrating") };
+        }
+
+        public PropertyValueTemplate.ConstResult IsConst()
+        {
+            return PropertyValueTemplate.ConstResult.NotConst;
+        }
+
+        public IComplexPropertySource CreateProperty(object custom)
+        {
+            throw new NotSupportedException();
+        }
+
+        public bool IsIndependent => false;
+    }
 }

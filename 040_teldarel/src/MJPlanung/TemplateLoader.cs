@@ -54,7 +54,7 @@ namespace Evdavik.Aggr
     /// <summary>
     /// Builds the statement templates from the "Daten" sections of the JA configuration: each
     /// JAData becomes a value (data), a formula, or one of the registered functions (attribute
-    /// function="Finanzrating" index="n", "AndereGewinnruecklagen", "MaxKreditrahmenSicherheit",
+    /// function="Finanzrating" index="n", "FinanzratingPD", "AndereGewinnruecklagen", "MaxKreditrahmenSicherheit",
     /// "MaxKreditrahmenVerschuldung"). Basis lines go into every statement template.
     /// </summary>
     public static class TemplateLoader
@@ -120,6 +120,8 @@ namespace Evdavik.Aggr
                 case "Finanzrating":
                     int.TryParse(d.attribute("index"), out int index);
                     return new PropertyInitializedFunctionTemplate(d.name, CreateFinanzratingFunction(index));
+                case "FinanzratingPD":
+                    return new PropertyInitializedFunctionTemplate(d.name, new teldarel.MJPlanung.FinanzratingPDFunction());
                 case "AndereGewinnruecklagen":
                     return new PropertyDelegateTemplate(d.name, CreateAndereGewinnruecklagen());
                 case "MaxKreditrahmenSicherheit":

@@ -164,8 +164,8 @@ namespace norlebex.UWert
         }
         /// <summary>Cost of equity for the given year's parameters.</summary>
         public double EKKZ(IDocument doc, IEKKParameter p) => EKK().Eigenkapitalkosten(p);
-        /// <summary>Cost-of-debt method chosen by fremdkapitalzinstyp (manual rate or the cost rate).</summary>
-        public IFKK FKK() => new ConstFKK(fremdkapitalzinstyp == FKZinsTyp.Kosten ? fkkosten.Fremdkapitalkosten(rlz, 1 - Niveau) : fremdkapitalzins);
+        /// <summary>Cost-of-debt method chosen by fremdkapitalzinstyp (manual rate, the implicit interest rate or the cost rate).</summary>
+        public IFKK FKK() => fremdkapitalzinstyp == FKZinsTyp.Zinsen ? new ZinsFKK(FKKAnpassen) : (IFKK)new ConstFKK(fremdkapitalzinstyp == FKZinsTyp.Kosten ? fkkosten.Fremdkapitalkosten(rlz, 1 - Niveau) : fremdkapitalzins);
 
         class ConstEKK : IEKK
         {
@@ -178,6 +178,13 @@ namespace norlebex.UWert
             readonly double k; public ConstFKK(double k) { this.k = k; }
             public double Fremdkapitalkosten(IFKKParameter param) => k;
             public EKKParameterRequested ParameterRequested() => EKKParameterRequested.none;
+        }
+        /// <summary>"Zinsen": the year's implicit interest rate (ImpliziterZinssatz, FKKResult); with FKKAnpassen ("Zeitverlauf anpassen") each year's (DiskontFKKCurrent), else the first year's (DiskontFKK).</summary>
+        class ZinsFKK : IFKK
+        {
+            readonly bool m_anpassen; public ZinsFKK(bool anpassen) { m_anpassen = anpassen; }
+            public double Fremdkapitalkosten(IFKKParameter param) => m_anpassen || !(param is WACCParamPerSimYear w) ? param.fremdkapitalzins : ((IFKKParameter)w.FirstYear).fremdkapitalzins;
+            public EKKParameterRequested ParameterRequested() => m_anpassen ? EKKParameterRequested.CurrentYear : EKKParameterRequested.FirstYear;
         }
     }
 
