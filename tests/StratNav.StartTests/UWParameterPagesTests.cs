@@ -69,7 +69,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max);
-		/// after a run the report shows the exit year's findings (EBIT 3,000 times the plan multiple 6) and the value in t=0 the valuation (UWEndwert) takes;
+		/// after a run the report shows the exit year's findings (EBIT 3,000 times the multiple drawn from 4 / 6 / 9, on average about 6.33) and the value in t=0 the valuation (UWEndwert) takes;
 		/// without risks the sale price and the equity need bear none (issue 69).</summary>
 		[Fact]
 		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
@@ -87,10 +87,13 @@ namespace StratNav.Tests
 				}
 			});
 			Assert.Contains("4 6 9", ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator"));
-			Assert.Null(SimulateCommand(200).Error);
+			var run = SimulateCommand(200);
+			Assert.Null(run.Error);
+			var price = run.Ergebnisse.Result["EndwertPreis", 0, 0].mw;
+			Assert.InRange(price, 18000, 20000);
 			var value = P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return new norlebex.UWert.UWEndwert(uw, 0).Unternehmenswert(); });
 			var page = ReportViewerPages.Page("Bewertungsmodell stochastischer Multiplikator");
-			Assert.Contains("t=0 3.000,00 Multiplikator 6,00 Net Book Value im Jahr t=0 0,00 Unsicherer Exitpreis im Jahr t=0 18.000,00", page);
+			Assert.Contains($"t=0 3.000,00 Multiplikator {price / 3000:N2} Net Book Value im Jahr t=0 0,00 Unsicherer Exitpreis im Jahr t=0 {price:N2}", page);
 			Assert.Contains("Unternehmenswert " + value.ToString("N2"), page);
 			Assert.Contains("Verkaufspreisrisiko 0,00 Eigenkapitalbedarf 0,00", page);
 		}
@@ -106,7 +109,7 @@ namespace StratNav.Tests
 			P.Ui(() =>
 			{
 				var plan = Doc.PlanJahresabschluesse().letzter(); plan["FesteAusschuettung"] = 100; plan["unsichereAusschuettung"] = 200;
-				var e = new norlebex.UWert.UWDocument(Doc).UWParameter.Endwert; e.Year = 1; e.FaktorPlan = 5;
+				var e = new norlebex.UWert.UWDocument(Doc).UWParameter.Endwert; e.Year = 1; e.FaktorMin = e.FaktorPlan = e.FaktorMax = 5;
 			});
 			var run = SimulateCommand(200);
 			Assert.Null(run.Error);
