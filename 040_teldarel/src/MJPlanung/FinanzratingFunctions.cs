@@ -249,6 +249,7 @@ namespace teldarel.MJPlanung
 
         public bool IsIndependent => false;
     }
+
     /// <summary>The default probability of the year's financial rating (function="FinanzratingPD"): the options' rfaktor times the rating to the power rpotenz (BaseRatingData.R15_To_P).</summary>
     public class FinanzratingPDFunction : InitializedExternalFunction
     {
