@@ -150,11 +150,11 @@ namespace Evdavik.BaseCtrl
 			if (changed) ValueChanged?.Invoke(value);
 		}
 
-		/// <summary>Parses the current text; false (and NaN) when it is no acceptable number.</summary>
+		/// <summary>Parses the current text; false (and the box's last accepted value) when it is no acceptable number.</summary>
 		public bool GetDoubleValue(out double value)
 		{
 			if (TryParseValue(Text, out value)) return true;
-			value = double.NaN;
+			value = m_value;
 			return false;
 		}
 
@@ -245,7 +245,7 @@ namespace Evdavik.BaseCtrl
 		public bool GetIntValue(out int value)
 		{
 			bool ok = GetDoubleValue(out double d);
-			value = ok && !double.IsNaN(d) ? (int)d : 0;
+			value = !double.IsNaN(d) ? (int)d : 0;
 			return ok;
 		}
 	}
