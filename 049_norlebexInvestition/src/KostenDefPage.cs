@@ -153,7 +153,7 @@ namespace norlebex.Investition
             components = new Container();
             var DataGridViewCellStyle3 = new DataGridViewCellStyle();
             var DataGridViewCellStyle4 = new DataGridViewCellStyle();
-            dataGridView1 = new DataGridView();
+            dataGridView1 = new Evdavik.BaseCtrl.NewRowGrid();
             Label = new DataGridViewTextBoxColumn();
             RF = new DataGridViewComboBoxColumn();
             Scope = new DataGridViewComboBoxColumn();

@@ -229,6 +229,61 @@ namespace Telerik.WinControls.UI
             OnCellValuePushed(this, new GridViewCellValueEventArgs(e.RowIndex, e.ColumnIndex, e.Value));
         }
 
+        // Bound under Mono, the new row adds one item as Telerik's grid does (as Evdavik.BaseCtrl.NewRowGrid): one item, in the cell
+        // clicked; a committed cell ends its adding; the new row's item left untouched (another row, another control) is dropped.
+        static readonly bool mono = Type.GetType("Mono.Runtime") != null;
+        bool m_adding;
+        int m_target = -1;
+        CurrencyManager Manager => DataSource == null ? null : BindingContext?[DataSource, DataMember] as CurrencyManager;
+
+        protected override void OnUserAddedRow(DataGridViewRowEventArgs e)
+        {
+            var cm = Manager;
+            if (mono && (m_adding || cm != null && NewRowIndex < cm.Count)) return;
+            int col = CurrentCellAddress.X;
+            m_adding = true;
+            try { base.OnUserAddedRow(e); }
+            finally { m_adding = false; }
+            if (mono && col >= 0 && CurrentCell != null && CurrentCellAddress.X != col) CurrentCell = Rows[CurrentCellAddress.Y].Cells[col];
+        }
+
+        protected override bool SetCurrentCellAddressCore(int columnIndex, int rowIndex, bool setAnchorCellAddress, bool validateCurrentCell, bool throughMouseClick)
+        {
+            int t = m_target;
+            m_target = rowIndex;
+            try { return base.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick); }
+            finally { m_target = t; }
+        }
+
+        protected override void OnCellEndEdit(DataGridViewCellEventArgs e)
+        {
+            base.OnCellEndEdit(e);
+            if (mono) Manager?.EndCurrentEdit();
+        }
+
+        protected override void OnRowLeave(DataGridViewCellEventArgs e)
+        {
+            base.OnRowLeave(e);
+            if (e.RowIndex != m_target) DropNew();
+        }
+
+        protected override void OnLeave(EventArgs e)
+        {
+            base.OnLeave(e);
+            DropNew();
+        }
+
+        void DropNew()
+        {
+            var cm = Manager;
+            if (!mono || m_adding || cm == null || cm.Count == 0 || !(cm.List is ICancelAddNew list)) return;
+            int n = cm.Count;
+            list.CancelNew(n - 1);
+            if (cm.Count == n) return;
+            AllowUserToAddRows = false;
+            AllowUserToAddRows = true;
+        }
+
         protected virtual void OnDataError(object sender, GridViewDataErrorEventArgs e) { }
         protected override void OnDataError(bool displayErrorDialogIfNoHandler, DataGridViewDataErrorEventArgs e)
         {

@@ -21,6 +21,8 @@ namespace StratNav.Tests
 		{
 			NewDocument();
 			var before = P.Rec.Errors.Count;
+			string[] Labels() => P.Ui(() => ((norlebex.Wind.Windpark)Doc["NORLEBEX.Wind"]).kostenstruktur.positionen.Select(k => k.label).ToArray());
+			var labels = Labels();
 			System.Exception error = null;
 			P.Answer(f =>
 			{
@@ -42,7 +44,7 @@ namespace StratNav.Tests
 			Assert.Empty(P.Command("EditOptions"));
 			Assert.Null(error);
 			Assert.Equal(before, P.Rec.Errors.Count);
-			Assert.Equal(new[] { "Versicherung" }, P.Ui(() => ((norlebex.Wind.Windpark)Doc["NORLEBEX.Wind"]).kostenstruktur.positionen.Select(k => k.label).ToArray()));
+			Assert.Equal(labels.Concat(new[] { "Versicherung" }), Labels());
 		}
 
 		/// <summary>Kreditspiegel, a new annuity loan: "Nominal" 100000, then "abc" (refused, marked on the box): the credit keeps 100000

@@ -11,7 +11,7 @@ namespace norlebex.Immo
   /// <summary>A grid editing a list of TItem; the list is exposed to the property binding as an object (null/DBNull = new list).</summary>
   public class ListGridControl<TList, TItem> : UserControl where TList : BindingList<TItem>, new()
   {
-    protected readonly DataGridView grid = new DataGridView { Dock = DockStyle.Fill, AutoGenerateColumns = true };
+    protected readonly DataGridView grid = new Evdavik.BaseCtrl.NewRowGrid { Dock = DockStyle.Fill, AutoGenerateColumns = true };
     protected TList m_list;
 
     public ListGridControl()
