@@ -35,7 +35,7 @@ namespace StratNav.Tests
 					grid.BeginEdit(true);
 					grid.EditingControl.Text = "Versicherung";
 					Return(grid.EditingControl);
-					grid.CurrentCell = grid.Rows[grid.NewRowIndex].Cells[0]; // a click into the new row
+					grid.CurrentCell = grid.Rows[grid.NewRowIndex].Cells[0]; // a click into the new row (Return moved there)
 					grid.CurrentCell = grid.Rows[0].Cells[1]; // and out of it
 				}
 				catch (System.Exception e) { error = e; }
