@@ -233,6 +233,7 @@ namespace StratNav.Tests
 		/// <summary>Runs on the UI thread; a test fails rather than hangs on a form nobody answers: the modal forms still open are named and closed, so the next calls run.</summary>
 		public T Ui<T>(Func<T> f, int seconds = 120)
 		{
+			if (m_ended != null) throw new InvalidOperationException("the UI thread ended on " + m_ended);
 			var ar = Window.BeginInvoke(f);
 			if (!ar.AsyncWaitHandle.WaitOne(seconds * 1000))
 			{
