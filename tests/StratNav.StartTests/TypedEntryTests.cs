@@ -41,11 +41,11 @@ namespace StratNav.Tests
 			var grid = P.Ui(() => ProgramHost.All(P.Window).OfType<Evdavik.TGV.TreeGridView>().Single(g => g.Visible));
 			for (int i = 0; i < 50 && !(P.Ui(() => grid.Rows[0].Cells["J1"].Value) is double); i++) System.Threading.Thread.Sleep(100); // filled on its own thread
 			var lines = new[] { ("Umsatz", 3333.0, K.Return), ("Material", 1234.0, K.Tab), ("Personal", 222.0, K.None) };
-			P.Ui(() =>
+			foreach (var (line, value, key) in lines)
 			{
-				foreach (var (line, value, key) in lines)
-					TypeInto(grid, grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells["Label"].Value == line).Cells["J1"], value.ToString(), key);
-			});
+				P.Ui(() => TypeInto(grid, grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells["Label"].Value == line).Cells["J1"], value.ToString(), key));
+				System.Threading.Thread.Sleep(500); // as a user types the next: the stored value's refill of the columns (its own thread) has ended
+			}
 			Assert.Equal(lines.Select(l => l.Item2), P.Ui(() => lines.Select(l => Doc.PlanJahresabschluesse().letzter()[l.Item1]).ToArray()));
 		}
 
