@@ -38,7 +38,6 @@ namespace StratNav.Tests
 		{
 			var asm = typeof(ProgramFixture).Assembly;
 			var dir = Path.GetDirectoryName(asm.Location);
-			Environment.CurrentDirectory = dir; // the process's folder, which an earlier collection's file dialogs may have moved, as a start from the program's folder has it
 			var domain = AppDomain.CreateDomain("StratNav", null, new AppDomainSetup { ApplicationBase = dir, ConfigurationFile = Path.Combine(dir, "StratNav.exe.config") }); // the program's configuration
 			domain.ExecuteAssembly(asm.Location);
 			domain.SetData("dat", dat); // the shipped configuration the program starts with
