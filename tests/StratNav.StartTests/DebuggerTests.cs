@@ -33,7 +33,7 @@ namespace StratNav.Tests
 				Assert.Equal(Simulate(), plain);
 				Debugger.MyDebugger = installed;
 
-				var dir = Path.GetDirectoryName(typeof(ProgramHost).Assembly.Location);
+				var dir = System.AppDomain.CurrentDomain.BaseDirectory;
 				var viewer = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(dir, "DebugViewer.exe") + "\" \"" + log + "\" ErgebnisVorSteuer Umsatz")
 				{ UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true });
 				try

@@ -39,7 +39,13 @@ namespace StratNav.Tests
 			var asm = typeof(ProgramFixture).Assembly;
 			var dir = Path.GetDirectoryName(asm.Location);
 			var domain = AppDomain.CreateDomain("StratNav", null, new AppDomainSetup { ApplicationBase = dir, ConfigurationFile = Path.Combine(dir, "StratNav.exe.config") }); // the program's configuration
-			domain.ExecuteAssembly(asm.Location);
+			// Mono shares an assembly file's resolved references between the domains of a process: a domain that loaded this test assembly
+			// would hold every module that an earlier configuration's tests used through it, and the program registers what is loaded
+			// (the restructuring's credits beside the financial navigator stop its start). Each configuration runs a copy of its own.
+			var own = Path.Combine(dir, Path.GetFileNameWithoutExtension(dat), Path.GetFileName(asm.Location));
+			Directory.CreateDirectory(Path.GetDirectoryName(own));
+			File.Copy(asm.Location, own, true);
+			domain.ExecuteAssembly(own);
 			domain.SetData("dat", dat); // the shipped configuration the program starts with
 			m_host = (ProgramHost)domain.CreateInstanceAndUnwrap(asm.FullName, typeof(ProgramHost).FullName);
 			m_host.Start();
@@ -122,7 +128,7 @@ namespace StratNav.Tests
 
 		static string ProgramDir()
 		{
-			var here = Path.GetDirectoryName(typeof(ProgramHost).Assembly.Location);
+			var here = AppDomain.CurrentDomain.BaseDirectory; // the tests' folder (this assembly runs from a copy)
 			return new[] { here, Path.Combine(here, ".."), Path.Combine(here, "..", "Debug") }.Select(Path.GetFullPath)
 				.First(d => File.Exists(Path.Combine(d, "StratNav.dat")) && File.Exists(Path.Combine(d, "StratNav.exe.config")));
 		}

@@ -14,6 +14,7 @@ namespace StratNav.Tests
 	public class StratNavFrameTests
 	{
 		public class Box { public string Value { get; set; } }
+		[System.Xml.Serialization.XmlRoot("Box")] public class DerivedBox : Box { }
 
 		class AppSettings : System.Configuration.ApplicationSettingsBase { }
 
@@ -66,6 +67,17 @@ namespace StratNav.Tests
 			Assert.Equal("binary", katalog.Get<Box>("Box").Value);
 			Assert.Equal("kopf & fuss", katalog.Get<Box>("Kopf").Value);
 			Assert.Empty(raw.RawElements);
+		}
+
+		/// <summary>An element read as a derived type (the program reads "JAConfig" as JAConfigN) is loaded when it is first asked for by its base
+		/// type (the key's): the start loads it in the background, and the first request may come before that ended.</summary>
+		[Fact]
+		public void AnElementOfADerivedTypeIsLoadedWhenFirstAskedForByItsBaseType()
+		{
+			var element = new KatalogElement("Box", typeof(DerivedBox), new KatalogStream("box.xml", typeof(DerivedBox).FullName, Encoding.UTF8.GetBytes("<Box><Value>v</Value></Box>")));
+			var box = element.GetObject<Box>();
+			Assert.IsType<DerivedBox>(box);
+			Assert.Equal("v", box.Value);
 		}
 	}
 }

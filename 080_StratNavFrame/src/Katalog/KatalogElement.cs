@@ -111,10 +111,10 @@ namespace StratNav.Frame.Katalog
 
         protected virtual void Load<T>() where T : class
         {
-            // When the type is known, T must be that exact type; a base class or interface is
-            // rejected.
-            if ((m_BaseType != null) & (!typeof(T).Equals(m_BaseType))) { throw new InvalidOperationException("Type Mismatch"); }
-            if (this.XMLStream != null) { m_LoadedObject = RawKatalog.Load(XMLStream, typeof(T)); }
+            // When the type is known, T must be that type or one it derives from (as the loaded
+            // object is cast on the fast path), and the element is read as its own type.
+            if ((m_BaseType != null) & (!typeof(T).IsAssignableFrom(m_BaseType ?? typeof(T)))) { throw new InvalidOperationException("Type Mismatch"); }
+            if (this.XMLStream != null) { m_LoadedObject = RawKatalog.Load(XMLStream, m_BaseType ?? typeof(T)); }
             if (m_LoadedObject == null)
                 throw new InvalidOperationException("Error Loading " + CommonName);
 
