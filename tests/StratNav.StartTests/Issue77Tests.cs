@@ -113,22 +113,12 @@ namespace StratNav.Tests
 	{
 		readonly ProgramFixture2 F;
 		public SaniFinanzratingPDTests(ProgramFixture2 f) { F = f; }
-		static ProgramHost P => ProgramHost.Current;
-		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		[Fact]
 		public void Restructuring_ReadsTheRatingsDefaultProbability() => F.Run(typeof(SaniFinanzratingPDTests), nameof(PD2_));
 		static void PD2_()
 		{
-			TreeWalkTests.DocumentWithData();
-			P.Ui(() =>
-			{
-				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
-				{
-					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
-				}
-			});
+			SaniParameterTests.DocumentForTheRestructuring();
 			var run = StratNavCommandTests.SimulateCommand(100);
 			Assert.Null(run.Error);
 			var f = run.Ergebnisse;

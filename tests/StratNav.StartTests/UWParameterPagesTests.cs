@@ -161,7 +161,8 @@ namespace StratNav.Tests
 		/// <summary>"Sanierung Bewertungsparameter": the phase-2 growth typed there values the restructuring; with the same seed 2 % for the default 1 % raises the company value (its terminal value, free cash flow / (WACC - growth + default rest), here about 3 % - growth: nearly doubled).</summary>
 		[Fact]
 		public void SaniParameter_ThePhase2GrowthValuesTheRestructuring() => F.Run(typeof(SaniParameterTests), nameof(SaniParameter_));
-		static void SaniParameter_()
+		/// <summary>A document with the actual and plan year of a company with revenue 5,000, a balance sheet of 4,000 and net bank debt of 800.</summary>
+		internal static void DocumentForTheRestructuring()
 		{
 			TreeWalkTests.DocumentWithData();
 			P.Ui(() =>
@@ -172,6 +173,11 @@ namespace StratNav.Tests
 					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
 				}
 			});
+		}
+
+		static void SaniParameter_()
+		{
+			DocumentForTheRestructuring();
 			var before = Simulate();
 			P.Select("Sanierung Bewertungsparameter");
 			P.Ui(() =>
