@@ -21,7 +21,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>"PD anpassen: Finanzrating": the DCF's default probability is the run's "FinanzratingPD", each loop's rfaktor · rating^rpotenz
-		/// (the weak company rates 5: 0.0004258 · 5^3.693), so the options' factor doubled doubles it; the company value is lower than with "ohne".</summary>
+		/// (the company's pre-tax result 3,000 on its equity 1,000 rates 1: 0.0004258 · 1^3.693), so the options' factor doubled doubles it; the company value is lower than with "ohne".</summary>
 		[Fact]
 		public void PDAnpassenFinanzrating_TheDCFTakesTheRatingsDefaultProbability() => F.Run(GetType(), nameof(FinanzratingPD_));
 		static void FinanzratingPD_()
@@ -35,7 +35,7 @@ namespace StratNav.Tests
 			Assert.Null(run.Error);
 			int tv = P.Ui(() => new norlebex.UWert.UWDocument(Doc).TVPeriod);
 			double pd = run.Ergebnisse.Result["FinanzratingPD", tv, 0].mw;
-			Assert.Equal(0.0004258 * Math.Pow(5, 3.693), pd, 6);
+			Assert.Equal(0.0004258, pd, 9);
 			var mit = CompanyValue();
 			P.Ui(() => u.PDAnpassen = norlebex.UWert.PDAnpassen.ohne);
 			Assert.True(mit < CompanyValue(), $"{mit} {CompanyValue()}");
@@ -107,7 +107,7 @@ namespace StratNav.Tests
 		}
 	}
 	/// <summary>Issue 77 in the second configuration: the restructuring's "FinanzratingPD2" is each loop's default probability of its financial rating,
-	/// not 0 for a weak company (at most 0.0004258 · 5^3.693 of the worst rating); the default rest "gemäß Finanzrating" takes it.</summary>
+	/// not 0 (at least the best rating's 0.0004258, at most 0.0004258 · 5^3.693 of the worst); the default rest "gemäß Finanzrating" takes it.</summary>
 	[Collection("Program2")]
 	public class SaniFinanzratingPDTests
 	{
@@ -123,7 +123,7 @@ namespace StratNav.Tests
 			Assert.Null(run.Error);
 			var f = run.Ergebnisse;
 			var pd2 = f.Result["FinanzratingPD2", f.MaxPeriods - 1, 0].mw;
-			Assert.InRange(pd2, 0.001, 0.0004258 * Math.Pow(5, 3.693) + 1e-6);
+			Assert.InRange(pd2, 0.0004258 - 1e-9, 0.0004258 * Math.Pow(5, 3.693) + 1e-6);
 			Assert.Equal(pd2, norlebex.Sanierung.Kredite.BankRenditen.AusfallRest(new norlebex.Sanierung.SaniParameter { EternityFinanzrating = true }, f, 0), 9);
 		}
 	}

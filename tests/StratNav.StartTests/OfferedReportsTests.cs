@@ -11,13 +11,13 @@ namespace StratNav.Tests
 	/// <summary>Registered reports the first configuration offers as report viewer nodes (issue 65).</summary>
 	public partial class StratNavCommandTests
 	{
-		/// <summary>"Rating-Cockpit" (beside "Rating-Cockpit-Light"): every bank answer "gut" rates the bank 2, equity 2,000,000 and cash 1,000,000 rate the finances 1.</summary>
+		/// <summary>"Rating-Cockpit" (beside "Rating-Cockpit-Light"): every bank answer "gut" rates the bank 2, revenue (EBIT) 200,000 on equity 2,000,000, a return of 10 %, rates the finances 1.</summary>
 		[Fact]
 		public void RatingCockpit_ShowsThePartialRatings() => F.Run(GetType(), nameof(RatingCockpit_));
 		static void RatingCockpit_()
 		{
 			NewDocument();
-			P.Ui(() => { var ja = Doc.IstJahresabschluesse().letzter(); ja["Eigenkapital"] = 2000000; ja["Liquiditaet"] = 1000000; });
+			P.Ui(() => { var ja = Doc.IstJahresabschluesse().letzter(); ja["Eigenkapital"] = 2000000; ja["Umsatz"] = 200000; });
 			P.Select("Bankenrating");
 			P.Ui(() => { var form = (WQCtrl.WQForm)Page(); foreach (var f in BankExtension.bankenfragenkatalog.fragen) form.set_antwort(f.nr.ToString(), 1); });
 			var page = ReportViewerPages.Page("Rating-Cockpit");
@@ -25,14 +25,14 @@ namespace StratNav.Tests
 			Assert.Contains("Finanzrating 1 25%", page);
 		}
 
-		/// <summary>"Gesamt-Finanzrating + Ratingprognose": the actual and the planned financial rating, and the plan's bank liabilities times
+		/// <summary>"Gesamt-Finanzrating + Ratingprognose": the actual and the planned financial rating (equity 2,000,000 with revenue 200,000: 1, without: 5), and the plan's bank liabilities times
 		/// the change of the default probability 0.0004258 * r^3.693 between them.</summary>
 		[Fact]
 		public void GesamtFinanzrating_ShowsTheMoneyEffectOfTheChange() => F.Run(GetType(), nameof(GesamtFinanzrating_));
 		static void GesamtFinanzrating_()
 		{
 			NewDocument();
-			P.Ui(() => { var ist = Doc.IstJahresabschluesse().letzter(); ist["Eigenkapital"] = 2000000; ist["Liquiditaet"] = 1000000; });
+			P.Ui(() => { var ist = Doc.IstJahresabschluesse().letzter(); ist["Eigenkapital"] = 2000000; ist["Umsatz"] = 200000; Doc.PlanJahresabschluesse().letzter()["Eigenkapital"] = 2000000; });
 			P.Select("Plan-Bilanz"); // the plan's bank liabilities, typed on its page
 			P.Ui(() =>
 			{

@@ -3,6 +3,7 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using Evdavik.Elements.Table;
+using Evdavik.Services;
 using Xunit;
 
 namespace StratNav.Tests
@@ -37,12 +38,13 @@ namespace StratNav.Tests
 			Assert.Contains("Überwachungszyklus vierteljährlich Letzte Überprüfung 30.11.2026", ReportViewerPages.Page(@"Risiken\" + risk.titel));
 		}
 
-		/// <summary>Ctrl+Alt+P opens "Rating-Feineinstellung": the computed stretch 0.5 of the financial rating puts its 5 at 1 + (5 - 1) * 0.5 = 3 in "Rating-Cockpit".</summary>
+		/// <summary>Ctrl+Alt+P opens "Rating-Feineinstellung": the computed stretch 0.5 of the financial rating (equity 1,000 without a result: 5) puts its 5 at 1 + (5 - 1) * 0.5 = 3 in "Rating-Cockpit".</summary>
 		[Fact]
 		public void CtrlAltP_TheFineTuningMovesTheRatingCockpit() => F.Run(typeof(StratNavCommandTests), nameof(RatingTuning_));
 		static void RatingTuning_()
 		{
 			NewDocument();
+			P.Ui(() => Doc.IstJahresabschluesse().letzter()["Eigenkapital"] = 1000);
 			Assert.Contains("Finanzrating 5 25%", ReportViewerPages.Page("Rating-Cockpit"));
 			P.Answer(f =>
 			{

@@ -18,8 +18,8 @@ namespace StratNav.Tests
 
 		static string Page(string node) => Regex.Replace(WebUtility.HtmlDecode(StratNavCommandTests.PageText(node)), @"\s+", " ");
 
-		/// <summary>"Rating-Prognose" rates the run's mean figures: empty before a run, then the simulated plan year's equity 1,200 and
-		/// liquid funds 700 (as entered: no risk or fluctuation changes them).</summary>
+		/// <summary>"Rating-Prognose" rates the run's mean figures: empty before a run, then the simulated plan year's return on capital,
+		/// the pre-tax result 5,000 over the equity 1,200 (as entered: no risk or fluctuation changes them), 416.7 %: rating 1.</summary>
 		[Fact]
 		public void Simulate_RatingPrognoseShowsTheRunsMeans() => F.Run(typeof(SingleYearResultPagesTests), nameof(Simulate_));
 		static void Simulate_()
@@ -34,14 +34,14 @@ namespace StratNav.Tests
 					ja["Umsatz"] = 5000; ja["Eigenkapital"] = 1200; ja["Liquiditaet"] = 700;
 				}
 			});
-			Assert.DoesNotContain("Eigenkapital", Page("Rating-Prognose"));
+			Assert.DoesNotContain("Gesamtkapitalrentabilität", Page("Rating-Prognose"));
 			Assert.Empty(P.Command("Simulate"));
 			var sf = P.Ui(() => Application.OpenForms.OfType<Evdavik.Aggr.SimulationForm>().Last());
 			Assert.True(sf.FinishedEvent.WaitOne(300000));
 			Assert.Null(sf.Run.Error);
 			var page = Page("Rating-Prognose");
-			Assert.Contains("Eigenkapital 1.200,00 €", page);
-			Assert.Contains("Liquide Mittel 700,00 €", page);
+			Assert.Contains("Gesamtkapitalrentabilität (ROCE) 416,7 %", page);
+			Assert.Contains("Finanzrating 1,0", page);
 		}
 
 		/// <summary>A new risk's loss of 1000 at probability 1, typed into the amount box below its assessment's scenarios:

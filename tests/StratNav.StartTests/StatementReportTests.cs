@@ -142,18 +142,17 @@ namespace StratNav.Tests
 			Assert.Equal(1000.0, P.Ui(() => grid.Rows[0].Cells["J0"].Value));
 		}
 
-		/// <summary>The impact pages vary the plan year's positions (revenue first) until the financial rating of equity and cash
-		/// changes class: equity 500,000 rates 2.5 and no cash 5, 3.75 in all; the subscribed capital (this configuration's equity)
-		/// of class 3.5 is 750,000 (equity rates 2), of class 4.5 150,000 (4); revenue does not move this rating.</summary>
+		/// <summary>The impact pages vary the plan year's positions (revenue first) until the financial rating of the return on capital
+		/// (pre-tax result 280,000 over the adjusted total 800,000: rating 1) changes class: the material of class 1.5 / 2.5 / 3.5 / 4.5
+		/// (return 8 / 6 / 4 / 2 %) is 616,000 / 632,000 / 648,000 / 664,000.</summary>
 		[Fact]
-		public void RatingImpact_TheCapitalOfEachClass() => F.Run(GetType(), nameof(RatingImpact_));
+		public void RatingImpact_TheMaterialOfEachClass() => F.Run(GetType(), nameof(RatingImpact_));
 		static void RatingImpact_()
 		{
 			Statement(1000);
-			P.Ui(() => Doc.PlanJahresabschluesse().letzter()["Liquiditaet"] = 0);
 			var errors = P.Rec.Errors.Count;
-			Assert.Matches("Gezeichnetes Kapital\\s+NaN €\\s+NaN €\\s+750\\.000,00 €\\s+500\\.000,00 €\\s+150\\.000,00 €", Page("Rating-Wirkung"));
-			Assert.Matches("Gezeichnetes Kapital\\s+150\\.000,00 €\\s+Plan: 500\\.000,00 €\\s+Diff: -350\\.000,00 €\\s+Z:4,5", Page("Universelle Wirkung"));
+			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+400\\.000,00 €\\s+616\\.000,00 €\\s+632\\.000,00 €\\s+648\\.000,00 €\\s+664\\.000,00 €", Page("Rating-Wirkung"));
+			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+664\\.000,00 €\\s+Plan: 400\\.000,00 €\\s+Diff: 264\\.000,00 €\\s+Z:4,5", Page("Universelle Wirkung"));
 			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 
