@@ -27,7 +27,7 @@ namespace StratNav.Tests
 				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
 				{
 					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
+					ja["Umsatz"] = 5000; ja["nettobankverbindlichkeiten"] = 800;
 				}
 				var ki = Doc.Get(norlebex.KreditSpiegel.KS.Kredite);
 				ki.kredite[0].nominal = 300; // the overdraft's limit; a loan of 500

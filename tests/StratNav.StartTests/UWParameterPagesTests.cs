@@ -161,7 +161,7 @@ namespace StratNav.Tests
 		/// <summary>"Sanierung Bewertungsparameter": the phase-2 growth typed there values the restructuring; with the same seed 2 % for the default 1 % raises the company value (its terminal value, free cash flow / (WACC - growth + default rest), here about 3 % - growth: nearly doubled).</summary>
 		[Fact]
 		public void SaniParameter_ThePhase2GrowthValuesTheRestructuring() => F.Run(typeof(SaniParameterTests), nameof(SaniParameter_));
-		/// <summary>A document with the actual and plan year of a company with revenue 5,000, a balance sheet of 4,000 and net bank debt of 800.</summary>
+		/// <summary>A document with the actual and plan year of a company with revenue 5,000, net bank debt of 800 and a balance sheet of 2,800 (equity, cash and net bank debt).</summary>
 		internal static void DocumentForTheRestructuring()
 		{
 			TreeWalkTests.DocumentWithData();
@@ -170,7 +170,7 @@ namespace StratNav.Tests
 				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
 				{
 					foreach (var k in new[] { "Material", "Personal", "Eigenkapital", "Liquiditaet" }) ja[k] = 1000;
-					ja["Umsatz"] = 5000; ja["BilanzsummeAktiv"] = 4000; ja["nettobankverbindlichkeiten"] = 800;
+					ja["Umsatz"] = 5000; ja["nettobankverbindlichkeiten"] = 800;
 				}
 			});
 		}

@@ -92,8 +92,8 @@ namespace norlebex.Risikofaktor
 		public override void Claim(EffectedPositions ep)
 		{
 			base.Claim(ep);
-			ep.Add("aoaufwendungen", op.Write);
-			ep.Add("aoertraege", op.Write);
+			ep.Add("aoaufwendungen", op.SafeAdd);
+			ep.Add("aoertraege", op.SafeAdd);
 		}
 
 		public override void Dump(IndentedTextWriter writer)

@@ -1,0 +1,147 @@
+using System.Globalization;
+using Evdavik;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Evdavik.Services;
+using norlebex.KreditSpiegel;
+using teldarel.data;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Issue 85: the statements' balance-sheet total, extraordinary positions and premiums.</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>"Jahresabschlüsse und Planung" with a measure's residual cost of 50: the GuV lines of "Statische Maßnahmen" (sales less the
+		/// expenses, plus the extraordinary result -50) add up to its pre-tax result.</summary>
+		[Fact]
+		public void GuVReport_ItsLinesAddUpToThePreTaxResultWithAResidualCost() => F.Run(GetType(), nameof(GuVLines_));
+		static void GuVLines_()
+		{
+			Statement();
+			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.Restkosten = 50);
+			var page = Page("Jahresabschlüsse und Planung");
+			double V(string line) => double.Parse(Regex.Match(page, Regex.Escape(line) + @"\s+(?:-?[\d.]+,\d\d €\s+){2}(-?[\d.]+,\d\d) €").Groups[1].Value, new CultureInfo("de-DE"));
+			Assert.Equal(-50, V("Außerordentliches Ergebnis"), 6);
+			var sum = V("Umsatzerlöse") - new[] { "Materialaufwand", "Personalaufwand", "Sonstige betriebliche Aufwendungen", "Abschreibungen", "Zinsaufwand", "Schäden aus Risiken" }.Sum(V) + V("Außerordentliches Ergebnis");
+			Assert.Equal(V("Ergebnis vor Steuern"), sum, 6);
+		}
+	}
+
+	[Collection("Program2")]
+	public class Issue85Tests2
+	{
+		readonly ProgramFixture2 F;
+		public Issue85Tests2(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>Equity 1,000, cash 1,000, net bank debt 800: the total is 2,800, the equity ratio (statement and economically adjusted) 1,000 / 2,800.</summary>
+		[Fact]
+		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(Issue85Tests2), nameof(EquityRatio_));
+		static void EquityRatio_()
+		{
+			SaniParameterTests.DocumentForTheRestructuring();
+			var ja = P.Ui(() => Doc.IstJahresabschluesse().letzter());
+			Assert.Equal(2800, P.Ui(() => ja["bilanzsumme"]), 6);
+			Assert.Equal(1000.0 / 2800, P.Ui(() => ja["eigenkapitalquote"]), 9);
+			Assert.Equal(1000.0 / 2800, P.Ui(() => ja["eigenkapitalquotewirtschaftlichbereinigt"]), 9);
+		}
+	}
+
+	[Collection("Program3")]
+	public class Issue85Tests3
+	{
+		readonly ProgramFixture3 F;
+		public Issue85Tests3(ProgramFixture3 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>A new document with equity 400,000, cash 80,000, pensions 50,000 and net bank debt 220,000 in its actual and plan year
+		/// (sales 800,000, material 300,000, other 80,000), an overdraft line and the property of ImmoSimulationTests.</summary>
+		static void Document()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() })
+					foreach (var (n, v) in new[] { ("Umsatz", 800000.0), ("Material", 300000.0), ("Sonstiges", 80000.0), ("Eigenkapital", 400000.0), ("Liquiditaet", 80000.0),
+						("pensionsrueckstellungen", 50000.0), ("nettobankverbindlichkeiten", 220000.0) })
+						ja[n] = v;
+				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo());
+				ImmoSimulationTests.Property(Doc.PlanJahresabschluesse()[0].startdate);
+			});
+		}
+
+		/// <summary>The total is equity, pensions, net bank debt and cash, 750,000: the equity ratio is 400,000 / 750,000.</summary>
+		[Fact]
+		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(Issue85Tests3), nameof(EquityRatio_));
+		static void EquityRatio_()
+		{
+			Document();
+			var ja = P.Ui(() => Doc.IstJahresabschluesse().letzter());
+			Assert.Equal(750000, P.Ui(() => ja["bilanzsumme"]), 6);
+			Assert.Equal(400000.0 / 750000, P.Ui(() => ja["eigenkapitalquote"]), 9);
+		}
+
+		/// <summary>A building risk "Wasserschaden" (p = 1, 5,000) on the property's building: the run's pre-tax result of the first year is lower by 5,000.</summary>
+		[Fact]
+		public void BuildingRisk_LowersThePreTaxResultByItsLoss() => F.Run(typeof(Issue85Tests3), nameof(BuildingRisk_));
+		static void BuildingRisk_()
+		{
+			Document();
+			double PreTax()
+			{
+				var run = StratNavCommandTests.SimulateCommand(100);
+				Assert.Null(run.Error);
+				return run.Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw;
+			}
+			var ohne = PreTax();
+			P.Ui(() => ((norlebex.Immo.ImmoDoc)Doc["NORLEBEX.IMMO"]).Layers[0].NodeList.Cast<Evdavik.Graph.NodeObj>().Single(n => n.SpeciesName == "Building")
+				.set_ItemObject("BuildingRisks", new norlebex.Immo.BuildingRiskList { new norlebex.Immo.BuildingRisk { wkt = 1, description = "Wasserschaden", damage = new Evdavik.Distribution.Cabinet { FixedValue = 5000 } } }));
+			Assert.Equal(ohne - 5000, PreTax(), 6);
+		}
+	}
+
+	[Collection("Program9")]
+	public class Issue85Tests9
+	{
+		readonly ProgramFixture9 F;
+		public Issue85Tests9(ProgramFixture9 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
+
+		/// <summary>The rate at 0,8 EUR per USD: a put bought (1,000 USD at 0,1, price 250) in "Mix 1" lowers that alternative's pre-tax result by its price;
+		/// the same hedge typed as a call bought (at 0,5, price 100) in "Mix 2" raises that one's by its gain, 1,000 · (0,8 - 0,5) - 100 = 200.</summary>
+		[Fact]
+		public void Hedges_ChangeTheirMixsPreTaxResult() => F.Run(typeof(Issue85Tests9), nameof(Hedges_));
+		static void Hedges_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			P.Ui(() =>
+			{
+				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) { ja["Umsatz"] = 5000; ja["Material"] = ja["Eigenkapital"] = ja["Liquiditaet"] = 1000; }
+				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo());
+				var usd = Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["USD"];
+				usd.Chain.Validate(usd.Parameter); usd.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 1.25;
+			});
+			P.Select("Währungsabsicherungen");
+			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<System.Windows.Forms.Button>().Single(b => b.Text == "Neue Absicherung").PerformClick());
+			double[] PreTax(string name, int type, string kurs, string preis, Mix mix)
+			{
+				StratNavCommandTests.TypeHedge(name, type, kurs, preis);
+				P.Select("Kreditspiegel");
+				P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].Mixe = mix);
+				var run = StratNavCommandTests.SimulateCommand(100);
+				Assert.Null(run.Error);
+				return Enumerable.Range(0, 3).Select(a => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a]?.mw ?? double.NaN).ToArray();
+			}
+			var put = PreTax("USD-Put", 3, "0,1", "250", Mix.Mix1); // Put-Long
+			Assert.Equal(put[0] - 250, put[1], 6);
+			var call = PreTax("USD-Call", 1, "0,5", "100", Mix.Mix2); // Call-Long
+			Assert.Equal(call[0] + 200, call[2], 6);
+		}
+	}
+}
