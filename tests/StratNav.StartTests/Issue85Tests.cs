@@ -47,6 +47,30 @@ namespace StratNav.Tests
 			Assert.Equal(1000.0 / 2800, P.Ui(() => ja["eigenkapitalquote"]), 9);
 			Assert.Equal(1000.0 / 2800, P.Ui(() => ja["eigenkapitalquotewirtschaftlichbereinigt"]), 9);
 		}
+
+		/// <summary>A risk (1,000 at p = 1) and an insurance "Feuer": the restructuring run ("Ohne" / "Mit Sanierung") ends, each alternative's
+		/// pre-tax result is the one without the insurance less the premium the run records for it.</summary>
+		[Fact]
+		public void Premium_TheRunWithAnInsuranceEndsLowerByThePremium() => F.Run(typeof(Issue85Tests2), nameof(Premium_));
+		static void Premium_()
+		{
+			SaniParameterTests.DocumentForTheRestructuring();
+			P.Ui(() => { var s = Doc.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 1000; });
+			Evdavik.Aggr.RunSimulation Run()
+			{
+				P.Ui(() => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = "42");
+				var run = StratNavCommandTests.SimulateCommand(100);
+				Assert.Null(run.Error);
+				return run;
+			}
+			double PreTax(Evdavik.Aggr.RunSimulation run, int a) => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a].mw;
+			var ohne = Run();
+			P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).Add(new Versicherung { kategorie = 1, police = "Feuer", DeckungssummeSng = 50000 }));
+			var mit = Run();
+			var sim = (Evdavik.Sim.SimBase)typeof(Evdavik.Aggr.RunSimulation).GetField("m_sim", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(mit);
+			var praemien = sim.Context.Get<System.Collections.Generic.List<double>>(norlebex.Risiken.RI.CtxPraemien);
+			for (int a = 0; a < 2; a++) Assert.Equal(PreTax(ohne, a) - praemien[a], PreTax(mit, a), 6);
+		}
 	}
 
 	[Collection("Program3")]
