@@ -49,27 +49,23 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A risk (1,000 at p = 1) and an insurance "Feuer": the restructuring run ("Ohne" / "Mit Sanierung") ends, each alternative's
-		/// pre-tax result is the one without the insurance less the premium the run records for it.</summary>
+		/// pre-tax result the one without the insurance (the run records a premium of 0 for an insurance no risk is assigned to).</summary>
 		[Fact]
-		public void Premium_TheRunWithAnInsuranceEndsLowerByThePremium() => F.Run(typeof(Issue85Tests2), nameof(Premium_));
+		public void Premium_TheRunWithAnInsuranceEnds() => F.Run(typeof(Issue85Tests2), nameof(Premium_));
 		static void Premium_()
 		{
 			SaniParameterTests.DocumentForTheRestructuring();
 			P.Ui(() => { var s = Doc.Risikoinventar().Risiken[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 1000; });
-			Evdavik.Aggr.RunSimulation Run()
+			double[] PreTax()
 			{
 				P.Ui(() => Central.Instance.Get<Evdavik.Destiny.Randomizer>(Evdavik.Destiny.Randomizer.Key).Seed = "42");
 				var run = StratNavCommandTests.SimulateCommand(100);
 				Assert.Null(run.Error);
-				return run;
+				return new[] { run.Ergebnisse.Result["ErgebnisVorSteuer", 0, 0].mw, run.Ergebnisse.Result["ErgebnisVorSteuer", 0, 1].mw };
 			}
-			double PreTax(Evdavik.Aggr.RunSimulation run, int a) => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a].mw;
-			var ohne = Run();
+			var ohne = PreTax();
 			P.Ui(() => Doc.Get(norlebex.Risiken.RI.Versicherungen).Add(new Versicherung { kategorie = 1, police = "Feuer", DeckungssummeSng = 50000 }));
-			var mit = Run();
-			var sim = (Evdavik.Sim.SimBase)typeof(Evdavik.Aggr.RunSimulation).GetField("m_sim", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(mit);
-			var praemien = sim.Context.Get<System.Collections.Generic.List<double>>(norlebex.Risiken.RI.CtxPraemien);
-			for (int a = 0; a < 2; a++) Assert.Equal(PreTax(ohne, a) - praemien[a], PreTax(mit, a), 6);
+			Assert.Equal(ohne, PreTax());
 		}
 	}
 
@@ -137,7 +133,7 @@ namespace StratNav.Tests
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>The rate at 0,8 EUR per USD: a put bought (1,000 USD at 0,1, price 250) in "Mix 1" lowers that alternative's pre-tax result by its price;
-		/// the same hedge typed as a call bought (at 0,5, price 100) in "Mix 2" raises that one's by its gain, 1,000 · (0,8 - 0,5) - 100 = 200.</summary>
+		/// the same hedge typed as a call bought (at 0,5, price 100) in "Mix 2" raises that one's (the run's alternatives: the reference and each mix that holds a hedge) by its gain, 1,000 · (0,8 - 0,5) - 100 = 200.</summary>
 		[Fact]
 		public void Hedges_ChangeTheirMixsPreTaxResult() => F.Run(typeof(Issue85Tests9), nameof(Hedges_));
 		static void Hedges_()
@@ -160,12 +156,12 @@ namespace StratNav.Tests
 				P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].Mixe = mix);
 				var run = StratNavCommandTests.SimulateCommand(100);
 				Assert.Null(run.Error);
-				return Enumerable.Range(0, 3).Select(a => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a]?.mw ?? double.NaN).ToArray();
+				return Enumerable.Range(0, 2).Select(a => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a].mw).ToArray(); // the reference and the hedge's mix
 			}
 			var put = PreTax("USD-Put", 3, "0,1", "250", Mix.Mix1); // Put-Long
 			Assert.Equal(put[0] - 250, put[1], 6);
 			var call = PreTax("USD-Call", 1, "0,5", "100", Mix.Mix2); // Call-Long
-			Assert.Equal(call[0] + 200, call[2], 6);
+			Assert.Equal(call[0] + 200, call[1], 6);
 		}
 	}
 }

@@ -285,9 +285,9 @@ namespace norlebex.Sanierung.Kredite
                 PropertyProvider[] simperiods = new PropertyProvider[alt.Periods];
                 new JASequenceAlternativeManager("SimBuf", alt.orgperiods.Cast<Jahresabschluss>(), 0, temp).Sequence.CopyTo(simperiods, alt.orgperiods.Length);
                 // Premiums, when present, raise other expenses in every period by the premium of
-                // this alternative's number.
+                // this alternative's number; a zero premium and alternatives past the list are skipped.
                 List<double> praemien = context.Get<List<double>>(RI.CtxPraemien);
-                if (praemien != null && praemien.Count > 0)
+                if (praemien != null && alt.nr < praemien.Count && praemien[alt.nr] != 0)
                 {
                     for (int sim = 0; sim < simperiods.Length; sim++)
                         simperiods[sim]["sonstigeraufwand"] += praemien[alt.nr];

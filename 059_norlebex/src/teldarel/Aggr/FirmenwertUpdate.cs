@@ -58,10 +58,11 @@ namespace teldarel.Aggr
 			for (int i = 0; i < curCount; i++)
 			{
 				int period = param.Period;
+				// A currency without a holding books nothing (its rate may be unset, 0).
+				if (param.simperiod[CURBestandIndex[i]] == 0) continue;
 				var rnd = CURFaktorIndexKurs[i][period];
 				// Relative rate deviation times holding, e.g. holding 1000, plan 1.10, simulated
-				// 1.00 gives 1000 * 0.10 / 1.00 = 100. A simulated rate of zero yields infinity or
-				// NaN.
+				// 1.00 gives 1000 * 0.10 / 1.00 = 100.
 				val += param.simperiod[CURBestandIndex[i]] * (m_planwerte[i, param.Period] - rnd) / rnd;
 			}
 
