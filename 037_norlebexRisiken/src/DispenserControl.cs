@@ -98,6 +98,7 @@ namespace norlebex.Risiken
 
 				boxAutoDraw.Checked = m_voting.AutoDraw;
 
+				grid.CancelEdit(); // a refused entry still in its editor (Mono's grid clears under it and loses its cells)
 				grid.Rows.Clear();
 				grid.Columns.Clear();
 

@@ -211,6 +211,7 @@ namespace norlebex.Risiken
 
         void Setup(string[] label)
         {
+            dataGridView1.CancelEdit(); // a refused entry still in its editor (Mono's grid clears under it and loses its cells)
             dataGridView1.Columns.Clear();
             dataGridView1.Rows.Clear();
             DataGridViewTextBoxColumn c = new DataGridViewTextBoxColumn();

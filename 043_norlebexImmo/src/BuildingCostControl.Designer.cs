@@ -26,7 +26,7 @@ namespace norlebex.Immo
         {
             this.components = new System.ComponentModel.Container();
             System.Windows.Forms.DataGridViewCellStyle priceCellStyle = new System.Windows.Forms.DataGridViewCellStyle();
-            this.dgv1 = new System.Windows.Forms.DataGridView();
+            this.dgv1 = new Evdavik.BaseCtrl.NewRowGrid();
             this.costBindingSource = new System.Windows.Forms.BindingSource(this.components);
             this.btnEdit = new System.Windows.Forms.Button();
             this.cidDataGridViewTextBoxColumn = new System.Windows.Forms.DataGridViewComboBoxColumn();

@@ -79,6 +79,12 @@ namespace Evdavik.Distribution
 				DataGridView.InvalidateCell (this);
 			}
 		}
+		/// <summary>The current new row's item, once added, gives the value, as on .NET (Mono gives the new row's default, which no editor takes).</summary>
+		protected override object GetValue (int rowIndex)
+		{
+			object item = DataGridView != null && rowIndex == DataGridView.NewRowIndex && rowIndex == DataGridView.CurrentCellAddress.Y ? DataGridView.Rows [rowIndex].DataBoundItem : null;
+			return item != null && !string.IsNullOrEmpty (OwningColumn.DataPropertyName) ? TypeDescriptor.GetProperties (item) [OwningColumn.DataPropertyName].GetValue (item) : base.GetValue (rowIndex);
+		}
 		public override Type EditType
 		{
 			get

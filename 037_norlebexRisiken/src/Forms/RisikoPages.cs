@@ -348,6 +348,7 @@ namespace norlebex.Risiken
             m_document = doc;
             m_basis.Text = relevanz?.basis;
             m_wert.Text = relevanz == null ? "" : currency?.Format(relevanz.wert) ?? relevanz.wert.ToString("N0");
+            m_fehler.SetError(m_wert, "");
             m_relevanz = relevanz;
             m_grid.Columns[1].ReadOnly = options != null && !options.relevanzeditable; // Extras, Einstellungen, "Allgemein": "Relevanz bearbeitbar"
             Fill();

@@ -150,10 +150,10 @@ namespace Evdavik.BaseCtrl
 			if (changed) ValueChanged?.Invoke(value);
 		}
 
-		/// <summary>Parses the current text; false (and the box's last accepted value) when it is no acceptable number.</summary>
+		/// <summary>Parses the current text; false (and the last value the box gave) when it is no acceptable number.</summary>
 		public bool GetDoubleValue(out double value)
 		{
-			if (TryParseValue(Text, out value)) return true;
+			if (TryParseValue(Text, out value)) { m_value = value; return true; }
 			value = m_value;
 			return false;
 		}
