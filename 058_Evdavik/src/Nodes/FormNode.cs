@@ -905,7 +905,7 @@ namespace Evdavik.Nodes
         public virtual bool Validating()
         {
             ContainerControl ctrl = TryGetControl() as ContainerControl;
-            if (ctrl != null && ctrl.CausesValidation && ctrl.ContainsFocus) ctrl.ValidateChildren(); // an entry still in its box (Mono does not implement Validate())
+            if (ctrl != null && ctrl.CausesValidation && ctrl.ActiveControl != null) ctrl.ValidateChildren(); // an entry still in its box (Mono does not implement Validate())
             return true;
         }
 
