@@ -82,7 +82,8 @@ namespace norlebex.Risiken
             row = table.AddRow();
             row.CopyProperties(TableStyles.Header);
             foreach (var h in new[] { "Nr.", "Risiko", "Kategorie", "Maßnahme", "Katalog" }) row.AddCell(h);
-            foreach (var l in m_data ?? new RisikoLegende[0])
+            // the risks whose relevance reaches the level chosen on the options page "Experten"
+            foreach (var l in (m_data ?? new RisikoLegende[0]).Where(l => l.relevanz >= unt.doc.Get(RI.Expert)))
             {
                 row = table.AddRow();
                 row.AddCell(l.nr.ToString());

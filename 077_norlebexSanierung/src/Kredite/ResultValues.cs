@@ -138,6 +138,11 @@ namespace norlebex.Sanierung.Kredite
                     }
                 }
                 jahr.GrowItemAdditive("gezKapital", sp.EKZInvestor - sp.ZuflussGesellschafter);
+                // The restructuring's costs are an expense of the year it begins in; the equity
+                // lacks them, after tax, from then on.
+                if (AbloeseParameter[0].m_int.anfang == ((Jahresabschluss)jahr).startdate)
+                    jahr["aoErgebnis"] -= sp.Beratung + sp.Sonstiges;
+                jahr.GrowItemAdditive("gezKapital", -(sp.Beratung + sp.Sonstiges) * (1 - sp.SaniSteuersatz));
             }
         }
         private double EigenkapitalModifikation(AbloeseParameter ap)

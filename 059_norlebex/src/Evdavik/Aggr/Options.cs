@@ -50,17 +50,15 @@ namespace Evdavik.Aggr
 		}
 	}
 
-	/// <summary>Print settings: collate risks (each on its own page) and the three header and footer texts.</summary>
+	/// <summary>Print settings: collate risks (each on its own page) and the three header and footer texts, which the print reads as "Printing".</summary>
 	[Serializable]
-	public class PrintOptions
+	public class PrintOptions : Evdavik.Render.HeaderFooter
 	{
-		public static readonly SettingsKey<PrintOptions> DefaultSettingsName = "PrintOptions";
+		public static readonly SettingsKey<PrintOptions> DefaultSettingsName = "Printing";
 		public static PrintOptions CurrentInstance => GeneralOptions.Current(DefaultSettingsName, ref s_default);
 		private static PrintOptions s_default;
 
 		public bool collaterisk { get; set; }
-		public string[] header { get; set; } = { string.Empty, string.Empty, string.Empty };
-		public string[] footer { get; set; } = { string.Empty, string.Empty, string.Empty };
 	}
 
 	/// <summary>Run settings of the simulations (loops, threads, memory options, quantile levels).</summary>
