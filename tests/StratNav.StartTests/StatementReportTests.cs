@@ -112,7 +112,7 @@ namespace StratNav.Tests
 				foreach (var r in risks) r.ResetSchaeden();
 				var s = risks[0].schaeden[0]; s.haeufigkeit = 1; s.Damage.FixedValue = 100;
 			});
-			Assert.Matches("Zinsaufwand\\s+20,00 €\\s+20,00 €[\\d.,€\\s]*Schäden aus Risiken\\s+0,00 €\\s+100,00 €[\\d.,€\\s]*Ergebnis vor Steuern\\s+280,00 €\\s+180,00 €", Page("Adjustierte Planung"));
+			Assert.Matches("Zinsaufwand\\s+20,00 €\\s+20,00 €[\\d.,€\\s]*Schäden aus Risiken\\s+0,00 €\\s+100,00 €[\\d.,€\\s]*Außerordentliches Ergebnis[\\d.,€\\s]*Ergebnis vor Steuern\\s+280,00 €\\s+180,00 €", Page("Adjustierte Planung"));
 		}
 
 		/// <summary>The JA-Editor fills its year columns on a thread of its own; rebuilding them meanwhile (each showing of the page does, ten
