@@ -902,10 +902,25 @@ namespace Evdavik.Nodes
             return control();
         }
 
+        static readonly MethodInfo s_onValidating = typeof(Control).GetMethod("OnValidating", BindingFlags.NonPublic | BindingFlags.Instance),
+            s_onValidated = typeof(Control).GetMethod("OnValidated", BindingFlags.NonPublic | BindingFlags.Instance);
         public virtual bool Validating()
         {
             ContainerControl ctrl = TryGetControl() as ContainerControl;
-            if (ctrl != null && ctrl.CausesValidation && ctrl.ActiveControl != null) ctrl.ValidateChildren(); // an entry still in its box (Mono does not implement Validate())
+            if (ctrl != null && ctrl.CausesValidation)
+            {
+                // Validate(), which Mono does not implement: the focused control and each of its parents below the page validate, innermost
+                // first (an entry still in its box is taken)
+                Control c = ctrl;
+                while (c is ContainerControl cc && cc.ActiveControl != null) c = cc.ActiveControl;
+                var e = new System.ComponentModel.CancelEventArgs();
+                for (; c != null && c != ctrl && !e.Cancel; c = c.Parent)
+                    if (c.CausesValidation)
+                    {
+                        s_onValidating.Invoke(c, new object[] { e });
+                        if (!e.Cancel) s_onValidated.Invoke(c, new object[] { EventArgs.Empty });
+                    }
+            }
             return true;
         }
 
