@@ -140,7 +140,8 @@ namespace StratNav.Tests
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>A hedge added on "Währungsabsicherungen", typed as a put bought (1000 USD at 0,1 EUR, price 250, in the first plan year) and put into
-		/// "Mix 1": the run's alternative of that bundle books its result, the price paid for a put out of the money, as extraordinary expense; the reference none.</summary>
+		/// "Mix 1": the run's alternative of that bundle books its result, the price paid for a put out of the money, as extraordinary expense; the reference none;
+		/// typed as a call in the money in "Mix 2", that bundle's alternative gains.</summary>
 		[Fact]
 		public void Waehrungsabsicherungen_AHedgeInABundle_ChangesItsAlternativesResult() => F.Run(typeof(HedgeRunTests), nameof(Run_));
 		static void Run_()
@@ -163,9 +164,18 @@ namespace StratNav.Tests
 			var run = StratNavCommandTests.SimulateCommand(100);
 			Assert.Null(run.Error);
 			var r = run.Ergebnisse.Result;
-			// the put is out of the money (the rate 1,25 USD per EUR is 0,8 EUR per USD, above 0,1), so the bundle's alternative pays its price
+			// the put is out of the money (the rate 1,25 USD per EUR is 0,8 EUR per USD, above 0,1), so the bundle's alternative pays its price,
+			// which lowers its pre-tax result (issue 85)
 			Assert.Equal(0, r["aoaufwendungen", 0, 0].mw);
 			Assert.Equal(250, r["aoaufwendungen", 0, 1].mw, 6);
+			Assert.Equal(r["ErgebnisVorSteuer", 0, 0].mw - 250, r["ErgebnisVorSteuer", 0, 1].mw, 6);
+			// the same hedge typed as a call bought (at 0,5, price 100) in "Mix 2", the run's alternative beside the reference: it gains
+			// 1,000 · (0,8 - 0,5) - 100 = 200
+			StratNavCommandTests.TypeHedge("USD-Call", 1, "0,5", "100"); // Call-Long
+			P.Select("Kreditspiegel");
+			P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].Mixe = Mix.Mix2);
+			r = StratNavCommandTests.SimulateCommand(100).Ergebnisse.Result;
+			Assert.Equal(r["ErgebnisVorSteuer", 0, 0].mw + 200, r["ErgebnisVorSteuer", 0, 1].mw, 6);
 		}
 	}
 }

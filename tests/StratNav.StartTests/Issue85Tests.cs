@@ -123,45 +123,4 @@ namespace StratNav.Tests
 			Assert.Equal(ohne - 5000, PreTax(), 6);
 		}
 	}
-
-	[Collection("Program9")]
-	public class Issue85Tests9
-	{
-		readonly ProgramFixture9 F;
-		public Issue85Tests9(ProgramFixture9 f) { F = f; }
-		static ProgramHost P => ProgramHost.Current;
-		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
-
-		/// <summary>The rate at 0,8 EUR per USD: a put bought (1,000 USD at 0,1, price 250) in "Mix 1" lowers that alternative's pre-tax result by its price;
-		/// the same hedge typed as a call bought (at 0,5, price 100) in "Mix 2" raises that one's (the run's alternatives: the reference and each mix that holds a hedge) by its gain, 1,000 · (0,8 - 0,5) - 100 = 200.</summary>
-		[Fact]
-		public void Hedges_ChangeTheirMixsPreTaxResult() => F.Run(typeof(Issue85Tests9), nameof(Hedges_));
-		static void Hedges_()
-		{
-			P.Rec.Reply = ConsoleResult.No;
-			Assert.Empty(P.Command("FileNew"));
-			P.Ui(() =>
-			{
-				foreach (var ja in new[] { Doc.IstJahresabschluesse().letzter(), Doc.PlanJahresabschluesse().letzter() }) { ja["Umsatz"] = 5000; ja["Material"] = ja["Eigenkapital"] = ja["Liquiditaet"] = 1000; }
-				Doc.Get(KS.Kredite).AddKredit(KSSetup.CreateDispo());
-				var usd = Doc.Get(norlebex.Risikofaktor.RF.RFI).CurrentSzenario["USD"];
-				usd.Chain.Validate(usd.Parameter); usd.Parameter["Y", -1, Evdavik.TimeSeries.ParamType.Double] = 1.25;
-			});
-			P.Select("Währungsabsicherungen");
-			P.Ui(() => ProgramHost.All(P.Program.CurrentNode.control()).OfType<System.Windows.Forms.Button>().Single(b => b.Text == "Neue Absicherung").PerformClick());
-			double[] PreTax(string name, int type, string kurs, string preis, Mix mix)
-			{
-				StratNavCommandTests.TypeHedge(name, type, kurs, preis);
-				P.Select("Kreditspiegel");
-				P.Ui(() => Doc.Get(KS.Waehrungsabsicherungen).absicherungen[0].Mixe = mix);
-				var run = StratNavCommandTests.SimulateCommand(100);
-				Assert.Null(run.Error);
-				return Enumerable.Range(0, 2).Select(a => run.Ergebnisse.Result["ErgebnisVorSteuer", 0, a].mw).ToArray(); // the reference and the hedge's mix
-			}
-			var put = PreTax("USD-Put", 3, "0,1", "250", Mix.Mix1); // Put-Long
-			Assert.Equal(put[0] - 250, put[1], 6);
-			var call = PreTax("USD-Call", 1, "0,5", "100", Mix.Mix2); // Call-Long
-			Assert.Equal(call[0] + 200, call[1], 6);
-		}
-	}
 }
