@@ -6,8 +6,8 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 86: the shipped financial rating grades the return on capital employed (GKR_ROCE, pre-tax result / adjusted balance sheet
-	/// total), 5.5 - 50 · GKR_ROCE within 1..5, so a loss moves it.</summary>
+	/// <summary>Issue 86: the shipped financial rating grades the return on capital employed (GKR_ROCE, EBIT / capital employed, issue 92),
+	/// 5.5 - 50 · GKR_ROCE within 1..5, so a loss moves it.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>Two risks (1,000 at p = 1, a triangle 1,000 / 2,000 / 6,000 at p = 0.5) on a plan year with a pre-tax result of 3,500 and equity 1,000:
@@ -26,17 +26,17 @@ namespace StratNav.Tests
 			Assert.Equal(1, r.mw, 9);
 		}
 
-		/// <summary>"Rating-Wirkung" of a plan year with a pre-tax result of 280,000 on the adjusted total 800,000 (rating 1): the return of class
-		/// 1.5 / 2.5 / 3.5 / 4.5 (8 / 6 / 4 / 2 %: a result of 64,000 / 48,000 / 32,000 / 16,000) is reached at EBITDA-effective damages of
-		/// 216,000 / 232,000 / 248,000 / 264,000; with material 700,000 (a loss of 20,000, rating 5) at revenue 1,084,000 / 1,068,000 / 1,052,000 / 1,036,000.</summary>
+		/// <summary>"Rating-Wirkung" of a plan year with an EBIT of 300,000 on the capital employed 800,000 (rating 1): the return of class
+		/// 1.5 / 2.5 / 3.5 / 4.5 (8 / 6 / 4 / 2 %: an EBIT of 64,000 / 48,000 / 32,000 / 16,000) is reached at EBITDA-effective damages of
+		/// 236,000 / 252,000 / 268,000 / 284,000; with material 700,000 (an EBIT of 0, rating 5) at revenue 1,064,000 / 1,048,000 / 1,032,000 / 1,016,000.</summary>
 		[Fact]
 		public void RatingImpact_ADamageAndRevenueReachEachClass() => F.Run(GetType(), nameof(RatingImpactClasses_));
 		static void RatingImpactClasses_()
 		{
 			Statement(1000);
-			Assert.Matches("EBITDA-wirksame Schäden\\s+0,00 €\\s+216\\.000,00 €\\s+232\\.000,00 €\\s+248\\.000,00 €\\s+264\\.000,00 €", Page("Rating-Wirkung"));
+			Assert.Matches("EBITDA-wirksame Schäden\\s+0,00 €\\s+236\\.000,00 €\\s+252\\.000,00 €\\s+268\\.000,00 €\\s+284\\.000,00 €", Page("Rating-Wirkung"));
 			P.Ui(() => Doc.PlanJahresabschluesse().letzter()["Material"] = 700000);
-			Assert.Matches("Umsatzerlöse \\(Wirkung\\)\\s+1\\.084\\.000,00 €\\s+1\\.068\\.000,00 €\\s+1\\.052\\.000,00 €\\s+1\\.036\\.000,00 €\\s+1\\.000\\.000,00 €", Page("Rating-Wirkung"));
+			Assert.Matches("Umsatzerlöse \\(Wirkung\\)\\s+1\\.064\\.000,00 €\\s+1\\.048\\.000,00 €\\s+1\\.032\\.000,00 €\\s+1\\.016\\.000,00 €\\s+1\\.000\\.000,00 €", Page("Rating-Wirkung"));
 		}
 	}
 

@@ -41,8 +41,8 @@ namespace StratNav.Tests
 
 		/// <summary>The stochastic multiplier's report ends with the static valuation: the value by the multiplier (here the actual year's sales),
 		/// the purchase price the EBIT can finance (300 / (2 * 5 %) - net bank debt 200, a factor 2.8 of the value 1000) and the rating's default probability
-		/// (the pre-tax result 280 over the adjusted total 7,000, equity 6,700, pensions 100 and net bank debt 200, a return of 4 %, gives the financial rating
-		/// 3.5: the options' 0.0004258 * 3.5^3.693 = 4.3 %, issues 69 and 86).</summary>
+		/// (the EBIT 300 over the capital employed 7,000, equity 6,700, pensions 100 and net bank debt 200, a return of 4.29 %, gives the financial rating
+		/// 5.5 - 50 * 4.29 % = 3.36: the options' 0.0004258 * 3.36^3.693 = 3.7 %, issues 69, 86 and 92).</summary>
 		[Fact]
 		public void StochasticMultiplier_ShowsTheStaticValuation() => F.Run(GetType(), nameof(PEBewertung_));
 		static void PEBewertung_()
@@ -50,7 +50,7 @@ namespace StratNav.Tests
 			Statement();
 			P.Ui(() => { var m = new norlebex.UWert.UWDocument(Doc).UWParameter.Multiplikator; m.MUmsatz = 1; m.MGewinnNachSteuern = 0; m.ZDGMax = 2; Doc.IstJahresabschluesse().letzter()["Eigenkapital"] = 6700; });
 			var text = ReportViewerPages.Page(@"Unternehmenswert\Bewertungsmodell stochastischer Multiplikator");
-			Assert.Contains("PE-Bewertung Statisch (heute) Simulation (Zukunft) Bewertung 1.000,00 Finanzierung des Kaufpreises 2.800,00 Ausfallwahrscheinlichkeit (Rating) 4,3 %", text);
+			Assert.Contains("PE-Bewertung Statisch (heute) Simulation (Zukunft) Bewertung 1.000,00 Finanzierung des Kaufpreises 2.800,00 Ausfallwahrscheinlichkeit (Rating) 3,7 %", text);
 		}
 
 		/// <summary>The strategy cockpit lists the dimensions that need steering with their measures' costs against the actual year's sales;

@@ -66,9 +66,10 @@ namespace StratNav.Tests
 			Assert.Matches(@"Ergebnis vor Steuern\s+280,00 €\s+280,00 €\s+227,50 €", Page("Jahresabschlüsse und Planung"));
 		}
 
-		/// <summary>"Universelle Wirkung" with the targets EBITDA and pre-tax result below 0 beside the financial rating's 4.5: each damage first reaches
-		/// the rating's class 4.5 (a return of 2 %: the pre-tax result 280 falls to 16 on the adjusted total 800) at 264, EBITDA (350) then is 86 with
-		/// the EBITDA-effective damage and stays 350 with the EBIT-effective damage and the impairment (below EBITDA).</summary>
+		/// <summary>"Universelle Wirkung" with the targets EBITDA and pre-tax result below 0 beside the financial rating's 4.5: each damage first brings
+		/// the pre-tax result 280 to 0 at 280 (the rating's class 4.5, a return of 2 %, would need 284: the EBIT 300 down to 16 on the capital employed 800),
+		/// where the rating is 5.5 - 50 * 20 / 800 = 4.25; EBITDA (350) then is 70 with the EBITDA-effective damage and stays 350 with the EBIT-effective
+		/// damage and the impairment (below EBITDA).</summary>
 		[Fact]
 		public void UniversalImpact_TheDamagesMoveEBITDAAndThePreTaxResult() => F.Run(GetType(), nameof(ImpactDamages_));
 		static void ImpactDamages_()
@@ -80,8 +81,8 @@ namespace StratNav.Tests
 				foreach (var name in new[] { "EBITDA", "ErgebnisVorSteuer" }) targets.Add(new Zielposition { Name = name, Grenze = 0, Verletzung = Zielverletzung.Less });
 			});
 			var page = Regex.Replace(Page("Universelle Wirkung"), @"\s+", " ");
-			foreach (var (line, ebitda) in new[] { ("EBITDA-wirksame Schäden", "86,00"), ("Wertminderungen (Impairment)", "350,00"), ("EBIT-wirksame Schäden", "350,00") })
-				Assert.Contains($"{line} 264,00 € Plan: 0,00 € Diff: 264,00 € Z:4,50 Z:500,00 € Z:{ebitda} € Z:16,00 €", page);
+			foreach (var (line, ebitda) in new[] { ("EBITDA-wirksame Schäden", "70,00"), ("Wertminderungen (Impairment)", "350,00"), ("EBIT-wirksame Schäden", "350,00") })
+				Assert.Contains($"{line} Z:4,25 Z:500,00 € Z:{ebitda} € 280,00 € Plan: 0,00 € Diff: 280,00 € Z:0,00 €", page);
 		}
 	}
 }

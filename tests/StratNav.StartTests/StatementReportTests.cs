@@ -55,8 +55,8 @@ namespace StratNav.Tests
 		{
 			Statement();
 			var text = Page("DuPont");
-			// the adjusted total 500 + 100 + 200 = 800: return on sales 280 / 1000, turnover 1000 / 800, ROCE 28 % * 1.25, return on equity 280 / 500
-			foreach (var (label, value) in new[] { ("Eigenkapitalrendite vor Steuern", "56,0%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "35,0%"), ("Umsatzrendite", "28,0%"),
+			// the adjusted total 500 + 100 + 200 = 800: return on sales 280 / 1000, turnover 1000 / 800, ROCE EBIT 300 / 800, return on equity 280 / 500
+			foreach (var (label, value) in new[] { ("Eigenkapitalrendite vor Steuern", "56,0%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "37,5%"), ("Umsatzrendite", "28,0%"),
 				("Kapitalumschlag \\(operativ\\)", "1,25"), ("Bilanzsumme \\(bereinigt\\)", "800,00 €") })
 				Assert.Matches(label + "\\s+" + value, text);
 		}
@@ -67,9 +67,9 @@ namespace StratNav.Tests
 		{
 			Statement();
 			var text = Page("Bonitätsmanagement");
-			// EBIT 280 + 20, its margin 300 / 1000, ROCE 280 / 800
+			// EBIT 280 + 20, its margin 300 / 1000, ROCE 300 / 800
 			foreach (var (label, value) in new[] { ("Umsatzerlöse", "1.000,00 €"), ("EBIT", "300,00 €"), ("Ergebnis vor Steuern", "280,00 €"), ("Netto-Bankverbindlichkeiten", "200,00 €"),
-				("EBIT-Marge", "30%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "35%") })
+				("EBIT-Marge", "30%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "37,5%") })
 				Assert.Matches(label + "\\s+" + value, text);
 			Assert.DoesNotContain("unendlich", text);
 			Assert.Matches("Bilanzsumme\\s+900,00 €", text); // 800 and cash 100: equity, pensions and the bank liabilities, net plus cash
@@ -143,16 +143,16 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The impact pages vary the plan year's positions (revenue first) until the financial rating of the return on capital
-		/// (pre-tax result 280,000 over the adjusted total 800,000: rating 1) changes class: the material of class 1.5 / 2.5 / 3.5 / 4.5
-		/// (return 8 / 6 / 4 / 2 %) is 616,000 / 632,000 / 648,000 / 664,000.</summary>
+		/// (EBIT 300,000 over the capital employed 800,000: rating 1) changes class: the material of class 1.5 / 2.5 / 3.5 / 4.5
+		/// (return 8 / 6 / 4 / 2 %) is 636,000 / 652,000 / 668,000 / 684,000.</summary>
 		[Fact]
 		public void RatingImpact_TheMaterialOfEachClass() => F.Run(GetType(), nameof(RatingImpact_));
 		static void RatingImpact_()
 		{
 			Statement(1000);
 			var errors = P.Rec.Errors.Count;
-			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+400\\.000,00 €\\s+616\\.000,00 €\\s+632\\.000,00 €\\s+648\\.000,00 €\\s+664\\.000,00 €", Page("Rating-Wirkung"));
-			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+664\\.000,00 €\\s+Plan: 400\\.000,00 €\\s+Diff: 264\\.000,00 €\\s+Z:4,5", Page("Universelle Wirkung"));
+			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+400\\.000,00 €\\s+636\\.000,00 €\\s+652\\.000,00 €\\s+668\\.000,00 €\\s+684\\.000,00 €", Page("Rating-Wirkung"));
+			Assert.Matches("Materialaufwand \\(Fortschreibung\\)\\s+684\\.000,00 €\\s+Plan: 400\\.000,00 €\\s+Diff: 284\\.000,00 €\\s+Z:4,5", Page("Universelle Wirkung"));
 			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 

@@ -54,7 +54,7 @@ namespace norlebex.uprofil
 					var f = m_labels?.PositionFormatter(k.member, FormatGrading.Standard);
 					row.AddCell(double.IsNaN(value) ? "-" : (f != null ? f.Format(value) : value.ToString("0.##")), true);
 				}
-				if (Content.HasFlag(ContentDisplay.ABC)) row.AddCell(rb == null || double.IsNaN(rb.rating()) ? "-" : rb.rating().ToString("0.0"), true);
+				if (Content.HasFlag(ContentDisplay.ABC)) row.AddCell(rb == null || double.IsNaN(rb.rating()) ? "-" : System.Math.Max(System.Math.Min(rb.rating() + 1, 5), 1).ToString("0.0"), true);
 				if (Content.HasFlag(ContentDisplay.Ampel))
 				{
 					var c = row.AddCell(rb == null ? string.Empty : "●", false);
