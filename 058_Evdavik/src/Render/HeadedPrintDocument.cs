@@ -7,8 +7,9 @@ namespace Evdavik.Render
 {
     /// <summary>
     /// Header and footer texts of printed pages (left, centre, right), stored in the settings as
-    /// "Printing". Placeholders: &amp;p page, &amp;P page count, &amp;d date, and properties set
-    /// on the print document (e.g. &amp;l, &amp;U).
+    /// "Printing". Placeholders: &amp;p page, &amp;P and &amp;n page count, &amp;f document name,
+    /// &amp;d and &amp;D date, &amp;t time, &amp;w and &amp;W weekday, and properties set on the
+    /// print document (e.g. &amp;l, &amp;U).
     /// </summary>
     public class HeaderFooter
     {
@@ -80,9 +81,16 @@ namespace Evdavik.Render
         {
             if (string.IsNullOrEmpty(text)) return string.Empty;
             foreach (var p in m_props) text = text.Replace(p.Key, p.Value);
-            return text.Replace("&p", m_page.ToString())
-                .Replace("&P", Math.Max(pagecount - 1, m_page).ToString())
-                .Replace("&d", DateTime.Now.ToShortDateString());
+            var now = DateTime.Now;
+            return text.Replace("&P", Math.Max(pagecount - 1, m_page).ToString())
+                .Replace("&p", m_page.ToString())
+                .Replace("&n", Math.Max(pagecount - 1, m_page).ToString())
+                .Replace("&D", now.ToLongDateString())
+                .Replace("&d", now.ToShortDateString())
+                .Replace("&t", now.ToShortTimeString())
+                .Replace("&W", now.ToString("dddd"))
+                .Replace("&w", now.ToString("ddd"))
+                .Replace("&f", DocumentName);
         }
 
         protected override void OnBeginPrint(PrintEventArgs e)
