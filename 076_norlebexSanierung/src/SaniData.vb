@@ -231,7 +231,7 @@ Public Class SaniDocument
         If item Is Nothing Then
             Return Double.NaN
         Else
-            Return -Math.Min(0, CType(item, Global.Evdavik.DropZone.Summary).Quantilwert(niveau))
+            Return Math.Max(0, -CType(item, Global.Evdavik.DropZone.Summary).Quantilwert(niveau))
         End If
     End Function
 

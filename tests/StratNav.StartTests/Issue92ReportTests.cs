@@ -1,0 +1,42 @@
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Issue 92: the first configuration's "Kennzahlen" node shows the key-figure definition "Bonitaet".</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>The statement's year under the title "Jahresabschluss": sales, EBIT 280 + 20, the pre-tax result, equity, cash and net bank debt.</summary>
+		[Fact]
+		public void Kennzahlen_TheYearsFigures() => F.Run(GetType(), nameof(Kennzahlen_));
+		static void Kennzahlen_()
+		{
+			Statement();
+			var text = Page("Kennzahlen");
+			Assert.Matches("Jahresabschluss\\s+\\d{4}", text);
+			foreach (var (label, value) in new[] { ("Umsatzerlöse", "1.000,00 €"), ("EBIT", "300,00 €"), ("Ergebnis vor Steuern", "280,00 €"), ("Eigenkapital", "500,00 €"),
+				("Liquide Mittel", "100,00 €"), ("Netto-Bankverbindlichkeiten", "200,00 €") })
+				Assert.Matches(label + "\\s+" + value, text);
+		}
+	}
+
+	/// <summary>Issue 92 in the second configuration: the restructuring valuation.</summary>
+	[Collection("Program2")]
+	public class Issue92Tests2
+	{
+		readonly ProgramFixture2 F;
+		public Issue92Tests2(ProgramFixture2 f) { F = f; }
+
+		/// <summary>Sales 5,000 against costs of 2,000: the pre-tax result 3,000 in every loop, no year needs capital (0,00 €);
+		/// its equity coverage is not negative.</summary>
+		[Fact]
+		public void Eigenkapitaldeckung_AYearWithoutCapitalNeedIsNotNegative() => F.Run(typeof(Issue92Tests2), nameof(Deckung_));
+		static void Deckung_()
+		{
+			SaniParameterTests.DocumentForTheRestructuring();
+			Assert.Null(StratNavCommandTests.SimulateCommand(100).Error);
+			var row = Regex.Match(ReportViewerPages.Page("Sanierung Bewertung"), "Eigenkapitaldeckung(.*?)Liquiditätsbedarf").Groups[1].Value;
+			Assert.Equal(" +unendlich +unendlich +unendlich +unendlich ", row); // the equity over a need of 0, each year without and with restructuring
+		}
+	}
+}
