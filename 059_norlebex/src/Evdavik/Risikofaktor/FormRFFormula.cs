@@ -221,7 +221,10 @@ namespace Evdavik.Risikofaktor
                m_paramset["Formula", ParamType.String] = f;
                }
             else
+               {
+               boxError.Text = f;
                return;
+               }
             UpdateChart();
             }
          catch (Exception)

@@ -39,6 +39,7 @@ namespace norlebex.Risikofaktor
             base.ToForm();
             // The form receives the inventory before the user-defined factors.
             Form.Inventar = Evdavik.Services._RFExtensionMember.RisikofaktorenInventar(m_document);
+            Form.Inventar.CurrentSzenario.EnsureCreation(RFSetup.CurrentDefinitions.All); // the defined factors, as the definition page makes them: a formula's labels are theirs
             Form.udfaktoren = Evdavik.Services._RFExtensionMember.RFUserdefined(m_document).udfaktoren;
         }
 
