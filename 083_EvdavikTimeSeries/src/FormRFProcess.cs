@@ -76,6 +76,7 @@ namespace Evdavik.TimeSeries
 		{
 			m_lines.Clear();
 			m_single.CancelEdit(); // an entry that did not parse is dropped (Mono keeps its cell in edit mode)
+			m_vector.CancelEdit(); // (Mono's grid cleared under it throws in its CellLeave)
 			m_single.Rows.Clear();
 			m_vector.Rows.Clear();
 			var chain = m_faktor.Chain;
