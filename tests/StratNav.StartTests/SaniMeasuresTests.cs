@@ -62,7 +62,7 @@ namespace StratNav.Tests
 
 		/// <summary>A plan year's DuPont shows the plan with the measures (issue 70; they apply where the restructuring extension registers its
 		/// adjustments' expected value): the measures' quota 0.9 saves 210,000 material, the gain less 30 % tax (147,000) repays bank debt at 5 %, 7,350
-		/// less interest ("Sanierung Planung"): the pre-tax result 1,717,350, its return on sales 1,717,350 / 5,500,000.</summary>
+		/// less interest ("Sanierung Planung"): the pre-tax result 1,717,350, EBIT 1,717,350 − 7,350 = 1,710,000 and its margin 1,710,000 / 5,500,000.</summary>
 		[Fact]
 		public void DuPont_APlanYearWithTheMeasures() => F.Run(GetType(), nameof(DuPontPlan_));
 		static void DuPontPlan_()
@@ -70,7 +70,7 @@ namespace StratNav.Tests
 			Plan();
 			P.Ui(() => Doc.Get(norlebex.Massnahmen.MN.MASSNAHMEN).Standard.materialkostenquote = 0.9);
 			var text = ReportViewerPages.Page("Planjahre\\" + P.Ui(() => Doc.PlanJahresabschluesse().letzter().jahrgang) + "\\DuPont");
-			Assert.Contains("Umsatzrendite 31,2% Ergebnis vor Steuern 1.717.350,00 €", text);
+			Assert.Contains("EBIT-Marge 31,1% EBIT 1.710.000,00 €", text);
 		}
 	}
 }

@@ -55,8 +55,8 @@ namespace StratNav.Tests
 		{
 			Statement();
 			var text = Page("DuPont");
-			// the adjusted total 500 + 100 + 200 = 800: return on sales 280 / 1000, turnover 1000 / 800, ROCE EBIT 300 / 800, return on equity 280 / 500
-			foreach (var (label, value) in new[] { ("Eigenkapitalrendite vor Steuern", "56,0%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "37,5%"), ("Umsatzrendite", "28,0%"),
+			// the adjusted total 500 + 100 + 200 = 800: EBIT margin 300 / 1000, turnover 1000 / 800, ROCE EBIT 300 / 800, return on equity 280 / 500
+			foreach (var (label, value) in new[] { ("Eigenkapitalrendite vor Steuern", "56,0%"), ("Gesamtkapitalrentabilität \\(ROCE\\)", "37,5%"), ("EBIT-Marge", "30,0%"),
 				("Kapitalumschlag \\(operativ\\)", "1,25"), ("Bilanzsumme \\(bereinigt\\)", "800,00 €") })
 				Assert.Matches(label + "\\s+" + value, text);
 		}

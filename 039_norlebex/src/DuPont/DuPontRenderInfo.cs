@@ -8,7 +8,7 @@ namespace norlebex.DuPont
 {
 	/// <summary>
 	/// DuPont scheme of one annual statement as an indented table: return on equity from return
-	/// on capital, which splits into return on sales (result / sales) and capital turnover
+	/// on capital (EBIT / capital), which splits into the EBIT margin (EBIT / sales) and capital turnover
 	/// (sales / capital).
 	/// </summary>
 	public class DuPontRenderInfo : TableRenderInfo
@@ -21,8 +21,8 @@ namespace norlebex.DuPont
 		{
 			Tuple.Create(0, "EigenkapitalrenditeVorSteuern", true),
 			Tuple.Create(1, "GKR_ROCE", true),
-			Tuple.Create(2, "Umsatzrendite", true),
-			Tuple.Create(3, "ErgebnisVorSteuer", false),
+			Tuple.Create(2, "EbitMarge", true),
+			Tuple.Create(3, "EBIT", false),
 			Tuple.Create(3, "umsatz", false),
 			Tuple.Create(2, "KapitalumschlagOperativ", false),
 			Tuple.Create(3, "umsatz", false),
