@@ -55,7 +55,7 @@ namespace norlebex.Risiken.Forms
     {
         protected readonly ColoredTabControl m_tabs = new ColoredTabControl { Dock = DockStyle.Top, Visible = false };
         protected readonly Label m_info = new Label { Dock = DockStyle.Top, AutoSize = false, Height = 40 };
-        protected readonly DataGridView m_grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = true, AllowUserToDeleteRows = true, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
+        protected readonly DataGridView m_grid = new Evdavik.BaseCtrl.NewRowGrid { Dock = DockStyle.Fill, AllowUserToAddRows = true, AllowUserToDeleteRows = true, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill };
         protected Risiko m_risiko;
         protected IDocument m_document;
 

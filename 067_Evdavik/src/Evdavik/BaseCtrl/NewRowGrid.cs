@@ -5,7 +5,7 @@ using System.Windows.Forms;
 namespace Evdavik.BaseCtrl
 {
 	/// <summary>
-	/// A grid bound to a list whose new row adds one item as .NET's does (used by the grids of 043 and 049; the Telerik stand-in's
+	/// A grid bound to a list whose new row adds one item as .NET's does (used by the grids of 037, 043 and 049; the Telerik stand-in's
 	/// RadGridView does the same). Mono's grid adds an item when the current cell enters the new row, then takes that item's row for
 	/// its new row and adds another (also at a click into another cell of it), moves to its first cell, cancels an item typed into
 	/// when it moves on to its next new row, and keeps an item left untouched. Here one item is added, in the cell clicked; a

@@ -1,0 +1,33 @@
+using System.IO;
+using System.Linq;
+using Xunit;
+
+namespace StratNav.Tests
+{
+	/// <summary>Issue 91: scenarios typed into the new row of a risk's "Bewertung" grid as a user does (first configuration).</summary>
+	public partial class StratNavCommandTests
+	{
+		/// <summary>A scenario typed cell by cell into the new row, then another cell clicked; another one typed and saved at once:
+		/// each is added once with its values, no error, the saved file has both losses.</summary>
+		[Fact]
+		public void RiskAssessment_ScenariosTypedIntoTheNewRowAreAddedOnce() => F.Run(typeof(StratNavCommandTests), nameof(NewScenario_));
+		static void NewScenario_()
+		{
+			NewDocumentWithRisks();
+			var risk = RiskPage(1);
+			var grid = norlebex.Risiken.RisikoBewertungNode.Form.Grid;
+			var file = Path.Combine(NewDir(), "r.riko");
+			int n = P.Ui(() => risk.schaeden.Count), errors = P.Rec.Errors.Count;
+			void Type(string text, double p, string loss)
+			{
+				int row = grid.NewRowIndex;
+				foreach (var (col, keys) in new[] { (0, text), (1, p.ToString()), (2, loss) }) { grid.Focus(); grid.CurrentCell = grid[col, row]; ProgramHost.TypeKeys(keys); }
+			}
+			P.Ui(() => { Type("Brand", 0.1, "70000"); grid.CurrentCell = grid[0, 0]; Type("Sturm", 0.25, "30000"); Current.CurrentFileInfo = new FileInfo(file); });
+			Assert.Empty(P.Command("FileSave"));
+			Assert.Equal(errors, P.Rec.Errors.Count);
+			Assert.Equal(new[] { ("Brand", 0.1, 70000.0), ("Sturm", 0.25, 30000.0) }, P.Ui(() => risk.schaeden.Skip(n).Select(s => (s.beschreibung, s.haeufigkeit, s.Damage.FixedValue)).ToArray()));
+			Assert.Contains("<Damage>30000</Damage>", File.ReadAllText(file));
+		}
+	}
+}
