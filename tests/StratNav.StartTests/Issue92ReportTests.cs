@@ -1,3 +1,4 @@
+using Evdavik.Services;
 using System.Text.RegularExpressions;
 using Xunit;
 
@@ -26,9 +27,11 @@ namespace StratNav.Tests
 	{
 		readonly ProgramFixture2 F;
 		public Issue92Tests2(ProgramFixture2 f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>Sales 5,000 against costs of 2,000: the pre-tax result 3,000 in every loop, no year needs capital (0,00 €);
-		/// its equity coverage is not negative.</summary>
+		/// its equity coverage is not negative; a loss in some loops is a need.</summary>
 		[Fact]
 		public void Eigenkapitaldeckung_AYearWithoutCapitalNeedIsNotNegative() => F.Run(typeof(Issue92Tests2), nameof(Deckung_));
 		static void Deckung_()
@@ -37,6 +40,10 @@ namespace StratNav.Tests
 			Assert.Null(StratNavCommandTests.SimulateCommand(100).Error);
 			var row = Regex.Match(ReportViewerPages.Page("Sanierung Bewertung"), "Eigenkapitaldeckung(.*?)Liquiditätsbedarf").Groups[1].Value;
 			Assert.Equal(" +unendlich +unendlich +unendlich +unendlich ", row); // the equity over a need of 0, each year without and with restructuring
+			// a loss of 5,000 at p = 0.5: the lower 5 % quantile of the pre-tax result (its template's "reverseniveau") is 3,000 − 5,000, a need of 2,000
+			P.Ui(() => { var d = Doc.Risikoinventar().Risiken[0].schaeden[0]; d.haeufigkeit = 0.5; d.Damage.FixedValue = 5000; });
+			Assert.Null(StratNavCommandTests.SimulateCommand(100).Error);
+			Assert.Contains("(RAC), 1 Jahr 2.000,00 € 2.000,00 € 2.000,00 € 2.000,00 €", ReportViewerPages.Page("Sanierung Bewertung"));
 		}
 	}
 }

@@ -85,7 +85,7 @@ namespace Evdavik.Aggr
         /// <summary>Whether the quantiles of a result count from the lower end (losses are low values).</summary>
         protected virtual bool ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member)
         {
-            return false;
+            return Evdavik.Aggr.Tools.TemplateAttributes.ReverseQuantilNiveau(template?.SimTemplate.GetTemplate(member.Name)); // its template's "reverseniveau"
         }
         bool IResultFrame.ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member) => ReverseQuantilNiveau(template, member);
 
