@@ -7,31 +7,9 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 87: the print page's footer is the print's, the expert level filters "Expertenempfehlung".</summary>
+	/// <summary>Issue 87: the expert level filters "Expertenempfehlung" (the print page's footer in the print: Issue92PrintTests).</summary>
 	public partial class StratNavCommandTests
 	{
-		/// <summary>A footer typed on "Drucken" and confirmed with OK is on the print document the print manager prepares.</summary>
-		[Fact]
-		public void PrintTab_TheTypedFooterIsPrinted() => F.Run(typeof(StratNavCommandTests), nameof(PrintFooter_));
-		static void PrintFooter_()
-		{
-			NewDocumentWithRisks();
-			P.Answer(f =>
-			{
-				var page = Tab(f, "Drucken");
-				if (page == null) return true;
-				Find<TextBox>(page, "FooterCenter").Text = "Vertraulich &p";
-				return ProgramHost.Press(f, "OK");
-			});
-			Assert.Empty(P.Command("EditOptions"));
-			try
-			{
-				var pd = P.Ui(() => (Evdavik.Render.HeadedPrintDocument)typeof(Evdavik.Render.PrintManager).GetMethod("prepareprinting", Hidden).Invoke(Evdavik.Render.PrintManager.Instance, null));
-				Assert.Equal("Vertraulich &p", pd.HeaderFooter.footer[1]);
-			}
-			finally { P.Ui(() => Evdavik.Aggr.PrintOptions.CurrentInstance.footer[1] = "&d"); }
-		}
-
 		/// <summary>"Experten" level 5: "Expertenempfehlung" lists the one risk of relevance 5, level 1 all risks.</summary>
 		[Fact]
 		public void ExpertLevel_TheReportListsTheRisksReachingIt() => F.Run(typeof(StratNavCommandTests), nameof(ExpertLevel_));
