@@ -29,5 +29,19 @@ namespace StratNav.Tests
 			Assert.Equal(new[] { ("Brand", 0.1, 70000.0), ("Sturm", 0.25, 30000.0) }, P.Ui(() => risk.schaeden.Skip(n).Select(s => (s.beschreibung, s.haeufigkeit, s.Damage.FixedValue)).ToArray()));
 			Assert.Contains("<Damage>30000</Damage>", File.ReadAllText(file));
 		}
+
+		/// <summary>Two cells of the untouched new row clicked, then another row: no error, no scenario added.</summary>
+		[Fact]
+		public void RiskAssessment_CellsOfTheUntouchedNewRowClickedAddNothing() => F.Run(typeof(StratNavCommandTests), nameof(UntouchedNewRow_));
+		static void UntouchedNewRow_()
+		{
+			NewDocumentWithRisks();
+			var risk = RiskPage(1);
+			var grid = norlebex.Risiken.RisikoBewertungNode.Form.Grid;
+			int n = P.Ui(() => risk.schaeden.Count), errors = P.Rec.Errors.Count;
+			P.Ui(() => { grid.Focus(); int row = grid.NewRowIndex; grid.CurrentCell = grid[1, row]; grid.CurrentCell = grid[0, row]; grid.CurrentCell = grid[0, 0]; });
+			Assert.Equal(errors, P.Rec.Errors.Count);
+			Assert.Equal(n, P.Ui(() => risk.schaeden.Count));
+		}
 	}
 }

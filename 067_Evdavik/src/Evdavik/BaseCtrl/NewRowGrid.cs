@@ -33,6 +33,8 @@ namespace Evdavik.BaseCtrl
 		protected override bool SetCurrentCellAddressCore(int columnIndex, int rowIndex, bool setAnchorCellAddress, bool validateCurrentCell, bool throughMouseClick)
 		{
 			int t = m_target;
+			// Mono cancels the new row's item when an unedited cell of it is left, also for another cell of the row (whose dropped cell it then enters and throws); DropNew drops it when the row is left
+			if (mono && rowIndex == CurrentCellAddress.Y) typeof(DataGridView).GetField("new_row_editing", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(this, false);
 			m_target = rowIndex;
 			try { return base.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick); }
 			finally { m_target = t; }
