@@ -4,11 +4,11 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 91: scenarios typed into the new row of a risk's "Bewertung" grid as a user does (first configuration).</summary>
+	/// <summary>Issue 91: a loss and scenarios typed into the new row of a risk's "Bewertung" grid as a user does (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
-		/// <summary>A scenario typed cell by cell into the new row, then another cell clicked; another one typed and saved at once:
-		/// each is added once with its values, no error, the saved file has both losses.</summary>
+		/// <summary>A scenario typed cell by cell into the new row, then another cell clicked; another one typed and saved at once, its loss
+		/// still in the cell's edit (the save ends it): each is added once with its values, no error, the saved file has the loss.</summary>
 		[Fact]
 		public void RiskAssessment_ScenariosTypedIntoTheNewRowAreAddedOnce() => F.Run(typeof(StratNavCommandTests), nameof(NewScenario_));
 		static void NewScenario_()
@@ -24,6 +24,7 @@ namespace StratNav.Tests
 				foreach (var (col, keys) in new[] { (0, text), (1, p.ToString()), (2, loss) }) { grid.Focus(); grid.CurrentCell = grid[col, row]; ProgramHost.TypeKeys(keys); }
 			}
 			P.Ui(() => { Type("Brand", 0.1, "70000"); grid.CurrentCell = grid[0, 0]; Type("Sturm", 0.25, "30000"); Current.CurrentFileInfo = new FileInfo(file); });
+			Assert.True(P.Ui(() => grid.IsCurrentCellInEditMode));
 			Assert.Empty(P.Command("FileSave"));
 			Assert.Equal(errors, P.Rec.Errors.Count);
 			Assert.Equal(new[] { ("Brand", 0.1, 70000.0), ("Sturm", 0.25, 30000.0) }, P.Ui(() => risk.schaeden.Skip(n).Select(s => (s.beschreibung, s.haeufigkeit, s.Damage.FixedValue)).ToArray()));
