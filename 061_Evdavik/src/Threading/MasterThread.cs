@@ -189,14 +189,16 @@ namespace Evdavik.Threading
         public SimStatus GetStatus()
         {
             SimStatus s = default(SimStatus);
-            s.Episode = m_episode;
+            // Read once: the running thread sets int.MaxValue at the end of the run.
+            int episode = m_episode;
+            s.Episode = episode;
 
             // The index is only valid while an episode is running. Values from different threads
             // can be read in between, so the counts are a snapshot.
-            if (m_episode >= 0 && m_episode < int.MaxValue)
+            if (episode >= 0 && episode < int.MaxValue)
             {
-                s.CurrentLoopInEpisode = m_episodes[m_episode].CurrentLoop;
-                s.TotalLoopsInEpisode = m_episodes[m_episode].TotalLoops;
+                s.CurrentLoopInEpisode = m_episodes[episode].CurrentLoop;
+                s.TotalLoopsInEpisode = m_episodes[episode].TotalLoops;
             }
             else
             {
