@@ -108,9 +108,12 @@ namespace norlebex.Risiken.Forms
         protected readonly Evdavik.Distribution.CabinetTextControl m_damage = new Evdavik.Distribution.CabinetTextControl { Dock = DockStyle.Bottom };
         /// <summary>The risk's simulated losses: mean, maximum loss at the level and histogram (given with the document's currency).</summary>
         public MikroSimulationControl Mikro { get; private set; }
+        /// <summary>The text typed into the cell being edited, as validated (Mono's new row gives its cell no value at CellEndEdit).</summary>
+        private string m_typed;
 
         public RisikoBewertung()
         {
+            m_grid.CellValidating += (s, e) => m_typed = m_grid.IsCurrentCellInEditMode ? Convert.ToString(e.FormattedValue) : null;
             m_grid.CellEndEdit += OnCellEndEdit;
             m_grid.CellFormatting += OnCellFormatting;
             Controls.Add(m_damage);
@@ -168,7 +171,7 @@ namespace norlebex.Risiken.Forms
         {
             if (e.RowIndex >= 0 && m_grid.Columns[e.ColumnIndex].Name == "Damage" && m_grid.Rows[e.RowIndex].DataBoundItem is Schaden s)
             {
-                var text = Convert.ToString(m_grid[e.ColumnIndex, e.RowIndex].Value);
+                var text = m_typed;
                 double v;
                 if (m_currency != null ? TryParse(text, out v) : double.TryParse(text, out v))
                 {
@@ -177,6 +180,7 @@ namespace norlebex.Risiken.Forms
                 }
                 m_grid[e.ColumnIndex, e.RowIndex].Value = null;
             }
+            m_typed = null;
             ShowKennzahlen();
         }
 
