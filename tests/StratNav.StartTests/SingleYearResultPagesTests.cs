@@ -19,7 +19,8 @@ namespace StratNav.Tests
 		static string Page(string node) => Regex.Replace(WebUtility.HtmlDecode(StratNavCommandTests.PageText(node)), @"\s+", " ");
 
 		/// <summary>"Rating-Prognose" rates the run's mean figures: empty before a run, then the simulated plan year's return on capital,
-		/// the pre-tax result 5,000 over the equity 1,200 (as entered: no risk or fluctuation changes them), 416.7 %: rating 1.</summary>
+		/// the pre-tax result 60 over the equity 1,200 (as entered: no risk or fluctuation changes them), 5.0 %, with its class beside it:
+		/// midway between the bounds 6 % and 4 % (ratings 1.5 and 2.5), class 2 + 1 = 3 (issue 95), and so rating 3.</summary>
 		[Fact]
 		public void Simulate_RatingPrognoseShowsTheRunsMeans() => F.Run(typeof(SingleYearResultPagesTests), nameof(Simulate_));
 		static void Simulate_()
@@ -31,7 +32,7 @@ namespace StratNav.Tests
 				var doc = NavBase.Program.CurrentDocument;
 				foreach (var ja in new[] { doc.IstJahresabschluesse().letzter(), doc.PlanJahresabschluesse().letzter() })
 				{
-					ja["Umsatz"] = 5000; ja["Eigenkapital"] = 1200; ja["Liquiditaet"] = 700;
+					ja["Umsatz"] = 60; ja["Eigenkapital"] = 1200; ja["Liquiditaet"] = 700;
 				}
 			});
 			Assert.DoesNotContain("Gesamtkapitalrentabilität", Page("Rating-Prognose"));
@@ -40,8 +41,8 @@ namespace StratNav.Tests
 			Assert.True(sf.FinishedEvent.WaitOne(300000));
 			Assert.Null(sf.Run.Error);
 			var page = Page("Rating-Prognose");
-			Assert.Contains("Gesamtkapitalrentabilität (ROCE) 416,7 %", page);
-			Assert.Contains("Finanzrating 1,0", page);
+			Assert.Contains("Gesamtkapitalrentabilität (ROCE) 5,0 % 3,0", page);
+			Assert.Contains("Finanzrating 3,0", page);
 		}
 
 		/// <summary>A new risk's loss of 1000 at probability 1, typed into the amount box below its assessment's scenarios:

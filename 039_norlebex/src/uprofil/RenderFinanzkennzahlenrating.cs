@@ -39,7 +39,7 @@ namespace norlebex.uprofil
 			if (Content.HasFlag(ContentDisplay.Ampel)) head.AddCell(string.Empty, false);
 			if (Content.HasFlag(ContentDisplay.Pfeil)) head.AddCell(string.Empty, false);
 
-			var bewertungen = (m_rating as MehrjahresFinanzrating)?.Bewertungen();
+			var bewertungen = MehrjahresFinanzrating.Bewertungen(m_rating);
 			var kennzahlen = m_rating.RatingKennzahlen()?.kennzahlen ?? new RatingKennzahl[0];
 			var werte = m_rating.Finanzkennzahlen() ?? new double[0];
 			for (int i = 0; i < kennzahlen.Length; i++)

@@ -371,11 +371,17 @@ namespace teldarel.data
             }
         }
 
-        public RatingBewertung[] Bewertungen()
+        public RatingBewertung[] Bewertungen() => Bewertungen(this);
+
+        /// <summary>
+        /// Classes of any rating's figures, also of a rating with none of its own (a run's means).
+        /// </summary>
+        public static RatingBewertung[] Bewertungen(IFinanzrating f)
         {
+            var rconstants = f.RatingKennzahlen();
             var r = new RatingBewertung[rconstants.kennzahlen.Length];
-            double[] z = Finanzkennzahlen();
-            var prev = Vorjahr();
+            double[] z = f.Finanzkennzahlen();
+            var prev = f.Vorjahr();
             double[] vz;
             if (prev == null)
             {
