@@ -226,6 +226,17 @@ namespace norlebex.UWert
             return true;
         }
 
+        /// <summary>
+        /// The valuation's reference and risk results count from the lower end (their losses), as UWComponent requests
+        /// them, so the split year's risk amount (SplittedLoop) is read from the same end as the unsplit one.
+        /// </summary>
+        protected override bool ReverseQuantilNiveau(SimPrepareTemplate template, IPosition member)
+        {
+            if (uwp != null && (member.Name == uwp.ergebnisbezug || member.Name == uwp.risikobezug))
+                return true;
+            return base.ReverseQuantilNiveau(template, member);
+        }
+
         /// <summary>Die Initialtemplate der Frame </summary>
         public override SimSetup CreateSetup(IDocument doc, Evdavik.Framework.Simulation.SimSettings opt)
         {
@@ -239,6 +250,7 @@ namespace norlebex.UWert
             setup.PrevPeriods = new JAROSequenceAlternativeManager("simulation", doc2.Jahresabschluesse, Evdavik.Services._GlobalTemplates.GlobalTemplates(Central.Instance).istreadonlytemplate).Sequence.AsArray1();
             setup.Context.Set(Ctx.RDoc, doc2);
             setup.Context.Set(Ctx.Document, doc);// hack
+            uwp = new UWDocument(doc).UWParameter;
             setup.Context.Set<FluctuationSet>(Evdavik.Fluctuation.Ftx.Planungsunsicherheiten, Risiken.EinjahresFrame.CreateSchwankungsSet("PU"));
             setup.AddComponent(new CustomFormulaComponent());
 
