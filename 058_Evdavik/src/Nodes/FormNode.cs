@@ -910,15 +910,16 @@ namespace Evdavik.Nodes
             if (ctrl != null && ctrl.CausesValidation)
             {
                 // Validate(), which Mono does not implement: the focused control and each of its parents below the page validate, innermost
-                // first (an entry still in its box is taken; a grid ends its cell's edit, a refused one is cancelled, but not in its new row, where
-                // Mono's EndEdit adds and moves on to another new row)
+                // first (an entry still in its box is taken; a grid ends its cell's edit, a refused one is cancelled; in its new row, where Mono's
+                // EndEdit adds and moves on to another new row, the cell is committed into the row's item, which Mono has added already)
                 Control c = ctrl;
                 while (c is ContainerControl cc && cc.ActiveControl != null) c = cc.ActiveControl;
                 var e = new System.ComponentModel.CancelEventArgs();
                 for (; c != null && c != ctrl && !e.Cancel; c = c.Parent)
                     if (c.CausesValidation)
                     {
-                        if (c is DataGridView g && g.CurrentCellAddress.Y != g.NewRowIndex && !g.EndEdit()) g.CancelEdit();
+                        if (c is DataGridView g)
+                            if (g.CurrentCellAddress.Y == g.NewRowIndex) g.CommitEdit(DataGridViewDataErrorContexts.Commit); else if (!g.EndEdit()) g.CancelEdit();
                         s_onValidating.Invoke(c, new object[] { e });
                         if (!e.Cancel) s_onValidated.Invoke(c, new object[] { EventArgs.Empty });
                     }
