@@ -40,7 +40,7 @@ namespace AppBuilder.Arrangement
             {
                 throw new InvalidOperationException("Der Pfad \"" + BasePath + "\" ist nicht absolut; keine Laufwerksangabe oder ähnl.");
             }
-            return baseUri.MakeRelativeUri(new Uri(absoluteFilename)).ToString().Replace('/', '\\');
+            return Uri.UnescapeDataString(baseUri.MakeRelativeUri(new Uri(absoluteFilename)).ToString()).Replace('/', '\\');
         }
     }
 }
