@@ -55,6 +55,7 @@ namespace norlebex.Assets
             public MarktwertanpassungEvent()
             {
                   Label = "Marktwertanpassung";
+                  growth = Double.NaN;
             }
             public override void Action(EventArguments args)
             {
