@@ -227,7 +227,7 @@ public class AutoVerkauf : BuyAssetEvent
         // Requires at least StepsBack snapshots, otherwise the index falls below zero.
         double mw_new = args.Spots[args.Spots.Count - StepsBack]["Marktwert"];
         double mw_old = args.Spots.Current()["Marktwert"];
-        double value = mw_new - mw_old;
+        double value = mw_old - mw_new;
 
         // An unchanged or risen value needs no sale, so no snapshot is written.
         if (value >= 0) return;    // wird kein Verkauf benötigt, dann brechen wir ab
