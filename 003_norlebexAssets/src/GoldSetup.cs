@@ -25,7 +25,7 @@ namespace norlebex.Assets
             // With no start value the market value falls back to the purchase price; otherwise the
             // start value is converted at the prior-year rate, e.g. 100 × 1.2 = 120.
             double mw = gold.Startwert == 0 ? gold.Einstandspreis : gold.Startwert * usdkursvorjahr.value();
-            ssGold["NRG"] = gold.Startwert == 0 ? 0 : mw > gold.Einstandspreis ? usdkursvorjahr.value() / (mw - gold.Einstandspreis) : 0;
+            ssGold["NRG"] = gold.Startwert == 0 ? 0 : mw > gold.Einstandspreis ? mw - gold.Einstandspreis : 0;
             // This is zero unless the prior-year rate exceeds the purchase rate, so the divisor is
             // always positive.
             ssGold["NRGCUR"] = usdkursvorjahr.value() > gold.Einstandskurs ? gold.Einstandspreis / (usdkursvorjahr.value() - gold.Einstandskurs) : 0;
