@@ -78,6 +78,7 @@ namespace norlebex.Assets
 			foreach (FormNode child in Nodes)
 				child.Document = m_document;
 
+			Inventar.List.ListChanged -= new ListChangedEventHandler(List_ListChanged);
 			Inventar.List.ListChanged += new ListChangedEventHandler(List_ListChanged);
 		}
 
@@ -317,7 +318,7 @@ namespace norlebex.Assets
 				if (value != m_Einstandskurs)
 				{
 					m_Einstandskurs = value;
-					OnPropertyChanged("CURKurs");
+					OnPropertyChanged("Einstandskurs");
 				}
 			}
 		}
@@ -392,7 +393,7 @@ namespace norlebex.Assets
 			// When Startwert is 0, the market value falls back to the cost price and the price
 			// reserve NRG stays 0.
 			double kurswert = gold.Startwert == 0 ? gold.Einstandspreis : gold.Startwert * kursVorjahr.value();
-			s["NRG"] = gold.Startwert == 0 ? 0 : kurswert > gold.Einstandspreis ? kursVorjahr.value() / (kurswert - gold.Einstandspreis) : 0;
+			s["NRG"] = gold.Startwert == 0 ? 0 : kurswert > gold.Einstandspreis ? (kurswert - gold.Einstandspreis) : 0;
 			s["NRGCUR"] = kursVorjahr.value() > gold.Einstandskurs ? gold.Einstandspreis / (kursVorjahr.value() - gold.Einstandskurs) : 0;
 
 			s.at = Time;
