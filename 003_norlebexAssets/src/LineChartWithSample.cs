@@ -30,11 +30,13 @@ namespace norlebex.Assets
                 // Y is formatted as a percentage, for example 0.125 shows as "12.5%". Beyond 100
                 // pixels from the left edge the label is right-aligned to the left of the line so
                 // it stays inside the chart.
-                g.DrawString(
-                    string.Format("{0:0.#%}:{1:g}", Sample.Y, Sample.X),
-                    new System.Drawing.Font(FontFamily.GenericSansSerif, 10), Brushes.Red,
-                    new PointF(chartrect.Left + x + (x > 100 ? -5 : 5), chartrect.Top + y + 5),
-                    new StringFormat() { Alignment = x > 100 ? StringAlignment.Far : StringAlignment.Near, LineAlignment = StringAlignment.Near });
+                using (var font = new System.Drawing.Font(FontFamily.GenericSansSerif, 10))
+                using (var format = new StringFormat() { Alignment = x > 100 ? StringAlignment.Far : StringAlignment.Near, LineAlignment = StringAlignment.Near })
+                    g.DrawString(
+                        string.Format("{0:0.#%}:{1:g}", Sample.Y, Sample.X),
+                        font, Brushes.Red,
+                        new PointF(chartrect.Left + x + (x > 100 ? -5 : 5), chartrect.Top + y + 5),
+                        format);
             }
         }
     }
