@@ -47,7 +47,7 @@ namespace Evdavik.Documents
             if (AddTypeSpec)
             {
                 // Stores the full type name, so XMLToObject(XmlElement) can find the type again
-                // through Type.GetType.
+                // through Type.GetType or among the loaded assemblies.
                 element.SetAttribute("type", newobject.GetType().FullName);
             }
         }
@@ -100,7 +100,16 @@ namespace Evdavik.Documents
             {
                 type = Type.GetType("System." + typeName);
             }
-            return XMLToObject(xml.InnerXml, type);
+            if (type == null)
+            {
+                // A full name without assembly is found by Type.GetType only in this assembly or mscorlib.
+                foreach (var assembly in AppDomain.CurrentDomain.GetAssemblies())
+                {
+                    if ((type = assembly.GetType(typeName)) != null)
+                        break;
+                }
+            }
+            return XMLToObject(type == typeof(string) ? xml.InnerText : xml.InnerXml, type);
         }
         /// <summary>
         /// determine the <paramref name="ElementType"/> and try to deserialize
@@ -212,9 +221,13 @@ namespace Evdavik.Documents
             object[] attrs = T.GetCustomAttributes(typeof(XmlRootAttribute), false);
             if (attrs.Length > 0)
             {
-                // An XmlRoot or XmlType attribute without an explicit name yields an empty or null
-                // name here, not the type name.
-                return ((XmlRootAttribute)attrs[0]).ElementName;
+                // An XmlRoot attribute without an explicit name falls through to the XmlType name or
+                // the type name; an XmlType attribute without a name yields an empty or null name.
+                string rootName = ((XmlRootAttribute)attrs[0]).ElementName;
+                if (!string.IsNullOrEmpty(rootName))
+                {
+                    return rootName;
+                }
             }
             attrs = T.GetCustomAttributes(typeof(XmlTypeAttribute), false);
             if (attrs.Length > 0)
