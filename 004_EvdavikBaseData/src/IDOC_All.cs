@@ -130,9 +130,9 @@ namespace Evdavik.BaseData
 				return res;
 			}
 
-			// args still begins with the member name that was just resolved, so PathResolve is
-			// first asked for a member with that name on the result.
-			var args = Fragment.ToList();
+			// args holds the segments after the member name that was just resolved, so PathResolve
+			// starts with the next segment on the result.
+			var args = Fragment.Skip(1).ToList();
 			// Each PathResolve call must take at least one segment or return null, or this loop
 			// never ends.
 			while (res != null && args.Count > 0)
@@ -662,7 +662,7 @@ namespace Evdavik.BaseData
 							args.RemoveAt(0);
 							return (m as MethodInfo).Invoke(r, null);
 						}
-						else if (args.Count == 2 && (m as MethodInfo).GetParameters().Length == 1)
+						else if (args.Count > 1 && (m as MethodInfo).GetParameters().Length == 1)
 						{
 							var n = ItemParameterResolve(r, m as MethodInfo, args[1]);
 							args.RemoveRange(0, 2);
