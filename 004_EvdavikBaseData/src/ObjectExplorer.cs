@@ -23,7 +23,7 @@ namespace Evdavik.BaseData
 		/// </summary>
 		public T Get<T>(string name) where T : struct
 		{
-			var result = PathResolve(m_object, new List<string> { name }, BindingFlags.Default);
+			var result = PathResolve(m_object, new List<string> { name }, BindingFlags.Public | BindingFlags.Instance);
 			var conv = TypeDescriptor.GetConverter(typeof(T));
 			if (result != null && conv.CanConvertFrom(result.GetType()))
 				return (T)(conv.ConvertFrom(result));
