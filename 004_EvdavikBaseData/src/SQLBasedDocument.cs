@@ -104,7 +104,7 @@ namespace Evdavik.BaseData
                 get
                 {
                     if (m_dataobject != null) return m_dataobject;
-                    if (String.IsNullOrEmpty(m_xmlrepresentation))
+                    if (!String.IsNullOrEmpty(m_xmlrepresentation))
                     {
                         m_dataobject = XmlConverter.XMLToObject(m_xmlrepresentation, DataType);
                         if ((m_dataobject == null) && m_specification.AutoCreate)
