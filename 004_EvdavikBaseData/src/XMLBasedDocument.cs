@@ -179,7 +179,7 @@ namespace Evdavik.BaseData
             // m_chunks is only filled by DoCreateMember, so LoadData must run after the members
             // are created. Each chunk reads its own element first; the extensions' AfterLoad then
             // sees every member loaded.
-            foreach (var ddi in m_chunks)
+            foreach (var ddi in Chunks)
             {
                 ddi.Load(this);
             }
@@ -203,7 +203,7 @@ namespace Evdavik.BaseData
             {
                 ex.BeforeSave();
             }
-            foreach (var ddi in m_chunks)
+            foreach (var ddi in Chunks)
             {
                 ddi.BeforeSave();
             }
@@ -449,6 +449,7 @@ namespace Evdavik.BaseData
                 // data.
                 m_xmlrepresentation = doc.GetChildNode(m_specification.ExternalName, m_specification.Lability == Lability.Persistent && !string.IsNullOrEmpty(m_specification.MemberName) && !m_specification.AutoCreate);
                 m_dataobject = null;
+                m_BackwardCompatibleMember = null;
                 IDocumentMemberSpecification[] ms = m_specification.BackwardCompatibleSpecification;
                 if (ms != null)
                 {
