@@ -26,10 +26,10 @@ namespace norlebex.BeteiligungsControlling
             var rect = new RectangleF(pos.X - diameter / 2, pos.Y - diameter / 2, diameter, diameter);
             var color = !(colorindex >= 9 && colorindex % 9 == colorindex / 9) ? Colors[colorindex % 9] : Color.White;
 
-            g.FillEllipse(new SolidBrush(color), rect);
+            using (var brush = new SolidBrush(color)) g.FillEllipse(brush, rect);
             // Indexes from 9 upward get a ring colored by index divided by 9, so up to 81 series
             // stay distinguishable.
-            if (colorindex>=9) g.DrawEllipse(new Pen(Colors[colorindex / 9], 3), rect);
+            if (colorindex>=9) using (var pen = new Pen(Colors[colorindex / 9], 3)) g.DrawEllipse(pen, rect);
         }
     }
 }
