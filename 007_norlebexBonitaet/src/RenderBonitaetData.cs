@@ -255,7 +255,7 @@ namespace norlebex.Bonitaet
 
             // Set before the column widths and before Render, so the light inner grid is part of
             // the measured table.
-            table.setInnerFrame(new Pen(Color.LightGray,1));
+            table.setInnerFrame(Pens.LightGray);
 
             table.Columns[0].minwidth = 150;
             table.Columns[0].maxwidth = 240; 
