@@ -73,12 +73,12 @@ namespace Evdavik.Boxes {
 		}
 
 		/// <summary>
-		/// DefaultValue(true) only tells the serializer to leave the attribute out when the value
-		/// is true. The constructors still start with every flag cleared, so allownegative reads
+		/// DefaultValue(false) only tells the serializer to leave the attribute out when the value
+		/// is false. The constructors still start with every flag cleared, so allownegative reads
 		/// false until it is set.
 		/// </summary>
 		[XmlAttribute]
-		[System.ComponentModel.DefaultValue(true)]
+		[System.ComponentModel.DefaultValue(false)]
 		public bool allownegative
 		{
 			get { return GetFlag(flags.allownegative); }
@@ -282,7 +282,7 @@ namespace Evdavik.Boxes {
 				// code, ignoring case; when nothing matches, the first caption is used.
 				string twocharlang = Central.Instance.Get(Sole.Resources).Culture.TwoLetterISOLanguageName.ToLower();
 				for (int i = 0; i < captions.Length; ++i)
-					if (captions[i].lang.ToLower() == twocharlang)
+					if (captions[i].lang != null && captions[i].lang.ToLower() == twocharlang)
 						return captions[i];
 				return captions[0];
 			}
@@ -317,10 +317,12 @@ namespace Evdavik.Boxes {
 		protected string m_name;
 
 		/// <summary>
-		/// Explicit implementation: the name is only reachable through INamedObject.
+		/// Explicit implementation of INamedObject; the public name property shares the same field.
 		/// </summary>
-		[XmlAttribute("name")]
 		string INamedObject.name { get => m_name; set => m_name = value; }
+
+		[XmlAttribute("name")]
+		public string name { get => m_name; set => m_name = value; }
 
 		public ReportLine[] lines;
 
