@@ -111,10 +111,10 @@ namespace Evdavik.Boxes
                     if (pt.Writeable)
                     {
                         object val = pt.get_Value(m_object);
-                        // A DataColumn of a value type cannot take null from a binding, so a
-                        // default is put in its place. For a missing DateTime that default is the
-                        // current time.
-                        if(val == null && pt.DataType.IsValueType)
+                        // A DataColumn of a value type or string cannot take null from a binding,
+                        // so a default is put in its place. For a missing DateTime that default is
+                        // the current time.
+                        if(val == null && (pt.DataType.IsValueType || pt.DataType == typeof(string)))
                         {
                             switch (Type.GetTypeCode(pt.DataType))
                             {
@@ -164,10 +164,10 @@ namespace Evdavik.Boxes
             {
                 try
                 {
-                    if (!newvalue.Equals(m_row[propertyname]))
+                    if (m_data.Columns.Contains(propertyname) && !object.Equals(newvalue ?? DBNull.Value, m_row[propertyname]))
                     {
                         m_setting = true;
-                        m_row[propertyname] = newvalue;
+                        m_row[propertyname] = newvalue ?? DBNull.Value;
                         m_source.ResetCurrentItem();
                     }
                 }
