@@ -21,6 +21,9 @@ namespace Evdavik.Boxes {
     public void Initialize(InputLine[] lines, ProviderTemplate template, PropertyBindingManager manager) {
       ColumnStyles.Clear();
       RowStyles.Clear();
+      while (Controls.Count > 0) {
+        Controls[0].Dispose();
+      }
       Controls.Clear();
       ColumnStyles.Add(new ColumnStyle(SizeType.AutoSize));
       ColumnStyles.Add(new ColumnStyle(SizeType.Percent, 100.0F));
