@@ -254,7 +254,7 @@ namespace Evdavik.Boxes {
 		public TreeEnumLevel[] Levels;
 
 		[XmlElement("item")]
-		public TreeEnumLevel[] items;
+		public TreeEnumItem[] items;
 	}
 
 	public class TemplateConfig {
