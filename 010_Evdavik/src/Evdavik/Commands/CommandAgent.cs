@@ -121,7 +121,18 @@ namespace Evdavik.Commands
 			}
 			public override bool Checked
 			{
-				get { return m_item.Pressed; }
+				get
+				{
+					if (m_item is ToolStripMenuItem)
+					{
+						return (m_item as ToolStripMenuItem).Checked;
+					}
+					if (m_item is ToolStripButton)
+					{
+						return (m_item as ToolStripButton).Checked;
+					}
+					return m_item.Pressed;
+				}
 				set
 				{
 					if (m_item is ToolStripMenuItem)
