@@ -99,6 +99,7 @@ namespace Evdavik.Commands
 						{
 							FC.columnsBox.SelectedItem = c;
 							FC.filterBox.Text = value.content;
+							FC.comparerBox.Text = value.notContainsComparison ? "enthält nicht" : "enthält";
 							return;
 						}
 					}
