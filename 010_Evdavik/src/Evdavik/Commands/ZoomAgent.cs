@@ -223,7 +223,7 @@ namespace Evdavik.Commands
         {
             if (m_target != null)
             {
-                ZoomSaveAs diag = new ZoomSaveAs();
+                using (ZoomSaveAs diag = new ZoomSaveAs())
                 if (diag.ShowDialog() == DialogResult.OK && !String.IsNullOrEmpty(diag.NameBox.Text))
                 {
                     // CurrentArea is renamed and then handed to SaveArea; whether this changes the
@@ -236,13 +236,15 @@ namespace Evdavik.Commands
         }
         private void toolStripZoomOrganize_Click(object sender, EventArgs e)
         {
-            if (m_target != null)
+            if (m_target != null && m_target.NamedAreas != null)
             {
-                ZoomOrganize diag = new ZoomOrganize();
-                diag.things = m_target.NamedAreas.Names;
-                if (diag.ShowDialog() == DialogResult.OK)
+                using (ZoomOrganize diag = new ZoomOrganize())
                 {
-                    m_target.NamedAreas.SortAndDelete(diag.things);
+                    diag.things = m_target.NamedAreas.Names;
+                    if (diag.ShowDialog() == DialogResult.OK)
+                    {
+                        m_target.NamedAreas.SortAndDelete(diag.things);
+                    }
                 }
             }
         }
@@ -379,8 +381,8 @@ namespace Evdavik.Commands
                 else
                     m_NamedZoomHandler = new List<ZoomHandler<string>>();
                 // Items 1 and 2 are shown only when at least one named area exists.
-                m_ZoomGoToButton.DropDownItems[1].Visible = m_target.NamedAreas.Areas.Length != 0;
-                m_ZoomGoToButton.DropDownItems[2].Visible = m_target.NamedAreas.Areas.Length != 0;
+                m_ZoomGoToButton.DropDownItems[1].Visible = m_target.NamedAreas.Areas != null && m_target.NamedAreas.Areas.Length != 0;
+                m_ZoomGoToButton.DropDownItems[2].Visible = m_target.NamedAreas.Areas != null && m_target.NamedAreas.Areas.Length != 0;
                 ZoomArea[] items = m_target.NamedAreas.Areas;
                 if (items != null && items.Length != 0)
                 {
