@@ -75,6 +75,12 @@ namespace HistNav
             get { if (string.IsNullOrEmpty(m_customname)) { return m_target.FullName; } else { return m_customname; } }
             set { m_customname = value; }
         }
+        [XmlAttribute]
+        public string CustomName
+        {
+            get { return m_customname; }
+            set { m_customname = value; }
+        }
         public override string ImageKey(bool Expanded, bool Selected)
         {
             // "Transparent" when there is no target or it has no image key.
