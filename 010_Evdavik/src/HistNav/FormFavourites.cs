@@ -21,7 +21,7 @@ namespace HistNav
                 if (m_NavigateTarget != value)
                 {
                     m_NavigateTarget = value;
-                    if (value.ImageList != null && value.ImageList.Images != null)
+                    if (value != null && value.ImageList != null && value.ImageList.Images != null)
                     {
                         foreach (string key in value.ImageList.Images.Keys)
                             imageList1.Images.Add(key, value.ImageList.Images[key]);
@@ -337,8 +337,8 @@ namespace HistNav
 
         private void treeView1_AfterLabelEdit(object sender, NodeLabelEditEventArgs e)
         {
-            if (e.Node is FavouriteTreeNode)
-                (e.Node as FavouriteTreeNode).Item.NodeTitle = e.Node.Text;
+            if (e.Node is FavouriteTreeNode && e.Label != null)
+                (e.Node as FavouriteTreeNode).Item.NodeTitle = e.Label;
         }
     }
 }
