@@ -38,9 +38,9 @@ namespace PagedFrameC
             m_tb = new TextBox {Dock = DockStyle.Top, AutoCompleteMode = AutoCompleteMode.SuggestAppend, AutoCompleteSource=AutoCompleteSource.CustomSource};
             m_tb.AutoCompleteCustomSource=new AutoCompleteStringCollection();
             SplitContainer1.Panel1.Controls.Add(m_tb);
-            // Index 0 puts the search box at the front of the z-order, and that order decides how
-            // it docks against the filled tree. Add alone leaves it at the end of the collection.
-            SplitContainer1.Panel1.Controls.SetChildIndex(this.m_tb, 0);
+            // Index 0 puts the tree at the front of the z-order, and that order decides how the
+            // search box docks against the filled tree: the tree docks last and fills the rest.
+            SplitContainer1.Panel1.Controls.SetChildIndex(this.TreeView1, 0);
 
             m_tb.TextChanged += M_tb_TextChanged1;
         }
