@@ -30,6 +30,11 @@ namespace ControlsApp.Behaviors
         /// </summary>
         private static void OnSelectedItemsPropertyChanged(DependencyObject target, DependencyPropertyChangedEventArgs args)
         {
+            var oldRef = args.OldValue as INotifyCollectionChanged;
+            if (oldRef != null)
+            {
+                oldRef.CollectionChanged -= ((SelectedMonthsBehavior)target).ContextSelectedItems_CollectionChanged;
+            }
             var chartRef = args.NewValue as INotifyCollectionChanged;
             if (chartRef != null)
             {
@@ -43,6 +48,7 @@ namespace ControlsApp.Behaviors
         private void UpdateTransfer(object items)
         {
             Transfer(items as IList, ComboBox.SelectedItems);
+            ComboBox.SelectionChanged -= ComboSelectionChanged;
             ComboBox.SelectionChanged += ComboSelectionChanged;
         }
 
