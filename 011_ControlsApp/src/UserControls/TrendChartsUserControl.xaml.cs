@@ -58,9 +58,9 @@ namespace ControlsApp.UserControls
                 Nullable<bool> result = dlg.ShowDialog();
                 if (result == true)
                 {
-                    // The PNG goes next to the chosen PDF under a fixed name, so a file with that
-                    // name already in the folder is overwritten and then deleted.
-                    filepath = System.IO.Path.GetDirectoryName(dlg.FileName) + filepath;
+                    // The PNG goes to a new temporary file, so no file in the chosen folder is
+                    // overwritten or deleted.
+                    filepath = System.IO.Path.GetTempFileName();
                     pdfpath = dlg.FileName;
                     // The dialog filter only allows .pdf, so the PNG path and the PDF path never
                     // collide.
@@ -87,10 +87,12 @@ namespace ControlsApp.UserControls
                     // The background is set to white for the snapshot only and put back
                     // afterwards, so transparent areas come out white and not black.
                     this.trendChartsControl.Background = Brushes.White;
+                    try
+                    {
                     var element = this.trendChartsControl.Content as UIElement;
                     // RenderSize is zero before the content has been laid out, and a zero width or
                     // height makes the RenderTargetBitmap constructor throw, which the outer catch
-                    // then swallows.
+                    // then reports.
                     Size size = element.RenderSize;
 
                     // At 96 DPI one device-independent unit is one pixel, so an 800 by 600 chart
@@ -102,8 +104,11 @@ namespace ControlsApp.UserControls
                     PngBitmapEncoder pngImage = new PngBitmapEncoder();
                     pngImage.Frames.Add(BitmapFrame.Create(target));
                     pngImage.Save(stream);
-
-                    this.trendChartsControl.Background = content;
+                    }
+                    finally
+                    {
+                        this.trendChartsControl.Background = content;
+                    }
 
                     // export png file to pdf
 
@@ -122,8 +127,9 @@ namespace ControlsApp.UserControls
                     block.InsertText(new System.Windows.Media.FontFamily("Arial"), System.Windows.FontStyles.Normal, System.Windows.FontWeights.Bold, "Trend Charts");
                     block.InsertLineBreak();
                     block.LeftIndent = 15;
-                    // The image reuses the stream the PNG was just written to, so its position is
-                    // at the end of the data when the block reads it.
+                    // The image reuses the stream the PNG was just written to, so it is rewound to
+                    // the start of the data before the block reads it.
+                    stream.Position = 0;
                     block.InsertImage(stream, page.Size.Width - 40, page.Size.Height - 60);
 
                     editor.DrawBlock(block);
@@ -133,7 +139,7 @@ namespace ControlsApp.UserControls
                     {
                         provider.Export(document, output);
                         // The success message appears only after Export returns, so a failed
-                        // export shows nothing because the catch below is empty.
+                        // export shows the error from the catch below instead.
                         System.Windows.MessageBox.Show("File exported successfully !", "PDF Export");
                     }
                 }
@@ -141,8 +147,8 @@ namespace ControlsApp.UserControls
                 // remove png file
                 try
                 {
-                    // The PNG is deleted only once the PDF has been written; if anything above
-                    // throws, this step is skipped and the PNG stays in the folder.
+                    // The PNG is deleted here once the PDF has been written; if anything above
+                    // throws, this step is skipped and the catch below removes the PNG.
                     if (File.Exists(imageFile))
                     {
                         File.Delete(imageFile);
@@ -157,6 +163,17 @@ namespace ControlsApp.UserControls
 
             catch (Exception ex)
             {
+                System.Windows.MessageBox.Show(ex.Message, "PDF Export");
+                try
+                {
+                    if (File.Exists(imageFile))
+                    {
+                        File.Delete(imageFile);
+                    }
+                }
+                catch (Exception)
+                {    // do nothing
+                }
             }
         }
 
@@ -210,6 +227,7 @@ namespace ControlsApp.UserControls
 
             catch (Exception ex)
             {
+                System.Windows.MessageBox.Show(ex.Message, "Copy to Clipboard");
             }
         }
 
