@@ -30,6 +30,7 @@ namespace Telerik.Windows.Controls.ChartView
     public class DateTimeContinuousAxis : CartesianAxis
     {
         public DateTimeRange ActualRange { get; set; } = new DateTimeRange();
+        public DateTimeRange ActualVisibleRange { get; set; } = new DateTimeRange();
         public event EventHandler<DateTimeRangeChangedEventArgs> ActualVisibleRangeChanged;
     }
 

@@ -48,7 +48,7 @@ namespace ControlsApp.UserControls
             if (daxis != null)
             {
                 // Only the left edge of the visible range is passed on after a pan or zoom.
-                ctx.setFirstHorizontalTick(daxis.ActualRange.Minimum);
+                ctx.setFirstHorizontalTick(daxis.ActualVisibleRange.Minimum);
             }
 
 
