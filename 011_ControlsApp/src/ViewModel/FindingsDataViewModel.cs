@@ -173,7 +173,7 @@ namespace ControlsApp.ViewModel
             set
             {
                 _selectedPeriod = value;
-                OnPropertyChanged("selectedPeriods");
+                OnPropertyChanged("selectedPeriod");
                 setPivotGridData(updateAll: false);
             }
         }
@@ -231,11 +231,10 @@ namespace ControlsApp.ViewModel
         //called when Select all/Unselect all or multi select is used
         private void selectedErgebnis_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            // Handlers rebuild only on adds or resets; a removal alone leaves NewItems null and is
-            // skipped, so code that removes items must call setPivotGridData itself. Reassigning
+            // Handlers rebuild on adds, removals and resets. Reassigning
             // the same instance goes through the setter, which raises PropertyChanged and rebuilds
             // the pivot.
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
             {
                 // During select-all every added item fires this handler. While isAllArtsSelected
                 // is set, the rebuild waits until the selection holds the whole list, so it runs
@@ -248,7 +247,7 @@ namespace ControlsApp.ViewModel
         }
         private void selectedResultArt_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
             {
                 if (!isAllArtsSelected || (isAllArtsSelected && selectedResultArt.Count == artList.Count()))
                 {
@@ -258,7 +257,7 @@ namespace ControlsApp.ViewModel
         }
         private void selectedAlternative_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
             {
                 if (!isAllArtsSelected || (isAllArtsSelected && selectedAlternatives.Count == alternativeList.Count()))
                 {
@@ -268,7 +267,7 @@ namespace ControlsApp.ViewModel
         }
         private void selectedPeriodicity_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
             {
                 if (!isAllArtsSelected || (isAllArtsSelected && selectedPeriodicity.Count == periodicityList.Count()))
                 {
@@ -278,7 +277,7 @@ namespace ControlsApp.ViewModel
         }
         private void selectedPeriod_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
             {
                 if (!isAllArtsSelected || (isAllArtsSelected && selectedPeriod.Count == PeriodList.Count()))
                 {
@@ -469,8 +468,7 @@ namespace ControlsApp.ViewModel
                 if (tree.Item is IDisplayPosition displayPosition)
                 {
                     var positionName = displayPosition.Name;
-                    // A removal does not trigger the collection handler's rebuild, so the pivot is
-                    // rebuilt here.
+                    // The pivot is rebuilt here after the removal.
                     selectedErgebnis.Remove(ergebnisList.Where(item => item.Key == positionName).First());
                     setPivotGridData();
                 }
@@ -556,7 +554,9 @@ namespace ControlsApp.ViewModel
                     PeriodList = new ObservableCollection<KeyValuePair<string, string>>(periodNames.Zip(periodNames, (x, y) => new KeyValuePair<string, string>(x, y)).ToList());
                     if (selectedPeriod.Count() > 0)
                     {
+                        selectedPeriod.CollectionChanged -= selectedPeriod_CollectionChanged;
                         selectedPeriod.Clear();
+                        selectedPeriod.CollectionChanged += selectedPeriod_CollectionChanged;
                     }
                     updateFieldList(positions, resultArts, Periodicity, alternatives, PeriodList);
 
@@ -666,9 +666,9 @@ namespace ControlsApp.ViewModel
                         Period = planung.TimeStamp.ToString("d-M-yyyy"),
                         Value = planung.HasMember<double>(position.Key) ? planung[position.Key] : double.NaN
                     };
-                    // Entries whose value formats as "NaN" are dropped, and they do not mark the
+                    // Entries whose value is NaN are dropped, and they do not mark the
                     // art as having data.
-                    if (item.Value.ToString() != "NaN")
+                    if (!double.IsNaN(item.Value))
                     {
                         resultArt.IsEnabled = true;
                         if (resultArts.Contains(resultArt))
@@ -683,9 +683,11 @@ namespace ControlsApp.ViewModel
             var resultArts = selectedResultArt.Count() > 0 ? selectedResultArt : artList;
             int periodVal = 0;
             int.TryParse(period.Value, out periodVal);
-            // The alternative must have a definition whose Periodicity.Months equals the parsed
-            // value; otherwise ansatzItem is null and ansatzItem.Nr throws.
+            // An alternative without a definition whose Periodicity.Months equals the parsed
+            // value yields no items.
             AlternativeDefinition ansatzItem = alternative.alternatives.Where(f => f.Periodicity.Months == periodVal).FirstOrDefault<AlternativeDefinition>();
+            if (ansatzItem == null)
+                return;
             if (ansatzItem.Nr == 1)
             {
                 ansatzItem.Nr = 1;
@@ -713,7 +715,7 @@ namespace ControlsApp.ViewModel
                         Period = period1.Date(index - readonlyIstjahre.Length).ToString("d-M-yyyy"),
                         Value = Helper.InfToNan(readonlyIstjahre[index][position.Key])
                     };
-                    if (item.Value.ToString() != "NaN")
+                    if (!double.IsNaN(item.Value))
                     {
                         resultArt.IsEnabled = true;
                         if (resultArts.Contains(resultArt))
@@ -740,7 +742,7 @@ namespace ControlsApp.ViewModel
                             Period = timeStamp.ToString("d-M-yyyy"),
                             Value = resultArt.Value.type == "range" ? num : pivotItemValue(resultArt, result)
                         };
-                        if (item.Value.ToString() != "NaN")
+                        if (!double.IsNaN(item.Value))
                         {
                             resultArt.IsEnabled = true;
                             if (resultArts.Contains(resultArt))
