@@ -433,13 +433,13 @@ namespace ControlsApp.ViewModel
 
             setDefaultAxis();
 
-            // When sets are stored, the first one is loaded, not the one whose index is stored as
-            // Current.
+            // When sets are stored, the one whose index is stored as Current is loaded, or the
+            // first one if that index is out of range.
             PropertySet<HistogramSettings> allPropertySets = _document.sampleDoc.UserSettings.GetValue(SettingsKey, (PropertySet<HistogramSettings>)null);
             if (allPropertySets != null)
             {
                 PropertySetList = new ObservableCollection<HistogramSettings>(allPropertySets.Definitions);
-                CurrentPropertySetValue = PropertySetList.FirstOrDefault();
+                CurrentPropertySetValue = allPropertySets.Current >= 0 && allPropertySets.Current < PropertySetList.Count ? PropertySetList[allPropertySets.Current] : PropertySetList.FirstOrDefault();
             }
             else
             {
@@ -542,14 +542,16 @@ namespace ControlsApp.ViewModel
                 // which need not be the current set.
                 HistogramSettings selectedItem = ((RadComboBoxItem)args).Content as HistogramSettings;
                 // The index of the current set is taken before removal, and the selection then
-                // moves one position back, stopping at 0. Example: sets A, B and C with C current
-                // select B after a delete. After the last set is removed, the panels keep their
+                // moves one position back, stopping at 0, when the removed set was at or before
+                // it. Example: sets A, B and C with C current select B after C is deleted. After
+                // the last set is removed, the panels keep their
                 // state and an empty definition list is stored.
                 var currentIndex = PropertySetList.IndexOf(CurrentPropertySetValue);
+                var removedIndex = PropertySetList.IndexOf(selectedItem);
                 PropertySetList.Remove(selectedItem);
                 if (PropertySetList.Count() > 0)
                 {
-                    if (currentIndex > 0)
+                    if (currentIndex > 0 && removedIndex <= currentIndex)
                     {
                         currentIndex--;
                     }
@@ -574,6 +576,7 @@ namespace ControlsApp.ViewModel
             settingControls.Clear();
             HistogramSettingsViewModel resultControl = new HistogramSettingsViewModel(_document);
             settingControls.Add(resultControl);
+            resultControl.PropertyChanged += ItemPropertyChanged;
             updatePropertyChanges = true;
             isRemoveVisible = false;
             setChartParams();
@@ -588,11 +591,14 @@ namespace ControlsApp.ViewModel
         {
             HistogramSettings selectedItem = ((RadComboBoxItem)args).Content as HistogramSettings;
             var dialog = new PropertySetInputUserControl(selectedItem.Name, PropertySetList.IndexOf(selectedItem));
+            var frame = new System.Windows.Threading.DispatcherFrame();
             dialog.Closed += Dialog_Closed;
+            dialog.Closed += (s, e) => frame.Continue = false;
             dialog.Show();
-            // Dispatcher.Run pushes a nested message loop on this thread, so this handler does not
-            // return until that loop ends. The rename itself is applied in Dialog_Closed.
-            System.Windows.Threading.Dispatcher.Run();
+            // PushFrame pushes a nested message loop on this thread that ends when the dialog
+            // closes, so this handler does not return until then. The rename itself is applied in
+            // Dialog_Closed.
+            System.Windows.Threading.Dispatcher.PushFrame(frame);
         }
 
         #region setSeries
@@ -946,9 +952,10 @@ namespace ControlsApp.ViewModel
                             var planungen = _document.planungen;
                             // An alternative number outside the planning array falls back to
                             // planning 0.
-                            if (alternative < 0 || alternative >= planungen.Length)
-                            { alternative = 0; }
-                            IEnumerable<IReadonlySnapshot> src = planungen[alternative].Items;
+                            var planIndex = alternative;
+                            if (planIndex < 0 || planIndex >= planungen.Length)
+                            { planIndex = 0; }
+                            IEnumerable<IReadonlySnapshot> src = planungen[planIndex].Items;
                             if (src == null || !src.Any())
                             {
                                 break;
@@ -1021,6 +1028,10 @@ namespace ControlsApp.ViewModel
                     maxFrequency = list.Average() + list.Max();
                     isScaleBreak = scaleBreakValue != seriesMax ? true : false;
                 }
+                else
+                {
+                    isScaleBreak = false;
+                }
             }
         }
 
@@ -1066,11 +1077,11 @@ namespace ControlsApp.ViewModel
                             string lowerLimit = string.Format("[{0} (⭣)]", Convert.ToString(chartItem.lowerLimit).Replace(".", ","));
 
                             // A limit that renders as 0 takes the limits from the same position in
-                            // the preceding series. Cumulative items never set limits, and within
+                            // the preceding series, if it has that position. Cumulative items never set limits, and within
                             // a group the distribution series comes straight after its density
                             // series. A real density limit of exactly 0 is replaced the same way.
                             // The first series is never patched.
-                            if ((upperLimit == "[0 (⭡)]" || lowerLimit == "[0 (⭣)]") && index != 0)
+                            if ((upperLimit == "[0 (⭡)]" || lowerLimit == "[0 (⭣)]") && index != 0 && indx < histogramSeries[index - 1].ChartItems.Count)
                             {
                                 var tmpChartItem = (histogramSeries[index - 1].ChartItems)[indx];
                                 upperLimit = string.Format("[{0} (⭡)]", Convert.ToString(tmpChartItem.upperLimit).Replace(".", ","));
