@@ -168,7 +168,7 @@ namespace HistChart
                             if (j != -1) {
                                 throw new InvalidOperationException();
                             }
-                            Frequence[0, pi] = p.cluster[i].absolute;
+                            Frequence[0, pi] += p.cluster[i].absolute;
                         } else if (j >= LengthX) {
                             if (j > LengthX) {
                                 throw new InvalidOperationException();
@@ -177,7 +177,7 @@ namespace HistChart
                             // overflow count is kept.
                             Frequence[LengthX - 1, pi] += p.cluster[i].absolute;
                         } else {
-                            Frequence[j, pi] = p.cluster[i].absolute;
+                            Frequence[j, pi] += p.cluster[i].absolute;
                         }
                     }
                 }
