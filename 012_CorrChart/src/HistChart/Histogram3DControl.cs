@@ -786,6 +786,10 @@ namespace HistChart
       {
         components.Dispose();
       }
+      if (disposing)
+      {
+        evdavikColors.PropertyChanged -= BaseColors_PropertyChanged;
+      }
       base.Dispose(disposing);
     }
 
