@@ -108,7 +108,8 @@ namespace Plot3D
         {
             // Alpha 128 makes the membrane about half transparent, so the surface behind it stays
             // visible.
-            i_Graph.FillPolygon(new SolidBrush(Color.FromArgb(128, m_color)), mi_points);
+            using (var brush = new SolidBrush(Color.FromArgb(128, m_color)))
+                i_Graph.FillPolygon(brush, mi_points);
         }
     }
 
