@@ -79,7 +79,15 @@ namespace Evdavik.Destiny
         public Generator Generator
         {
             get { return m_Generator; }
-            set { m_Generator = value; }
+            set
+            {
+                m_Generator = value;
+                gammaDistributionAlpha = new GammaDistribution(value);
+                gammaDistributionAlpha.Theta = 1;
+                gammaDistributionBeta = new GammaDistribution(value);
+                gammaDistributionBeta.Theta = 1;
+                UpdateHelpers();
+            }
         }
         
         /// <summary>
@@ -170,7 +178,7 @@ namespace Evdavik.Destiny
 		public BetaDistribution(double alpha, double beta, Generator generator)
             : this(alpha, beta)
         {
-            m_Generator = generator;
+            Generator = generator;
         }
         #endregion
 
@@ -265,7 +273,7 @@ namespace Evdavik.Destiny
 
         public virtual double Dichte(double x)
         {
-            return m_statistics.BetaFunction(x, alpha);
+            return m_statistics.BetaFunction(alpha, beta);
         }
     }
 }
