@@ -48,7 +48,7 @@ namespace Evdavik.Destiny
         public Generator Generator
         {
             get { return m_Generator; }
-            set { m_Generator = value; }
+            set { m_Generator = value; normalDistribution.Generator = value; }
         }
 
         /// <summary>
