@@ -47,7 +47,7 @@ namespace Evdavik.Destiny
         public Generator Generator
         {
             get { return m_Generator; }
-            set { m_Generator = value; }
+            set { m_Generator = value; normalDistribution.Generator = value; }
         }
 
         /// <summary>
