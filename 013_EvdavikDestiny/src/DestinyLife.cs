@@ -179,10 +179,12 @@ namespace Evdavik.Destiny
 		/// </summary>
 		public void Save(int loop, int period, int randomindex, double value)
 		{
-			lock(m_stream)
+			lock(m_syncRoot3)
 			{
+				long pos = m_stream.Position;
 				m_stream.Seek(m_dataOffset + (loop * this.RowLength + randomindex) * 8, SeekOrigin.Begin);
 				m_writer.Write(value);
+				m_stream.Seek(pos, SeekOrigin.Begin);
 			}
 		}
 	}
