@@ -41,12 +41,12 @@ namespace Evdavik.Destiny
             {
                 next = m_generator.Next();
             }
-            return m_discreteValues[ next / m_part];
+            return m_discreteValues[Math.Min(next / m_part, m_discreteValues.Length - 1)];
         }
 
         public override double Draw(double niveau)
         {
-            return m_discreteValues[(int)(niveau * (double) int.MaxValue)/m_part];
+            return m_discreteValues[Math.Min((int)(niveau * (double) int.MaxValue)/m_part, m_discreteValues.Length - 1)];
         }
 
         #region Codegeneration
