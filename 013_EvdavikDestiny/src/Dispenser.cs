@@ -102,6 +102,7 @@ namespace Evdavik.Destiny
             // Only PerPeriod and PerLoop generations can be inserted; distinct ranges must go
             // through AddAllocator.
             if (drawing.type!=Destiny.DrawingType.PerPeriod && drawing.type!=Destiny.DrawingType.PerLoop) throw new InvalidOperationException("InsertAllocator not perPeriod or perLoop");
+            allocator.Index = Index;
             InsertGeneration(order, new SampleGeneration(allocator, sampling, drawing));
         }
 
