@@ -59,7 +59,7 @@ namespace Evdavik.Destiny
             // ignored, so the label is not updated, and a different group throws.
             if (items.TryGetValue(name, out var exist))
             {
-                if (exist.group != group)
+                if (exist.group != (group ?? string.Empty))
                     throw new InvalidProgramException($"adding item {name} to group {group} but already assigned to group {exist.group}");
             }
             else
