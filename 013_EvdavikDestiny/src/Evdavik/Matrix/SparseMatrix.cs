@@ -172,13 +172,13 @@ namespace Evdavik.Matrix
 			public double __content__;
 
 			/// <summary>
-			/// Ids are stored in ordinal order so that (a,b) and (b,a) give the same key.
+			/// Ids are stored in case-insensitive ordinal order so that (a,b) and (b,a) give the same key.
 			/// </summary>
 			public Wert(string id1, string id2)
 				: this()
 			{
 				// A null id sorts before any non-null string, so a single null lands in col1.
-				int v = string.Compare(id1, id2, StringComparison.Ordinal);
+				int v = string.Compare(id1, id2, StringComparison.OrdinalIgnoreCase);
 
 				if (v <= 0)
 				{
