@@ -48,9 +48,9 @@ namespace Evdavik.Destiny
 					if ((type & AllocationType.Output) == AllocationType.OutputUniform)
 						return new AllocationSkill(AllocationType.Modifying | AllocationType.InputNormal | AllocationType.OutputUniform, ModifyOutputUniform);
 
-					// With my = 1 and sigma = 0 the affine step would map x to 1 + 0*x, so no
+					// With my = 0 and sigma = 1 the affine step would map x to 0 + 1*x, so no
 					// modifying delegate is returned at all.
-					if (m_my == 1 && m_sigma == 0)
+					if (m_my == 0 && m_sigma == 1)
 						return new AllocationSkill(AllocationType.Modifying | AllocationType.InputNormal | AllocationType.OutputNormal, null);
 					return new AllocationSkill(AllocationType.Modifying | AllocationType.InputNormal | AllocationType.OutputNormal, ModifyInputNormal);
 				}
@@ -81,14 +81,14 @@ namespace Evdavik.Destiny
         protected List<ISampler> m_sample = new List<ISampler>();
 
         /// <summary>
-        /// One sampler per thread and period is reused. The new sampler stores only the thread, so
-        /// a later lookup for a non-default period may not match it and adds another.
+        /// One sampler per thread and period is reused. The new sampler stores both the thread and
+        /// the period, so a later lookup for the same pair matches it.
         /// </summary>
         public ISampler CreateBuffer(ICompetence cp)
 		{
 			foreach (ISampler sampler in m_sample)
 				if (sampler.Competence.thread == cp.thread && sampler.Competence.period == cp.period) return sampler;
-			var sample = new SimpleSampler(new Sim.Competence() { thread = cp.thread });
+			var sample = new SimpleSampler(new Sim.Competence() { thread = cp.thread, period = cp.period });
 			m_sample.Add(sample);
 			return sample;
         }
