@@ -14,7 +14,9 @@ namespace Evdavik.Destiny
         public double N01()
         {
             // Random.NextDouble can return 0, which qnorm maps to negative infinity.
-            return norm.qnorm(NextDouble());
+            double u;
+            do u = NextDouble(); while (u == 0);
+            return norm.qnorm(u);
         }
         public double NPositiv(double mu, double sigma)
         {
