@@ -48,9 +48,9 @@ namespace Evdavik.Destiny
 			double mu = (m_min + m_lambda * m_mod + m_max) / (m_lambda + 2);
 
 			m_beta.Minimum = m_min;
-			// The divisor contains (mod - mu), which is zero for a symmetric mode, as with the
+			// Alpha in the simplified form, which stays defined for a symmetric mode, as with the
 			// defaults.
-			m_beta.Alpha = (mu - m_min) * (2 * m_mod - m_min - m_max) / ((m_mod - mu) * (m_max - m_min));
+			m_beta.Alpha = 1 + m_lambda * (m_mod - m_min) / (m_max - m_min);
 			m_beta.Beta = m_beta.Alpha * (m_max - mu) / (mu - m_min);
 			m_beta.Maximum = m_max;
 		}
@@ -73,9 +73,10 @@ namespace Evdavik.Destiny
 			}
 			set
 			{
-				// Replaces only the lock target. m_beta keeps the generator given to the
-				// constructor.
+				// Replaces the lock target and the generator used by m_beta.
 				m_Generator = value;
+				m_beta = new Beta4Distribution(value);
+				UpdateHelpers();
 			}
 		}
 		public void StartDichte() => m_beta.StartDichte();
