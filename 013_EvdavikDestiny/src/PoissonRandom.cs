@@ -75,7 +75,7 @@ namespace Evdavik.Destiny
 			{
 				// Poisson recurrence p(i) = p(i-1)*lambda/i.
 				m_lastp *= m_lambda / i;
-				if (m_lastp > m_entryEpsilon)
+				if (m_lastp > m_entryEpsilon || i <= m_lambda)
 				{
 					// add next kumulative value to List
 					lastk += m_lastp;
