@@ -236,9 +236,9 @@ namespace Evdavik.Destiny
         public double Draw(double niveau) => -m_internal.Draw(niveau);
 
         /// <summary>
-        /// Forwards to the inner Draw, not DrawLocked, so the inner generator is not locked here.
+        /// Forwards to the inner DrawLocked, so the inner generator is locked there.
         /// </summary>
-        public double DrawLocked() => -m_internal.Draw();
+        public double DrawLocked() => -m_internal.DrawLocked();
 
         public Generator Generator
 		{
