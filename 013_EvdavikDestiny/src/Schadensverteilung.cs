@@ -16,7 +16,12 @@ namespace Evdavik.Destiny {
 
         public Generator Generator {
             get { return m_Generator; }
-            set { m_Generator = value; }
+            set {
+                m_Generator = value;
+                normalDistribution.Generator = value;
+                chiSquareDistribution = new ChiSquareDistribution(value);
+                UpdateHelpers();
+            }
         }
 
         /// <summary>
@@ -331,12 +336,13 @@ namespace Evdavik.Destiny {
             m_qc = qc;
             m_alpha = alpha;
 
-            // a is searched in [max(qa - (qc - qa), 0), qa]. When b == qa there is no left tail,
+            // a is searched in [max(qa - (qc - qa), 0), qa], without the 0 floor when qa is
+            // negative. When b == qa there is no left tail,
             // and the range collapses to qa. Example: qa 2, qc 10 gives a in [0, 2].
             if (b == qa)
                 m_amin = qa;
             else
-                m_amin = Math.Max(m_qa - (m_qc - m_qa), 0);
+                m_amin = m_qa < 0 ? m_qa - (m_qc - m_qa) : Math.Max(m_qa - (m_qc - m_qa), 0);
             m_amax = qa;
 
             m_cmin = qc;
@@ -415,11 +421,11 @@ namespace Evdavik.Destiny {
         public void Finer()
         {
             // The old step widths are taken before the ranges are overwritten. The new ranges
-            // reach two steps to each side of the best point, with a kept in [0, qa] and c kept at
-            // least qc.
+            // reach two steps to each side of the best point, with a kept in [0, qa] (or above the
+            // current lower bound when that is negative) and c kept at least qc.
             double astep = (m_amax - m_amin) / m_steps;
             double cstep = (m_cmax - m_cmin) / m_steps;
-            m_amin = Math.Max(0.0, m_minimuma - 2 * astep);
+            m_amin = Math.Max(Math.Min(0.0, m_amin), m_minimuma - 2 * astep);
             m_amax = Math.Min(m_qa, m_minimuma + 2 * astep);
             m_cmin = Math.Max(m_qc, m_minimumc - 2 * cstep);
             m_cmax = m_minimumc + 2 * cstep;
