@@ -77,7 +77,7 @@ namespace Evdavik.Destiny
 
             for (int i = 1; i < 16; i++)
             {
-                m_EndIndex[i - 1] = FindSectionEnd(i * (int.MaxValue / 16));
+                m_EndIndex[i - 1] = FindSectionEnd(i * (int.MaxValue / 16 + 1) - 1);
             }
         }
 
