@@ -106,13 +106,13 @@ namespace Evdavik.Destiny
     public virtual ISampler CreateBuffer(Sim.ICompetence rp) // to generate Buffer for Simulation
     {
       // A cached sampler is reused only when both thread and period match. A new sampler is built
-      // with the thread alone.
+      // with the thread and the period.
       foreach (var potentialsample in this.m_sample)
         if (potentialsample.Competence.thread == rp.thread
           && potentialsample.Competence.period == rp.period)
           return potentialsample;
 
-      var newsampler = new SimpleDrawingSampler(this, new Sim.Competence() { thread = rp.thread });
+      var newsampler = new SimpleDrawingSampler(this, new Sim.Competence() { thread = rp.thread, period = rp.period });
       m_sample.Add(newsampler);
       return newsampler;
     }
