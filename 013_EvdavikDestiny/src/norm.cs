@@ -78,6 +78,7 @@ namespace Evdavik.Destiny
 
         public static double pnorm(double x)
         {
+            if (double.IsNaN(x)) return double.NaN;
             // ±Infinity are answered before any arithmetic.
             if (double.IsInfinity(x))
                 if (x < 0) return 0;
@@ -182,12 +183,14 @@ namespace Evdavik.Destiny
             return cum;
         }
         /// <summary>
-        /// A zero sigma makes the division ±Infinity, which pnorm maps to 0 or 1.
+        /// A zero sigma gives 0 below mu and 1 at or above it.
         /// </summary>
         public static double pnorm(double x, double mu, double sigma)
         {
             if (sigma < 0)
                 return double.NaN;
+            if (sigma == 0 && !double.IsNaN(x) && !double.IsNaN(mu))
+                return x < mu ? 0 : 1;
 
             return pnorm((x - mu) / sigma);
         }
@@ -350,7 +353,7 @@ namespace Evdavik.Destiny
                 { /* p is 0 or 1 */
                     if (r > 1e-300)
                     {
-                        r = -2 * Math.Log(p);
+                        r = -2 * Math.Log(r);
                         var value = Math.Log(2 * Math.PI * r);
                         value = value / r + (2 - value) / (r * r) + (-14 + 6 * value - value * value) / (2 * r * r * r);
                         r = Math.Sqrt(r * (1 - value));
