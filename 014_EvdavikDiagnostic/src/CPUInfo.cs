@@ -34,7 +34,7 @@ namespace Evdavik.Diagnostic
 			public ushort wProcessorRevision;
 		}
 
-		[DllImport("kernel32.dll", EntryPoint = "GetSystemInfo", CallingConvention = CallingConvention.Cdecl)]
+		[DllImport("kernel32.dll", EntryPoint = "GetSystemInfo", CallingConvention = CallingConvention.StdCall)]
 		private static extern void GetSystemInfo(ref CPUInfo._SYSTEM_INFO info);
 
 		public enum PROCESSOR_ARCHITECTURE
