@@ -199,6 +199,8 @@ namespace Evdavik.Diagnostic
             this.Cancel.Size = new System.Drawing.Size(75, 23);
             this.Cancel.TabIndex = 12;
             this.Cancel.Text = "Abbrechen";
+            this.Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel;
+            this.Cancel.Click += new System.EventHandler(this.Cancel_Click);
             // 
             // Progress
             // 
