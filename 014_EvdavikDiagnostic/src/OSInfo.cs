@@ -148,7 +148,23 @@ namespace Evdavik.Diagnostic
 					// ProductType 1 means workstation, so any other type on major 6 is reported as
 					// the server edition.
 					if (ProductType == 1)
-						os = "Windows Vista";
+					{
+						switch (MinorVersion)
+						{
+							case 0:
+								os="Windows Vista";
+								break;
+							case 1:
+								os="Windows 7";
+								break;
+							case 2:
+								os="Windows 8";
+								break;
+							case 3:
+								os="Windows 8.1";
+								break;
+						}
+					}
 					else
 						os = "Windows Server 2008";
 				}
