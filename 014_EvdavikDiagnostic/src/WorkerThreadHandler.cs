@@ -79,6 +79,9 @@ namespace Evdavik.Diagnostic
 			{
 				WebClient myClient=new WebClient();
 				System.IO.Stream stream=myClient.OpenRead(url);
+				FileStream fileStream;
+				try
+				{
 				
 				var disposition = string.Empty;
 				disposition = myClient.ResponseHeaders["content-disposition"];
@@ -94,7 +97,14 @@ namespace Evdavik.Diagnostic
 					}
 				}
 
-				FileStream fileStream=new FileStream(filename.FullName, FileMode.Create, FileAccess.Write);
+				fileStream=new FileStream(filename.FullName, FileMode.Create, FileAccess.Write);
+				}
+				catch
+				{
+					stream.Close();
+					myClient.Dispose();
+					throw;
+				}
 				// A missing or unparsable length leaves filelength 0, which makes percent 0 and
 				// SecondsLeft 0.
 				Int64.TryParse(myClient.ResponseHeaders["content-length"], out filelength);
@@ -122,7 +132,7 @@ namespace Evdavik.Diagnostic
 							{
 								stat.Advance(iFileLen);
 								if (Tick!=null)
-									Tick((filelength==0?0:(int)(iFileLen*100/filelength)), 
+									Tick((filelength==0?0:(int)((long)iFileLen*100/filelength)), 
 										(int)stat.BytesPerSecond, iFileLen, stat.SecondsLeft);													
 							}
 							lastTime=curTime;
@@ -138,6 +148,7 @@ namespace Evdavik.Diagnostic
 				{
 					stream.Close();
 					fileStream.Close();
+					myClient.Dispose();
 				}
 			
 			}
