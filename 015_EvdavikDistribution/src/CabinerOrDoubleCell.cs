@@ -196,14 +196,18 @@ namespace Evdavik.Distribution
 			m_DropImmediatly = false;
 			// Throws unless the cell holds a Cabinet or a double.
 			ctrl.EditedValue = new CabinetOrDouble(this.Value, rowIndex);
-			// A handler is added each time editing starts and is never removed here, so repeated
-			// edits add further subscriptions.
+			// A handler is added each time editing starts; any earlier one is removed first, and the
+			// handler removes itself once the current cell changes.
+			this.DataGridView.CurrentCellChanged -= new EventHandler(DataGridView_CurrentCellChanged);
 			this.DataGridView.CurrentCellChanged += new EventHandler(DataGridView_CurrentCellChanged);
 		}
 
 		private void DataGridView_CurrentCellChanged(object sender, EventArgs e)
 		{
 			// Redraws only if the button is still shown as pressed, resetting it to normal.
+			DataGridView grid = sender as DataGridView;
+			if (grid != null)
+				grid.CurrentCellChanged -= new EventHandler(DataGridView_CurrentCellChanged);
 			if (m_pressed)
 			{
 				m_pressed = false;
@@ -369,7 +373,7 @@ namespace Evdavik.Distribution
 			{
 				// Ensure that the cell used for the template is a CabinetCell. 
 				if (value != null &&
-					!value.GetType().IsAssignableFrom(typeof(CabinetCell)))
+					!typeof(CabinetCell).IsAssignableFrom(value.GetType()))
 				{
 					throw new InvalidCastException("Must be a CustomCell");
 				}
