@@ -28,6 +28,7 @@ namespace Evdavik.Distribution {
             // Null fills the box with every registered distribution.
             AllowedDistributions = null;
             m_empty = new Label() { Text = "Kein Objekt", AutoSize = true, Location= new Point(5,28) };
+            this.Controls.Add(m_empty);
             }
 
 
@@ -75,7 +76,7 @@ namespace Evdavik.Distribution {
                     // Items are anonymous objects built in AllowedDistributions, so Member is read
                     // by reflection. If Picked is not in the list, idx stays -1 and the selection
                     // is cleared.
-                    if (((string)boxDistribution.Items[i].GetType().GetProperty("Member").GetValue(boxDistribution.Items[i], null)) == cabinet.Picked) {
+                    if (cabinet != null && ((string)boxDistribution.Items[i].GetType().GetProperty("Member").GetValue(boxDistribution.Items[i], null)) == cabinet.Picked) {
                         idx = i;
                         break;
                     }
@@ -93,6 +94,14 @@ namespace Evdavik.Distribution {
 
         private void UpdatePicked() {
             try {
+                if (m_cabinet == null) {
+                    if (m_currentControl != null) {
+                        this.Controls.Remove(m_currentControl as Control);
+                        m_currentControl = null;
+                        }
+                    m_empty.Visible = true;
+                    return;
+                    }
                 var newControl = GetControl(m_cabinet.Picked);
                 // Validates the editor still shown before it may be swapped out, so its pending
                 // input is checked before removal.
@@ -172,6 +181,9 @@ namespace Evdavik.Distribution {
         protected override void Dispose(bool disposing) {
             if (disposing && components != null) {
                 components.Dispose();
+                }
+            if (disposing && m_cabinet != null) {
+                m_cabinet.PropertyChanged -= m_cabinet_PropertyChanged;
                 }
             base.Dispose(disposing);
             }
