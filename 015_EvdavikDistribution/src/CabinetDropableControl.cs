@@ -90,6 +90,7 @@ namespace Evdavik.Distribution
 						m_Cabinet.PropertyChanged -= new PropertyChangedEventHandler(myCabinet_PropertyChanged);
 					}
 					m_Cabinet = value;
+					_CheckBox.Visible = true;
 					// Raised before subscribing to the new cabinet.
 					if (ValueModified != null) ValueModified(this, EventArgs.Empty);
 					if (m_Cabinet != null)
@@ -163,7 +164,8 @@ namespace Evdavik.Distribution
 				// Nothing beyond the white background is drawn unless a factory is picked.
 				if (value != null && value.PickedFactory != null)
 				{
-					g.DrawString("00", new Font("Arial", 8.25f), Brushes.Black, r.Left, r.Top);
+					using (Font font = new Font("Arial", 8.25f))
+						g.DrawString("00", font, Brushes.Black, r.Left, r.Top);
 				}
 			}
 			catch (Exception)
@@ -181,12 +183,13 @@ namespace Evdavik.Distribution
 			get { return m_singlevalue; }
 			set 
 			{
-				// Setting this field directly skips the property, so the old cabinet stays
-				// subscribed and no invalidate happens.
+				// Setting this field directly skips the property, so the old cabinet is
+				// detached here and no invalidate happens.
+				if (m_Cabinet != null)
+					m_Cabinet.PropertyChanged -= new PropertyChangedEventHandler(myCabinet_PropertyChanged);
 				m_Cabinet = null;
 				m_singlevalue = value;
-				// Hides the drop-down button permanently; setting Cabinet later does not show it
-				// again.
+				// Hides the drop-down button until a new cabinet is set through Cabinet.
 				_CheckBox.Visible = false;
 				if (ValueModified != null)
 					ValueModified(this, EventArgs.Empty);
