@@ -115,7 +115,11 @@ namespace Evdavik.Distribution
 			if (m_DropImmediatly)
 			{
 				// The delay lets the grid finish showing the editor before the drop-down opens. A
-				// new timer is made on each call and never disposed.
+				// new timer is made on each call; any earlier one is released first.
+				if (m_timer != null)
+				{
+					m_timer.Dispose();
+				}
 				m_timer = new System.Windows.Forms.Timer();
 				m_timer.Interval = 100;
 				m_timer.Start();
@@ -126,7 +130,9 @@ namespace Evdavik.Distribution
 		void m_timer_Tick(object sender, EventArgs e)
 		{
 			// Stopped first so the drop-down opens only once.
-			m_timer.Stop();
+			Timer timer = (Timer)sender;
+			timer.Stop();
+			timer.Dispose();
 			// Checking the box opens the drop-down through OnCheckStateChanged.
 			_CheckBox.Focus();	// hides cell editor
 			_CheckBox.CheckState = CheckState.Checked;
