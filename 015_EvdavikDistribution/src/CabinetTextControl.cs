@@ -135,8 +135,8 @@ namespace Evdavik.Distribution
 			get { return m_singlevalue; }
 			set
 			{
-                // Clears the field directly, so the old cabinet's PropertyChanged handler stays
-                // attached and still calls UpdateText.
+                // Detaches the old cabinet's PropertyChanged handler and clears the field.
+                if (m_Cabinet != null) m_Cabinet.PropertyChanged -= myCabinet_PropertyChanged;
                 m_Cabinet = null;
                 m_singlevalue = value;
                 _CheckBox.Visible = false;
@@ -226,7 +226,8 @@ namespace Evdavik.Distribution
 				g.FillRectangle(Brushes.White, r);
 				if (value != null && value.PickedFactory != null)
 				{
-					g.DrawString("00", new Font("Arial", 8.25f), Brushes.Black, new PointF(r.Left, r.Top));
+					using (Font f = new Font("Arial", 8.25f))
+						g.DrawString("00", f, Brushes.Black, new PointF(r.Left, r.Top));
 				}
 			}
 			catch (Exception)
