@@ -29,8 +29,8 @@ namespace Evdavik.Distribution
 			_CheckBox.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Right;
             _CheckBox.Paint +=new PaintEventHandler(_CheckBox_Paint);
 
-			// Set before the button is added, so it starts hidden and ValueModified has no
-			// subscriber yet.
+			// Set before the button is added, so it starts hidden unless a cabinet is given and
+			// ValueModified has no subscriber yet.
 			EditedValue = c;
 
 			Controls.Add(_CheckBox);
@@ -65,8 +65,8 @@ namespace Evdavik.Distribution
                 if ((m_editedvalue!=null)&&(m_editedvalue.CabinetValue!=null))
                     m_editedvalue.CabinetValue.PropertyChanged -=new PropertyChangedEventHandler(myCabinet_PropertyChanged);
                 m_editedvalue = value;
-                // Every assignment hides the dropdown button, even for a cabinet value.
-                _CheckBox.Visible = false;
+                // The dropdown button is shown only for a cabinet value.
+                _CheckBox.Visible = (m_editedvalue != null) && (m_editedvalue.CabinetValue != null);
                 // Fires on every assignment, including setting the same value again.
                 ValueModified?.Invoke(this,EventArgs.Empty);
                 if ((m_editedvalue != null) && (m_editedvalue.CabinetValue != null))
@@ -144,7 +144,7 @@ namespace Evdavik.Distribution
 				if ((value != null)&&(value.PickedFactory!=null))
 				{
 					// Paint errors are swallowed so a cell render never throws.
-					g.DrawString("00", new Font("Arial",8.25f),Brushes.Black,new PointF(r.Left,r.Top));
+					using (Font f = new Font("Arial",8.25f)) g.DrawString("00", f,Brushes.Black,new PointF(r.Left,r.Top));
 				}
 			}
 			catch (Exception)
