@@ -84,8 +84,9 @@ namespace Evdavik.Distribution
 
 		public void ClearDistributions()
 		{
-			// Only the name table is emptied; the XML specs list keeps every entry ever added.
+			// Both the name table and the XML specs list are emptied.
 			m_Registered.Clear();
+			m_specs.Clear();
 		}
 	}
 }
