@@ -166,7 +166,10 @@ namespace Evdavik.Distribution
         if ((value!=null) && (value.Length == 1) && Double.TryParse(value[0].InnerText, System.Globalization.NumberStyles.Float, System.Globalization.NumberFormatInfo.InvariantInfo, out stdabw))
         {
           // The result depends on Absolute and ew already being set when this element is read.
-          DevRelative = Absolute ? ew * stdabw : stdabw;
+          if (Absolute)
+            DevAbsolute = ew * stdabw;
+          else
+            DevRelative = stdabw;
         }
       }
       // Returns null so this element is only ever read, never written back.
