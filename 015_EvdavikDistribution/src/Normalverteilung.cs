@@ -59,8 +59,9 @@ namespace Evdavik.Distribution
                 IDistribution n = NormalDistribution.Create(p.ew, p.GetDevAbsolute());
                 // Steps through 101 quantiles from 0 to 1 in 0.01 steps, placing points densely
                 // where probability mass lies.
-                for (double d = 0; d <= 1; d += 0.01)
+                for (int i = 0; i <= 100; i++)
                 {
+                    double d = i / 100.0;
                     // The end quantiles 0 and 1 are replaced by 0.00001 and 0.99999, since the
                     // exact ends would map to infinite x values.
                     double w = n.Draw(d == 0 ? 0.00001 : (d >= 1 ? 0.99999 : d));
