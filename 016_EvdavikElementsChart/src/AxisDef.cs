@@ -400,8 +400,14 @@ namespace Evdavik.Elements.Chart
 		static public void ComputeSteps(double mn, double mx, out double stepwidth, out int steps, ref INumberFormat<double> numberformat)
 		{
 			stepwidth = Math.Pow(10, Math.Floor(Math.Log10(Math.Max(Math.Abs(mx), Math.Abs(mn)))));
-			// With mn = mx = 0, Log10 yields -infinity, stepwidth becomes 0 and the divisions give
-			// NaN; the catch keeps steps at 0 if the cast throws.
+			// With mn = mx = 0, Log10 yields -infinity and stepwidth becomes 0, so there are no
+			// steps; the catch keeps steps at 0 if the cast throws.
+			if (stepwidth == 0)
+			{
+				steps = 0;
+				if (numberformat == null) numberformat = teldarel.common.currency.N;
+				return;
+			}
 			try
 			{
 				steps = (int)Math.Round(Math.Ceiling(mx / stepwidth) - Math.Floor(mn / stepwidth));
