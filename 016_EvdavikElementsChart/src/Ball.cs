@@ -26,12 +26,15 @@ namespace Evdavik.Elements.Chart
 				PathGradientBrush p = new PathGradientBrush(path) { CenterPoint = new PointF(r.Left + r.Width / 3, r.Top + r.Height / 3), CenterColor = color1, SurroundColors = new Color[] { color2 } };
 				
 				g.FillEllipse(p, r);
+				p.Dispose();
+				path.Dispose();
 				
 				// A white edge colour would vanish on a light background, so a black outline is
 				// used in that case.
 				if (color2.Name != Color.White.Name)
 				{
-					g.DrawEllipse(new Pen(color2), r);
+					using (Pen pen = new Pen(color2))
+						g.DrawEllipse(pen, r);
 				}
 				else
                     g.DrawEllipse(Pens.Black, r);
