@@ -89,10 +89,12 @@ namespace Evdavik.Elements.Chart {
 					// Unsubscribe first so the replaced chart no longer repaints this control. Its
 					// axes, title and element 0 then move to the new chart.
 					m_chart.AreaChanged-=new Evdavik.Elements.Chart.ChartDef.AreaChangedEventHandler(OnAreaChanged);
-					value.YAxis=m_chart.YAxis;
-					value.XAxis=m_chart.XAxis;
-					value[0]=m_chart[0];
-					value.titel=m_chart.titel;
+					if (value!=null) {
+						value.YAxis=m_chart.YAxis;
+						value.XAxis=m_chart.XAxis;
+						value[0]=m_chart[0];
+						value.titel=m_chart.titel;
+					}
 				}
 				m_chart=value;
 				if (m_chart!=null) m_chart.AreaChanged+=new Evdavik.Elements.Chart.ChartDef.AreaChangedEventHandler(OnAreaChanged);
