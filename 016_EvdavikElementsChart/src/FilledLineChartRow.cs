@@ -21,7 +21,8 @@ namespace Evdavik.Elements.Chart
                 // line to that height.
                 p.Add(new Point(points[points.Count - 1].X, (int)pen.Width));
                 p.Add(new Point(points[0].X, (int)pen.Width));
-                g.FillPolygon(new SolidBrush( pen.Color),p.ToArray());
+                using (SolidBrush brush = new SolidBrush( pen.Color))
+                    g.FillPolygon(brush,p.ToArray());
             }
             base.DrawLine(g, points);
         }
