@@ -13,7 +13,7 @@ namespace Evdavik.Elements.Chart
 
         protected override void DrawLine(Graphics g, List<Point> points)
         {
-            if (points.Count > 2)
+            if (points.Count > 1)
             {
                 int n = points.Count;
                 for (int i = 0; i < n - 1; i++)
