@@ -66,7 +66,8 @@ namespace Evdavik.Elements.Chart
 
                 Point p = points[0];
                 // A single point cannot form a line, so it is drawn as a 3x3 dot centred on it.
-                g.FillEllipse(new SolidBrush(pen.Color), p.X - 1, p.Y - 1, 3, 3);
+                using (SolidBrush brush = new SolidBrush(pen.Color))
+                    g.FillEllipse(brush, p.X - 1, p.Y - 1, 3, 3);
             }
             points.Clear();
         }
