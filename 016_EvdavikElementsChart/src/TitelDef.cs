@@ -80,9 +80,11 @@ namespace Evdavik.Elements.Chart
                 // horizontally.
                 RectangleF r = new RectangleF(Padding.Left, Padding.Top, width - Padding.Left - Padding.Right, height - Padding.Top - Padding.Bottom);
 
-                StringFormat sf = new StringFormat();
-                sf.Alignment = StringAlignment.Center;
-                g.DrawString(Text, Font, Brushes.Black, r, sf);
+                using (StringFormat sf = new StringFormat())
+                {
+                    sf.Alignment = StringAlignment.Center;
+                    g.DrawString(Text, Font, Brushes.Black, r, sf);
+                }
             }
             /// <summary>
             /// Größe des Titels berechnen
