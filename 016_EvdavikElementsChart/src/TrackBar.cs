@@ -23,7 +23,10 @@ namespace Evdavik.Elements.Chart
                     p.CenterColor = color1;
                     p.SurroundColors = new Color[] {color2};
                     g.FillEllipse(p, r);
-                    g.DrawEllipse(new Pen(color2), r);
+                    using (Pen pen = new Pen(color2))
+                    {
+                        g.DrawEllipse(pen, r);
+                    }
                 }
             }
         }
