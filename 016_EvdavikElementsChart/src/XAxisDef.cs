@@ -49,7 +49,7 @@ namespace Evdavik.Elements.Chart
 		{
 			if (ticklabels != null)
 			{
-				StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center };
+				using (StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center })
 				foreach (KeyValuePair<double, string> kvp in ticklabels)
 				{
 					if (!String.IsNullOrEmpty(kvp.Value))
@@ -197,7 +197,7 @@ namespace Evdavik.Elements.Chart
 
 		public override void DrawLabels(Graphics g)
 		{
-			StringFormat sf = new StringFormat() { Alignment = StringAlignment.Far, LineAlignment = StringAlignment.Center };
+			using (StringFormat sf = new StringFormat() { Alignment = StringAlignment.Far, LineAlignment = StringAlignment.Center })
 			foreach (KeyValuePair<double, string> kvp in ticklabels)
 			{
 				GraphicsState state = g.Save();
