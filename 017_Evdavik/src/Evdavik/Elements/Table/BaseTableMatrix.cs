@@ -339,7 +339,7 @@ namespace Evdavik.Elements.Table
         {
             if (PrintArea.IsEmpty) return false;
             if (m_printrows == null) return false;
-            if (row <= PrintArea.cells.Top || row >= PrintArea.cells.Bottom) return false;
+            if (row < PrintArea.cells.Top || row >= PrintArea.cells.Bottom) return false;
             if (PageFirstRow(row + 1)) return true;
             return row == PrintArea.cells.Bottom - 1;
         }
@@ -405,7 +405,7 @@ namespace Evdavik.Elements.Table
                 int h0 = PrintArea.cells.Left;
                 for (int c = h0; c < PrintArea.cells.Right; c++)
                 {
-                    if (width + Column[c].width > pagesize.Width)
+                    if (c > h0 && width + Column[c].width > pagesize.Width)
                     {
                         rp.Add(h0);
                         h0 = c;
@@ -422,7 +422,7 @@ namespace Evdavik.Elements.Table
                 h0 = PrintArea.cells.Top;
                 for (int ro = h0; ro < PrintArea.cells.Bottom; ro++)
                 {
-                    if (width + Row[ro].height > pagesize.Height)
+                    if (ro > h0 && width + Row[ro].height > pagesize.Height)
                     {
                         rp.Add(h0);
                         h0 = ro;
