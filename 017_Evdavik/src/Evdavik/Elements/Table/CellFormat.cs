@@ -4,6 +4,7 @@ using System.Drawing.Printing;
 using System.Drawing.Drawing2D;
 using System.Collections;
 using System.Text;
+using System.Globalization;
 using Evdavik.Formatting;
 
 namespace Evdavik.Elements.Table
@@ -162,7 +163,7 @@ namespace Evdavik.Elements.Table
 						OnPropertyChanged(key);
 					}
 				}
-				else if (prop[key] != value)
+				else if (!Equals(prop[key],value))
 				{
 					// Hook for changing
 					OnPropertyChanging(key,value);
@@ -594,7 +595,7 @@ namespace Evdavik.Elements.Table
 			{
 				// Font
 				if (prop.ContainsKey(CellProp.FontName)) result.AppendFormat("font-family:{0}; ",prop[CellProp.FontName]);
-				if (prop.ContainsKey(CellProp.FontSize)) result.AppendFormat("font-size:{0}pt; ",(float)prop[CellProp.FontSize]);
+				if (prop.ContainsKey(CellProp.FontSize)) result.AppendFormat(CultureInfo.InvariantCulture,"font-size:{0}pt; ",(float)prop[CellProp.FontSize]);
 				if (prop.ContainsKey(CellProp.Bold)) result.AppendFormat("font-weight:{0}; ",((bool)prop[CellProp.Bold])?"bold":"400");
 				if (prop.ContainsKey(CellProp.Italic)) result.AppendFormat("font-style:{0}; ",((bool)prop[CellProp.Italic])?"italic":"normal");
 				if (prop.ContainsKey(CellProp.Underline)) result.AppendFormat("text-decoration:{0}; ",((bool)prop[CellProp.Underline])?"underline":"none");
