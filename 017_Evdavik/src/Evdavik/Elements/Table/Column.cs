@@ -76,11 +76,13 @@ namespace Evdavik.Elements.Table
 			// mit 2000 als Espacing breite (höchster Wert bis hier getestet vom Framework)
 			if (WordWrap)
 			{
-				StringFormat stf = new StringFormat();
-				stf.Alignment = contentalign;
-				// 2000 is the layout width for wrapped measuring; the added 4 plus left and right
-				// padding give the total pixel width.
-				return g.MeasureString(m_name,Font,2000,stf).Width + LeftPadding + RightPadding + 4;
+				using (StringFormat stf = new StringFormat())
+				{
+					stf.Alignment = contentalign;
+					// 2000 is the layout width for wrapped measuring; the added 4 plus left and right
+					// padding give the total pixel width.
+					return g.MeasureString(m_name,Font,2000,stf).Width + LeftPadding + RightPadding + 4;
+				}
 			}
 			else
 			{
@@ -93,35 +95,37 @@ namespace Evdavik.Elements.Table
 		{
 			if (WordWrap)
 			{
-				StringFormat stf = new StringFormat();
-				stf.Alignment = contentalign;
-				// maxlines nur beachten wenn der Text Zeichen wie space, tab, minus, punkt enthält
-				if (m_name.IndexOfAny(new char[]{' ','\t','-','.'}) < 0)
-					maxlines = 0;
-				
-				if (maxlines == 0)
+				using (StringFormat stf = new StringFormat())
 				{
-					// MeasureString ohne Begrenzung
-					SizeF s = g.MeasureString(m_name,Font,2000,stf);
-					return s.Width + LeftPadding + RightPadding + 4;
-				}
-				else
-				{
-					float width = 0;
-					// The box is maxlines text lines high, measured with "Ag" to cover ascenders
-					// and descenders.
-					float height = maxlines * g.MeasureString("Ag",Font).Height;
-					SizeF s,s1 = new SizeF(width,height);
-					int fit,l;
-					// The width grows in 10-pixel steps until all characters fit within maxlines,
-					// for example three lines of 14 px give a 42 px box.
-					do
+					stf.Alignment = contentalign;
+					// maxlines nur beachten wenn der Text Zeichen wie space, tab, minus, punkt enthält
+					if (m_name == null || m_name.IndexOfAny(new char[]{' ','\t','-','.'}) < 0)
+						maxlines = 0;
+
+					if (maxlines == 0)
 					{
-						s1.Width += 10;
-						s = g.MeasureString(m_name,Font,s1,stf,out fit,out l);
-						// diese Bedingung berücksichtigt auch mehr Zeilen als Zeichen
-					} while ((fit < m_name.Length) || (l > maxlines));
-					return s.Width + LeftPadding + RightPadding + 4;
+						// MeasureString ohne Begrenzung
+						SizeF s = g.MeasureString(m_name,Font,2000,stf);
+						return s.Width + LeftPadding + RightPadding + 4;
+					}
+					else
+					{
+						float width = 0;
+						// The box is maxlines text lines high, measured with "Ag" to cover ascenders
+						// and descenders.
+						float height = maxlines * g.MeasureString("Ag",Font).Height;
+						SizeF s,s1 = new SizeF(width,height);
+						int fit,l;
+						// The width grows in 10-pixel steps until all characters fit within maxlines,
+						// for example three lines of 14 px give a 42 px box.
+						do
+						{
+							s1.Width += 10;
+							s = g.MeasureString(m_name,Font,s1,stf,out fit,out l);
+							// diese Bedingung berücksichtigt auch mehr Zeilen als Zeichen
+						} while ((fit < m_name.Length) || (l > maxlines));
+						return s.Width + LeftPadding + RightPadding + 4;
+					}
 				}
 			}
 			else
@@ -136,10 +140,12 @@ namespace Evdavik.Elements.Table
 		{
 			if (WordWrap)
 			{
-				StringFormat stf = new StringFormat();
-				stf.Alignment = contentalign;
-				// Measures wrapped at the column width truncated to whole pixels.
-				return g.MeasureString(m_name,Font,(int)m_width,stf).Height + TopPadding + BottomPadding + 4;
+				using (StringFormat stf = new StringFormat())
+				{
+					stf.Alignment = contentalign;
+					// Measures wrapped at the column width truncated to whole pixels.
+					return g.MeasureString(m_name,Font,(int)m_width,stf).Height + TopPadding + BottomPadding + 4;
+				}
 			}
 			else
 			{
@@ -152,21 +158,23 @@ namespace Evdavik.Elements.Table
 		{
 			if (WordWrap)
 			{
-				StringFormat stf = new StringFormat();
-				stf.Alignment = contentalign;
-				// maxlines nur beachten wenn der Text Zeichen wie space, tab, minus, punkt enthält
-				if (m_name.IndexOfAny(new char[]{' ','\t','-','.'}) < 0)
-					maxlines = 0;
+				using (StringFormat stf = new StringFormat())
+				{
+					stf.Alignment = contentalign;
+					// maxlines nur beachten wenn der Text Zeichen wie space, tab, minus, punkt enthält
+					if (m_name == null || m_name.IndexOfAny(new char[]{' ','\t','-','.'}) < 0)
+						maxlines = 0;
 
-				if (maxlines == 0)
-				{
-					return g.MeasureString(m_name,Font,(int)m_width,stf).Height + TopPadding + BottomPadding + 4;
-				}
-				else
-				{
-					// With a line limit the height is fixed to maxlines text lines, regardless of
-					// how many the text really needs.
-					return maxlines * g.MeasureString("Ag",Font).Height + TopPadding + BottomPadding + 4;
+					if (maxlines == 0)
+					{
+						return g.MeasureString(m_name,Font,(int)m_width,stf).Height + TopPadding + BottomPadding + 4;
+					}
+					else
+					{
+						// With a line limit the height is fixed to maxlines text lines, regardless of
+						// how many the text really needs.
+						return maxlines * g.MeasureString("Ag",Font).Height + TopPadding + BottomPadding + 4;
+					}
 				}
 			}
 			else
