@@ -139,6 +139,7 @@ namespace Evdavik.Elements.Table
         {
             if (row >= Rows) return;
             int ro = Rows;
+            if (count > ro - row) count = ro - row;
             object[,] dc = data;
             Hashtable[,] pc = prop;
             data = new object[ro - count, Columns];
