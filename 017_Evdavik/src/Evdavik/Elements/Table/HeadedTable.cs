@@ -185,7 +185,7 @@ namespace Evdavik.Elements.Table
 				matrix.Column[i].width = (int)Math.Ceiling(w);
 			}
 			// Headers keep at least 20 pixels even when empty.
-			rowHeader.Width = (int)Math.Max(20f, rowHeader.OptimalWidth(g));
+			rowHeader.Width = (int)Math.Max(20f, rowHeader.OptimalWidth(g)*m_zoom);
 			columnHeader.Height = (int)Math.Max(20f, columnHeader.OptimalHeight(g));
 			g.Dispose();
 			PerformLayout();
@@ -278,6 +278,8 @@ namespace Evdavik.Elements.Table
 			get { return tableView.matrix; }
 			set 
 			{
+				if (tableView.matrix != null)
+					tableView.matrix.ZoomChanged -= new BaseTableMatrix.ZoomChangedHandler(OnZoomChangedHandler);
 				tableView.matrix = value;
 				Initialize(value);
 			}
@@ -615,7 +617,7 @@ namespace Evdavik.Elements.Table
 			// Rows scrolled above the top give no rectangle.
 			if (rect.Top < 0)
 				return false;
-			rect.Height  = Items[item].width*m_zoom;
+			rect.Height  = Items[item].width;
 			return true;
 		}
 
