@@ -78,13 +78,15 @@ namespace Evdavik.Elements.Table
         {
             //now draw the text
             RectangleF paddedrect = PaddedRectangle;
-            StringFormat format = new StringFormat();
+            using (StringFormat format = new StringFormat())
+            {
             format.Alignment = m_cell.StringAlign();
             format.LineAlignment = m_cell.LineAlign();
             
             using (SolidBrush b = new SolidBrush(m_cell.textcolor))
             using (Font f = m_cell.font())
                 g.DrawString(m_cell.text, f, b, paddedrect, format);
+            }
         }
 
         /// <summary>
