@@ -136,6 +136,8 @@ namespace Evdavik.Elements.Table
                     T castvalue;
                     if (value is T)
                         castvalue = (T) value;
+                    else if (value == null && default(T) == null)
+                        castvalue = default(T);
                     else
                         throw new InvalidOperationException(string.Format("value is not of type {0}", typeof (T)));
 
