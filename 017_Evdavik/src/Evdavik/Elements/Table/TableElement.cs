@@ -354,7 +354,7 @@ namespace Evdavik.Elements.Table
 			{
 				// style properties
 				if (prop.ContainsKey(CellProp.FontName)) sb.AppendFormat("font-family:{0}; ", prop[CellProp.FontName]);
-				if (prop.ContainsKey(CellProp.FontSize)) sb.AppendFormat("font-size:{0}pt; ", (float)prop[CellProp.FontSize]);
+				if (prop.ContainsKey(CellProp.FontSize)) sb.AppendFormat(System.Globalization.CultureInfo.InvariantCulture, "font-size:{0}pt; ", (float)prop[CellProp.FontSize]);
 				if (prop.ContainsKey(CellProp.Bold)) sb.AppendFormat("font-weight:{0}; ", ((bool)prop[CellProp.Bold]) ? "bold" : "400");
 				if (prop.ContainsKey(CellProp.Italic)) sb.AppendFormat("font-style:{0}; ", ((bool)prop[CellProp.Italic]) ? "italic" : "normal");
 				if (prop.ContainsKey(CellProp.Underline)) sb.AppendFormat("text-decoration:{0}; ", ((bool)prop[CellProp.Underline]) ? "underline" : "none");
@@ -439,7 +439,7 @@ namespace Evdavik.Elements.Table
 						style = "solid"; break;
 				}
 				// The pen width is taken as a pixel count.
-				return String.Format("border{0}:{1} {2}px {3}; ", stylename, HtmlColor(p.Color), p.Width, style);
+				return String.Format(System.Globalization.CultureInfo.InvariantCulture, "border{0}:{1} {2}px {3}; ", stylename, HtmlColor(p.Color), p.Width, style);
 			}
 			return String.Empty;
 		}
@@ -612,7 +612,7 @@ namespace Evdavik.Elements.Table
 				if (prop.ContainsKey(CellProp.brush))
 				{
 					Brush b = (Brush)prop[CellProp.brush];
-					if (b.GetType() == typeof(SolidBrush))
+					if (b is SolidBrush)
 					{
 						range.Interior.Color = ToExcelColor(((SolidBrush)b).Color);
 					}
