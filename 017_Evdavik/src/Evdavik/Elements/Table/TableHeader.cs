@@ -394,9 +394,10 @@ namespace Evdavik.Elements.Table
 				rcClean.Height = Math.Min(rcClean.Height, Height)-4;
 
 			// support transparency
-			Region rgnClean = new Region(ClientRectangle);
-			rgnClean.Exclude(rcClean);	
-			Invalidate(rgnClean);
+			using (Region rgnClean = new Region(ClientRectangle)) {
+				rgnClean.Exclude(rcClean);	
+				Invalidate(rgnClean);
+			}
 		}
 		#endregion
 
