@@ -174,11 +174,10 @@ namespace Evdavik.Elements.Table
                         totalWidth = widths.RealWidth(index, cells[i].cspan());
                         if (totalWidth < cells[i].width)
                         {
-                            // The column is picked by the cell position i, not the column index;
-                            // both match only while no earlier cell spans.
-                            if (widths[i].maxwidth > 0 && widths[i].maxwidth <= widths[i].realwidth + cells[i].width - totalWidth)
+                            // The column is picked by the column index where this cell starts.
+                            if (widths[index].maxwidth > 0 && widths[index].maxwidth <= widths[index].realwidth + cells[i].width - totalWidth)
                             {
-                                widths[i].realwidth = widths[i].maxwidth;
+                                widths[index].realwidth = widths[index].maxwidth;
                                 TableColumnWidth w = new TableColumnWidth();
                                 w.fixedwidth = widths.RealWidth(index, cells[i].cspan());
                                 cells[i].Render(g, w);
@@ -187,7 +186,7 @@ namespace Evdavik.Elements.Table
                                 SetHeight(Math.Max(size.Height, cells[i].height));
                             }
                             else
-                                widths[i].realwidth += cells[i].width - totalWidth;
+                                widths[index].realwidth += cells[i].width - totalWidth;
                         }
                     }
                     index += cells[i].cspan();
@@ -205,9 +204,9 @@ namespace Evdavik.Elements.Table
                 // single-column cells take the column width.
                 if (cells[i].cspan() <= 1 | includecolspan)
                     cells[i].SetWidth(widths.RealWidth(index, cells[i].cspan()));
-                // Only the first covered column adds to the row width, so a spanning cell adds
-                // less than its full span.
-                size.Width += widths[index].realwidth;
+                // Every covered column adds to the row width, so a spanning cell adds its full
+                // span.
+                size.Width += widths.RealWidth(index, cells[i].cspan());
                 index += cells[i].cspan();
             }
         }
@@ -229,9 +228,9 @@ namespace Evdavik.Elements.Table
             for (int i = 0; i < cells.Count; i++)
             {
                 // The width is the largest of min, fixed and real width, e.g. min 40, fixed 0,
-                // real 55 gives 55; widths is indexed by cell position, not by column.
-                sb.Append(cells[i].HtmlString(Math.Max(Math.Max(widths[i].minwidth, widths[i].fixedwidth), widths[i].realwidth)));
-                index += cells[i].colspan;
+                // real 55 gives 55; widths is indexed by column, not by cell position.
+                sb.Append(cells[i].HtmlString(Math.Max(Math.Max(widths[index].minwidth, widths[index].fixedwidth), widths[index].realwidth)));
+                index += cells[i].cspan();
             }
 
             sb.Append("\t</tr>\r\n");
