@@ -230,9 +230,8 @@ namespace Evdavik.Elements.Table
 
         public override bool Clear(CellArgs a)
         {
-            // Clearing stores an empty string rather than null, so a later toggle or paint casts
-            // that string to bool and throws.
-            a.cell.Value = string.Empty;
+            // Clearing stores null, which paint and toggle treat as unchecked.
+            a.cell.Value = null;
             return true;
         }
 
@@ -274,8 +273,8 @@ namespace Evdavik.Elements.Table
         public override bool OnLButtonDown(CellArgs a, int posX, int posY, bool justfocused)
         {
             // A radio button can only be switched on from here; clicking an already checked one
-            // does nothing, and a null value throws on the cast.
-            if (a.cell.ReadOnly || ((bool) a.cell.Value))
+            // does nothing, and a null value counts as unchecked.
+            if (a.cell.ReadOnly || (a.cell.Value != null && (bool) a.cell.Value))
                 return false;
             var r = a.PaddedRectangle;
             if (Math.Abs(posX - r.X - r.Width/2) < 8 && Math.Abs(posY - r.Y - r.Height/2) < 8)
@@ -546,6 +545,7 @@ namespace Evdavik.Elements.Table
                 format.Trimming = StringTrimming.None;
                 format.FormatFlags = StringFormatFlags.NoWrap;
                 g.DrawString(v, a.cell.Font, a.cell.foreground, a.PaddedRectangle, format);
+                format.Dispose();
             }
             if ((a.state & CellState.focused) == CellState.focused && !a.cell.ReadOnly)
             {
