@@ -119,7 +119,7 @@ namespace Evdavik.Elements.Table
 																			   this.MoveUp,
 																			   this.MoveDown});
 			this.ButtonSize = new System.Drawing.Size(22, 22);
-			this.Cursor = System.Windows.Forms.Cursors.IBeam;
+			this.Cursor = System.Windows.Forms.Cursors.Default;
 			this.ImageList = this.toolImages;
 			this.Size = new System.Drawing.Size(100, 59);
 
