@@ -293,6 +293,7 @@ namespace Evdavik.Elements.Table
 		{
 			if (disposing)
 			{
+				DefaultEmptyBackgroundChanged -= new EmptyHandlder(OnDefaultEmptyBackgroundChanged);
 				if (components != null)
 					components.Dispose();
 			}
@@ -668,9 +669,9 @@ namespace Evdavik.Elements.Table
 						else
 							if (this.ColSpan)
 							{
-								// The running position starts from the table's left edge, not its
-								// top, and is then used as the end of each vertical line segment.
-								float last_y = table.WindowRectScrolled.Left; //Rückverfolgen der einzelnen geschriebenen Linien
+								// The running position starts from the table's top edge and is
+								// then used as the end of each vertical line segment.
+								float last_y = table.WindowRectScrolled.Top; //Rückverfolgen der einzelnen geschriebenen Linien
 								for (int r = visCellRect.cells.Top; r < visCellRect.cells.Bottom; r++)
 								{
 									last_y += m_matrix.Row[r].height;
@@ -1672,14 +1673,14 @@ namespace Evdavik.Elements.Table
 				//update scrollbars and ScrollPos
 				AutoScrollMinSize = new Size((int)(m_matrix.Column.TotalWidth * m_zoom), (int)(m_matrix.Row.TotalWidth * m_zoom));
 
-				// When zooming out the read position is negative and is negated while scaling;
-				// when zooming in it is scaled as read. The setter treats the sign as WinForms
+				// The read position is negative and is negated while scaling, both when zooming
+				// out and when zooming in. The setter treats the sign as WinForms
 				// defines, so this branch keeps the two cases consistent with the scroll size just
 				// set.
 				if (dx < 1)
 					AutoScrollPosition = new Point((int)(-AutoScrollPosition.X * dx), (int)(-AutoScrollPosition.Y * dy));
 				else
-					AutoScrollPosition = new Point((int)(AutoScrollPosition.X * dx), (int)(AutoScrollPosition.Y * dy));
+					AutoScrollPosition = new Point((int)(-AutoScrollPosition.X * dx), (int)(-AutoScrollPosition.Y * dy));
 			}
 
 			base.ScaleCore(dx, dy);
