@@ -48,7 +48,7 @@ namespace Evdavik.Elements.Table
                 Rectangle rc = Rectangle.Round(a.FullRectangleScrolledZoomed);
                 // The button takes the rightmost 16 pixels, narrower if the cell is: a 10-pixel
                 // cell gets a 10-pixel button at its left edge.
-                rc.X = rc.Right - 16;
+                rc.X = rc.Right - Math.Min(16, rc.Width);
                 rc.Width = Math.Min(16, rc.Width);
                 ControlPaint.DrawComboButton(g,rc,ButtonState.Normal);
             }
@@ -64,7 +64,7 @@ namespace Evdavik.Elements.Table
             {
                 // Hit area must match the button rectangle drawn in Paint.
                 Rectangle rc = Rectangle.Round(a.FullRectangleScrolledZoomed);
-                rc.X = rc.Right - 16;
+                rc.X = rc.Right - Math.Min(16, rc.Width);
                 rc.Width = Math.Min(16, rc.Width);
                 if (rc.Contains(posX, posY))
                 {
