@@ -36,12 +36,14 @@ namespace Evdavik.Elements.Table
 
         public virtual void PaintButton(Graphics g, CellArgs a, Rectangle rc, int button)
         {
-            // Alignment is also changed on the cell's shared StringFormat.
-            StringFormat fmt = a.cell.StringFormat;
-            fmt.Trimming = StringTrimming.None;
-            fmt.FormatFlags = StringFormatFlags.NoWrap;
-            fmt.Alignment = StringAlignment.Center;
-            g.DrawString("...", a.cell.Font, Brushes.Black, rc, fmt);
+            // The cell's StringFormat is a new object on each access; it is changed here and disposed.
+            using (StringFormat fmt = a.cell.StringFormat)
+            {
+                fmt.Trimming = StringTrimming.None;
+                fmt.FormatFlags = StringFormatFlags.NoWrap;
+                fmt.Alignment = StringAlignment.Center;
+                g.DrawString("...", a.cell.Font, Brushes.Black, rc, fmt);
+            }
         }
 
         public override void Paint(Graphics g, CellArgs a)
