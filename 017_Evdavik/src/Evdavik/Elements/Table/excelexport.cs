@@ -74,7 +74,7 @@ namespace Evdavik.Elements.Table
 			maxwidth *= g.DpiX/72f;
 			// The range spans from nextline to nextline+RowCount-1 (1-based rows) and all table
 			// columns; RCtoA1 expects 0-based values, hence the -1 on the row.
-			Excel.Range r = info.worksheet.Range[RCtoA1(info.nextline-1,0),RCtoA1(info.nextline+table.RowCount()-1,table.ColumnCount()-1)];
+			Excel.Range r = info.worksheet.Range[RCtoA1(info.nextline-1,0),RCtoA1(info.nextline+table.RowCount()-2,table.ColumnCount()-1)];
 			r.WrapText = true;
 			table.CurrencyFormat = document.Get<Ext.currency>("currency");
 			table.ExportExcel(r);
