@@ -102,9 +102,9 @@ namespace Evdavik.Elements.Table
 						return rc;
 					case coType.windowscrolled:
 					{
-						// Starts from document coordinates, so the scaled result does not include
-						// the scroll offset.
-						RectangleF r=DocumentRect;
+						// The scroll offset is already included here, so scaling alone gives the
+						// zoomed window coordinates.
+						RectangleF r=rc;
 						r.X*=tc.zoom;
 						r.Y*=tc.zoom;
 						r.Height*=tc.zoom;
