@@ -71,6 +71,7 @@ namespace Evdavik.ExcImport
             ComboBox_ImportMode.Items.Add(t["Append"]);
             ComboBox_ImportMode.Items.Add(t["Overwrite"]);
             ComboBox_ImportMode.SelectedIndex = 0;
+            ComboBoxImportMode_SelectedIndexChanged(ComboBox_ImportMode, EventArgs.Empty);
             // The default cutoff is December 31 of the current year.
             DateTimePicker_ImportYear.Value = new DateTime(DateTime.Now.Year, 12, 31);
 
@@ -163,16 +164,22 @@ namespace Evdavik.ExcImport
         [DllImport("user32", EntryPoint = "SendMessageA", ExactSpelling = true, CharSet = CharSet.Ansi, SetLastError = true)]
         public static extern long SendMessage(long hWnd, long wMsg, long wParam, long lParam);
 
+        [DllImport("user32", EntryPoint = "FindWindowA", ExactSpelling = true, CharSet = CharSet.Ansi, SetLastError = true)]
+        private static extern IntPtr FindWindowNative(string lpClassName, IntPtr lpWindowName);
+
+        [DllImport("user32", EntryPoint = "SendMessageA", ExactSpelling = true, CharSet = CharSet.Ansi, SetLastError = true)]
+        private static extern IntPtr SendMessageNative(IntPtr hWnd, uint wMsg, IntPtr wParam, IntPtr lParam);
+
         /// <summary>
         /// GetExcel calls this before GetObject. It does nothing when no XLMAIN window exists.
         /// </summary>
         public static void DetectExcel()
         {
             string windowname = "XLMAIN";
-            long win = FindWindow(ref windowname, 0);
-            if (win != 0)
+            IntPtr win = FindWindowNative(windowname, IntPtr.Zero);
+            if (win != IntPtr.Zero)
             {
-                SendMessage(win, 1042, 0, 0);
+                SendMessageNative(win, 1042, IntPtr.Zero, IntPtr.Zero);
             }
         }
 
