@@ -31,12 +31,13 @@ namespace norlebex.FRegeln.forms {
             this.InitializeComponent();
             ResourceCulture.Handle(this);
             Faustregeln f = katalog.Faustregeln;
-            ziele = new Ziel[((f.regeln.Length - 1) + 1)];
+            int n = ((f == null) ? 0 : f.regeln.Length);
+            ziele = new Ziel[((n - 1) + 1)];
             Regel r;
             Point pos = new Point(10, 50);
             CheckBox cb;
             int i = 0;
-            for (i = 0; (i <= (f.regeln.Length - 1)); i++) {
+            for (i = 0; (i <= (n - 1)); i++) {
                 r = f.regeln[i];
                 cb = new CheckBox();
                 cb.Location = pos;
