@@ -13,17 +13,23 @@ namespace RemoteDbg
 
         private static IpcClientChannel clientChannel = null;
         private static bool registered = false;
+        private static int sessionCount = 0;
+        private bool disposed = false;
 
         /// <summary>
-        /// Each instance creates and registers a new client channel, while the well-known type is
+        /// The client channel is shared by all open sessions, and the well-known type is
         /// registered only once per process.
         /// </summary>
         public DebugSession()
         {
-            // This overwrites the shared static field, so Dispose unregisters only the channel
-            // created last.
-            clientChannel = new IpcClientChannel();
-            ChannelServices.RegisterChannel(clientChannel, false);
+            // The first session creates and registers the shared channel; each session is counted
+            // so Dispose unregisters it only when the last one is released.
+            if (clientChannel == null)
+            {
+                clientChannel = new IpcClientChannel();
+                ChannelServices.RegisterChannel(clientChannel, false);
+            }
+            sessionCount++;
 
 
             if (!registered)
@@ -54,9 +60,17 @@ namespace RemoteDbg
 
         void IDisposable.Dispose()
         {
-            // Disposing unregisters the shared static channel, which also affects any other open
-            // session.
-            if (clientChannel != null) ChannelServices.UnregisterChannel(clientChannel);
+            // Disposing releases this session; the shared static channel is unregistered when the
+            // last open session is disposed.
+            if (disposed) return;
+            disposed = true;
+            sessionCount--;
+            if (sessionCount <= 0 && clientChannel != null)
+            {
+                ChannelServices.UnregisterChannel(clientChannel);
+                clientChannel = null;
+                sessionCount = 0;
+            }
         }
 
         public bool CreateTable(string name, string[] headers)
