@@ -46,6 +46,10 @@ namespace RemoteDbg
         {
             m_text.WriteText(content);
         }
+        public override void Write(char value)
+        {
+            m_text.WriteText(value.ToString());
+        }
         /// <summary>
         /// Appends this writer's NewLine, so changing NewLine changes what the viewer receives.
         /// </summary>
