@@ -54,7 +54,7 @@ namespace norlebex.FinanzNav
 				// Each alternative gets a fresh LeasingWirkungen, which also feeds the
 				// non-sales-dependent assets below.
 				aa.ApplyLeasing(teldarel.data.MMix.FromIndex(i), lwn, intervalle, doc.Planungen.ItemArray);
-				anlagen.Add(new EffectAnlagespiegel(doc.Intervalle(0),
+				anlagen.Add(new EffectAnlagespiegel(intervalle,
 				                                     aa.UmsatzabhaengigeAnlagen(),
 				                                     aa.UmsatzunabhaengigeAnlagen(idx, intervalle, lwn)));
 
