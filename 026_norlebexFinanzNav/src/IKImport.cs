@@ -19,6 +19,19 @@ namespace norlebex.FinanzNav
 {
 	public partial class IKImport
 	{
+		private static string Spaltenbuchstaben(char start, int offset)
+		{
+			int n = start - 'A' + offset + 1;
+			string s = "";
+			while (n > 0)
+			{
+				n--;
+				s = (char)('A' + n % 26) + s;
+				n /= 26;
+			}
+			return s;
+		}
+
 		protected static string[] korritems = new string[] { "EUR3M", "EUR5Y", "USD3M", "USD5Y", "CHF3M", "CHF5Y", "JPY3M", "JPY5Y", "CZK3M",
 															   "CZK5Y", "HUF3M", "HUF5Y", "PLN3M", "PLN5Y", "SKK3M", "SKK5Y", "Konjunktur",
 															   "USDKurs", "CHFKurs", "JPYKurs", "CZKKurs", "HUFKurs", "PLNKurs", "SKKKurs" };
@@ -87,7 +100,7 @@ namespace norlebex.FinanzNav
 					{
 						// Nothing is cleared until the user agrees, so cancelling leaves the
 						// existing statements untouched.
-						list.Clear(true);
+						List<Jahresabschluss> importiert = new List<Jahresabschluss>();
 
 						for (int i = 0; i <= 22; i += 2)
 						{
@@ -98,11 +111,11 @@ namespace norlebex.FinanzNav
 							// small numbers are skipped and add no statement.
 							if (values[0, i] != null && values[0, i] is double && (double)values[0, i] > 30000.0)
 							{
-								// Builds a single-column range such as "E1:E80". Because the
-								// letter is computed as a char, it stays valid only up to column
-								// Z.
-								object[,] raw = openDialog.ImportedTable("Kurzfassung", ((char)('E' + i)) + "1:" + ((char)('E' + i)) + "80");
-								object[,] big = openDialog.ImportedTable("Bilanz", ((char)('E' + i)) + "1:" + ((char)('E' + i)) + "500");
+								// Builds a single-column range such as "E1:E80". The letters are
+								// computed from the column index, so columns past Z are named
+								// correctly.
+								object[,] raw = openDialog.ImportedTable("Kurzfassung", Spaltenbuchstaben('E', i) + "1:" + Spaltenbuchstaben('E', i) + "80");
+								object[,] big = openDialog.ImportedTable("Bilanz", Spaltenbuchstaben('E', i) + "1:" + Spaltenbuchstaben('E', i) + "500");
 
 								int d = 0;
 
@@ -163,12 +176,12 @@ namespace norlebex.FinanzNav
 								double ausgangGAIM = 0.0;
 								double ausgangGASA = 0.0;
 
-								// The list was cleared above, so this is the year imported just
-								// before in this run. For the first column it is empty and the
+								// The imported list holds only this run's years, so this is the
+								// year imported just before. For the first column it is empty and the
 								// opening advance payments stay 0.
-								if (list.Length > 0)
+								if (importiert.Count > 0)
 								{
-									Jahresabschluss letzter = list[list.Length - 1];
+									Jahresabschluss letzter = importiert[importiert.Count - 1];
 
 									ausgangGAIM = (double)letzter["GeleisteteAnzahlungenIM"];
 									ausgangGASA = (double)letzter["geleisteteAnzahlungenSA"];
@@ -287,10 +300,13 @@ namespace norlebex.FinanzNav
 								//unsortiert
 								jabs["Beschaeftigte"] = Convert.ToDouble(big[164, d]);
 
-								list.Add(jabs);
+								importiert.Add(jabs);
 							}
 						}
 
+						list.Clear(true);
+						foreach (Jahresabschluss ja in importiert)
+							list.Add(ja);
 					}
 
 				}
@@ -336,10 +352,11 @@ namespace norlebex.FinanzNav
 
 					string[] anlbezs = new string[] { "konzessionen", "immobileSA", "technischeAnlagen", "geleisteteAnzahlungenSA" };
 
-					// Rows: 0 holds the opening balances, and row k holds plan year k. Columns
+					// Rows: 0 holds the opening balances, and row k holds column pair k. Columns
 					// come in blocks of four per asset in the order of anlbezs: 0–3 balances, 4–7
 					// additions, 8–11 disposals, 12–15 depreciation, 16–19 write-ups.
 					double[,] umbuchungsmatrix = new double[13, 20];
+					List<int> matrixzeilen = new List<int>();
 
 					for (int a = 0; a < anzAnlagen; a++)
 						umbuchungsmatrix[0, a] = (double)letztesist[anlbezs[a]];
@@ -363,8 +380,8 @@ namespace norlebex.FinanzNav
 
 							}
 
-							object[,] raw = openDialog.ImportedTable("VorschauKurz", ((char)('G' + i)) + "1:" + ((char)('G' + i)) + "80"); //VorschauKurz
-							object[,] big = openDialog.ImportedTable("VorschauLang", ((char)('G' + i)) + "1:" + ((char)('G' + i)) + "500"); //VorschauLang
+							object[,] raw = openDialog.ImportedTable("VorschauKurz", Spaltenbuchstaben('G', i) + "1:" + Spaltenbuchstaben('G', i) + "80"); //VorschauKurz
+							object[,] big = openDialog.ImportedTable("VorschauLang", Spaltenbuchstaben('G', i) + "1:" + Spaltenbuchstaben('G', i) + "500"); //VorschauLang
 
 							int d = 0;
 
@@ -399,7 +416,8 @@ namespace norlebex.FinanzNav
 							aufzinsungen.Add(Convert.ToDouble(raw[30, d]));
 							// The tax rate is taxes divided by pre-tax result, floored at 0 so a
 							// loss gives no negative rate. For example, 250 / 1000 = 0.25.
-							jabs["steuersatz"] = Math.Max(0.0, Convert.ToDouble(raw[30, d]) / Convert.ToDouble(raw[28, d]));
+							double vorSteuer = Convert.ToDouble(raw[28, d]);
+							jabs["steuersatz"] = vorSteuer == 0.0 ? 0.0 : Math.Max(0.0, Convert.ToDouble(raw[30, d]) / vorSteuer);
 
 
 
@@ -535,6 +553,7 @@ namespace norlebex.FinanzNav
 							//unsortiert
 							jabs["Beschaeftigte"] = Convert.ToDouble(big[164, d]);
 
+							matrixzeilen.Add((int)(i / 2) + 1);
 							planabschluesse.Add(jabs);
 						}
 					}
@@ -580,9 +599,10 @@ namespace norlebex.FinanzNav
 
 							for (int a = 1; a < planabschluesse.Count; a++)
 							{
-								// Plan year a reads row a of the matrix. Offsets 4, 8, 12 and 16
+								// Plan year a reads the matrix row recorded for it. Offsets 4, 8, 12 and 16
 								// pick this asset's addition, disposal, depreciation and write-up.
-								lp.Add(new PerPeriod() { begin = planabschluesse[a].startdate, investition = umbuchungsmatrix[a, 4 + i], abgaenge = umbuchungsmatrix[a, 8 + i], abschreibung = umbuchungsmatrix[a, 12 + i], zuschreibung = umbuchungsmatrix[a, 16 + i] });
+								int z = matrixzeilen[a - 1];
+								lp.Add(new PerPeriod() { begin = planabschluesse[a].startdate, investition = umbuchungsmatrix[z, 4 + i], abgaenge = umbuchungsmatrix[z, 8 + i], abschreibung = umbuchungsmatrix[z, 12 + i], zuschreibung = umbuchungsmatrix[z, 16 + i] });
 							}
 
 							// ToArray copies the periods, so clearing lp for the next asset does
