@@ -54,11 +54,11 @@ namespace norlebex.FinanzNav
             row.AddCell();
             TableCell cell = row.AddCell("positiv");
             cell.align = ContentAlignment.MiddleLeft;
-            cell.colspan = 9;
+            cell.colspan = 5;
             row.AddCell();
             cell = row.AddCell("negativ");
             cell.align = ContentAlignment.MiddleRight;
-            cell.colspan = 10;
+            cell.colspan = 5;
             row.AddCell() ;
             row.AddCell() ;
             row.CopyProperties(TableStyles.Header);
@@ -115,7 +115,7 @@ namespace norlebex.FinanzNav
 
 
             // Column 0 is the label, so it keeps its variable width.
-            for (i = 1; i < titles.Length; i++)
+            for (i = 1; i <= titles.Length; i++)
                 table.Columns[i].fixedwidth = 45;
             table.Render(r.g);
             // Runs after Render, so it acts on rows that have already been laid out.
