@@ -48,7 +48,7 @@ namespace norlebex.FinanzNav.definition
         }
 
         /// <summary>
-        /// Returns the index of the option whose value is within 0.001 of the parsed result, or -1.
+        /// Returns the index of the option whose sign-inverted value is within 0.001 of the parsed result, or -1.
         /// </summary>
         public int ResultToOption(string nr, string result)
         {
@@ -64,7 +64,7 @@ namespace norlebex.FinanzNav.definition
 
                 for (int i = 0; i < f.options.Length; i++)
                 {
-                    if (Math.Abs(f.options[i] - r) < 0.001)
+                    if (Math.Abs(-f.options[i] - r) < 0.001)
                         return i;
                 }
             }
