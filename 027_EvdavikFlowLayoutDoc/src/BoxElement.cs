@@ -77,10 +77,10 @@ namespace Evdavik.FlowLayoutDoc
 			{
 				penblack.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDotDot;
 			}
-			if (m_sides.HasFlag(BoxSide.Dot))
+			if (m_sides.HasFlag(BoxSide.Dot) && !m_sides.HasFlag(BoxSide.DashDot))
 			{
 				// The dash checks run in order and the last matching flag wins, so Dot overrides
-				// the other dash flags.
+				// the other dash flags, except when its bit is part of DashDot.
 				penblack.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot;
 			}
 			// HasFlag(all) is true only when all four side bits are set.
@@ -121,6 +121,7 @@ namespace Evdavik.FlowLayoutDoc
 				}
 
 			}
+			penblack.Dispose();
 		}
 	}
 
