@@ -49,7 +49,9 @@ namespace Evdavik.FlowLayoutDoc
 			// is split evenly above and below.
 			if (m_fontSize >= m_inside.Size.Height * m_ScreenToFont)
 			{
-				float delta = l.g.MeasureString(DrawBracket.Open(m_mode), new Font("Verdana", m_fontSize), PointF.Empty, StringFormat.GenericTypographic).Height;
+				float delta;
+				using (Font measureFont = new Font("Verdana", m_fontSize))
+					delta = l.g.MeasureString(DrawBracket.Open(m_mode), measureFont, PointF.Empty, StringFormat.GenericTypographic).Height;
 				if (delta > m_inside.Size.Height)
 				{
 					m_framespace.top = (delta - m_inside.Size.Height) / 2f;
