@@ -774,9 +774,9 @@ namespace Evdavik.FlowLayoutDoc
 				if (prop.ContainsKey(CellProp.FontSize))
 				{
 
-					// The float is formatted with the current culture, so a comma decimal
-					// separator can appear in the CSS.
-					s.AppendFormat("font-size:{0}pt; ", (float)prop[CellProp.FontSize]);
+					// The float is formatted with the invariant culture, so the CSS always uses a
+					// period as decimal separator.
+					s.AppendFormat(System.Globalization.CultureInfo.InvariantCulture, "font-size:{0}pt; ", (float)prop[CellProp.FontSize]);
 				}
 				if (prop.ContainsKey(CellProp.Bold))
 				{
@@ -885,7 +885,7 @@ namespace Evdavik.FlowLayoutDoc
 						dash = "solid";
 						break;
 				}
-				return string.Format("border{0}:{1} {2}px {3}; ", stylename, HtmlColor(p.Color), p.Width, dash);
+				return string.Format(System.Globalization.CultureInfo.InvariantCulture, "border{0}:{1} {2}px {3}; ", stylename, HtmlColor(p.Color), p.Width, dash);
 			}
 			return string.Empty;
 		}
