@@ -61,16 +61,22 @@ namespace Evdavik.FlowLayoutDoc
             base.Draw(g);
             if (this.Count > 0)
             {
-                g.DrawLine(new Pen(this.Format.textcolor, 1), new PointF(Left, m_CenterLine + Top), new PointF(Left + Size.Width, m_CenterLine + Top));
+                using (var pen = new Pen(this.Format.textcolor, 1))
+                {
+                    g.DrawLine(pen, new PointF(Left, m_CenterLine + Top), new PointF(Left + Size.Width, m_CenterLine + Top));
+                }
             }
         }
 
         public override void Layout(FlowLayout l)
         {
             base.Layout(l);
-            // The bar sits midway in the gap under the first child. Layout indexes this[0] with no
-            // count check, so an empty stack fails here.
-            m_CenterLine = this[0].Size.Height + Gap / 2;
+            // The bar sits midway in the gap under the first child. An empty stack has no first
+            // child and draws no bar, so it is skipped here.
+            if (this.Count > 0)
+            {
+                m_CenterLine = this[0].Size.Height + Gap / 2;
+            }
         }
 
         public override LineAlignment PreferedAlignment
