@@ -28,24 +28,29 @@ namespace Evdavik.FlowLayoutDoc
         {
             if (FontSize >= targetHeight * scale)
             {
-                SizeF w = g.MeasureString(openBracket ? Open(mode) : Close(mode), new Font("Verdana", FontSize), PointF.Empty, StringFormat.GenericTypographic);
-                return w.Width;
+                using (var font = new Font("Verdana", FontSize))
+                {
+                    SizeF w = g.MeasureString(openBracket ? Open(mode) : Close(mode), font, PointF.Empty, StringFormat.GenericTypographic);
+                    return w.Width;
+                }
             }
             var m = new FontMetrics();
-            m.Font = new Font("Symbol", FontSize);
-            m.Update(g);
-            switch (mode)
+            using (m.Font = new Font("Symbol", FontSize))
             {
-                case BracketMode.round:
-                    return m.StringWidth(g, "æ");
-                case BracketMode.square:
-                    return m.StringWidth(g, "é");
-                case BracketMode.curly:
-                    return Math.Max(m.StringWidth(g, "ì"), m.StringWidth(g, "ì"));
+                m.Update(g);
+                switch (mode)
+                {
+                    case BracketMode.round:
+                        return m.StringWidth(g, "æ");
+                    case BracketMode.square:
+                        return m.StringWidth(g, "é");
+                    case BracketMode.curly:
+                        return Math.Max(m.StringWidth(g, "ì"), m.StringWidth(g, "ì"));
+                }
+                // Modes without a tall Symbol piece of their own are drawn with the round pieces,
+                // so they take the round piece width.
+                return m.StringWidth(g, "æ");
             }
-            // Modes without a tall Symbol piece give NaN, so callers get a width that spreads
-            // through any sum they feed it into.
-            return float.NaN;
         }
 
         public static void Draw(Graphics g, PointF location, Brush color, BracketMode mode, bool openBracket, float FontSize, float targetHeight, float scale)
@@ -53,7 +58,8 @@ namespace Evdavik.FlowLayoutDoc
             //le symbole est suffisamment grand pour l'hauter voulue
             if (FontSize >= targetHeight * scale)
             {
-                g.DrawString(openBracket ? Open(mode) : Close(mode), new Font("Verdana", FontSize), color, location, StringFormat.GenericTypographic);
+                using (var font = new Font("Verdana", FontSize))
+                    g.DrawString(openBracket ? Open(mode) : Close(mode), font, color, location, StringFormat.GenericTypographic);
             }
             else
             {
@@ -89,6 +95,7 @@ namespace Evdavik.FlowLayoutDoc
                 // The fill starts one baseline below the top piece and covers what is left once
                 // the top and bottom pieces are taken out. A negative remainder draws nothing.
                 FillCenter(g, new PointF(location.X, location.Y + 0 + fm.Baseline), color, fm, ((char)centerOpen).ToString(), ((char)centerClose).ToString(), targetHeight - fm.Baseline - fm.Height);
+                fm.Font.Dispose();
             }
         }
 
@@ -118,6 +125,7 @@ namespace Evdavik.FlowLayoutDoc
                     g.DrawString(CenterElement, fm.Font, brush, r, format);
                     r.Y += fm.Baseline;
                 }
+                format.Dispose();
                 return;
             }
             var format2 = (StringFormat)StringFormat.GenericTypographic.Clone();
@@ -127,6 +135,7 @@ namespace Evdavik.FlowLayoutDoc
             float newTargethight = (targetHeight - fm.Baseline) / 2;
             PointF newLocation = new PointF(location.X, location.Y + newTargethight);
             g.DrawString(CenterElement, fm.Font, brush, newLocation, format2);
+            format2.Dispose();
             FillCenter(g, location, brush, fm, FillElement, FillElement, newTargethight);
             FillCenter(g, new PointF(location.X, newLocation.Y + fm.Baseline), brush, fm, FillElement, FillElement, newTargethight);
         }
