@@ -72,9 +72,9 @@ namespace Evdavik.FlowLayoutDoc {
 				return new Size(proposedSize.Width, 15);
 
 			Graphics g = this.CreateGraphics();
-			// The horizontal wrap width is reduced by the vertical margin sum and 10 more pixels,
+			// The horizontal wrap width is reduced by the horizontal margin sum and 10 more pixels,
 			// and the measured size then grows by the whole margin.
-			Size s = m_items[SelectedIndex].MeasureDoc(g, proposedSize.Width - this.Margin.Vertical - 10);
+			Size s = m_items[SelectedIndex].MeasureDoc(g, proposedSize.Width - this.Margin.Horizontal - 10);
 			g.Dispose();
 			
 			s += this.Margin.Size;
@@ -150,7 +150,8 @@ namespace Evdavik.FlowLayoutDoc {
 
 		private void FlowComboBox2_Paint(object sender, System.Windows.Forms.PaintEventArgs e)
 		{
-			e.Graphics.FillRectangle(new SolidBrush(BackColor), this.ClientRectangle);
+			using (SolidBrush brush = new SolidBrush(BackColor))
+				e.Graphics.FillRectangle(brush, this.ClientRectangle);
 
 			if (SelectedIndex >= 0 && SelectedIndex < m_items.Count) 
 			{
