@@ -67,8 +67,8 @@ namespace Evdavik.FlowLayoutDoc
         protected void OnItemClick(object sender, EventArgs e)
         {
             // Each item control's Tag must hold its int index. Any other Tag type throws here.
-            m_owner.SelectedIndex = (int)(sender as Control).Tag;
             Hide();
+            m_owner.SelectedIndex = (int)(sender as Control).Tag;
         }
 
         protected override void Dispose(bool disposing)
@@ -96,7 +96,7 @@ namespace Evdavik.FlowLayoutDoc
             this.SizeGripStyle = SizeGripStyle.Hide;
             this.StartPosition = FormStartPosition.Manual;
             this.Click += new EventHandler(this.FlowComboBoxDropDown_Click);
-            this.Leave += new EventHandler(this.FlowComboBoxDropDown_Leave);
+            this.Deactivate += new EventHandler(this.FlowComboBoxDropDown_Leave);
             this.ResumeLayout(false);
         }
     }
