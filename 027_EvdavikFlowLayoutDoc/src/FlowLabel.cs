@@ -21,7 +21,10 @@ namespace Evdavik.FlowLayoutDoc
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            e.Graphics.FillRectangle(new SolidBrush(BackColor), e.ClipRectangle);
+            using (SolidBrush brush = new SolidBrush(BackColor))
+            {
+                e.Graphics.FillRectangle(brush, e.ClipRectangle);
+            }
             if (m_document != null)
             {
                 m_document.Draw(e.Graphics);
@@ -84,7 +87,7 @@ namespace Evdavik.FlowLayoutDoc
 
             if (MultiLine)
             {
-                DoLayout(proposedSize.Width - this.Margin.Vertical - this.Padding.Vertical - 20);
+                DoLayout(proposedSize.Width - this.Margin.Horizontal - this.Padding.Horizontal - 20);
                 return new Size((int)Math.Ceiling(m_docsize.Width) + this.Margin.Horizontal + this.Padding.Horizontal, (int)Math.Ceiling(m_docsize.Height) + this.Margin.Vertical + this.Padding.Vertical);
             }
             // Single-line layout uses a width of 10000 so the text does not wrap. For example, a
@@ -124,7 +127,10 @@ namespace Evdavik.FlowLayoutDoc
         {
             // The layout runs at the no-wrap width, but the bitmap uses the control's current
             // Width and Height.
-            DoLayout(10000);
+            if (m_document != null)
+            {
+                DoLayout(10000);
+            }
             Bitmap b = new Bitmap(Width, Height);
             DrawToBitmap(b, new Rectangle(0, 0, b.Width, b.Height));
             return b;
