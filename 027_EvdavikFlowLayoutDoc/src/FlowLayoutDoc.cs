@@ -313,9 +313,11 @@ namespace Evdavik.FlowLayoutDoc
         {
             RectangleF r = new RectangleF(Location, Size);
             // Dividing by the scale keeps the frame about 2 pixels wide at any zoom.
-            g.DrawRectangle(new Pen(Color.FromArgb(128, Color.Green), 2 / g.Transform.Elements[0]), r.Left, r.Top, r.Width, r.Height);
+            using (var pen = new Pen(Color.FromArgb(128, Color.Green), 2 / g.Transform.Elements[0]))
+                g.DrawRectangle(pen, r.Left, r.Top, r.Width, r.Height);
             r = new RectangleF(new PointF(this.Location.X + Format.Padding.Left, this.Location.Y + Format.Padding.Top), m_size - (SizeF)Format.Padding.Size);
-            g.DrawRectangle(new Pen(Color.FromArgb(128, Color.Orange), 2 / g.Transform.Elements[0]), r.Left, r.Top, r.Width, r.Height);
+            using (var pen = new Pen(Color.FromArgb(128, Color.Orange), 2 / g.Transform.Elements[0]))
+                g.DrawRectangle(pen, r.Left, r.Top, r.Width, r.Height);
 
         }
 
