@@ -91,9 +91,6 @@ namespace Evdavik.FlowLayoutDoc
                 m_BaseLine -= (brect.Top - Top);
                 m_CenterLine -= (brect.Top - Top);
                 offSize.Height = -(brect.Top - Top);
-
-                m_BaseLine += offSize.Height;
-                m_CenterLine += offSize.Height;
             } 
 
             if (brect.Left < Left)
