@@ -208,6 +208,7 @@ namespace Evdavik.FlowLayoutDoc
                 if (!found)
                 {
                     toolTip1.Active = false;
+                    m_currentToolTip = null;
                 }
             }
         }
