@@ -42,7 +42,8 @@ namespace Evdavik.FlowLayoutDoc
         public override void Draw(Graphics g)
         {
             base.Draw(g);
-            g.DrawString(m_text, Format.Font, new SolidBrush(Format.textcolor), InternalLocation, StringFormat.GenericTypographic);
+            using (Brush b = new SolidBrush(Format.textcolor))
+                g.DrawString(m_text, Format.Font, b, InternalLocation, StringFormat.GenericTypographic);
         }
 
         public override string ToString()
@@ -106,15 +107,22 @@ namespace Evdavik.FlowLayoutDoc
             CharacterRangeElement[] ranges = SplitToWords(l);
 
             // measure foreach ranges an get the regions that result
-            CharacterRange[] cranges = new CharacterRange[ranges.Length];
-            for (int i = 0; i < ranges.Length; i++)
-                cranges[i] = ranges[i].m_range;
-            StringFormat fmt = new StringFormat(StringFormat.GenericTypographic);
-            fmt.SetMeasurableCharacterRanges(cranges);
-            // The tall layout rectangle lets GDI+ wrap the words at the given width without
-            // clipping lower lines; each region then shows where a word landed.
-            Region[] r = l.g.MeasureCharacterRanges(m_text, Format.Font, new RectangleF(0, 0, width, 200000),
-                fmt);
+            Region[] r = new Region[ranges.Length];
+            using (StringFormat fmt = new StringFormat(StringFormat.GenericTypographic))
+            {
+                // GDI+ accepts at most 32 measurable ranges per call, so words are measured in batches.
+                for (int s = 0; s < ranges.Length; s += 32)
+                {
+                    CharacterRange[] cranges = new CharacterRange[Math.Min(32, ranges.Length - s)];
+                    for (int i = 0; i < cranges.Length; i++)
+                        cranges[i] = ranges[s + i].m_range;
+                    fmt.SetMeasurableCharacterRanges(cranges);
+                    // The tall layout rectangle lets GDI+ wrap the words at the given width without
+                    // clipping lower lines; each region then shows where a word landed.
+                    l.g.MeasureCharacterRanges(m_text, Format.Font, new RectangleF(0, 0, width, 200000),
+                        fmt).CopyTo(r, s);
+                }
+            }
 
             for (int i = 0; i < r.Length; i++)
             {
@@ -215,10 +223,12 @@ namespace Evdavik.FlowLayoutDoc
             StringFormat fmt = new StringFormat(StringFormat.GenericTypographic);
             CharacterRange[] cranges = new CharacterRange[1] { new CharacterRange(0, Text.Length) };
             fmt.SetMeasurableCharacterRanges(cranges);
-            // The fixed 100 x 30 rectangle can clip measurement of long or large text, which
-            // shortens or hides the line.
-            RectangleF llu = g.MeasureCharacterRanges(Text, Format.Font, new RectangleF(location, new Size(100, 30)),
-                fmt)[0].GetBounds(g);
+            // The rectangle is sized to the drawn string, so long or large text is measured whole.
+            Region[] rg = g.MeasureCharacterRanges(Text, Format.Font, new RectangleF(location, g.MeasureString(Text, Format.Font)),
+                fmt);
+            RectangleF llu = rg[0].GetBounds(g);
+            rg[0].Dispose();
+            fmt.Dispose();
 
             using (Pen p = new Pen(Format.textcolor))
             {
@@ -246,8 +256,11 @@ namespace Evdavik.FlowLayoutDoc
             StringFormat fmt = new StringFormat(StringFormat.GenericTypographic);
             CharacterRange[] cranges = new CharacterRange[1] { new CharacterRange(0, Text.Length) };
             fmt.SetMeasurableCharacterRanges(cranges);
-            RectangleF llu = g.MeasureCharacterRanges(Text, Format.Font, new RectangleF(location, new Size(100, 30)),
-                fmt)[0].GetBounds(g);
+            Region[] rg = g.MeasureCharacterRanges(Text, Format.Font, new RectangleF(location, g.MeasureString(Text, Format.Font)),
+                fmt);
+            RectangleF llu = rg[0].GetBounds(g);
+            rg[0].Dispose();
+            fmt.Dispose();
 
             using (Pen p = new Pen(Format.textcolor))
             {
