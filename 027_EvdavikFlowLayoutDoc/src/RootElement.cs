@@ -50,10 +50,12 @@ namespace Evdavik.FlowLayoutDoc
         {
             DrawBackground(g);
             m_inside.Draw(g);
-            var p = (Pen)Pens.Black.Clone();
-            p.StartCap = System.Drawing.Drawing2D.LineCap.Round;
-            p.EndCap = System.Drawing.Drawing2D.LineCap.Round;
-            g.DrawLines(p, m_rootshape);
+            using (var p = (Pen)Pens.Black.Clone())
+            {
+                p.StartCap = System.Drawing.Drawing2D.LineCap.Round;
+                p.EndCap = System.Drawing.Drawing2D.LineCap.Round;
+                g.DrawLines(p, m_rootshape);
+            }
         }
     }
 }
