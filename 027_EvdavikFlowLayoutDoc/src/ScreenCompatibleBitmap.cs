@@ -15,6 +15,7 @@ namespace Evdavik.FlowLayoutDoc
         Graphics m_Graphics;
         Bitmap m_bitmap;
         IntPtr m_memdc;
+        IntPtr m_hbmp;
 
 
         [DllImport("Gdi32.dll", CharSet = CharSet.Auto)]
@@ -28,6 +29,9 @@ namespace Evdavik.FlowLayoutDoc
 
         [DllImport("Gdi32.dll", CharSet = CharSet.Auto)]
         extern static bool DeleteDC(IntPtr handle);
+
+        [DllImport("Gdi32.dll", CharSet = CharSet.Auto)]
+        extern static bool DeleteObject(IntPtr handle);
 
 
 
@@ -43,6 +47,7 @@ namespace Evdavik.FlowLayoutDoc
             IntPtr hdc = g.GetHdc();
             m_memdc = CreateCompatibleDC(hdc);
             IntPtr bmp = CreateCompatibleBitmap(hdc, sz.Width, sz.Height);
+            m_hbmp = bmp;
             SelectObject(m_memdc, bmp);
             g.ReleaseHdc(hdc);
 
@@ -66,6 +71,7 @@ namespace Evdavik.FlowLayoutDoc
             m_Graphics.Dispose();
             m_bitmap.Dispose();
             DeleteDC(m_memdc);
+            DeleteObject(m_hbmp);
         }
 
         public void ImageToClipboard()
