@@ -71,7 +71,8 @@ namespace Evdavik.FlowLayoutDoc
             SizeF size = g.MeasureString(text, font);
             // The text is drawn black on white, and the first row holding any non-white pixel
             // gives the blank height above the glyph.
-            var bmp = new Bitmap((int)Math.Ceiling(size.Width), (int)Math.Ceiling(size.Height), System.Drawing.Imaging.PixelFormat.Format24bppRgb);
+            using (var bmp = new Bitmap((int)Math.Ceiling(size.Width), (int)Math.Ceiling(size.Height), System.Drawing.Imaging.PixelFormat.Format24bppRgb))
+            {
             var gt = Graphics.FromImage(bmp);
             if (gt != null)
             {
@@ -95,6 +96,7 @@ namespace Evdavik.FlowLayoutDoc
                 }
             }
             else return -1;
+            }
         }
     }
 }
