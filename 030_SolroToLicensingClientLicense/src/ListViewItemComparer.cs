@@ -29,14 +29,15 @@ namespace SolroTo.Licensing.Client.License
             string _SubItemX = ((ListViewItem)x).SubItems[_col].Text;
             string _SubItemY = ((ListViewItem)y).SubItems[_col].Text;
 
-            if (DateTime.TryParse(_SubItemX, out DateTime _DateTimeX) && // Eğer X ve Y Kolonu DateTime verisini içeriyorsa;
+            if (!(Version.TryParse(_SubItemX, out _) && Version.TryParse(_SubItemY, out _)) &&
+                DateTime.TryParse(_SubItemX, out DateTime _DateTimeX) && // Eğer X ve Y Kolonu DateTime verisini içeriyorsa;
                 DateTime.TryParse(_SubItemY, out DateTime _DateTimeY))
             {
                 returnVal = DateTime.Compare(_DateTimeX, _DateTimeY);
             }
             else
             {
-                // Only reached when either cell fails to parse as a date, e.g. "1.2.3" against
+                // Reached when both cells parse as versions or either cell fails to parse as a date, e.g. "1.2.3" against
                 // "Active".
                 if (Version.TryParse(_SubItemX, out Version VersionX) && //Version verisiyle karşılaştırıyorsak
                     Version.TryParse(_SubItemY, out Version VersionY))
