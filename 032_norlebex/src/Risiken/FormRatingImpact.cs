@@ -162,6 +162,7 @@ namespace norlebex.Risiken
 		public void SetResults(IDocument doc)
 		{
 			m_doc = doc;
+			m_plan = PLANJAHRESABSCHLUESSE.Wrap(doc);
 			YearBox.Items.Clear();
 			YearBox.Items.AddRange(Enumerable.Range(0, m_plan.Content.Length).Select(x => m_label.Period.NumberToName(x)).ToArray());
 			// Clamps the kept year to the last available period, e.g. three periods and year 5
