@@ -227,6 +227,7 @@ namespace norlebex.Risiken
         public void SetDocument(IDocument doc)
         {
             m_doc = doc;
+            m_plan = JA.PLANJAHRESABSCHLUESSE.Wrap(doc);
             var label = Evdavik.Aggr.DefaultResultLabel.Create(doc);
 
             // Detach from the previous object first, otherwise it would keep re-rendering this
@@ -331,6 +332,8 @@ namespace norlebex.Risiken
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing && m_data != null)
+                m_data.PropertyChanged -= M_data_PropertyChanged;
             if (disposing && components != null)
                 components.Dispose();
             base.Dispose(disposing);
