@@ -38,7 +38,7 @@ namespace norlebex.Risiken
                 if (value != period)
                 {
                     period = value;
-                    PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("PeriodLabel"));
+                    PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(Period)));
                 }
             }
         }
@@ -90,7 +90,7 @@ namespace norlebex.Risiken
                 if (!ArrayExtension.ArrayEquals(value, morePositions, EqualityComparer<string>.Default))
                 {
                     morePositions = value;
-                    PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(morePositions)));
+                    PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(MorePositions)));
                 }
             }
         }
