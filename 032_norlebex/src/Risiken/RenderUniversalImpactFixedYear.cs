@@ -30,7 +30,7 @@ namespace norlebex.Risiken
 
         protected override void OnDocumentChanged()
         {
-            if (doc == null || m_data?.Zielposition?.Count == 0 ||
+            if (doc == null || (m_data?.Zielposition?.Count ?? 0) == 0 ||
                 m_data?.Zielposition[0]?.IsValid != true) return;
             try
             {
