@@ -96,10 +96,16 @@ namespace norlebex.Risiken.Zielwert
                 m_currentArray = t.Item1;
                 // Resume one past the fork so the forking element is not visited again.
                 m_currentIndex = t.Item2 + 1;
+                m_current = m_currentArray.Elements[m_currentIndex];
                 return true;
 
             }
-            public void Reset() => m_currentArray = null;
+            public void Reset()
+            {
+                m_currentArray = null;
+                m_current = null;
+                Stack.Clear();
+            }
         }
 
         /// <summary>
@@ -155,6 +161,7 @@ namespace norlebex.Risiken.Zielwert
                     var t = Stack.Pop();
                     m_currentArray = t.Item1;
                     m_currentIndex = t.Item2;
+                    m_current = m_currentArray.Elements[m_currentIndex];
                     return true;
                 }
 
