@@ -57,7 +57,7 @@ namespace norlebex.Risiken.Zielwert
                 if (name != value)
                 {
                     name = value;
-                    this.PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("name"));
+                    this.PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("Name"));
                 }
             }
         }
@@ -97,7 +97,7 @@ namespace norlebex.Risiken.Zielwert
             {
                 // Replaces the whole array, e.g. {5, 7} becomes {3} after setting 3.
                 ZielWerte = new double[1] { value };
-                this.PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("name"));
+                this.PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("Grenze"));
             }
         }
 
