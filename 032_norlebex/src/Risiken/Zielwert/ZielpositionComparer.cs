@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 
 namespace norlebex.Risiken.Zielwert
@@ -10,6 +11,6 @@ namespace norlebex.Risiken.Zielwert
         /// Sum of parts, so different combinations can collide; equality still decides through
         /// Zielposition.Equals.
         /// </summary>
-        public int GetHashCode(Zielposition obj) => (obj.ZielWerte?.Length ?? 0) + (obj.Name?.GetHashCode() ?? 0) + obj.Verletzung.GetHashCode();
+        public int GetHashCode(Zielposition obj) => (obj.ZielWerte?.Length ?? 0) + (obj.Name == null ? 0 : StringComparer.OrdinalIgnoreCase.GetHashCode(obj.Name)) + obj.Verletzung.GetHashCode();
     }
 }
