@@ -33,7 +33,7 @@ namespace norlebex.gesamtrating {
 		public double InternalValue {
 			get {
 				var beta=SimOptions.RisikoOptions().Beta;
-				return Math.Max(InternalValue, (direct.InternalValue*beta)+(teil.InternalValue*(1-beta)));
+				return Math.Max(direct.InternalValue, (direct.InternalValue*beta)+(teil.InternalValue*(1-beta)));
 			}
 		}
 		public string Note => throw new NotImplementedException();
