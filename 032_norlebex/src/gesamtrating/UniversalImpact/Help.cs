@@ -98,6 +98,13 @@ namespace norlebex.gesamtrating.UniversalImpact
             return c.ToFormula(new CustomCondition.DefaultPositionCall(m_owner), nff)+ appendix;
         }
 
+        private CurrencyFormatter ZielFormat(string name)
+        {
+            CurrencyFormatter nff = new CurrencyFormatter(m_currency);
+            nff.SetFormat("default", m_owner.PositionFormatter(name, FormatGrading.Absolute));
+            return nff;
+        }
+
         public IEnumerable<IDisplayPosition> SuggestedStructure()
         {
             var t = _CentralServices.Translator(Central.Instance);
@@ -105,14 +112,11 @@ namespace norlebex.gesamtrating.UniversalImpact
             // totals.
             if (m_list.Zielposition.Any())
             {
-                CurrencyFormatter nff = new CurrencyFormatter(m_currency);
-                // All labels share the format of the first target position, so positions with
-                // another format show their thresholds in that one.
-                nff.SetFormat("default", m_owner.PositionFormatter(m_list.Zielposition.First().Name, FormatGrading.Absolute));
-
+                // Each label below uses the owner's absolute format of its own target position,
+                // as PositionLabel does.
                 var top = new PositionList.DisplayPosition("Universalimpact", t["Covenants.Gefährdungswahrscheinlichkeit"]);
                 foreach (var item in m_list.Zielposition)
-                    top.AddChildren(new PositionList.DisplayPosition(item.ConditionName, ZielLabel(nff, item, string.Empty)));
+                    top.AddChildren(new PositionList.DisplayPosition(item.ConditionName, ZielLabel(ZielFormat(item.Name), item, string.Empty)));
                 // The total's name must match the CreateTotalAs name set in
                 // UniversalImpactComponent, or its result finds no label.
                 top.AddChildren(new PositionList.DisplayPosition(prefix + "Total", t["Covenants.Gefährdungswahrscheinlichkeit"]));
@@ -120,7 +124,7 @@ namespace norlebex.gesamtrating.UniversalImpact
 
                 top = new PositionList.DisplayPosition("UniversalimpactBedingt", t["Covenants.Gefährdungswahrscheinlichkeit"] + t["Covenants.Appendix.Bedingt"]);
                 foreach (var item in m_list.Zielposition)
-                    top.AddChildren(new PositionList.DisplayPosition(item.ConditionName + "_2", ZielLabel(nff, item, " (bedingt)")));
+                    top.AddChildren(new PositionList.DisplayPosition(item.ConditionName + "_2", ZielLabel(ZielFormat(item.Name), item, " (bedingt)")));
                 top.AddChildren(new PositionList.DisplayPosition(prefix + "Total_2", t["Covenants.Gefährdungswahrscheinlichkeit"] + t["Covenants.Appendix.Bedingt"]));
                 yield return top;
             }
