@@ -163,7 +163,12 @@ namespace norlebex.GFAnalyse.Forms
             m_sgf = sgf;
             m_branchen = branchen;
             SuspendLayout();
+            Control[] old = Controls.Cast<Control>().ToArray();
             Controls.Clear();
+            if (IsHandleCreated)
+                BeginInvoke(new Action(() => DisposeControls(old)));
+            else
+                DisposeControls(old);
             lines = new List<ButtonAndText>();
 
             int toppos = 10;
@@ -177,6 +182,17 @@ namespace norlebex.GFAnalyse.Forms
             AutoScrollMinSize = new Size(490, toppos);
             ResumeLayout();
             DisableDemo();
+        }
+
+        private static void DisposeControls(Control[] old)
+        {
+            foreach (Control c in old)
+            {
+                Font f = c.Tag is ButtonAndText ? c.Font : null;
+                c.Dispose();
+                if (f != null)
+                    f.Dispose();
+            }
         }
 
         protected override void Dispose(bool disposing)
