@@ -75,7 +75,8 @@ namespace norlebex.GFAnalyse.Forms
         public void OnCultureChanged()
         {
             var lookup = Evdavik.Services._CentralServices.Translator(Central.Instance);
-            // Clearing the items also drops the selected weight.
+            // Clearing the items also drops the selected weight, so it is put back afterwards.
+            var selected = gewicht.SelectedIndex;
             gewicht.Items.Clear();
             gewicht.Items.AddRange(new object[]
             {
@@ -83,6 +84,7 @@ namespace norlebex.GFAnalyse.Forms
                 lookup["VC.Wichtig"],
                 lookup["VC.SehrWichtig"]
             });
+            gewicht.SelectedIndex = selected;
         }
 
         public void OnMRCSizeChanged(object sender, EventArgs e)
