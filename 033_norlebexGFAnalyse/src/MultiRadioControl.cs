@@ -151,6 +151,7 @@ namespace norlebex.GFAnalyse
 				Point p = new Point(this.Width - this.Items.Length * 20, this.Items.Length * 20);
 				if (p.Equals(this.ButtonTopLeft))
 				{
+					this.ResumeLayout(false);
 					return;
 				}
 				this.ButtonTopLeft = p;
