@@ -99,6 +99,7 @@ namespace norlebex.GFAnalyse
 
             var symbolfont = new Font("Arial", 8f, FontStyle.Regular);
             var symbolsize = g.MeasureString("88", symbolfont);
+            symbolfont.Dispose();
 
             int i = 0;
             foreach (var sgf in data)
