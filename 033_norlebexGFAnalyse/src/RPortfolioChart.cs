@@ -63,7 +63,8 @@ namespace norlebex.GFAnalyse
         protected override void DrawChart(Graphics g)
         {
             var area = chartrect;
-            g.FillRectangle(new SolidBrush(Color.FromArgb(247, 232, 213)), area);
+            using (var areabrush = new SolidBrush(Color.FromArgb(247, 232, 213)))
+                g.FillRectangle(areabrush, area);
             g.DrawRectangle(Pens.Black, area.X, area.Y, area.Width, area.Height);
 
             // Integer division means the grid lines can sit up to a pixel short of exact thirds.
@@ -71,7 +72,8 @@ namespace norlebex.GFAnalyse
             int hstep = (int)area.Height / (3);
             // The dashed diagonal runs from the top-left to the bottom-right corner of the plot
             // area.
-            g.DrawLine(new Pen(Color.Black) { DashStyle = DashStyle.Dash }, area.Location, new PointF(area.Right, area.Bottom));
+            using (var dashpen = new Pen(Color.Black) { DashStyle = DashStyle.Dash })
+                g.DrawLine(dashpen, area.Location, new PointF(area.Right, area.Bottom));
 
             g.DrawLine(Pens.Black, area.Left, area.Top + hstep, area.Right, area.Top + (hstep));
             g.DrawLine(Pens.Black, area.Left, area.Top + 2 * hstep, area.Right, area.Top + 2 * hstep);
@@ -79,8 +81,9 @@ namespace norlebex.GFAnalyse
             g.DrawLine(Pens.Black, area.Left + wstep, area.Top, area.Left + wstep, area.Bottom);
             g.DrawLine(Pens.Black, area.Left + 2 * wstep, area.Top, area.Left + 2 * wstep, area.Bottom);
 
-            var symbolfont = new Font("Arial", 8f, FontStyle.Regular);
-            var symbolsize = g.MeasureString("88", symbolfont);
+            SizeF symbolsize;
+            using (var symbolfont = new Font("Arial", 8f, FontStyle.Regular))
+                symbolsize = g.MeasureString("88", symbolfont);
 
             int i = 0;
             foreach (var sgf in data)
