@@ -32,6 +32,8 @@ namespace norlebex.GFAnalyse
     /// </summary>
     public void Initialize(int number, Size sz) {
       Size = new Size(number * sz.Width, sz.Height);
+      while (Controls.Count > 0)
+        Controls[0].Dispose();
       Controls.Clear();
       radio = new RadioCollection<int>();
       RadioButton[] btn = new RadioButton[number];
