@@ -230,15 +230,15 @@ namespace norlebex.GFAnalyse
 				table.Columns[1].fixedwidth = (int)Math.Round((table.Columns[1].realwidth + r.pagewidth) - table.size.Width);
 			}
 			int ROWWHEIGHT = 0;
-			// Rows from index 2 to RowCount-4 are the question rows when printing, with the two
+			// Rows from index 2 to RowCount-5 are the question rows when printing, with the two
 			// title rows above and the financial, spacer, total and legend rows below; without
-			// printing the range is off by two.
-			for (int i = 2, len = table.RowCount() - 4; i <= len; i++)
+			// printing there are no title rows and the range starts at 0.
+			for (int i = r.printing ? 2 : 0, len = table.RowCount() - 5; i <= len; i++)
 			{
 				ROWWHEIGHT = Math.Max(ROWWHEIGHT, table.rows[i].height);
 			}
 
-			for (int i = 2, len = table.RowCount() - 4; i <= len; i++)
+			for (int i = r.printing ? 2 : 0, len = table.RowCount() - 5; i <= len; i++)
 			{
 				table.rows[i].minheight = ROWWHEIGHT;
 			}
