@@ -62,9 +62,9 @@ namespace norlebex.GFAnalyse.definition
         public float OptionToResult(int opt)
         {
             if (opt < 0) return float.NaN;
-            // Sums option opt across all questions without sorting again; opt beyond the option
+            // Averages option opt across all questions without sorting again; opt beyond the option
             // count throws.
-            return Fragen.Sum(x => x.Options[opt].Value);
+            return Fragen.Average(x => x.Options[opt].Value);
         }
         public float ResultToOption(float result)
         {
