@@ -37,7 +37,7 @@ namespace teldarel.rating
         /// Threshold for PoD per risk row i and future-potential column. risiko15 reads only rows 0
         /// to 3; the 1000 entries in the last row act as an effectively unbounded limit.
         /// </summary>
-        protected static float[,] pscale = new float[,] {{0.0033f,   0.0047f,  0.0172f,  0.0619f, 0f},
+        protected static float[,] pscale = new float[,] {{0.00033f,  0.0047f,  0.0172f,  0.0619f, 0f},
                                                     {0.00154f,  0.00781f, 0.0266f,  0.0877f, 0f},
                                                     {0.00781f,  0.022f,   0.03614f, 0.11346f, 0f},
                                                     {0.03614f,  0.03614f, 0.11346f, 0.11346f, 0f},
