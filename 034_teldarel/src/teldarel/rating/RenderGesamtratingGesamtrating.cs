@@ -60,15 +60,15 @@ namespace teldarel.rating
 
 			table.CopyProperties(TableStyles.Title);
 
-			// The scale caption row spans every cell of the heading row; with PD shown that row is
-			// counted as 4 cells, otherwise 3.
+			// The scale caption row spans every cell of the heading row; that row holds 3 cells,
+			// as PD is appended to the text of the last one.
 			if (rd.ScaleName != string.Empty)
 			{
 				row = table.AddRow();
 				var cell = row.AddCell(rd.ScaleName);
 				cell.fontsize = 8.25f;
 				cell.align = ContentAlignment.MiddleCenter;
-				cell.colspan = podon ? 4 : 3;
+				cell.colspan = 3;
 				row.CellPadding = 1;
 			}
 
