@@ -51,22 +51,22 @@ namespace norlebex.Rating
 		/// </summary>
 		public override float erfolgspotentiale
 		{
-			get { return (float)m_selfrating.erfolgspotentiale; }
+			get { return m_selfrating == null ? float.NaN : (float)m_selfrating.erfolgspotentiale; }
 		}
 
 		public override float branchen
 		{
-			get { return (float)m_selfrating.branchen; }
+			get { return m_selfrating == null ? float.NaN : (float)m_selfrating.branchen; }
 		}
 
 		public override float bankbeziehung
 		{
-			get { return (float)m_selfrating.bankbeziehung; }
+			get { return m_selfrating == null ? float.NaN : (float)m_selfrating.bankbeziehung; }
 		}
 
 		public override float Risiko15
 		{
-			get { return (float)m_selfrating.risiko15; }
+			get { return m_selfrating == null ? float.NaN : (float)m_selfrating.risiko15; }
 		}
 
 		#endregion
