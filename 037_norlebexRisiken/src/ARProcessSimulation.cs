@@ -238,10 +238,11 @@ namespace norlebex.Risiken
 		/// </summary>
 		public Image CreateBigImage(DateTime startyear, IBasiswerte basis)
 		{
-			var chart_ = new Chart
+			using (var chart_ = new Chart
 			{
 				Size = new Size(300, 200),
-			};
+			})
+			{
 
 			chart_.BeginInit();
 			var formatter = new PURangeChartFormatter(chart_, System.Globalization.CultureInfo.CurrentCulture);
@@ -257,6 +258,7 @@ namespace norlebex.Risiken
 				chart_.SaveImage(stream, ChartImageFormat.Png);
 				stream.Position = 0;
 				return Image.FromStream(stream);
+			}
 			}
 		}
 	}
