@@ -42,6 +42,7 @@ namespace norlebex.Risiken
 
 			// set the size of the tooltip
 			e.ToolTipSize = new Size(image.Width + (2 * (PADDING + BORDER_THICKNESS)), image.Height + (2 * (PADDING + BORDER_THICKNESS)));
+			image.Dispose();
 			// Remembered because the Draw event does not provide the size needed for positioning.
 			ttSize = e.ToolTipSize;
 		}
@@ -66,6 +67,7 @@ namespace norlebex.Risiken
 
 				// draw the image
 				e.Graphics.DrawImage(image, Rectangle.Inflate(e.Bounds, -(PADDING + BORDER_THICKNESS), -(PADDING + BORDER_THICKNESS)));
+				image.Dispose();
 			}
 
 			// Positionierung
