@@ -102,6 +102,7 @@ namespace norlebex.Risiken
             // m_finished false.
             for(int i =0; i<m_loopcount;i++)
             {
+                m_nextloop = i + 1;
                 tl.RunLoop(i);
                 // Condition, ConditionAlternative and ConditionYear must be set before the run;
                 // the check reads only the chosen alternative and year of the loop just run.
