@@ -180,7 +180,9 @@ namespace norlebex.Risiken
 
             }
             e.CellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
-            numberstyle style = Central.Instance.GlobalTemplates().plantemplate.SourceTemplate.GetTemplate(m_lines[e.RowIndex].line.formatcontent1).NumberStyleFormat();
+            var numbertemplate = Central.Instance.GlobalTemplates().plantemplate.SourceTemplate.GetTemplate(m_lines[e.RowIndex].line.formatcontent1);
+            if (numbertemplate == null) return;
+            numberstyle style = numbertemplate.NumberStyleFormat();
             // The "%" in the format multiplies by 100, so 0.125 shows as "12.5 %". With
             // "#,##0.00", 1234.5 shows as "1,234.50" using the current culture's separators.
             e.CellStyle.Format = style == numberstyle.percent ? "0.## %" : (style == numberstyle.number ? "#,##0.00" : "#,##0.00 €");
@@ -255,7 +257,7 @@ namespace norlebex.Risiken
                     if (!treeGridView1.Columns.Contains(column.ColumnName)) treeGridView1.Columns.Add(new DataGridViewTextBoxColumn { Name = column.ColumnName, DataPropertyName = column.ColumnName });
                 }
                 // spaltenwerte neu vergeben
-                ThreadPool.QueueUserWorkItem(Fill);
+                Fill(null);
             }
 
         }
