@@ -85,7 +85,7 @@ namespace norlebex.Risiken
       kreditrahmen.PU = doc.PlanParameter;
       kreditrahmen.BaseYear = doc.Planungen[0];
 
-      txtComment.Text = doc.PlanParameter.Comment;
+      txtComment.Text = doc.PlanParameter?.Comment;
 
 
       if (doc.PlanParameter != null)
