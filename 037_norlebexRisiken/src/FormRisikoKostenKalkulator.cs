@@ -535,6 +535,12 @@ namespace norlebex.Risiken
         tpl.Controls.Remove(TCR);
         tpl.Controls.Remove(Nettoschaeden);
         tpl.Controls.Remove(Praemien);
+        titel.Dispose();
+        Deckungskapital.Dispose();
+        EKK.Dispose();
+        TCR.Dispose();
+        Nettoschaeden.Dispose();
+        Praemien.Dispose();
       }
 
       // set all values to empty
