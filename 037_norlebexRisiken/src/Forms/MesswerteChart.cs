@@ -73,6 +73,8 @@ namespace norlebex.Risiken.Forms {
 				bottom = 0f;
 			// The axis always includes zero, so the bottom is never above 0.
 			bottom = Math.Min(0f, bottom);
+			if (yellow == float.MinValue)
+				yellow = bottom;
 
 			YAxis.ticklabels.Clear();
 			// A zero span would make the step computation meaningless, so the axis collapses to
