@@ -56,7 +56,7 @@ namespace norlebex.Risiken.Forms
 
 
         /// <summary>
-        /// This always sets the non-insurance labels, whatever kind is currently selected.
+        /// This sets the non-insurance labels, then the insurance wording if that kind is selected.
         /// </summary>
         public void OnCultureChanged()
         {
@@ -82,6 +82,8 @@ namespace norlebex.Risiken.Forms
             Wirkung3.Text = loc[ "Massnahme.begrenzen" ];
             Wirkung4.Text = loc[ "Massnahme.überwälzen" ];
             Wirkung5.Text = loc[ "Massnahme.nichtabsicherbar" ];
+            if( Art3.Checked )
+                VersicherungAktiviert();
             
         }
 
