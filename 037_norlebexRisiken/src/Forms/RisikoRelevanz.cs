@@ -142,12 +142,12 @@ namespace norlebex.Risiken.Forms
         private void SetContent()
         {
             // Rows 1 to 4 show "< " plus their own level's upper bound. Row 5 shows "> " plus
-            // level 5's value.
+            // level 4's upper bound.
             Limit12.Text = "< " + FormatLimit(1);
             Limit23.Text = "< " + FormatLimit(2);
             Limit34.Text = "< " + FormatLimit(3);
             Limit45.Text = "< " + FormatLimit(4);
-            Limit45a.Text = "> " + FormatLimit(5);
+            Limit45a.Text = "> " + FormatLimit(4);
         }
 
         /// <summary>
