@@ -61,7 +61,7 @@ namespace norlebex.Risiken.Forms
 				List<string> all = new List<string>(m_risiken);
 				foreach(RiskFolder t in m_folder)
 				{
-					all.AddRange(t.Risiken);
+					all.AddRange(t.AlleRisiken);
 				}
 				return all.ToArray();
 			}
