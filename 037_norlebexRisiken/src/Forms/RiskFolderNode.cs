@@ -69,6 +69,7 @@ namespace norlebex.Risiken.Forms
 		/// </summary>
 		public void SetData(RiskFolderNodeData rfnd, RiskFolder folder)
 		{
+			if (m_rfnd != null) DetachInventar();
 			// Renamed is only subscribed for non-root nodes, so only they unsubscribe it.
 			if (m_folder != null)
 			{
@@ -132,8 +133,18 @@ namespace norlebex.Risiken.Forms
 				}
 			}
 
-			// Subscribed on every SetData call and never removed.
+			// Removed again at the start of the next SetData call, together with the subtree.
 			m_rfnd.inventar.RiskDelete += DeleteRisk;
+		}
+
+		private void DetachInventar()
+		{
+			m_rfnd.inventar.RiskDelete -= DeleteRisk;
+			foreach (TreeNode tn in Nodes)
+			{
+				RiskFolderNode rfn = tn as RiskFolderNode;
+				if (rfn != null) rfn.DetachInventar();
+			}
 		}
 
 		/// <summary>
@@ -314,7 +325,7 @@ namespace norlebex.Risiken.Forms
 		}
 
 		/// <summary>
-		/// Deletes the risks of the folder and of its direct subfolders from the inventory before
+		/// Deletes the risks of the folder and of all its subfolders from the inventory before
 		/// dropping the folder.
 		/// </summary>
 		private void m_form_DeleteFolder(FormKategoryRoot sender,RiskFolder folder)
@@ -405,7 +416,7 @@ namespace norlebex.Risiken.Forms
 					RiskFolderNode rfn = Nodes[i] as RiskFolderNode;
 					if (rfn != null)
 					{
-						findex = Array.IndexOf(m_folder.Folder, rfn.Folder);
+						findex = Array.IndexOf(m_folder.Folder, rfn.Folder) + (i == index ? 0 : 1);
 						break;
 					}
 				}
