@@ -40,8 +40,8 @@ namespace Evdavik.AppComposition.Arrangement
 			if (!folderUri.IsAbsoluteUri)
 				throw new InvalidOperationException("Der Pfad \"" + BasePath + "\" ist nicht absolut; keine Laufwerksangabe oder ähnl.");
 
-			// The Uri result uses '/' and percent-escapes characters such as spaces.
-			return folderUri.MakeRelativeUri(new Uri(absoluteFilename)).ToString().Replace('/', '\\');
+			// The Uri result uses '/' and percent-escapes characters such as spaces; both are undone.
+			return Uri.UnescapeDataString(folderUri.MakeRelativeUri(new Uri(absoluteFilename)).ToString()).Replace('/', '\\');
 		}
 	}
 }
