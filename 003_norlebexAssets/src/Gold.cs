@@ -82,7 +82,7 @@ namespace norlebex.Assets
 			    if (value != m_Einstandskurs)
 			    {
 				    m_Einstandskurs = value;
-				    OnPropertyChanged("CURKurs");
+				    OnPropertyChanged("Einstandskurs");
 			    }
 		    }
 	    }
