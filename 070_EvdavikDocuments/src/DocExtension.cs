@@ -87,9 +87,9 @@ namespace Evdavik.Documents
 			object res = this[sks[0]];
 			if (res == null) return null;
 			if (sks.Length == 1) return res;
-			// The list still holds the member name, so PathResolve first looks up a type member
-			// with that same name on the member data.
-			List<string> remainder = sks.ToList();
+			// The list holds the parts after the member name, so PathResolve starts with the next
+			// part on the member data.
+			List<string> remainder = sks.Skip(1).ToList();
 
 			// Each PathResolve call consumes one or two parts; a null result stops the loop.
 			while (res != null && remainder.Count > 0)
