@@ -232,9 +232,9 @@ namespace Evdavik.Documents
 						}
 						else
 						{
-							// A one-parameter method only resolves when its argument is the last
-							// part of the path.
-							if (args.Count == 2 && (mi as MethodInfo).GetParameters().Length == 1)
+							// A one-parameter method takes the next part as its argument, e.g.
+							// "Item/0", like the indexer.
+							if (args.Count > 1 && (mi as MethodInfo).GetParameters().Length == 1)
 							{
 								object res = ItemParameterResolve(r, mi as MethodInfo, args[1]);
 								args.RemoveRange(0, 2);
