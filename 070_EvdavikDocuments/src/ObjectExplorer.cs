@@ -22,7 +22,7 @@ namespace Evdavik.Documents
         /// </summary>
         public T Get<T>(string name) where T : struct
         {
-            var v = PathResolve(m_object, new List<string> { name });
+            var v = PathResolve(m_object, new List<string> { name }, BindingFlags.Public | BindingFlags.Instance);
             var c = TypeDescriptor.GetConverter(typeof(T));
             if (v != null)
             {
