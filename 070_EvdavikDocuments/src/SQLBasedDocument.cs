@@ -119,7 +119,7 @@ namespace Evdavik.Documents
                 {
                     if (m_dataobject != null)
                         return m_dataobject;
-                    if (string.IsNullOrEmpty(m_xmlrepresentation))
+                    if (!string.IsNullOrEmpty(m_xmlrepresentation))
                     {
                         m_dataobject = XmlConverter.XMLToObject(m_xmlrepresentation, DataType);
                         if (m_dataobject == null && m_specification.AutoCreate)
