@@ -112,14 +112,14 @@ namespace Evdavik.Documents
 
         /// <summary>
         /// Loads every chunk before any extension's AfterLoad, so extensions see fully loaded
-        /// members. m_chunks must already hold members; when it is null this throws.
+        /// members. With no members created yet there is nothing to load.
         /// </summary>
         public void LoadData()
         {
 
             if (m_doc == null)
                 throw new InvalidOperationException("No XMLDocument attached");
-            foreach (var c in this.m_chunks)
+            foreach (var c in this.Chunks)
             {
                 c.Load(this);
             }
@@ -143,7 +143,7 @@ namespace Evdavik.Documents
             {
                 x.BeforeSave();
             }
-            foreach (var c in this.m_chunks)
+            foreach (var c in this.Chunks)
             {
                 c.BeforeSave();
             }
@@ -323,6 +323,7 @@ namespace Evdavik.Documents
                 // auto-created; otherwise a missing element stays null.
                 m_xmlrepresentation = doc.GetChildNode(m_specification.ExternalName, m_specification.Lability == Lability.OnXmlDocument && !string.IsNullOrEmpty(m_specification.MemberName) && !m_specification.AutoCreate);
                 m_dataobject = null;
+                m_BackwardCompatibleMember = null;
                 var backWA = m_specification.BackwardCompatibleSpecification;
                 if (backWA != null)
                 {
