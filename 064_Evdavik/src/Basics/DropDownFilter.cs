@@ -58,7 +58,7 @@ namespace Evdavik.Basics
         return fc;
       }
       // Column ids match case-insensitively. A null value or an unknown column clears the
-      // selection and the filter text; the comparer box is left unchanged.
+      // selection and the filter text; the comparer box is then left unchanged.
       set
       {
         if (value != null)
@@ -69,6 +69,7 @@ namespace Evdavik.Basics
             {
               FC.columnsBox.SelectedItem = item;
               FC.filterBox.Text = value.content;
+              FC.comparerBox.Text = value.notContainsComparison ? "enthält nicht" : "enthält";
 
               return;
             }
