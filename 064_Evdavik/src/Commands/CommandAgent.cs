@@ -153,7 +153,7 @@ namespace Evdavik.Commands
 
       public override bool Visible { get => m_item.Visible; set => m_item.Visible = value; }
 
-      public override bool Checked { get => m_item.Pressed; set { if (m_item is ToolStripMenuItem) ((ToolStripMenuItem)m_item).Checked = value; if (m_item is ToolStripButton) ((ToolStripButton)m_item).Checked = value; } }
+      public override bool Checked { get => m_item is ToolStripMenuItem ? ((ToolStripMenuItem)m_item).Checked : m_item is ToolStripButton ? ((ToolStripButton)m_item).Checked : m_item.Pressed; set { if (m_item is ToolStripMenuItem) ((ToolStripMenuItem)m_item).Checked = value; if (m_item is ToolStripButton) ((ToolStripButton)m_item).Checked = value; } }
 
       /// <summary>
       /// A null handler leaves the item disabled, and RemoveHandler always disables it, so a
