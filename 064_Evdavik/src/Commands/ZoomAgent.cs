@@ -130,7 +130,7 @@ namespace Evdavik.Commands
 		{
 			if (m_target != null)
 			{
-				ZoomSaveAs zsa = new ZoomSaveAs();
+				using (ZoomSaveAs zsa = new ZoomSaveAs())
 				if (zsa.ShowDialog() == DialogResult.OK
 					&& !string.IsNullOrEmpty(zsa.NameBox.Text))
 				{
@@ -146,12 +146,14 @@ namespace Evdavik.Commands
 
 		private void toolStripZoomOrganize_Click(object sender, EventArgs e)
 		{
-			if (m_target != null)
+			if (m_target != null && m_target.NamedAreas != null)
 			{
-				ZoomOrganize zo = new ZoomOrganize();
-				zo.things = m_target.NamedAreas.Names;
-				if(zo.ShowDialog() == DialogResult.OK)
-					m_target.NamedAreas.SortAndDelete(zo.things);
+				using (ZoomOrganize zo = new ZoomOrganize())
+				{
+					zo.things = m_target.NamedAreas.Names;
+					if(zo.ShowDialog() == DialogResult.OK)
+						m_target.NamedAreas.SortAndDelete(zo.things);
+				}
 			}
 		}
 
@@ -293,8 +295,8 @@ namespace Evdavik.Commands
 					m_NamedZoomHandler.Clear();
 				else
 					m_NamedZoomHandler = new List<ZoomHandler<string>> ();
-				ZoomGoToButton.DropDownItems[1].Visible = m_target.NamedAreas.Areas.Length > 0;
-				ZoomGoToButton.DropDownItems[2].Visible = m_target.NamedAreas.Areas.Length > 0;
+				ZoomGoToButton.DropDownItems[1].Visible = m_target.NamedAreas.Areas != null && m_target.NamedAreas.Areas.Length > 0;
+				ZoomGoToButton.DropDownItems[2].Visible = m_target.NamedAreas.Areas != null && m_target.NamedAreas.Areas.Length > 0;
 				ZoomArea[] areas = m_target.NamedAreas.Areas;
 				if (areas != null && areas.Length > 0)
 				{
