@@ -38,7 +38,8 @@ namespace Evdavik.BasicApp
 			};
 			m_tb.AutoCompleteCustomSource = new AutoCompleteStringCollection();
 			SplitContainer1.Panel1.Controls.Add(m_tb);
-			SplitContainer1.Panel1.Controls.SetChildIndex(m_tb, 0);
+			// The tree goes to the front so it docks last and fills what the search box leaves, as in SetDetails.
+			SplitContainer1.Panel1.Controls.SetChildIndex(TreeView1, 0);
 
 			m_tb.TextChanged += M_tb_TextChanged1;
 		}
