@@ -43,5 +43,27 @@ namespace StratNav.Tests
 			Assert.Equal(115.5, adjusted["Marktwert"], 6);
 			Assert.Equal(2.155, adjusted["Ertrag"], 6);
 		}
+
+		static SpotList Run(VermoegensPosition position)
+		{
+			position.Preview.Context = new EventContext
+			{
+				fi = new Faktoren(),
+				plan = new[] { new Period { startdate = new DateTime(2020, 1, 1), enddate = new DateTime(2020, 12, 31) } }
+			};
+			position.Preview.ForcedUpdateEventsAndSpots();
+			return position.Preview.Spots;
+		}
+
+		/// <summary>Issue 98: the price reserve at setup is the gain over the cost price (100 at rate 1 over 90 gives 10), and a
+		/// fund whose value rose (100 to 105) is not sold automatically.</summary>
+		[Fact]
+		public void SetupReserveIsTheGainAndARiseIsNotSold()
+		{
+			Assert.Equal(10, Run(new Gold { Startwert = 100, Einstandspreis = 90, Einstandskurs = 1, Ertragssatz = 0.02 })[1]["NRG"], 6);
+			var spots = Run(new FTE { Startwert = 100, Einstandspreis = 90, Ertragssatz = 0.03 });
+			Assert.DoesNotContain(Enumerable.Range(0, spots.Count).Select(i => spots[i]), s => s.EventLabel == "Automatischer Verkauf");
+			Assert.Equal(105, spots.Current()["Marktwert"], 6);
+		}
 	}
 }
