@@ -706,6 +706,7 @@ namespace CorrChart
                 {
                     components.Dispose();
                 }
+                BaseColors.PropertyChanged -= BaseColors_PropertyChanged;
             }
             base.Dispose(disposing);
         }
