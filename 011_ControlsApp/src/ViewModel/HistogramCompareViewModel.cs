@@ -980,7 +980,7 @@ namespace ControlsApp.ViewModel
                             break;
                     }
                     histogramAnnotationsItem.VerticalOffset = annotationOffset;
-                    if (histogramAnnotationsItem.Value.ToString() != "NaN")
+                    if (!double.IsNaN(histogramAnnotationsItem.Value))
                     {
                         artItem.IsEnabled = true;
                         if (histogramSettings.selectedResultArt.Contains(artItem))
