@@ -145,22 +145,22 @@ namespace ControlsApp.ViewModel
 
         private void SelectedYears_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            // Only additions and Reset re-raise selectedYears. A removal alone raises no property
-            // change. Assigning the same instance exists only to raise the change notification.
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            // Additions, removals and Reset re-raise selectedYears. Assigning the same instance
+            // exists only to raise the change notification.
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
                 selectedYears = sender as ObservableCollection<KeyValuePair<string, int>>;
         }
 
         private void SelectedMonths_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
                 selectedMonths = sender as ObservableCollection<KeyValuePair<string, int>>;
         }
 
 
         private void Selectedhistograms_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            if (e.NewItems != null || e.Action == NotifyCollectionChangedAction.Reset)
+            if (e.NewItems != null || e.OldItems != null || e.Action == NotifyCollectionChangedAction.Reset)
                 selectedhistograms = sender as ObservableCollection<KeyValuePair<string, string>>;
         }
 
