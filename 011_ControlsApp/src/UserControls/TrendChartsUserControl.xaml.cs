@@ -184,12 +184,12 @@ namespace ControlsApp.UserControls
             // GetTempFileName creates an empty file with a unique name, so several copies in a row
             // do not interfere with each other.
             string filePath = Path.GetTempFileName();
+            var content = this.trendChartsControl.Background;
             // convert UserControl into png file and copy to clipboard
             try
             {
-                var content = this.trendChartsControl.Background;
                 // White is set only for the snapshot; if anything before the restore inside the
-                // using block throws, the white background stays.
+                // using block throws, the catch below puts the background back.
                 trendChartsControl.Background = Brushes.White;
                 var element = this.trendChartsControl.Content as UIElement;
                 Size size = element.RenderSize;
@@ -227,6 +227,7 @@ namespace ControlsApp.UserControls
 
             catch (Exception ex)
             {
+                this.trendChartsControl.Background = content;
                 System.Windows.MessageBox.Show(ex.Message, "Copy to Clipboard");
             }
         }
