@@ -64,6 +64,19 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void HistogramOverPeriodsKeepsTheClusterBelowTheScaleInBinZero()
+		{
+			var f = new Findings { MaxPeriods = 1, MaxAlternatives = 1, loops = 7 };
+			var h = new Evdavik.DropZone.histogram { Scale = new Evdavik.DropZone.HistogramScale(HistogramStyle.Linear, 1, 300, 0, 300),
+				cluster = new[] { new Evdavik.DropZone.histogramcluster { lowerlimit = -1, absolute = 4 }, new Evdavik.DropZone.histogramcluster { lowerlimit = 0, absolute = 3 } } };
+			f.Result.Add(new ResultName("Umsatz", 0, 0), new Result(new ResultName("Umsatz", 0, 0)) { Histogram2 = h, mw = 1 });
+			var data = new HistChart.Histogram3DDataService(f) { Position = "Umsatz", Alternative = 0 }.CreateData(0.95, 0.99);
+			// the cluster one bin below the scale is folded into bin 0 beside bin 0's own count
+			Assert.Equal(7, data.Frequence[0, 0]);
+			Assert.Equal(7, data.Frequence.Cast<int>().Sum());
+		}
+
+		[Fact]
 		public void SurfaceIsDrawnInTheColoursOfItsHeights()
 		{
 			var data = new Correlation3DDataService(Simulated(("Umsatz", Umsatz), ("Ergebnis", Ergebnis))) { Position1 = "Umsatz", Position2 = "Ergebnis" }.CreateData();
