@@ -90,6 +90,8 @@ namespace Evdavik.Destiny
         /// </summary>
         readonly int m_part;
 
+        readonly int m_N;
+
         public SchadensverteilungDiskretGleichverteilt(int N)
         {
             if (N < 2)
@@ -99,6 +101,7 @@ namespace Evdavik.Destiny
 
             // At least two slices are required.
             m_part = int.MaxValue / N;
+            m_N = N;
         }
 
         public override double Draw()
@@ -108,13 +111,13 @@ namespace Evdavik.Destiny
             {
                 next = m_generator.Next();
             }
-            return next / m_part;
+            return Math.Min(next / m_part, m_N - 1);
         }
 
         public override double Draw(double niveau)
         {
             // Level 0.5 with N 3 gives 1073741823 / 715827882 = 1.
-            return ((int)(niveau * (double)int.MaxValue))/ m_part;
+            return Math.Min(((int)(niveau * (double)int.MaxValue))/ m_part, m_N - 1);
         }
 
         #region Codegeneration
