@@ -101,11 +101,11 @@ namespace Evdavik.Matrix {
             public Double __content__;
 
             /// <summary>
-            /// Ids are stored in ordinal order so the pair is symmetric; ties and case differences
-            /// otherwise are left to the comparer.
+            /// Ids are stored in case-insensitive ordinal order so the pair is symmetric; ties are
+            /// left to the comparer.
             /// </summary>
             public Wert(String id1, String id2) : this() {
-                if (String.Compare(id1, id2, StringComparison.Ordinal) <=0) {
+                if (String.Compare(id1, id2, StringComparison.OrdinalIgnoreCase) <=0) {
                     col1 = id1;
                     col2 = id2;
                 }
