@@ -97,9 +97,11 @@ namespace Evdavik.Destiny {
 
         public void Save(int loop, int period, int randomindex, double value)
             {
-			lock (m_stream) {
+			lock (m_syncRoot3) {
+			    long pos = m_stream.Position;
 			    m_stream.Seek(this.m_dataOffset + ((loop * RowLength + randomindex) * 8), SeekOrigin.Begin);
                 m_writer.Write(value);
+			    m_stream.Seek(pos, SeekOrigin.Begin);
 			    }
 
             }
