@@ -8,6 +8,16 @@ namespace StratNav.Tests
     public class RemoteDbgTests
     {
         [Fact]
+        public void TwoDebugSessionsCanBeOpenAtOnce()
+        {
+            var first = new DebugSession();
+            var second = new DebugSession();
+            ((System.IDisposable)second).Dispose();
+            ((System.IDisposable)first).Dispose();
+            ((System.IDisposable)new DebugSession()).Dispose();
+        }
+
+        [Fact]
         public void DebugSessionSendsATableToTheViewer()
         {
             string dir = Path.GetDirectoryName(typeof(RemoteDbgTests).Assembly.Location);
