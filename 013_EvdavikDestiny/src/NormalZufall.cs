@@ -41,7 +41,9 @@ namespace Evdavik.Destiny
         }
         public double NMy0(double sigma)
         {
-            return sigma * norm.qnorm(NextDouble());
+            double u;
+            do u = NextDouble(); while (u == 0);
+            return sigma * norm.qnorm(u);
         }
         public double NPositivMy1(double sigma)
         {
@@ -65,7 +67,9 @@ namespace Evdavik.Destiny
         }
         public double N(double mu, double sigma)
         {
-            m_lastqnorm = norm.qnorm(NextDouble());
+            double u;
+            do u = NextDouble(); while (u == 0);
+            m_lastqnorm = norm.qnorm(u);
             return m_last = mu + sigma * m_lastqnorm;
         }
         public double NPositiv(double mu, double sigma)
@@ -84,7 +88,9 @@ namespace Evdavik.Destiny
         }
         public double NMy0(double sigma)
         {
-            m_lastqnorm = norm.qnorm(NextDouble());
+            double u;
+            do u = NextDouble(); while (u == 0);
+            m_lastqnorm = norm.qnorm(u);
             return m_last= sigma * m_lastqnorm;
         }
         public double NPositivMy1(double sigma)
