@@ -9,6 +9,9 @@ namespace Evdavik.Distribution
 			if (disposing && components != null) {
 				components.Dispose ();
 			}
+			if (disposing && m_cabinet != null) {
+				m_cabinet.PropertyChanged -= m_cabinet_PropertyChanged;
+			}
 			base.Dispose (disposing);
 		}
 

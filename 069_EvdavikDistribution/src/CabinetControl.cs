@@ -35,6 +35,7 @@ namespace Evdavik.Distribution
 			// Null fills the drop-down with every registered distribution.
 			AllowedDistributions = null;
             m_empty = new Label { Text = "Kein Objekt", AutoSize = true, Location = new Point (5, 28) };
+			this.Controls.Add (m_empty);
 
 		}
 
@@ -106,7 +107,7 @@ namespace Evdavik.Distribution
 				{
 					string member = (string)boxDistribution.Items [i].GetType ().GetProperty ("Member").GetValue (boxDistribution.Items [i], null);
 
-					if (string.Equals (member, cabinet.Picked, StringComparison.OrdinalIgnoreCase)) // the cabinet's "fix" is the list's "Fix"
+					if (cabinet != null && string.Equals (member, cabinet.Picked, StringComparison.OrdinalIgnoreCase)) // the cabinet's "fix" is the list's "Fix"
 					{
 						index = i;
 						break;
@@ -128,6 +129,16 @@ namespace Evdavik.Distribution
 		{
 			try
 			{
+				if (m_cabinet == null)
+				{
+					if (m_currentControl != null)
+					{
+						Controls.Remove (m_currentControl as Control);
+						m_currentControl = null;
+					}
+					m_empty.Visible = true;
+					return;
+				}
 				var control = GetControl (m_cabinet.Picked);
 				// Validates before swapping, so the outgoing control commits its pending input.
 				this.ValidateChildren ();
