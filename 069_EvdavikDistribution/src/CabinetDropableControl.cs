@@ -76,6 +76,7 @@ namespace Evdavik.Distribution
 						m_Cabinet.PropertyChanged -= myCabinet_PropertyChanged;
 					}
 					m_Cabinet = value;
+					_CheckBox.Visible = true;
 					if (ValueModified != null)
 					{
 						ValueModified (this, EventArgs.Empty);
@@ -151,7 +152,8 @@ namespace Evdavik.Distribution
 			try {
 				g.FillRectangle (Brushes.White, r);
 				if (value != null && value.PickedFactory!=null) {
-					g.DrawString ("00", new Font ("Arial", 8.25f), Brushes.Black, r.Left, r.Top);
+					using (Font font = new Font ("Arial", 8.25f))
+						g.DrawString ("00", font, Brushes.Black, r.Left, r.Top);
 				}
 			} catch (Exception) {
 			}
@@ -167,7 +169,9 @@ namespace Evdavik.Distribution
 			set
 			{
 				// Sets the field rather than the Cabinet property, so ValueModified fires only
-				// once, from this setter.
+				// once, from this setter. The old cabinet is detached here.
+				if (m_Cabinet != null)
+					m_Cabinet.PropertyChanged -= myCabinet_PropertyChanged;
 				m_Cabinet = null;
 				m_singlevalue = value;
 				_CheckBox.Visible = false;
