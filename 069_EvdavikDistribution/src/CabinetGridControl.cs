@@ -79,7 +79,9 @@ namespace Evdavik.Distribution
 		{
 			if (m_DropImmediatly) {
 				// Opens the drop-down 100 ms later, after this call has returned and the grid has
-				// finished starting the edit.
+				// finished starting the edit. Any earlier timer is released first.
+				if (m_timer != null)
+					m_timer.Dispose();
 				m_timer = new System.Windows.Forms.Timer();
 				m_timer.Interval = 100;
 				m_timer.Start();
@@ -90,7 +92,9 @@ namespace Evdavik.Distribution
 		private void m_timer_Tick(object sender, EventArgs e)
 		{
 			// Stopped on the first tick, so the drop-down opens only once.
-			m_timer.Stop();
+			Timer timer = (Timer)sender;
+			timer.Stop();
+			timer.Dispose();
 			_CheckBox.Focus();
 			// Checking the button opens the drop-down through CheckStateChanged.
 			_CheckBox.CheckState = CheckState.Checked;
