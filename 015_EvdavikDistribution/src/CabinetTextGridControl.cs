@@ -109,10 +109,13 @@ namespace Evdavik.Distribution
 				_CheckBox.CheckState=CheckState.Unchecked;
 				// The 100 ms delay lets the grid finish showing the control before the dropdown
 				// opens.
+				if (m_timer != null)
+					m_timer.Dispose();
 				m_timer = new Timer();
 				m_timer.Interval = 100;
 				m_timer.Start();
-				// The timer is not disposed after it stops; a new one is made for each edit.
+				// A new timer is made for each edit; the earlier one is released above, and each is
+				// disposed on its tick.
 				m_timer.Tick+=new System.EventHandler(m_timer_Tick);
 			}
 		}
@@ -120,7 +123,9 @@ namespace Evdavik.Distribution
 		private void m_timer_Tick(object sender, System.EventArgs e)
 		{
 			// Stopped on the first tick, so it fires only once.
-			m_timer.Stop();
+			Timer timer = (Timer)sender;
+			timer.Stop();
+			timer.Dispose();
 			_CheckBox.Focus();
 			_CheckBox.CheckState = CheckState.Checked;
 		}
