@@ -45,8 +45,9 @@ namespace Evdavik.Distribution
                 LogNormalDistribution n = new LogNormalDistribution(p.ew, p.GetDevAbsolute());
                 // Samples quantiles 0 to 1 in steps of 0.01 and plots each quantile's x against
                 // the density there.
-                for (double d = 0; d <= 1; d += 0.01)
+                for (int i = 0; i <= 100; i++)
                 {
+                    double d = i / 100.0;
                     // Quantiles 0 and 1 are pulled inside to 0.00001 and 0.99999 to keep x finite.
                     double w = n.Draw(d == 0 ? 0.00001 : (d >= 1 ? 0.99999 : d));
                     double f = n.Dichte(w);
