@@ -156,7 +156,7 @@ namespace Evdavik.Elements.Chart
 			{
 				int width = (int)Math.Round((double)(this.width - topgap) / ticklabels.Count);
 				RectangleF r = new RectangleF(0, 0, width, labelheight);
-				StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center };
+				using (StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center })
 				foreach (KeyValuePair<double, string> kvp in ticklabels)
 				{
 					g.DrawRectangle(Pens.Black, r.X, r.Y, r.Width, r.Height);
@@ -177,8 +177,8 @@ namespace Evdavik.Elements.Chart
 				// Unbounded height lets long labels wrap within the cell width and report their
 				// full height.
 				SizeF constraint = new SizeF(width, 2147483647);
-				StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center };
 				labelheight = 0;
+				using (StringFormat sf = new StringFormat() { Alignment = StringAlignment.Center })
 				foreach (KeyValuePair<double, string> kvp in ticklabels)
 					labelheight = (int)Math.Round(Math.Max(labelheight, g.MeasureString(kvp.Value, tickfont, constraint, sf).Height));
 			}
