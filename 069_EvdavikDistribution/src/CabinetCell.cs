@@ -68,12 +68,17 @@ namespace Evdavik.Distribution
 			m_DropImmediatly = false;
 			// Value must be a Cabinet or a double here, or the CabinetOrDouble constructor throws.
 			ctl.EditedValue = new CabinetOrDouble (Value, rowIndex);
+			this.DataGridView.CurrentCellChanged -= DataGridView_CurrentCellChanged;
 			this.DataGridView.CurrentCellChanged += DataGridView_CurrentCellChanged;
 		}
 
 		private void DataGridView_CurrentCellChanged (object sender, EventArgs e)
 		{
-			// Clears the pressed look if the current cell moves while the button is held.
+			// Clears the pressed look if the current cell moves while the button is held. The handler
+			// removes itself once the current cell changes.
+			var grid = sender as DataGridView;
+			if (grid != null)
+				grid.CurrentCellChanged -= DataGridView_CurrentCellChanged;
 			if (m_pressed) {
 				m_pressed = false;
 				DataGridView.InvalidateCell (this);
