@@ -29,7 +29,7 @@ namespace Evdavik.Distribution
 		{
 			get {return base.CellTemplate;}
 			set {
-				if (value != null && !value.GetType ().IsAssignableFrom (typeof(CabinetCell))) {
+				if (value != null && !typeof(CabinetCell).IsAssignableFrom (value.GetType ())) {
 					throw new InvalidCastException ("Must be a CustomCell");
 				}
 				base.CellTemplate = value;
