@@ -129,6 +129,18 @@ namespace StratNav.Tests
 			Assert.IsType<Constant>(c.CreateDistribution());
 			Assert.Throws<InvalidOperationException>(() => c.GetIllustration("nosuch", true));
 		}
+
+		[Fact]
+		public void LegacyRelativeSpreadOfAnAbsoluteNormalIsLoaded()
+		{
+			var reg = (Distributions)Evdavik.Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("normal") == null) reg.Register(new Normalverteilung());
+			var xml = "<Cabinet><Picked>normal</Picked><Normal><Name>normal</Name><Absolute>true</Absolute><ew>200</ew><stdabw>0.1</stdabw></Normal></Cabinet>";
+			var c = (Cabinet)new System.Xml.Serialization.XmlSerializer(typeof(Cabinet)).Deserialize(new System.IO.StringReader(xml));
+			var p = (IllustrateNormal)c.PickedIllustration;
+			Assert.Equal(200, p.ew);
+			Assert.Equal(20, p.GetDevAbsolute(), 6);
+		}
 	}
 
 	/// <summary>Time series (083): a random walk is simulated over the years.</summary>
