@@ -138,7 +138,7 @@ namespace Evdavik.Elements.Table
             {
                 // The property table is created lazily on the first write, so cells without
                 // properties cost no Hashtable.
-                if (value != this.GetProperty(key, false))
+                if (!Equals(value, this.GetProperty(key, false)))
                 {
                     if (prop == null)
                     {
