@@ -216,9 +216,8 @@ namespace Evdavik.FlowLayoutDoc
 				else
 				{
 					object oldvalue;
-					// Compares references. Boxed value types such as float, bool or Color never
-					// compare equal here, so setting the same value again still fires both events.
-					if (prop.TryGetValue(key, out oldvalue) && value == oldvalue)
+					// Compares values, so setting the value already held fires no events.
+					if (prop.TryGetValue(key, out oldvalue) && Equals(value, oldvalue))
 						return;
 
 					// Fires before the store, so handlers still read the old value through
