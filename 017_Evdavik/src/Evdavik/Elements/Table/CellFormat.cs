@@ -692,7 +692,7 @@ namespace Evdavik.Elements.Table
 						default :
 							style = "solid"; break;
 					}
-					return string.Format("border{0}:{1} {2}px {3}; ",stylename,HtmlColor(p.Color),p.Width,style);
+					return string.Format(CultureInfo.InvariantCulture,"border{0}:{1} {2}px {3}; ",stylename,HtmlColor(p.Color),p.Width,style);
 				}
 			}
 			return string.Empty;
