@@ -186,7 +186,7 @@ namespace Evdavik.Elements.Table
 			}
 			// Headers keep at least 20 pixels even when empty.
 			rowHeader.Width = (int)Math.Max(20f, rowHeader.OptimalWidth(g)*m_zoom);
-			columnHeader.Height = (int)Math.Max(20f, columnHeader.OptimalHeight(g));
+			columnHeader.Height = (int)Math.Max(20f, columnHeader.OptimalHeight(g)*m_zoom);
 			g.Dispose();
 			PerformLayout();
 		}
