@@ -135,7 +135,7 @@ namespace Evdavik.Elements.Table
 			if (IsTableButton) return true;
 			rect.X = GetItemLeftScrolled(item);
 			if (rect.Left < 0) return false;
-			rect.Width = Items[item].width * m_zoom;
+			rect.Width = Items[item].width;
 			return true;
 		}
 
