@@ -240,9 +240,11 @@ namespace Evdavik.Elements.Table
         public void CreateHTML(HtmlOutput ho, ColumnWidths widths)
         {
             ho.htmltext.AppendFormat("\t<tr{0}>\n", HtmlStyle(false));
+            int index = 0;
             for (int i = 0; i < cells.Count; i++)
             {
-                cells[i].CreateHTML(Math.Max(Math.Max(widths[i].minwidth, widths[i].fixedwidth), widths[i].realwidth), ho);
+                cells[i].CreateHTML(Math.Max(Math.Max(widths[index].minwidth, widths[index].fixedwidth), widths[index].realwidth), ho);
+                index += cells[i].cspan();
             }
             ho.htmltext.Append("\t</tr>\n");
 
