@@ -552,7 +552,7 @@ namespace Evdavik.Elements.Table
                 var r = Rectangle.Round(a.FullRectangleScrolledZoomed);
                 // The drop-down button occupies the right 16 pixels of the cell and is only shown
                 // when the cell is focused and editable.
-                r.X = r.Right - 16;
+                r.X = r.Right - Math.Min(16, r.Width);
                 r.Width = Math.Min(16, r.Width);
                 ControlPaint.DrawComboButton(g, r, ButtonState.Normal);
             }
