@@ -58,7 +58,7 @@ namespace Evdavik.Elements.Table
                 {
                     // With two 16-pixel buttons on a 100-pixel cell starting at x 0, button 0
                     // spans 84 to 100 and button 1 spans 68 to 84.
-                    rc.X = rcfull.Right-ButtonWidth(i);
+                    rc.X = rcfull.Right-Math.Min(ButtonWidth(i), rcfull.Width);
                     rc.Width = Math.Min(ButtonWidth(i), rcfull.Width);
                     ControlPaint.DrawButton(g, rc, ButtonState.Normal);
 
@@ -82,7 +82,7 @@ namespace Evdavik.Elements.Table
                 // Same layout as Paint, so a click maps to the button drawn under it.
                 for (int i = 0; i < m_buttoncount; i++)
                 {
-                    rc.X = rcfull.Right - ButtonWidth(i);
+                    rc.X = rcfull.Right - Math.Min(ButtonWidth(i), rcfull.Width);
                     rc.Width = Math.Min(ButtonWidth(i), rcfull.Width);
                     if (rc.Contains(posX, posY))
                     {
