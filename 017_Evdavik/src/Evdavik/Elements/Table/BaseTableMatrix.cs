@@ -321,8 +321,7 @@ namespace Evdavik.Elements.Table
             if (PrintArea.IsEmpty) return false;
             if (m_printcolumns == null) return false;
 
-            // The first column of the area is never reported as a page's last column.
-            if (column <= PrintArea.cells.Left || column >= PrintArea.cells.Right) return false;
+            if (column < PrintArea.cells.Left || column >= PrintArea.cells.Right) return false;
             if (PageFirstColumn(column + 1)) return true;
             return column == PrintArea.cells.Right - 1;
         }
