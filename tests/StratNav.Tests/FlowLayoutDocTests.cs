@@ -87,5 +87,59 @@ namespace StratNav.Tests
             Assert.Equal(6.25f, items[2].Format.fontsize);
             Assert.Equal(4, items[2].Format.BottomPadding);
         }
+    
+
+        [Fact]
+        public void NestedLineKeepsRaisedTextOnTheOuterBaseline()
+        {
+            // issue 98: a base line whose large text sits above its top shifted its baseline twice
+            var small = new FlowTextElement("a", new CellFormat());
+            var big = new FlowTextElement("X", new CellFormat { fontsize = 20 });
+            var inner = new FlowLine { big };
+            var power = new BaseOffsetElement { Format = new CellFormat(), Scaler = new FontScaler(), Main = inner, Upper = new FlowTextElement("2", new CellFormat()) };
+            var outer = new FlowLine { small, power };
+
+            using (var bmp = new Bitmap(300, 100))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                var l = new FlowLayout(g, 300, false);
+                outer.Layout(l);
+                float Base(IFlowElement e)
+                {
+                    var a = new AlignArg(l) { Origin = LineAlignment.Base };
+                    e.GetAlignment(a);
+                    return e.Location.Y + a.Y;
+                }
+                Assert.Equal(Base(small), Base(big), 2);
+            }
+        }
+
+        [Fact]
+        public void LongParagraphWrapsAtWordsAndFractionsAndBracketsLayOut()
+        {
+            // issue 98: more than 32 words threw while wrapping; an empty fraction threw; a tall
+            // angle bracket got a NaN width
+            var cf = new CellFormat();
+            var doc = new FlowLayoutDocument();
+            doc.BeginParagraph();
+            doc.AddText(string.Join(" ", Enumerable.Range(1, 40).Select(i => "word" + i)), cf, false);
+            doc.EndParagraph();
+            var tall = new MatrixElement { Format = cf, Cells = Enumerable.Range(0, 4).Select(i => new IFlowElement[] { new FlowTextElement("r" + i, new CellFormat(cf)) }).ToArray() };
+            var bracket = new BracketElement(BracketMode.angle, BracketSide.both, tall) { Format = cf };
+            var div = new FlowDivElement { Format = cf };
+
+            using (var bmp = new Bitmap(300, 300))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                var l = new FlowLayout(g, 150, false);
+                doc.Layout(l);
+                Assert.True(doc.Single().Count > 2);
+                Assert.All(doc.Single(), line => Assert.True(line.Size.Width <= 150));
+                bracket.Layout(l);
+                Assert.True(bracket.Size.Width > tall.Size.Width && !float.IsNaN(bracket.Size.Width));
+                div.Layout(l);
+                Assert.Equal(0f, div.Size.Height);
+            }
+        }
     }
 }
