@@ -180,7 +180,12 @@ namespace norlebex.Risiken.Zielwert
 
                 return true;
             }
-            public void Reset() => m_currentArray = null;
+            public void Reset()
+            {
+                m_currentArray = null;
+                m_current = null;
+                Stack.Clear();
+            }
         }
     }
 
