@@ -73,6 +73,23 @@ namespace StratNav.Tests
             LicenseManager.Initialize();
         }
 
+        /// <summary>The licence list sorted by its version column (issue 98): "1.2.3" comes before "1.10.0", though both also read as
+        /// dates (1 Feb 2003, 1 Oct 2000).</summary>
+        [Fact]
+        public void LicenseList_SortsTheVersionColumnByVersion()
+        {
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                var a = new ListViewItem(new[] { "A", "1.2.3" });
+                var b = new ListViewItem(new[] { "B", "1.10.0" });
+                Assert.True(new ListViewItemComparer(1, SortOrder.Ascending).Compare(a, b) < 0);
+                Assert.True(new ListViewItemComparer(1, SortOrder.Descending).Compare(a, b) > 0);
+            }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
         [Fact]
         public void Activation_RefusedByServer_ReportsRefusalAndKeepsDialogOpen()
         {
