@@ -48,9 +48,8 @@ namespace norlebex.gesamtrating
                 var cell = row.AddCell(scale.name);
                 cell.fontsize = 8.25f;
                 cell.align = ContentAlignment.MiddleCenter;
-                // The heading row has three cells, so the span is 3. It widens to 4 when ShowPoD
-                // is on.
-                cell.colspan = Evdavik.Aggr.SimOptions.UIOptions.ShowPoD ? 4 : 3;
+                // The heading row has three cells, so the span is 3.
+                cell.colspan = 3;
                 row.CellPadding = 1;
             }
 
