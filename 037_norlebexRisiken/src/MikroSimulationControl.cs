@@ -252,6 +252,7 @@ namespace norlebex.Risiken
 	    {
 		    if( disposing )
 		    {
+			    SetRisiko(null, m_currency);
 			    if(components != null)
 			    {
 				    components.Dispose();
