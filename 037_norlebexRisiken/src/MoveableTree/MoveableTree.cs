@@ -660,10 +660,12 @@ namespace norlebex.Risiken.MoveableTree
 				XmlSerializer serializer = new XmlSerializer(typeof(NodeBox));
 
 				// Create a filestream around the file to read data from
-				FileStream fsRead = new FileStream(ofdSaveTmpFile.FileName, FileMode.Open);
-				moveableGrid1.Clear();
-				m_root = (NodeBox)serializer.Deserialize(fsRead);
-				fsRead.Close();
+				using (FileStream fsRead = new FileStream(ofdSaveTmpFile.FileName, FileMode.Open))
+				{
+					moveableGrid1.Clear();
+					m_root = (NodeBox)serializer.Deserialize(fsRead);
+					fsRead.Close();
+				}
 				AddRoot();
 			}
 		}
