@@ -277,7 +277,7 @@ namespace norlebex.Risiken
                     }
                     
                     // Fremdwährungen
-                    if (Fremdwährungen)
+                    if (Fremdwährungen && m_währung1 != null && m_währung2 != null)
                     { 
                         foreach (var fw in m_setup.Lines.OfType<FWSchwankungLine>())
                         {
