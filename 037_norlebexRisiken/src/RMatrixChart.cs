@@ -133,6 +133,8 @@ namespace norlebex.Risiken
 				if(item.risk!=null)
             		g.DrawString(item.risk.nr.ToString(),f,Brushes.White,rc,sf);
 			}
+			f.Dispose();
+			sf.Dispose();
 			
 		}
 		
@@ -218,10 +220,10 @@ namespace norlebex.Risiken
 			
 			// setze Kugeln zusammen
 			double radiusquad = Math.Sqrt(18);
-			for (int i = 0; i < m_data.Count-2; i++) {
+			for (int i = 0; i < m_data.Count-1; i++) {
 				float x1 = XAxis.ScaleValue(m_data[i].x);
 				float y1 = YAxis.ScaleValue(m_data[i].y);
-				for (int j = i+1; j < m_data.Count-1; ) {
+				for (int j = i+1; j < m_data.Count; ) {
 					float delta_x = x1 - XAxis.ScaleValue(m_data[j].x);
 					float delta_y = y1 - YAxis.ScaleValue(m_data[j].y);
 					double delta = (float)Math.Sqrt(delta_x*delta_x+delta_y*delta_y);
