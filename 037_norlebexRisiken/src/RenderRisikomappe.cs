@@ -287,8 +287,8 @@ namespace norlebex.Risiken
             RenderLine(table, t["Massnahmen.Durchfuehrung"] + " " + t["Massnahmen.Beginn"], EmptyDate(m.Durchfuehrung_Begin), true);
             RenderLine(table, t["Massnahmen.Durchfuehrung"] + " " + t["Massnahmen.Ende"], EmptyDate(m.Durchfuehrung_Ende), true);
             RenderLine(table, t["Massnahmen.Durchfuehrung"] + " " + t["Massnahmen.durch"], m.Durchfuehrung_Durch, true);
-            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"], m.Feststellung_durch, true);
-            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"] + " " + t["Massnahmen.durch"], EmptyDate(m.Feststellung_am), false);
+            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"], EmptyDate(m.Feststellung_am), true);
+            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"] + " " + t["Massnahmen.durch"], m.Feststellung_durch, false);
         }
 
         public void RowReaktiv(TableDef table, int nr, ReaktiveMassnahme m)
@@ -319,8 +319,8 @@ namespace norlebex.Risiken
             RenderLine(table, t["Massnahmen.Kosten"], einfuehrungskosten, true);
             RenderLine(table, t["Massnahmen.Freigegeben"] + " " + t["Massnahmen.durch"], m.Freigegeben_durch, true);
             RenderLine(table, t["Massnahmen.Freigegeben"] + " " + t["Massnahmen.am"], EmptyDate(m.Freigegeben_am), true);
-            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"], m.Feststellung_durch, true);
-            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"] + " " + t["Massnahmen.durch"], EmptyDate(m.Feststellung_am), false);
+            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"], EmptyDate(m.Feststellung_am), true);
+            RenderLine(table, t["Massnahmen.Einsatzfaehigkeit"] + " " + t["Massnahmen.durch"], m.Feststellung_durch, false);
         }
 
         public void RowSchaden(TableDef table, string name, int index, bool keeptogether = true)
