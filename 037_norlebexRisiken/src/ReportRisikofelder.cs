@@ -57,9 +57,9 @@ namespace norlebex.Risiken
 				tr.AddCell(item.bezeichnung);
 			}
 
-			// The number of body rows is the length of the longest field list. Max throws if the
-			// catalog is empty.
-			int mx = k.katalog.Max(x => x.risikofelder.Length);
+			// The number of body rows is the length of the longest field list. An empty
+			// catalog gives no body rows.
+			int mx = k.katalog.Select(x => x.risikofelder.Length).DefaultIfEmpty(0).Max();
 			for (int i = 0; i < mx; i++)
 			{
 				tr = this.table.AddRow();
