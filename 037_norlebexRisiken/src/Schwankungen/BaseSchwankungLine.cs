@@ -71,8 +71,8 @@ namespace norlebex.Risiken.Schwankungen
 
         public void UpdateAbsolutwerte()
         {
-            // Any failure in formatting or simulation is swallowed, leaving the labels and charts
-            // from the last successful run.
+            // Any failure in formatting or simulation is written to the debug output, leaving the
+            // labels and charts from the last successful run.
             try
             {
                 if (m_basis!=null)
@@ -102,15 +102,17 @@ namespace norlebex.Risiken.Schwankungen
                 // null call draws the relative chart.
                 m_pictureAbs.Image = m_arp.CreateImage(this);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                m_arp = null;
+                Debug.WriteLine(ex);
             }
             
         }
 
         public Image CreateBigImage(IBasiswerte basis)
         {
-            // Returns null until UpdateAbsolutwerte has created a simulation.
+            // Returns null until UpdateAbsolutwerte has created a simulation, or after a failed run.
             return m_arp?.CreateBigImage(m_startyear, basis);
         }
 
