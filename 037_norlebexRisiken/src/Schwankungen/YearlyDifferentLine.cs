@@ -56,8 +56,9 @@ namespace norlebex.Risiken.Schwankungen
                 for (int i = 0; i < planungen.Length; i++)
                     m_boxyears.Items.Add(planungen[i].Stichtag.ToShortDateString());
                 // Selecting index 0 raises SelectedIndexChanged and therefore DataChanged. With no
-                // plans, setting index 0 on an empty list throws.
-                m_boxyears.SelectedIndex = 0;
+                // plans no year is selected.
+                if (m_boxyears.Items.Count > 0)
+                    m_boxyears.SelectedIndex = 0;
             }
         }
         public void SetDocument(Evdavik.Aggr.SchwankungenDocument doc)
