@@ -215,7 +215,10 @@ namespace norlebex.Risiken
 
 		public void AddLine(VarAnteilMengeDefinition va, int index)
 		{
-			m_lines.Add(new Line(tableLayoutPanel1, this.errorProvider1, index, va));
+			var line = new Line(tableLayoutPanel1, this.errorProvider1, index, va);
+			line.PosVarAnteil = m_pos;
+			line.NegVarAnteil = m_neg;
+			m_lines.Add(line);
 			this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
 		}
 
@@ -289,6 +292,8 @@ namespace norlebex.Risiken
 
 		protected override void Dispose(bool disposing)
 		{
+			if (disposing)
+				VariableAnteile.AsymmetricChanged -= new EmptyEventHandler(OnAsymmetricChanged);
 			if (disposing && components != null)
 				components.Dispose();
 			base.Dispose(disposing);
