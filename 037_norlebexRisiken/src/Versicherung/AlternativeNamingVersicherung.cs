@@ -164,7 +164,7 @@ namespace norlebex.Risiken.Versicherung {
             descriptions.Add(new AlternativeDescription() {
               Alternative = descriptions.Count
             , Buendel = i
-            , Label = $"{StyleName[0]} Mix {i} {s.MixMemberName}"
+            , Label = $"{StyleName[2]} Mix {i} {s.MixMemberName}"
             , Variante = 'E'
             , VID = s.vid
             });
