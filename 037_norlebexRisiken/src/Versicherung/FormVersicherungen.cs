@@ -38,6 +38,7 @@ namespace norlebex.Risiken.Versicherung
         public void SetData(Versicherungen value)
         {
             this.LockPaint = true;
+            for (int i = Controls.Count - 1; i >= 0; i--) if (Controls[i] != PictureBox1) Controls[i].Dispose();
             Controls.Clear();
 
             versicherungskategorien kategorien = VersicherungExtension.versicherungskategorien;
@@ -74,7 +75,7 @@ namespace norlebex.Risiken.Versicherung
 
                         bullet.Size = new Size(10, 12);
 
-                        bullet.Location = new Point(this.AutoScrollPosition.X + headerbutton.Location.X, this.AutoScrollPosition.Y + polizzenbottom + 4);
+                        bullet.Location = new Point(headerbutton.Location.X, polizzenbottom + 4);
 
                         bullet.UseMnemonic = false;
                         this.Controls.Add(bullet);
@@ -90,7 +91,7 @@ namespace norlebex.Risiken.Versicherung
                             ForeColor = Color.DarkBlue,
                             Text = item.police,
                             Size = sf.ToSize(),
-                            Location = new Point(this.AutoScrollPosition.X + headerbutton.Location.X + 10, this.AutoScrollPosition.Y + polizzenbottom + 4),
+                            Location = new Point(headerbutton.Location.X + 10, polizzenbottom + 4),
                             UseMnemonic = false
                         };
 
@@ -111,6 +112,7 @@ namespace norlebex.Risiken.Versicherung
             }
 
             g.Dispose();
+            font.Dispose();
 
             // Controls.Clear removed it as well. It is added last so it sits at the back of the
             // z-order, behind the headers and labels.
