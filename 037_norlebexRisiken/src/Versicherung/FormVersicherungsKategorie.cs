@@ -98,7 +98,8 @@ namespace norlebex.Risiken.Versicherung
       for (int i = 0; i < vv.Count; i++)
       {
         lines[i].Versicherung = vv[i];
-        lines[i].Risiken = from r in risiken where r.HasVersicherung(vv[i]) select r;
+        var vi = vv[i];
+        lines[i].Risiken = from r in risiken where r.HasVersicherung(vi) select r;
       }
     }
     #endregion Methoden
@@ -127,7 +128,11 @@ namespace norlebex.Risiken.Versicherung
           else
           {
             for (i = value; i < l; i++)
+            {
               Controls.Remove(lines[i]);
+              lines[i].VDelete -= Delete_Click;
+              lines[i].Dispose();
+            }
             // Removed lines are also dropped from the list, which keeps lines aligned with vv.
             lines.RemoveRange(value, lines.Count - value);
           }
