@@ -72,7 +72,7 @@ namespace norlebex.Risiken.data
 
         public double BasisWert { get; }
 
-        public string BasisGroesse => m_relevanz.basis;
+        public string BasisGroesse => m_relevanz?.basis;
 
         public IRisikoRelevanzSkala Skala { get; }
 
