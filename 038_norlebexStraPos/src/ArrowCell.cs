@@ -72,22 +72,27 @@ namespace norlebex.StraPos
 				{
 					if (frompoint != topoint)
 					{
-						AdjustableArrowCap customEndCap = new AdjustableArrowCap(2f, 2f);
+						using (AdjustableArrowCap customEndCap = new AdjustableArrowCap(2f, 2f))
 						// Line thickness rises with weight: weight 0 gives 2 pixels, weight 2
 						// gives 6.
-						Pen pen = new Pen(Color.Black, (weight + 1) * 2)
+						using (Pen pen = new Pen(Color.Black, (weight + 1) * 2)
 						{
 							CustomEndCap = customEndCap
-						};
-						// The arrow runs between step centres at 2*point + 1 units, so step 0 is
-						// centred at one unit.
-						g.DrawLine(pen, (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f);
+						})
+						{
+							// The arrow runs between step centres at 2*point + 1 units, so step 0 is
+							// centred at one unit.
+							g.DrawLine(pen, (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f);
+						}
 					}
 					else
 					{
 						// With no move, a short vertical bar marks the position instead of an
 						// arrow.
-						g.DrawLine(new Pen(Color.Black, (weight + 1) * 2), (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f - 3f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f + 3f);
+						using (Pen markPen = new Pen(Color.Black, (weight + 1) * 2))
+						{
+							g.DrawLine(markPen, (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f - 3f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f + 3f);
+						}
 					}
 				}
 			}
