@@ -135,6 +135,7 @@ namespace norlebex.StraPos
 			e.Graphics.SmoothingMode = SmoothingMode.AntiAlias;
 			int num = 0;
 			int num2 = items.Length;
+			using (format)
 			using (Brush brush = new SolidBrush(Color.FromArgb(0, 25, 64)))
 			using (Font font = new Font("Arial", 10f, FontStyle.Regular))
 			using (Font font2 = new Font("Arial", 10f, FontStyle.Bold))
