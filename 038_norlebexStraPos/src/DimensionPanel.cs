@@ -47,6 +47,13 @@ namespace norlebex.StraPos
 			{
 				components.Dispose();
 			}
+			if (disposing && inventar != null)
+			{
+				inventar.RiskInsert -= InsertRisk;
+				inventar.RiskDelete -= DeleteRisk;
+				foreach (StrategieDimension dimension in inventar.dimensionen)
+					dimension.Rename -= RenameRisk;
+			}
 			base.Dispose(disposing);
 		}
 
@@ -175,7 +182,14 @@ namespace norlebex.StraPos
 		protected void InitPanel()
 		{
 			SuspendLayout();
+			Control[] oldControls = Enumerable.OfType<Control>(Controls).Where(c => c != NeueDimension).ToArray();
+			Font oldTitleFont = title?.Font;
 			Controls.Clear();
+			foreach (Control oldControl in oldControls)
+			{
+				oldControl.Dispose();
+			}
+			oldTitleFont?.Dispose();
 			// Controls.Clear also removes the add button, so it is put back each time.
 			Controls.Add(NeueDimension);
 			count = 0;
@@ -262,10 +276,15 @@ namespace norlebex.StraPos
 		protected override void OnPaintBackground(PaintEventArgs pevent)
 		{
 			base.OnPaintBackground(pevent);
-			System.Drawing.Drawing2D.LinearGradientBrush linearGradientBrush = new System.Drawing.Drawing2D.LinearGradientBrush(new PointF(0f, 0f), new PointF(0f, Height), BaseColors.LighterBackground, BaseColors.LighterBackground);
-			pevent.Graphics.FillRectangle(linearGradientBrush, pevent.ClipRectangle);
+			using (System.Drawing.Drawing2D.LinearGradientBrush linearGradientBrush = new System.Drawing.Drawing2D.LinearGradientBrush(new PointF(0f, 0f), new PointF(0f, Height), BaseColors.LighterBackground, BaseColors.LighterBackground))
+			{
+				pevent.Graphics.FillRectangle(linearGradientBrush, pevent.ClipRectangle);
+			}
 			Rectangle r = new Rectangle(0, 0, Width - 1, Height - 1);
-			pevent.Graphics.DrawRectangle(new Pen(BaseColors.LightestBackground), r);
+			using (Pen pen = new Pen(BaseColors.LightestBackground))
+			{
+				pevent.Graphics.DrawRectangle(pen, r);
+			}
 		}
 
 		public void OnTitleSelect(object sender, LinkLabelLinkClickedEventArgs e)
