@@ -54,12 +54,12 @@ namespace norlebex.StraPos
     //========================================================================
     public void DeleteRisk(StrategieDimension risk)
     {
-      // Returns straight after removal, so the panel is not refreshed for deletions.
+      // Stops searching straight after removal, then refreshes the panel.
       foreach (StrategieNode node in Nodes)
         if (node.str == risk)
         {
           Nodes.Remove(node);
-          return;
+          break;
         }
       form?.InitPanel();
     }
