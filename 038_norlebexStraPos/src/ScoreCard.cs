@@ -80,6 +80,7 @@ namespace norlebex.StraPos
 			g.DrawLine(dash, 0, h, size.Width, h);
 			g.DrawLine(dash, 0, 2 * h, size.Width, 2 * h);
 			g.DrawLine(dash, deltaW, h, deltaW, 2 * h);
+			dash.Dispose();
 		}
 
 		public override void render(RenderLayoutArgs r)
