@@ -39,8 +39,8 @@ namespace norlebex.StraPos
 		public int Ampel(float w)
 		{
 			int ampsign = -1;
-			// Without both thresholds no light can be set; -1 is shown as white.
-			if (float.IsNaN(SchwelleGelb) | float.IsNaN(SchwelleRot))
+			// Without both thresholds and a value no light can be set; -1 is shown as white.
+			if (float.IsNaN(SchwelleGelb) | float.IsNaN(SchwelleRot) | float.IsNaN(w))
 				return -1;
 			if (SchwelleGelb < SchwelleRot)
 			{
