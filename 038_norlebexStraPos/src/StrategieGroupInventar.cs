@@ -95,7 +95,7 @@ namespace norlebex.StraPos
 				if (RiskDelete != null)
 					RiskDelete(strat);
 				m_dimensionen.Remove(strat);
-				return false;
+				return true;
 			}
 			return false;
 		}
