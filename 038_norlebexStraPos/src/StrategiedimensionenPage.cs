@@ -183,14 +183,16 @@ namespace norlebex.StraPos
 					{
 						StrategieGroupInventar strategieGroupInventar = this.si.FindGroup("S");
 						katalogDimension = (KatalogDimension)this.Stossrichtung.Items[i];
-						strategieGroupInventar.Add(new StrategieDimension(katalogDimension));
+						this.sr = new StrategieDimension(katalogDimension);
+						strategieGroupInventar.Add(this.sr);
 						flag = true;
 					}
 				}
 				// Text matching no catalogue item becomes a free dimension under the key "Sx".
 				if (!flag)
 				{
-					this.si.FindGroup("S").Add(new StrategieDimension("Sx", this.Stossrichtung.Text));
+					this.sr = new StrategieDimension("Sx", this.Stossrichtung.Text);
+					this.si.FindGroup("S").Add(this.sr);
 				}
 			}
 			if (this.wk != null && this.Wertschoepfung.Text != this.wk._titel)
@@ -207,14 +209,16 @@ namespace norlebex.StraPos
 					{
 						StrategieGroupInventar strategieGroupInventar2 = this.si.FindGroup("W");
 						katalogDimension = (KatalogDimension)this.Wertschoepfung.Items[i];
-						strategieGroupInventar2.Add(new StrategieDimension(katalogDimension));
+						this.wk = new StrategieDimension(katalogDimension);
+						strategieGroupInventar2.Add(this.wk);
 						flag2 = true;
 					}
 				}
 				if (!flag2)
 				{
 					// The free value chain dimension uses the key "Wx".
-					this.si.FindGroup("W").Add(new StrategieDimension("Wx", this.Wertschoepfung.Text));
+					this.wk = new StrategieDimension("Wx", this.Wertschoepfung.Text);
+					this.si.FindGroup("W").Add(this.wk);
 				}
 			}
 		}
