@@ -688,6 +688,8 @@ namespace norlebex.StraPos.forms
 		{
 			this.massnahmen = massnahmen;
 			CTab.Data = str;
+			int prevsel = lastsel;
+			lastsel = -1;
 			ListBoxMassnahmen.Items.Clear();
 			// An empty collection gets one blank measure, so the list always has an entry at index
 			// 0 to select.
@@ -700,11 +702,11 @@ namespace norlebex.StraPos.forms
 			{
 				ListBoxMassnahmen.Items.Add(massnahmen[i].bezeichnung);
 			}
-			// lastsel carries over from an earlier call; it is assumed to still be a valid index
-			// into the new collection, and SelectedIndex throws if it is out of range.
-			if (lastsel >= 0)
+			// The index shown before this call is selected again when it exists in the new
+			// collection; the measure is always reloaded because lastsel was reset.
+			if (prevsel >= 0 && prevsel < massnahmen.count)
 			{
-				ListBoxMassnahmen.SelectedIndex = lastsel;
+				ListBoxMassnahmen.SelectedIndex = prevsel;
 			}
 			else
 			{
