@@ -32,6 +32,7 @@ namespace norlebex.StraPos.forms {
 			this.tabitems = tabitems;
 			this.cursel = cursel;
 			InitializeComponent();
+			ResourceCulture.Handle(this);
 
 			Kategorie.BackColor = BaseColors.LighterBackground;
 			Soll.BackColor = BaseColors.LighterBackground;
