@@ -182,7 +182,7 @@ public class StrategieRisiken : Evdavik.BaseCtrl.BaseControl
 			list.Add(r);
 		}
 		// copy back
-		ri.list = risiken;
+		ri.list = list;
 	}
 	
 	public void SetData(Risikoinventar ri, StrategieDimension str)
@@ -274,12 +274,12 @@ public class StrategieRisiken : Evdavik.BaseCtrl.BaseControl
 		case "MoveUp":
 			tab.SwapLineData(Table.table.CellFocus.Y, Table.table.CellFocus.Y-1);
 			risiken.Insert(Table.table.CellFocus.Y-1, risiken[Table.table.CellFocus.Y]);
-			risiken.RemoveAt(Table.table.CellFocus.Y);
+			risiken.RemoveAt(Table.table.CellFocus.Y+1);
 			Table.table.CellFocus = new Point(Table.table.CellFocus.X, Table.table.CellFocus.Y-1);
 			break;
 		case "MoveDown":
 			tab.SwapLineData(Table.table.CellFocus.Y, Table.table.CellFocus.Y+1);
-			risiken.Insert(Table.table.CellFocus.Y+1, risiken[Table.table.CellFocus.Y]);
+			risiken.Insert(Table.table.CellFocus.Y+2, risiken[Table.table.CellFocus.Y]);
 			risiken.RemoveAt(Table.table.CellFocus.Y);
 			Table.table.CellFocus = new Point(Table.table.CellFocus.X, Table.table.CellFocus.Y+1);
 			break;
@@ -303,6 +303,7 @@ public class StrategieRisiken : Evdavik.BaseCtrl.BaseControl
 		r.PlanWert = (float)matrix[line, 4].Value;
 		r.IstWert = (float)matrix[line, 5].Value;
 		r.Sensitivitaet = (float)matrix[line, 7].Value;  // enter sensitivity
+		r.Bemerkung = (string)matrix[line, 9].Value;
 		matrix[line, 6].Value = r.Abweichung;
 		matrix[line, 8].Value = r.Delta;
 		matrix[line, 9].Value = r.Bemerkung;
