@@ -54,7 +54,7 @@ namespace norlebex.EP
                 // If the table is wider than the page, the first column is narrowed by the
                 // overflow.
                 if (table.size.Width > r.pagewidth)
-                    table.Columns[0].fixedwidth = (int)Math.Round(table.Columns[1].realwidth - (table.size.Width - r.pagewidth));
+                    table.Columns[0].fixedwidth = (int)Math.Round(table.Columns[0].realwidth - (table.size.Width - r.pagewidth));
             }
             table.Render(r.g);
         }
