@@ -79,7 +79,8 @@ namespace norlebex.EP
                     corners[i] = locate(i, theaxis.scalevalue(-data[i]));
                  else 
                     corners[i] = locate(i, theaxis.scalevalue(-5));
-            g.FillPolygon(new System.Drawing.SolidBrush(Color.LightGreen), corners);
+            using (var fill = new System.Drawing.SolidBrush(Color.LightGreen))
+                g.FillPolygon(fill, corners);
 
             // Each ring is drawn as a polygon through every spoke at the same scaled distance, so
             // the grid has as many corners as there are perspectives.
@@ -215,6 +216,7 @@ namespace norlebex.EP
                     radar[i].X = (float)(Math.Cos(g1) * radius);
                     radar[i].Y = (float)(Math.Sin(g1) * radius);
 
+                    if (corrected) labelsri[i] = hlabels[i].render(r.g, 70);
                     var point = locate(i, 1);
                     labelsri[i].Offset((int)Math.Round(point.X - dimension[i].Width),
                                       (int)Math.Round(point.Y - dimension[i].Height));
@@ -225,9 +227,8 @@ namespace norlebex.EP
                 // The shrink is applied at most once: corrected alternates, so a second pass
                 // always ends the loop.
                 corrected = bounds.Height > r.firstpageheight && mustfit && !corrected;
-                // Subtracts the overflow measured against half the page height, a larger step than
-                // the plain overflow.
-                if (corrected) radius -= (bounds.Height - r.firstpageheight / 2f);
+                // Subtracts the overflow beyond the page height.
+                if (corrected) radius -= (bounds.Height - r.firstpageheight);
             } while (corrected);
                 bounds.Width +=  SpiderRenderInfo.c;
                 bounds.Height += SpiderRenderInfo.c;
