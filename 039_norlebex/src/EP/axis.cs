@@ -59,7 +59,7 @@ namespace norlebex.EP
             index++;
             // Stops once the next major line would pass max; with -5..-1 and spacing 2 it yields
             // -3 and -1.
-            if (majorgrid * index <= maxvalue - minvalue)
+            if (majorgrid != 0 && majorgrid * index <= maxvalue - minvalue)
             {
                 value = scalevalue(minvalue + index * majorgrid);
                 return true;
@@ -72,7 +72,7 @@ namespace norlebex.EP
             do
             {
                 index++;
-                if (minorgrid * index > maxvalue - minvalue) return false;
+                if (minorgrid == 0 || minorgrid * index > maxvalue - minvalue) return false;
             } while (Math.IEEERemainder(minorgrid * index, majorgrid) == 0);
             value = scalevalue(minvalue + index * minorgrid);
             return true;
