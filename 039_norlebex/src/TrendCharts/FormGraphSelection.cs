@@ -161,7 +161,7 @@ public class FormGraphSelection : Form
 	/// </summary>
 	public static void doselect(Evdavik.Documents.IDocument doc)
 	{
-		FormGraphSelection formGraphSelection = new FormGraphSelection
+		using FormGraphSelection formGraphSelection = new FormGraphSelection
 		{
 			Trend = doc.Get(UP.TrendCharts)
 		};
