@@ -167,7 +167,7 @@ namespace norlebex.TrendCharts
 							};
 							for (int i = 0; i < jas.Length; i++)
 							{
-								int pt1 = series.Points.AddXY(jas[i].startdate, jas[i][part.Name]);
+								int pt1 = series.Points.AddXY(jas[i].enddate, jas[i][part.Name]);
 								// An infinite value cannot be plotted, so it becomes an empty
 								// point styled by EmptyPointStyle.
 								if (double.IsInfinity(series.Points[pt1].YValues[0]))
