@@ -113,7 +113,7 @@ namespace norlebex.uprofil
 			// Adds a note only when a comment is requested, and a NaN-rating note only when the
 			// statement adds none of its own; the node always stays printable.
 			if (comment != null) {
-				Jahresabschluesse.Content.letzter().PrintComment (ref comment);
+				ja.PrintComment (ref comment);
 				if (string.IsNullOrEmpty (comment) & double.IsNaN (Finanzkennzahlen().Rating ())) {
 					comment = "Nicht alle Werte berechenbar";
 				}
