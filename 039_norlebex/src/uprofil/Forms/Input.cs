@@ -102,7 +102,7 @@ namespace norlebex.uprofil.Forms
 			// belonging to sections[i].
 			var plan = jac.Input[formname] ?? throw new System.ArgumentException("Form " + formname + " not defined");
 			m_boxes = sections
-				.Select(x => new GenericJABox() { Text = plan.FindSection(x).langde })
+				.Select(x => new GenericJABox() { Text = plan.FindSection(x)?.langde })
 				.ToArray();
 		}
 
