@@ -63,7 +63,7 @@ namespace norlebex.uprofil
 
 		public override NodeID NodeUniqueID {
 			get {
-				return new NodeID ("#JA#\\\\" + m_id + "\\\\" + NodeName);
+				return new NodeID ("#JA#\\\\" + JAID + "\\\\" + NodeName);
 			}
 		}
 
