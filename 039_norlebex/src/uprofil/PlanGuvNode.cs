@@ -88,6 +88,8 @@ namespace norlebex.uprofil
       base.Activate ();
 
       m_transfer.Disabled = false;
+      form.ForceDataToForm -= new ForceDataToFormEventHandler (OnForceUpdate);
+      form.ForceDataToForm += new ForceDataToFormEventHandler (OnForceUpdate);
     }
 
     /// <summary>
@@ -165,6 +167,7 @@ namespace norlebex.uprofil
       base.Deactivate ();
 
       m_transfer.Disabled = true;
+      form.ForceDataToForm -= new ForceDataToFormEventHandler (OnForceUpdate);
     }
 
     public override void FromForm ()
