@@ -33,11 +33,12 @@ namespace norlebex.uprofil
         /// </summary>
         private void InitializeComponent()
         {
+            this.components = new System.ComponentModel.Container();
             this.ApplyButton = new System.Windows.Forms.Button();
             this.LabelProzent = new System.Windows.Forms.Label();
             this.VorgabeControl = new System.Windows.Forms.Label();
             this.ProzentControl = new Evdavik.BaseCtrl.PercentBox();
-            this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider();
+            this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider(this.components);
             this.CurrencyControl = new System.Windows.Forms.Label();
             this.InputControl = new System.Windows.Forms.TextBox();
             this.LabelControl = new System.Windows.Forms.Label();
