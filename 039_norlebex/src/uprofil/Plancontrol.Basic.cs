@@ -333,7 +333,7 @@ namespace norlebex.uprofil
 
                 // No LockPercent here, so the TextChanged handler recomputes the percent column
                 // from the quoted figure.
-                InputControl.Text = m_currency.Format(q);
+                InputControl.Text = FormatString.Format(q);
 
                 ForceModifyMember?.Invoke(this, JAMember, q);
                 ForceDataToForm?.Invoke(this);
