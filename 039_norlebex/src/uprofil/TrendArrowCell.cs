@@ -40,6 +40,7 @@ namespace norlebex.uprofil
 				g.DrawPath(Pens.Black, p);
 				g.Restore(state);
 			}
+			p.Dispose();
 		}
 
 		public override string HtmlString(int width)
