@@ -399,9 +399,8 @@ namespace teldarel.data
 
             for (int i = 0; i < r.Length; ++i)
             {
-                // Smooth is taken from the shared current instance, not from m_gewichte used for
-                // Rating().
-                r [i] = new RatingBewertung(rconstants.kennzahlen [i], z [i], GewichteFinanzrating.CurrentInstance.Smooth, vz [i]);
+                // Smooth is taken from the rating's own weights, the same used for Rating().
+                r [i] = new RatingBewertung(rconstants.kennzahlen [i], z [i], ((f as MehrjahresFinanzrating)?.m_gewichte ?? GewichteFinanzrating.CurrentInstance).Smooth, vz [i]);
             }
             return r;
         }
