@@ -74,7 +74,7 @@ namespace teldarel.data
             }
             return string.Format(
                 CultureInfo.InvariantCulture,
-                "{0} - {1}/{2} + temp / {2}", ToDoubleString(m), ToDoubleString(-werte[i]), ToDoubleString(f * (werte[i - 1] - werte[i]))
+                "{0} - {1}/{2} - temp / {2}", ToDoubleString(m), ToDoubleString(-werte[i]), ToDoubleString(f * (werte[i - 1] - werte[i]))
             );
         }
     }
