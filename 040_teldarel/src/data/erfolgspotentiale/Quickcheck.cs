@@ -362,10 +362,10 @@ namespace teldarel.data.erfolgspotentiale
                 var px = item[index];
                 if (px != null)
                 {
-                    // Out-of-range input is stored as -1. get_wichtung reads that back as 0, but
-                    // score() would index EPGewichte with -1 and throw IndexOutOfRangeException.
+                    // Out-of-range input is stored as 0, the "irrelevant" weight, which is also
+                    // what get_wichtung reads back.
                     if (value < 0 | value > 2)
-                        px.wichtung = -1;
+                        px.wichtung = 0;
                     else
                         px.wichtung = value;
                 }
