@@ -105,7 +105,7 @@ namespace teldarel.data.erfolgspotentiale.definition
                     return -1;
                 for (int i = 0; i < frage.options.Length; i++)
                 {
-                    if (Math.Abs(frage.options[i].value - antwort) < 0.001)
+                    if (Math.Abs(-frage.options[i].value - antwort) < 0.001)
                         return i;
                 }
             }
