@@ -104,8 +104,7 @@ namespace teldarel.data
             double delta = 0.3;
             foreach (int i in q)
             {
-                branchenantwort bf = this.Find(i);
-                bf = m_items[ii];
+                branchenantwort bf = m_items.Last(a => a.nr == i);
                 if (ii == katalog.fragen.Length / 2.0)
                 {
                     delta = 0.15;
