@@ -127,12 +127,13 @@ namespace teldarel.uprofil.data
         private double SensitivitaetZins(IPropertyAccessor<double> result)
         {
             Jahresabschluss alternative = new JAAlternativeManager(m_snapshot, null).Alternative;
-            // The interest shock goes through the shared context rather than the copy, so the
-            // raised rate stays in m_context for every later Apply that reads it.
-            m_context["ImpliziterZinssatz"] = alternative["ImpliziterZinssatz"] + 0.01;
+            // The interest shock goes through a context of its own rather than the copy, so the
+            // raised rate never reaches m_context or any later Apply that reads it.
+            ModificationContext zinsContext = new ModificationContext();
+            zinsContext["ImpliziterZinssatz"] = alternative["ImpliziterZinssatz"] + 0.01;
 
             if (m_norm != null)
-                m_norm.Apply(alternative, m_context);
+                m_norm.Apply(alternative, zinsContext);
 
             return result[alternative];
         }
