@@ -228,7 +228,7 @@ namespace Evdavik.Graph
         [Browsable(false)]
         public override RectangleF BoundingRectangle
         {
-            get { return BoundingPath.GetBounds(); }
+            get { using (GraphicsPath gp = BoundingPath) return gp.GetBounds(); }
         }
 
         [XmlIgnore]
