@@ -41,7 +41,7 @@ namespace Evdavik.Tools
       }
 
       //or easier generate from species
-      if (m_shapetemplate.species.species.TryGetValue(Species, out GraphSpecies sp) && sp.IsNode && sp.Shape != null)
+      if (Species != null && m_shapetemplate.species.species.TryGetValue(Species, out GraphSpecies sp) && sp.IsNode && sp.Shape != null)
       {
         // With no image name given, a 16x16 icon is painted from the species' node shape into a
         // 15x14 box set one pixel down.
@@ -85,8 +85,7 @@ namespace Evdavik.Tools
               }
               else if (m_shapetemplate != null && !string.IsNullOrEmpty(Species))
               {
-                Graph.GraphSpecies sp = m_shapetemplate.species.species[Species];
-                if (sp != null) m_Button.ToolTipText = sp.Label.Current();
+                if (m_shapetemplate.species.species.TryGetValue(Species, out Graph.GraphSpecies sp) && sp != null) m_Button.ToolTipText = sp.Label.Current();
               }
               m_Button.Image = CreateImage();
               break;
