@@ -111,9 +111,8 @@ namespace Evdavik.Graph
 				{
 					foreach(GraphSpecies gs in m_shapetemplate.species.species.Values)
 					{
-						// Species receive the requested value, not the clamped m_zoom, so they can
-						// disagree with the control when the request lay outside the limits.
-						gs.OnZoomChanged(newzoom);
+						// Species receive the clamped m_zoom, so they agree with the control.
+						gs.OnZoomChanged(m_zoom);
 					}
 				}
 			if(ZoomChanged!=null)
@@ -447,8 +446,11 @@ namespace Evdavik.Graph
 				if(toolInfo != null)
 					toolInfo.tool.EndTool(ref toolInfo,e.Location);
 			}
-			catch(Exception )
-			{}
+			catch(Exception exp)
+			{
+				toolInfo=null;
+				Central.Instance.Get<IErrorHandler>(Sole.ErrorHandler).ReportError(exp);
+			}
 			finally
 			{	if(m_Manager != null)
 					m_Manager.Current=m_Manager["ToolPointer"];
