@@ -19,20 +19,20 @@ namespace Evdavik.Graph
 
 		public void Draw(Graphics g,RectangleF r)
 		{
-			// The IEEE remainder can be negative, which would put the first line left of r.Left.
-			// Adding one step moves the line onto or past the visible edge.
+			// The IEEE remainder lies between minus and plus half a step; one step is added when it
+			// is not positive, so the first line lies on r.Left or less than one step right of it.
 			float start = (float)Math.IEEERemainder(r.Left, Distance.Width);
-			if (start != 0) start += Distance.Width;
+			if (start <= 0) start += Distance.Width;
 			// Dividing by the horizontal scale keeps grid lines about half a pixel thick at any
 			// zoom.
-			gridpen.Width = .5f/g.Transform.Elements[0];
-			for (float i = r.Left - start; i < r.Right; i += Distance.Width)
+			using (System.Drawing.Drawing2D.Matrix m = g.Transform) gridpen.Width = .5f/m.Elements[0];
+			for (float i = r.Left + Distance.Width - start; i < r.Right; i += Distance.Width)
 			{
 				g.DrawLine(gridpen, i, r.Top, i, r.Bottom);
 			}
 
 			start = (float)Math.IEEERemainder(r.Top, Distance.Height);
-			if (start != 0) start += Distance.Height;
+			if (start <= 0) start += Distance.Height;
 			for (float i = r.Top + Distance.Height - start; i < r.Bottom; i += Distance.Height)
 			{
 				g.DrawLine(gridpen, r.Left,i, r.Right, i);
