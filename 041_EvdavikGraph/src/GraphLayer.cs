@@ -499,6 +499,12 @@ namespace Evdavik.Graph
       {
           m_drawontop[i].Draw(di);
       }
+      if ((state & DrawInfo.LevelState.strikout) != 0)
+      {
+        di.m_strikeOutBrush1.Dispose();
+        di.m_strikeOutBrush2.Dispose();
+        di.m_strikeOutBrush3.Dispose();
+      }
     }
     public bool HitTest(HitTestInfo hti)
     {
