@@ -60,6 +60,7 @@ namespace Evdavik.Graph
         thin.Widen(p);
       thin.CloseFigure();
       thick.AddPath(thin, true);
+      thin.Dispose();
       return thick;
     }
 
@@ -188,10 +189,14 @@ namespace Evdavik.Graph
     {
       try
       {
-        GraphicsPath cloned = (GraphicsPath)docPath.Clone();
-        cloned.Transform(ii.Transform);
-        // The bounds are truncated to whole pixels; for example 10.7 becomes 10.
-        ii.Control.Invalidate(Rectangle.Truncate(cloned.GetBounds()));
+        using (GraphicsPath cloned = (GraphicsPath)docPath.Clone())
+        {
+          cloned.Transform(ii.Transform);
+          // The bounds are widened outward to whole pixels; for example a left edge of 10.7 becomes 10.
+          RectangleF b = cloned.GetBounds();
+          ii.Control.Invalidate(Rectangle.FromLTRB((int)Math.Floor(b.Left), (int)Math.Floor(b.Top),
+            (int)Math.Ceiling(b.Right), (int)Math.Ceiling(b.Bottom)));
+        }
       }
       catch (Exception)
       {
@@ -237,9 +242,12 @@ namespace Evdavik.Graph
             paths[i].CloseFigure();
             // The new outline is added to the stored old outline, so a single invalidate covers
             // the before and after areas.
-            paths[i].AddPath(m_obj.TolerantPath(listener[i].Zoom, 4), false);
+            using (GraphicsPath now = m_obj.TolerantPath(listener[i].Zoom, 4))
+              paths[i].AddPath(now, false);
             m_obj.OnInvalidate(listener[i], paths[i]);
+            paths[i].Dispose();
           }
+          paths = null;
         }
       }
     }
@@ -247,7 +255,8 @@ namespace Evdavik.Graph
     {
       foreach (IInvalidatable ii in OnAskInvalidate())
       {
-        OnInvalidate(ii, this.TolerantPath(ii.Zoom, 4));
+        using (GraphicsPath path = this.TolerantPath(ii.Zoom, 4))
+          OnInvalidate(ii, path);
       }
     }
     #endregion
