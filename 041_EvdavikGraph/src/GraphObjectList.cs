@@ -122,9 +122,11 @@ namespace Evdavik.Graph
       public System.Drawing.RectangleF TotalArea()
       {
           System.Drawing.RectangleF totalarea = System.Drawing.RectangleF.Empty;
+          bool first = true;
           foreach (GraphObject o in this)
           {
-              totalarea = System.Drawing.RectangleF.Union(totalarea, o.BoundingRectangle);
+              totalarea = first ? o.BoundingRectangle : System.Drawing.RectangleF.Union(totalarea, o.BoundingRectangle);
+              first = false;
           }
           return totalarea;
       }
