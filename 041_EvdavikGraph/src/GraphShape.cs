@@ -75,7 +75,8 @@ namespace Evdavik.Graph
                 // The rectangle r needs nonzero width and height. TileFlipXY mirrors the gradient
                 // outside r so adjacent tiles join without seams.
                 LinearGradientBrush gradientBrush =
-                        new LinearGradientBrush(r, styles.FillColor, styles["FillForeground"], gradient.Value)
+                        new LinearGradientBrush(r, Color.FromArgb(alpha, styles.FillColor),
+                                                Color.FromArgb(alpha, styles["FillForeground"]), gradient.Value)
                         { WrapMode = WrapMode.TileFlipXY };
 
                 return gradientBrush;
@@ -83,7 +84,8 @@ namespace Evdavik.Graph
             else if (hatch != null)
             {
                 // FillForeground draws the hatch lines over a FillColor background.
-                HatchBrush hatchedBrush = new HatchBrush(hatch.Value, styles["FillForeground"], styles.FillColor);
+                HatchBrush hatchedBrush = new HatchBrush(hatch.Value, Color.FromArgb(alpha, styles["FillForeground"]),
+                                                         Color.FromArgb(alpha, styles.FillColor));
                 return hatchedBrush;
             }
             else
