@@ -42,21 +42,25 @@ namespace Evdavik.Graph
 		{
 			// Clone keeps the page transform; the ellipses are then drawn in device space so their
 			// pixel size stays fixed.
-			Matrix transformation = di.m_graphics.Transform.Clone();
+			Matrix current = di.m_graphics.Transform;
+			Matrix transformation = current.Clone();
+			current.Dispose();
 			Matrix nonTransformation = di.m_graphics.Transform;
 			nonTransformation.Reset();
 			di.m_graphics.Transform = nonTransformation;
-            di.m_graphics.DrawEllipse(new Pen(Color.Red, 2), NodeObj.TransformRectangle(transformation, Rectangle(AnchorDiameter/2 / transformation.Elements[0])));
+            using (Pen pen = new Pen(Color.Red, 2))
+                di.m_graphics.DrawEllipse(pen, NodeObj.TransformRectangle(transformation, Rectangle(AnchorDiameter/2 / transformation.Elements[0])));
             di.m_graphics.DrawEllipse(Pens.Red, NodeObj.TransformRectangle(transformation, Rectangle(AnchorDiameter / transformation.Elements[0])));
 			di.m_graphics.Transform = transformation;
+			transformation.Dispose();
+			nonTransformation.Dispose();
 		}
 		/// <summary>
-		/// Uses reference hashing while Equals compares values, so equal anchor points can hash
-		/// differently and fail lookups in hash-based collections.
+		/// Hashes the same values that Equals compares, so equal anchor points hash alike.
 		/// </summary>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode ();
+			return (grph == null ? 0 : grph.GetHashCode()) ^ anchor;
 		}
 		public override bool Equals(object obj)
 		{
