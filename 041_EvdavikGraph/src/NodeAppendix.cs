@@ -42,6 +42,8 @@ namespace Evdavik.Graph
             {
                 if (bSet == false)
                     m_state &= ~Flag;
+                else
+                    m_state |= Flag;
             }
             else
             {
