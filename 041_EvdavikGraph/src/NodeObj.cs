@@ -124,6 +124,7 @@ namespace Evdavik.Graph
 					di.m_graphics.FillRegion(di.m_strikeOutBrush2, region);
 				else if ((StrikeoutMode & State.strikeout3) != 0)
 					di.m_graphics.FillRegion(di.m_strikeOutBrush3, region);
+				region.Dispose();
 			}
 		}        
 		/// <summary>
