@@ -119,12 +119,15 @@ namespace Evdavik.Graph
 				return;
 			}
 			// CreatePage adds nothing when the object has no template or no input form. The
-			// visible control is then left unchanged.
+			// empty label is then shown.
 			if (!this.m_forms.ContainsKey(propertyTemplates[0]))
 			{
 				CreatePage(graphobject,propertyTemplates[0]);
 				if (!this.m_forms.ContainsKey(propertyTemplates[0]))
+				{
+					this.CurrentVisible = this.labelEmpty;
 					return;
+				}
 			}
 
 			IGraphForm igf = this.m_forms[propertyTemplates[0]];
