@@ -36,7 +36,8 @@ namespace Evdavik.Graph
             get{
                 GraphicsPath path=new GraphicsPath();
                 path.AddLine(start,end);
-                path.Widen(new Pen(Color.Black,3));
+                using(Pen pen=new Pen(Color.Black,3))
+                    path.Widen(pen);
                 return path;
             }
         }
@@ -576,6 +577,8 @@ namespace Evdavik.Graph
 		{
 			ToolRectInfo rectInfo=(ToolRectInfo)info;
 			Rectangle sizeLast=rectInfo.Last;
+			if(sizeLast.IsEmpty)
+				sizeLast.Location=rectInfo.DragStart;
 			info.control.Capture=false;
 			info = null;
 			Graphics g=rectInfo.control.CreateGraphics();
@@ -652,7 +655,8 @@ namespace Evdavik.Graph
 			rectInfo.RemoveLast(g);
 			g.Dispose();
 			Point start = info.control.PointToClient(sizeLast.Location);
-			((IZoomable)info.control).CurrentArea = new ZoomArea(info.control.ControlToDoc(new RectangleF(start,sizeLast.Size)));
+			if(sizeLast.Width>0 && sizeLast.Height>0)
+				((IZoomable)info.control).CurrentArea = new ZoomArea(info.control.ControlToDoc(new RectangleF(start,sizeLast.Size)));
 			info = null;
 		}
 
