@@ -21,7 +21,10 @@ namespace Evdavik.Graph
 		{
 			GraphicsPath p = m_line.Path;
 			p.Transform(m_control.Transform);
-			m_control.Invalidate(new Region(p));
+			using (Region r = new Region(p))
+			{
+				m_control.Invalidate(r);
+			}
 		}
 
 		public void Show()
