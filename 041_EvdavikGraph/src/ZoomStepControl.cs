@@ -37,6 +37,7 @@ namespace Evdavik.Graph
 		{
 			m_species = specie;
 			m_template = template;
+			ZoomListView.AllowUserToAddRows = m_species != null;
 
 			if (m_species == null)
 			{
