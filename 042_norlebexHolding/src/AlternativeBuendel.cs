@@ -4,8 +4,8 @@ namespace norlebex.Holding
 	{
 		public int DocumentFromAlternative(int alternative)
 		{
-			// Throws DivideByZeroException if AlternativePerDocument is zero; e.g. 7 % 3 gives 1.
-			return alternative % AlternativePerDocument;
+			// Throws DivideByZeroException if AlternativePerDocument is zero; e.g. 7 / 3 gives 2.
+			return alternative / AlternativePerDocument;
 		}
 
 		public int TotalAlternativen(int documents)
