@@ -12,8 +12,9 @@ namespace norlebex.Holding
 			// rectangle swaps width and height to match.
 			e.Graphics.TranslateTransform(0,Height);
 			e.Graphics.RotateTransform(-90);
-			e.Graphics.DrawString(Text, Font, Brushes.Black, new System.Drawing.RectangleF(0,0,this.Height,this.Width), new StringFormat(){Alignment = StringAlignment.Near, LineAlignment = StringAlignment.Center});
-			e.Graphics.RotateTransform(-90);
+			using (StringFormat format = new StringFormat(){Alignment = StringAlignment.Near, LineAlignment = StringAlignment.Center})
+				e.Graphics.DrawString(Text, Font, Brushes.Black, new System.Drawing.RectangleF(0,0,this.Height,this.Width), format);
+			e.Graphics.RotateTransform(90);
 			e.Graphics.TranslateTransform(0,-Height);
 		}
 	}
