@@ -78,7 +78,7 @@ namespace norlebex.Immo
     {
       // ToArray copies the matches first, because removing items while enumerating the list itself
       // would throw.
-      foreach (var x in this.Where(y => !(from z in this select z.cid).Except(from w in def select w.cid).Contains(y.cid)).ToArray())
+      foreach (var x in this.Where(y => (from z in this select z.cid).Except(from w in def select w.cid).Contains(y.cid)).ToArray())
         Remove(x);
     }
   }
