@@ -95,7 +95,7 @@ namespace norlebex.Immo
     {
       // Die Kosten müssen zu einer Kostendefinition passen, ansonsten werden die Kosten entfernt. Dies
       // ist beim Umbenennen bspw. notwendig.
-      foreach (var x in this.Where(y => !(from z in this select z.cid).Except(from w in def select w.cid).Contains(y.cid)).ToArray())
+      foreach (var x in this.Where(y => (from z in this select z.cid).Except(from w in def select w.cid).Contains(y.cid)).ToArray())
         Remove(x);
     }
   }
