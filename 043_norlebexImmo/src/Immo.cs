@@ -19,8 +19,8 @@ namespace norlebex.Immo
 
         public AssetSale()
         {
-            m_abschlag = new Cabinet() { FixedValue = 1.0 };
-            m_dauer = new Cabinet() { FixedValue = 0.0 };
+            abschlag = new Cabinet() { FixedValue = 1.0 };
+            dauer = new Cabinet() { FixedValue = 0.0 };
         }
 
         public Cabinet abschlag
@@ -339,7 +339,7 @@ namespace norlebex.Immo
 
         private void m_faktor_PropertyChanged(object sender, PropertyChangedEventArgs e)
         {
-            OnPropertyChanged("faktor");
+            OnPropertyChanged("risikozuschlag");
         }
 
         public Cabinet abschlag
