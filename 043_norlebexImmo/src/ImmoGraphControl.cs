@@ -12,6 +12,22 @@ namespace norlebex.Immo
     public ImmoGraphControl()
     {
       AddHandler();
+      Enter += (s, e) => AddHandler();
+      Disposed += (s, e) => RemoveHandler();
+    }
+
+    private void RemoveHandler()
+    {
+      var commandAgent = CommandAgent.Main;
+      foreach (var name in new[] {
+        "AlignObjectsLeft", "AlignObjectsRight", "AlignObjectsTop", "AlignObjectsBottom",
+        "AlignObjectsCenter", "AlignObjectsMiddle", "MakeSameHeight", "MakeSameWidth", "MakeSameSize",
+        "HorizontalSpacingEqual", "HorizontalSpacingMore", "HorizontalSpacingLess",
+        "VerticalSpacingEqual", "VerticalSpacingMore", "VerticalSpacingLess" })
+      {
+        if (commandAgent[name].Handler != null && commandAgent[name].Handler.Target == this)
+          commandAgent[name].Handler = null;
+      }
     }
 
     /// <summary>
