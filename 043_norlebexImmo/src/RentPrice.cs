@@ -39,7 +39,7 @@ namespace norlebex.Immo
                 if (m_faktor != value)
                 {
                     m_faktor = value;
-                    OnPropertyChanged("faktor");
+                    OnPropertyChanged("Faktor");
                 }
             }
         }
