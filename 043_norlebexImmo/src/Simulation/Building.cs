@@ -260,8 +260,9 @@ namespace norlebex.Immo.Simulation
         public Building Clone()
         {
             Building clone = (Building)this.MemberwiseClone();
+            clone.compounds = new List<Compound>(compounds.Count);
             for (int i = 0; i < compounds.Count; ++i)
-                compounds[i] = compounds[i].Clone();
+                clone.compounds.Add(compounds[i].Clone());
 
             return clone;
         }
@@ -399,9 +400,9 @@ namespace norlebex.Immo.Simulation
             }
 
             // average sale
-            if (month < 11)
+            if (month > 0 && month < 12)
             {
-                sale /= (month + 1);
+                sale /= month;
                 sale *= 12;
             }
             if (dump != null)
@@ -759,7 +760,7 @@ namespace norlebex.Immo.Simulation
         public SimCosts Costs;
         public SimRisks Risks;
 
-        public readonly List<Compound> compounds = new List<Compound>();
+        public List<Compound> compounds = new List<Compound>();
 
         private Multiplier[] m_multiplier;
 
@@ -958,15 +959,15 @@ namespace norlebex.Immo.Simulation
             // this step.
             if (ImmediateDeprecation)
             {
-                worth.afaValue = worth.Building + worth.Charges + payed;
+                worth.afaValue += worth.Building + worth.Charges + payed;
                 worth.Building = 0.0;
                 worth.Charges = 0.0;
             }
 
             // Advance payments cover the shares due inside the construction period that fall in
-            // this step, from nextmonth up to but not including month.
+            // this step, from nextmonth up to and including month.
             worth.gelAnzahlungen +=
-                payed * shares.Where(x => starttime + x.Month < month && starttime + x.Month >= worth.nextmonth && starttime + x.Month <= endtime).Sum(x => x.share);
+                payed * shares.Where(x => starttime + x.Month <= month && starttime + x.Month >= worth.nextmonth && starttime + x.Month <= endtime).Sum(x => x.share);
 
             // Whether the step reaches the construction end is decided before Deprecation moves
             // nextmonth on.
@@ -1109,7 +1110,7 @@ namespace norlebex.Immo.Simulation
                 if (month < r.starttime)
                     return;
 
-                if (i + 1 == stages.Count || stages[i + 1].starttime >= month)
+                if (i + 1 == stages.Count || stages[i + 1].starttime > month)
                 {
                     r.StepTo(b, Math.Min(month, r.starttime + r.duration));
                     return;
