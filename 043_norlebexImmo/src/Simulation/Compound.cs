@@ -9,7 +9,7 @@ namespace norlebex.Immo.Simulation
     public class Compound
     {
         public readonly string id;
-        public readonly List<Unit> units;
+        public List<Unit> units;
         public readonly Building Building;
         DrawPrototype discr;
 
@@ -22,14 +22,14 @@ namespace norlebex.Immo.Simulation
             this.Building = Building;
         }
         /// <summary>
-        /// The clone shares the units list with this compound, so the loop swaps clones into that
-        /// shared list and leaves both compounds pointing at the same cloned units.
+        /// The clone gets its own units list holding clones of this compound's units.
         /// </summary>
         public Compound Clone()
         {
             var c = (Compound)MemberwiseClone();
+            c.units = new List<Unit>(units.Count);
             for (int i = 0, m = units.Count; i < m; i++)
-                units[i] = units[i].Clone();
+                c.units.Add(units[i].Clone());
             return c;
         }
 
