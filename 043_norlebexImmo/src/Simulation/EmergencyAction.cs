@@ -122,7 +122,7 @@ namespace norlebex.Immo.Simulation
          // Verkaufserloes is moved into EmergencyEstateSale and zeroed, so it is not counted
          // again.
          param.simperiod[verkaufserloes] = 0;
-         param.simperiod[sales] = es;
+         param.simperiod[sales] = SalePerYear[param.Period] + param.simperiod[estatesale];
          if (es > 0)
          {
             Resterloes.Add(param.simperiod, es);
