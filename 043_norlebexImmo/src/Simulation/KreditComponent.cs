@@ -24,9 +24,10 @@ namespace norlebex.Immo.Simulation
       var doc = setup.Context.Get<IDocument>(Ctx.Document);
       kd.kreditinventar.CreateUniqueIDs(1);
       kredite = new List<IEnumerable<Effect>>();
-      // Only alternative 0 is built, so kredite has a single entry and CreateEffects indexes it by
+      // Every alternative is built, so kredite has one entry per alternative and CreateEffects indexes it by
       // ini.Alternative.
-      kredite.Add(CreateEffectKredit(setup.Context, 0, setup.Alternative[0].PeriodCount));
+      for (int i = 0; i < setup.Alternative.Count(); i++)
+        kredite.Add(CreateEffectKredit(setup.Context, i, setup.Alternative[i].PeriodCount));
     }
 
     public override void CreateEffects(SimSetup setup, AlternativePeriod ini)
