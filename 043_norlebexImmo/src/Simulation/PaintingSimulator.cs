@@ -152,9 +152,10 @@ namespace norlebex.Immo.Simulation
                                     x += k.p.Rent.MarketPrice(year);
                                 if (k.p.Rent2 != null)
                                     x += k.p.Rent2.MarketPrice(year);
-                                sumMaxIncomeY +=x*k.share;
-					            if(k.p.Rent.scale==RentScale.Unit)
-					                sumMaxIncomeY/=total;
+                                double y = x*k.share;
+					            if(k.p.Rent != null && k.p.Rent.scale==RentScale.Unit)
+					                y/=total;
+                                sumMaxIncomeY += y;
 					        }
 				        }
 				        double sumMaxIncomeM = total * sumMaxIncomeY;
