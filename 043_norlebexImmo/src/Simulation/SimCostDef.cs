@@ -77,13 +77,13 @@ namespace norlebex.Immo.Simulation
          switch (def.recurrence)
          {
             case Recurrence.yearly:
-               // A yearly payment carries 12 monthly shares, a quarterly payment carries 4.
-               // Example: a QMMonth cost paid quarterly gets faktor 4, while the building
-               // constructor uses 3 for the same case.
+               // A yearly payment carries 12 monthly shares, a quarterly payment carries 3.
+               // Example: a QMMonth cost paid quarterly gets faktor 3, as in the building
+               // constructor for the same case.
                faktor *= 12;
                break;
             case Recurrence.quarterly:
-               faktor *= 4;
+               faktor *= 3;
                break;
             case Recurrence.UniqueAtStart:
             case Recurrence.UniqueAtEnd:
