@@ -87,7 +87,7 @@ namespace norlebex.Immo.Simulation
             {
                 var fp = payment * def.forwardfaktorpermonth;
                 for (int i = 0; i < def.forwardmonths; i++)
-                    cm.Months[month + i].forwardedexpenses += fp;
+                    cm[month + i].forwardedexpenses += fp;
             }
         }
     }
@@ -528,11 +528,12 @@ namespace norlebex.Immo.Simulation
         {
             if (phasen.Count == 0) // dann sind wir zu weit in der Zukunft
                 return;
+            // Clears the months before booking, so rebooking the same range does not add up
+            // twice.
+            for (int i = frommonth; i < tomonth; i++)
+                months[i].Reset();
             for (int i = frommonth; i < tomonth; i++)
             {
-                // Clears the month before booking, so rebooking the same range does not add up
-                // twice.
-                months[i].Reset();
                 if (costs != null)
                     m_iterator.AddExpenses(i);
                 if (rentprices != null)
