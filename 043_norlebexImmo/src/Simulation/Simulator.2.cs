@@ -309,6 +309,7 @@ namespace norlebex.Immo.Simulation
             // Restarting clears all buildings and recycled objects, so a second Run starts from
             // nothing.
             rec.Clear();
+            timelines.Clear();
             buildings = new List<Building>();
             SimCostDefinitions scd = new SimCostDefinitions(m_doc.costdefinitions);
             if (this.m_doc.costdefinitions.Any(x => x.ClaimedForwardable > 0 && x.scale == ReferenceScale.TotalRent))
@@ -386,9 +387,9 @@ namespace norlebex.Immo.Simulation
             debuglist = null;
             foreach (Building building in buildings)
             {
-                // The first comparison uses >=, so a building that ends exactly at year*12 is
-                // still valued that year. Its step is empty because StepEnd equals StepStart.
-                if (building.endmonth >= year * 12 && building.startmonth < 12 * (year + 1))
+                // A building that ends exactly at year*12 was already valued at its end month in
+                // the previous year, so only in year 0 is an end month of year*12 still valued.
+                if ((year == 0 ? building.endmonth >= 0 : building.endmonth > year * 12) && building.startmonth < 12 * (year + 1))
                 {
                     trm.StepStart = Math.Max(year * 12, building.startmonth);
                     trm.StepEnd = Math.Min((year + 1) * 12, building.endmonth);
