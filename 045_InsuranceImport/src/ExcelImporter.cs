@@ -33,7 +33,7 @@ namespace InsuranceImport
 
                 // A sheet renamed or removed after it was picked ends the import here with nothing
                 // added.
-                if (dataTable == null) throw new ArgumentException($"Excel contains no worksheet '{workSheet}'");
+                if (dataTable == null) throw new InvalidOperationException($"Excel contains no worksheet '{workSheet}'");
 
                 // Any bad cell aborts the whole sheet, since ToArray runs every row before
                 // returning.
