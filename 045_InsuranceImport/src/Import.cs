@@ -43,10 +43,12 @@ namespace InsuranceImport
 
         private static ExcelImportSettings QueryUserForImportSettings()
         {
-            var dialog = new SelectExcelFileDialog();
-            if (dialog.ShowDialog() != DialogResult.OK) return null;
+            using (var dialog = new SelectExcelFileDialog())
+            {
+                if (dialog.ShowDialog() != DialogResult.OK) return null;
 
-            return dialog.ExcelImportSettings();
+                return dialog.ExcelImportSettings();
+            }
         }
     }
 }
