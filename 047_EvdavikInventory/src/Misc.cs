@@ -226,7 +226,7 @@ namespace Evdavik.Inventory
                         // Years are indexed by how many have been closed so far, so the plan must
                         // hold an entry for every year an event date falls into; a date past the
                         // last planned year indexes beyond the plan.
-                        if (sorted[i].Date > ec.plan[years.Count].enddate.Date)
+                        while (sorted[i].Date > ec.plan[years.Count].enddate.Date)
                         {
                             CloseYear();
                         }
