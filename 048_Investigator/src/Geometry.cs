@@ -67,8 +67,10 @@ namespace Investigator
 
         public static Microsoft.Msagl.Node CreateNodeGeometry(GeometryGraph graph, Microsoft.Msagl.Drawing.Node node, Microsoft.Msagl.Core.Geometry.Point center)
         {
-            double width, height;
-            StringMeasure.MeasureWithFont(node.Label.Text, new Font(node.Label.FontName, (float)node.Label.FontSize), out width, out height);
+            double width = 0, height = 0;
+            if (node.Label != null)
+                using (var font = new Font(node.Label.FontName, (float)node.Label.FontSize))
+                    StringMeasure.MeasureWithFont(node.Label.Text, font, out width, out height);
 
             // The label margin is added on both sides. A width of 40 with a margin of 3 gives 46.
             if (node.Label != null)
