@@ -45,9 +45,9 @@ namespace Investigator
             // Every input of this mill and of all nested mills, gathered recursively.
             var all = AllInput(mill, supply);
 
-            // Each direct input depends on all collected inputs, itself included; the indexer
+            // Each direct output depends on all collected inputs; the indexer
             // throws when a name is not in the scheme.
-            foreach (var r in input.Inputs)
+            foreach (var r in input.Outputs)
             {
                 (scheme[r.name] as Requirement).dependsFrom = all.Select(x=> new Dependency(x.name)).ToArray();
             }
