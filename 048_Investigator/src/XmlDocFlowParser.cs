@@ -784,9 +784,10 @@ namespace Investigator
             m_dict.Add("omega", "ω");//greek small letter omega,U+03C9 ISOgrk3
             m_dict.Add("thetasym", "ϑ");//greek small letter theta symbol,U+03D1 NEW
             m_dict.Add("upsih", "ϒ");//greek upsilon with hook symbol,U+03D2 NEW
-            m_dict.Add("piv", " ϖ");//greek pi symbol, U+03D6 ISOgrk3
+            m_dict.Add("piv", "ϖ");//greek pi symbol, U+03D6 ISOgrk3
             m_dict.Add("bull", "•");//bullet = black small circle,U+2022 ISOpub
             m_dict.Add("hellhip", "…");//horizontal ellipsis = three dot leader,U+2026 ISOpub
+            m_dict.Add("hellip", "…");//horizontal ellipsis = three dot leader,U+2026 ISOpub
             m_dict.Add("prime", "′");//prime = minutes = feet, U+2032 ISOtech
             m_dict.Add("Prime", "″");//double prime = seconds = inches,U+2033 ISOtech
             m_dict.Add("oline", "‾");//overline = spacing overscore,U+203E NEW
