@@ -93,6 +93,13 @@ namespace teldarel.KRahmen
             header.AddCell(loc["KR.Sicherheit"], false).colspan = 3;
             header.AddCell(loc["KR.Verschuldung"], false).colspan = 3;
 
+            if (m_pl.Content.Count == 0)
+            {
+                TableStyles.DefaultTableFrame(table);
+                table.Render(r.g);
+                return;
+            }
+
             // Rows pair collateral on the left with the three earnings items on the right; later
             // rows fill the right side with an empty 3-column cell so every row stays 6 columns
             // wide.
