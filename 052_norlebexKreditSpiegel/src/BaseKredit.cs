@@ -362,7 +362,7 @@ namespace norlebex.KreditSpiegel
     }
 
     [XmlIgnore]
-    public Kreditphasen Kreditphasen => m_lockedPhasen ?? (m_lockedPhasen = new Kreditphasen(this, Phasen));
+    public Kreditphasen Kreditphasen => m_lockedPhasen ?? new Kreditphasen(this, Phasen);
 
     [XmlIgnore]
     public Mix Mixe { get => m_Mixe; set { if (value != m_Mixe) { m_Mixe = value; OnModified(); } } }
