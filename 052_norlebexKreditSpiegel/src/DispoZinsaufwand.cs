@@ -415,7 +415,7 @@ namespace norlebex.KreditSpiegel
                     // Ratinganfang: --> AAA<AA<A<BBB<BB<B<CCC<CC<C<D=N=99999
                     // in CCR_Ausfall: Schwellen sind rechts neben den jeweiligen Ratingklassen dran und müssen ab der besseren Klasse definiert werden
                     // - d.h. Start mit -rating als AAA<rtg<=A entspricht der 10 bei institutsinternen Ratingklassen
-                    pvt = new PropertyFormulaTemplate<double>("DPRating", m_dp.Param.GrossesRatingIsAAA ? string.Empty : ("-"+m_dp.Param.member+"[-1]"));
+                    pvt = new PropertyFormulaTemplate<double>("DPRating", m_dp.Param.GrossesRatingIsAAA ? (m_dp.Param.member+"[-1]") : ("-"+m_dp.Param.member+"[-1]"));
                     pvt.Compile(pdef);
                     ini.CodeGenerators.Add(pvt);
                     // Headroom formula: the upper bound minus the external liabilities that are
