@@ -50,7 +50,8 @@ namespace norlebex.KreditSpiegel
             {
                 // Example: liabilities 500, non-overdraft 200, funds 400, cap 250 gives min(300,
                 // 150) = 150, so funds drop to 250 and liabilities to 350.
-                var dbetrag = System.Math.Min(vBanken - m_JARelation.NonDispoVerbindlichkeiten, param.simperiod[i_lqMittel] - m_MaxLimi);
+                var dispoDiff = vBanken - m_JARelation.NonDispoVerbindlichkeiten;
+                var dbetrag = dispoDiff < 0.0 ? dispoDiff : System.Math.Min(dispoDiff, param.simperiod[i_lqMittel] - m_MaxLimi);
                 a_lqMittel.Add(param.simperiod, -dbetrag);
                 vBanken -= dbetrag;
             }
