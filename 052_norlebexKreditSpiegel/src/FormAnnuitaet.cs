@@ -56,7 +56,7 @@ namespace norlebex.KreditSpiegel {
 		[System.Diagnostics.DebuggerStepThrough()]
 		private void InitializeComponent() {
 			this.components = new System.ComponentModel.Container();
-			this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider();
+			this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider(this.components);
 			this.Zahlungsweise = new KreditSpiegel.ZahlungsweiseBox();
 			this.Label7 = new System.Windows.Forms.Label();
 			this.Label8 = new System.Windows.Forms.Label();
