@@ -177,6 +177,7 @@ namespace norlebex.KreditSpiegel {
 			this.Size = new System.Drawing.Size(535, 78);
 			this.Panel1.ResumeLayout(false);
 			this.Panel1.PerformLayout();
+			((System.ComponentModel.ISupportInitialize)(this.errorProvider1)).EndInit();
 			this.ResumeLayout(false);
 			this.PerformLayout();
 
