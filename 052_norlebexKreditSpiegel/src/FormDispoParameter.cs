@@ -111,9 +111,8 @@ namespace norlebex.KreditSpiegel
 		private FormLiquiditaetsParameter formLiquiditaetsParameter1;
 		#region eigener Code
 		/// <summary>
-		/// Wired only to ZinsButton, but any change within the group flips its checked state, so
-		/// this one handler sees every choice; while one button is turning off and another on, the
-		/// last check wins.
+		/// Wired to all three buttons, so this one handler sees every choice; while one button is
+		/// turning off and another on, the last check wins.
 		/// </summary>
 		private void ZinsButton_CheckedChanged(object sender, EventArgs e)
 		{
@@ -165,6 +164,7 @@ namespace norlebex.KreditSpiegel
 			this.AbsolutButton.TabStop = true;
 			this.AbsolutButton.Text = "absolut gleichverteilt";
 			this.AbsolutButton.UseVisualStyleBackColor = true;
+			this.AbsolutButton.CheckedChanged += new System.EventHandler(this.ZinsButton_CheckedChanged);
 			// 
 			// GewichtButton
 			// 
@@ -176,6 +176,7 @@ namespace norlebex.KreditSpiegel
 			this.GewichtButton.TabStop = true;
 			this.GewichtButton.Text = "Proportional Aushaftung";
 			this.GewichtButton.UseVisualStyleBackColor = true;
+			this.GewichtButton.CheckedChanged += new System.EventHandler(this.ZinsButton_CheckedChanged);
 			// 
 			// ZinsButton
 			// 
