@@ -55,6 +55,17 @@ namespace norlebex.KreditSpiegel {
 		}
 
 		protected override void Dispose(bool disposing) {
+			if (disposing) {
+				if (m_kredit != null) {
+					m_kredit.InstrumentAdded -= OnAddInstrument;
+				}
+				if (m_instrumente != null) {
+					foreach (BaseInstrument bi in m_instrumente) {
+						bi.DeleteRequested -= OnDeleteInstrument;
+						bi.Modified -= OnModified;
+					}
+				}
+			}
 			if (disposing && components != null) {
 				components.Dispose();
 			}
@@ -112,9 +123,10 @@ namespace norlebex.KreditSpiegel {
 			var c = b.Control();
 			b.instrument = bi;
 			c.Tag = bi;
-			c.Location = new Point(this.Left, topline);
+			c.Location = new Point(0, topline);
 			topline += c.Height + 5;
 			Box.AddLine(c, c.Height);
+			Box.Width = Math.Max(Box.Width, c.Width + 5);
 
 			bi.DeleteRequested += OnDeleteInstrument;
 			bi.Modified += OnModified;
@@ -168,6 +180,7 @@ namespace norlebex.KreditSpiegel {
 				}
 				m_instrumente.Clear();
 				this.Box.Clear();
+				topline = 20;
 
 				// A null value leaves the panel empty and does not change its size.
 				if (value != null) {
@@ -180,7 +193,7 @@ namespace norlebex.KreditSpiegel {
 						var a = instrument.CreateControl(m_kredit, this.EP1, this.m_fi);
 						a.Kredit = m_kredit;
 						var b = a.Control();
-						b.Location = new Point(this.Left, topline);
+						b.Location = new Point(0, topline);
 						topline += b.Height + 5;
 						Box.AddLine(b, b.Height);
 						w = Math.Max(w, b.Width);
