@@ -827,8 +827,8 @@ namespace norlebex.KreditSpiegel
 			if(m_set<=0 && DataGrid1.Visible)
 			{
 				// Raising m_set first keeps Row_Changed from treating the row writes below as user
-				// edits. The matching UnlockUpdate at the end can start a full UpdateZahlungsreihe
-				// once the count returns to zero.
+				// edits. The matching UnlockUpdate at the end only lowers the count again and
+				// starts no full UpdateZahlungsreihe.
 				LockUpdate();
 				
 				List<string> l=new List<string>();
@@ -905,7 +905,7 @@ namespace norlebex.KreditSpiegel
 												  m_kredit.Instrumente[j].FillPreviewColumns(j,dr,p,k,this.ZinsParam);
 					}
 				}
-				UnlockUpdate();
+				UnlockUpdate(false);
 			}
 		}
 
@@ -921,6 +921,7 @@ namespace norlebex.KreditSpiegel
 
 		protected virtual void UpdateZahlungsreihe()
 		{
+			bool locked=false;
 			try
 			{
 				// m_set works as a nesting counter. LockUpdate and UnlockUpdate must be called in
@@ -928,6 +929,7 @@ namespace norlebex.KreditSpiegel
 				if(m_set<=0 && (DataGrid1.Visible || DataGrid2.Visible))
 				{
 					LockUpdate();
+					locked=true;
 					// The tables are rebuilt each time because the instrument preview columns
 					// depend on the current number of instruments.
 					InitTableKredit();
@@ -1010,10 +1012,12 @@ namespace norlebex.KreditSpiegel
 					// Passing false returns the counter to its previous value without starting a
 					// second rebuild from within this one.
 					UnlockUpdate(false);
+					locked=false;
 				}
 			}
 			catch(Exception ex)
 			{
+				if(locked) UnlockUpdate(false);
 				Evdavik.Services._CentralServices.ErrorHandler(Central.Instance).ReportError(ex);
 			}
 		}
