@@ -158,6 +158,8 @@ namespace norlebex.KreditSpiegel
 		[DebuggerStepThrough()]
 		private void InitializeComponent()
 		{
+			this.components = new System.ComponentModel.Container();
+			this.errorProvider1 = new System.Windows.Forms.ErrorProvider(this.components);
 			this.Bezeichnung = new System.Windows.Forms.TextBox();
 			this.LabelTyp = new System.Windows.Forms.Label();
 			this.DateTimeEffektiv = new System.Windows.Forms.DateTimePicker();
@@ -311,10 +313,9 @@ namespace norlebex.KreditSpiegel
 			this.Size = new System.Drawing.Size(662, 40);
 			this.Panel1.ResumeLayout(false);
 			this.ResumeLayout(false);
-			this.components = new System.ComponentModel.Container();
-			this.errorProvider1 = new System.Windows.Forms.ErrorProvider(this.components);
 			((System.ComponentModel.ISupportInitialize)(this.errorProvider1)).BeginInit();
 			this.errorProvider1.ContainerControl = this;
+			((System.ComponentModel.ISupportInitialize)(this.errorProvider1)).EndInit();
 
 		}
 		#endregion
