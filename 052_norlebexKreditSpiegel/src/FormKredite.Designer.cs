@@ -111,16 +111,19 @@ namespace norlebex.KreditSpiegel
         if (Ist != null)
         {
           double earnings = Ist.letzter()["zinsaufwendungen"] / Ist.letzter()["verzinslicheVerbindlichkeiten"];
+          bool hasRate = !double.IsNaN(earnings) && !double.IsInfinity(earnings);
           disp.anfang = Ist.letzter().enddate.AddDays(1);
           disp.nominal = Ist.letzter()["verbindlichkeitenBanken"];
           disp.Phasen[0].PeriodInMonths = 1;
-          disp.Phasen[0].Zinssatz.Festzins = earnings;
+          if (hasRate)
+            disp.Phasen[0].Zinssatz.Festzins = earnings;
           tilg.anfang = disp.anfang;
           tilg.nominal = Ist.letzter()["langfristigeBankverbindlichkeiten"];
           if (Ist.Length > 1)
             (tilg.Phasen[1] as PhaseTilgung).tilgungsbetrag = tilg.nominal - Ist[Ist.Length - 2]["langfristigeBankverbindlichkeiten"];
           tilg.Phasen[1].PeriodInMonths = 12;
-          tilg.Phasen[1].Zinssatz.Festzins = earnings;
+          if (hasRate)
+            tilg.Phasen[1].Zinssatz.Festzins = earnings;
           tilg.Phasen[1].TotalLength = new DaySpan(6, 0, 0);
         }
         m_ki.AddKredit(disp);
@@ -144,6 +147,11 @@ namespace norlebex.KreditSpiegel
 
     protected override void Dispose(bool disposing)
     {
+      if (disposing && m_ki != null)
+      {
+        m_ki.KreditAdded -= OnKreditAdded;
+        m_ki.KreditDeleted -= OnKreditDeleted;
+      }
       if (disposing && (this.components != null))
       {
         this.components.Dispose();
