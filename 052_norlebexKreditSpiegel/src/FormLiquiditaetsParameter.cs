@@ -48,9 +48,9 @@ namespace norlebex.KreditSpiegel
 
             GroupBoxMain.Text = trans["Kreditrahmen.KontokorrentEinstellungen"];
             Label4.Text = trans["Kreditrahmen.SchwelleHoheLiquideMittelZurKontokorrenttilgungBenutzenNull"];
-            // This header is replaced again by SetDP with the rating-dependent text, so a culture
-            // change before SetDP shows this wording until the next SetDP.
-            this.formulaMitte.header = trans["Kreditrahmen.KennzahlSchlechterAlsKennzahlUntergrenze"];
+            // The formula headers carry the rating-dependent text set by SetDP; this label
+            // holds the text for a key figure worse than the lower limit.
+            this.Label12.Text = trans["Kreditrahmen.KennzahlSchlechterAlsKennzahlUntergrenze"];
         }
 
 
