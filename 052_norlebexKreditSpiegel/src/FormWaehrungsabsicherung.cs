@@ -119,7 +119,7 @@ namespace norlebex.KreditSpiegel
 		{
 			// Compares the selected risk-factor objects, so two entries for the same currency that
 			// are distinct objects do not trigger the warning.
-			if (Waehrung.SelectedRF == AufBox.SelectedRF)
+			if (Waehrung.SelectedRF != null && Waehrung.SelectedRF == AufBox.SelectedRF)
 			{
 				labelMessage.Text = "Sicherung in gleicher Währung";
 			}
