@@ -74,6 +74,11 @@ namespace norlebex.KreditSpiegel
 		#region protected
 		protected override void Dispose(bool disposing)
 		{
+			if (disposing && m_ki != null)
+			{
+				m_ki.WAAdded -= new Waehrungsabsicherungen.WAAddedEventHandler(OnKreditAdded);
+				m_ki.WADeleted -= new Waehrungsabsicherungen.WADeletedEventHandler(OnKreditDeleted);
+			}
 			if (disposing && (components != null))
 			{
 				components.Dispose();
