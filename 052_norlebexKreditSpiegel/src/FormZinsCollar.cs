@@ -394,6 +394,8 @@ namespace norlebex.KreditSpiegel {
                     LUntergrenze.Visible = false;
                     LabelTyp.Text = Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)["VC.ZinsCap"];
                 } else {
+                    Untergrenze.Visible = true;
+                    LUntergrenze.Visible = true;
                     Untergrenze.SetDoubleValue(m_instrument.Untergrenze);
                 }
                 if (m_instrument.Obergrenze == double.MaxValue) {
@@ -401,9 +403,11 @@ namespace norlebex.KreditSpiegel {
                     LObergrenze.Visible = false;
                     LabelTyp.Text = Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)["VC.ZinsFloor"];
                 } else {
+                    Obergrenze.Visible = true;
+                    LObergrenze.Visible = true;
                     Obergrenze.SetDoubleValue(m_instrument.Obergrenze);
                 }
-                if (Obergrenze.Visible & Untergrenze.Visible) {
+                if (m_instrument.Obergrenze != double.MaxValue & m_instrument.Untergrenze != double.MinValue) {
                     LabelTyp.Text = Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)["VC.Zins-Collar"];
                 }
             }
