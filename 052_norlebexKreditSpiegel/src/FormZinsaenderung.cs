@@ -157,6 +157,7 @@ namespace norlebex.KreditSpiegel {
         private void OnDurationChanged() {
             if (!m_set) {
                 m_instrument.Span = Duration.Span;
+                m_instrument.OnModified();
             }
         }
 
