@@ -237,6 +237,10 @@ namespace norlebex.KreditSpiegel.Forms
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing && !DesignMode)
+            {
+                teldarel.data.GewichteFinanzrating.CurrentInstance.PropertyChanged -= OnPropertyChanged;
+            }
             if (disposing && components != null)
             {
                 components.Dispose();
