@@ -125,17 +125,17 @@ namespace norlebex.KreditSpiegel
 
         private void BoxMember1_SelectedIndexChanged(object sender, EventArgs e)
         {
-            m_dp.Items[0].member = this.items[this.BoxMember1.SelectedIndex];
+            if (this.BoxMember1.SelectedIndex >= 0) m_dp.Items[0].member = this.items[this.BoxMember1.SelectedIndex];
         }
 
         private void BoxMember2_SelectedIndexChanged(object sender, EventArgs e)
         {
-            m_dp.Items[1].member = this.items[this.BoxMember2.SelectedIndex];
+            if (this.BoxMember2.SelectedIndex >= 0) m_dp.Items[1].member = this.items[this.BoxMember2.SelectedIndex];
         }
 
         private void BoxMember3_SelectedIndexChanged(object sender, EventArgs e)
         {
-            m_dp.Items[2].member = this.items[this.BoxMember3.SelectedIndex];
+            if (this.BoxMember3.SelectedIndex >= 0) m_dp.Items[2].member = this.items[this.BoxMember3.SelectedIndex];
         }
 
         private void BoxOperation_SelectedIndexChanged(object sender, EventArgs e)
