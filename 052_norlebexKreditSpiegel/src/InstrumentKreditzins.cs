@@ -97,8 +97,8 @@ namespace norlebex.KreditSpiegel
 				peKr.MoveNext();
 			}
 
-			// When the change starts exactly on a phase boundary, the result holds only a clone of
-			// that phase with the new rate.
+			// When the change starts exactly on a phase boundary, that phase is replaced by a clone
+			// with the new rate, limited to Span if the phase is longer.
 			if (DateTime.Compare(peKr.Current.PhaseBegin, m_AnfangWirkung.Date) == 0)
 			{ // Exact Phasen boundary
 
@@ -107,9 +107,25 @@ namespace norlebex.KreditSpiegel
 				{
 					return k;
 				}
-				KreditPhase[] NewPhasen = new KreditPhase[1];
-				NewPhasen[0] = phaseMod;
-				NewPhasen[0].Zinssatz = Zins.Clone();
+				phaseMod.Zinssatz = Zins.Clone();
+				if (Ende < peKr.Current.Phase.AbsoluteLength(peKr.Current.PhaseBegin).ende)
+				{
+					KreditPhase[] PhasenB = peKr.Current.Phase.Split(peKr.Current, Ende.Date);
+					if (PhasenB == null)
+					{
+						return k;
+					}
+					phaseMod.TotalLength = Span;
+					KreditPhase[] NewPhasenB = new KreditPhase[k.Length + 1];
+					Array.Copy(k.phasen, NewPhasenB, KrIndex);
+					NewPhasenB[KrIndex] = phaseMod;
+					NewPhasenB[KrIndex + 1] = PhasenB[1];
+					Array.Copy(k.phasen, KrIndex + 1, NewPhasenB, KrIndex + 2, k.Length - KrIndex - 1);
+					return new Kreditphasen(k.kredit, NewPhasenB);
+				}
+				KreditPhase[] NewPhasen = new KreditPhase[k.Length];
+				Array.Copy(k.phasen, NewPhasen, k.Length);
+				NewPhasen[KrIndex] = phaseMod;
 				return new Kreditphasen(k.kredit, NewPhasen);
 			}
 
