@@ -54,19 +54,19 @@ namespace norlebex.KreditSpiegel
 
                 foreach (KreditIntervalThread perioden in m_kreditzahlungen[year])
                 {
-                    // Only the rate of the last period in the year is kept, while the volume sums
-                    // all periods, so the bounds are tested once per year.
+                    // Each period's rate is tested against the bounds with that period's own
+                    // volume.
                     zins = perioden.zins[year];
 
                     // Volume is the covered amount times years, capped per period by remaining
                     // debt, both converted with this year's simulated rates.
-                    volumen += perioden.lengthInYears * Math.Min(m_InstrumentWaehrung.ConvertToEUR(m_nominal, year), m_KreditWaehrung.ConvertToEUR(perioden.restschuldNative, year));
-                }
+                    volumen = perioden.lengthInYears * Math.Min(m_InstrumentWaehrung.ConvertToEUR(m_nominal, year), m_KreditWaehrung.ConvertToEUR(perioden.restschuldNative, year));
 
-                if (zins > m_obergrenze)
-                    wert += (zins - m_obergrenze) * volumen;
-                if (zins < m_untergrenze)
-                    wert -= (m_untergrenze - zins) * volumen;
+                    if (zins > m_obergrenze)
+                        wert += (zins - m_obergrenze) * volumen;
+                    if (zins < m_untergrenze)
+                        wert -= (m_untergrenze - zins) * volumen;
+                }
             }
 
             return wert;
