@@ -34,7 +34,7 @@ namespace norlebex.KreditSpiegel
 				return new Euro();
 			IRisikofaktor faktor = rf[waehrung];
 			if (faktor == null)
-				throw new InvalidOperationException(string.Format("Währung", waehrung));
+				throw new InvalidOperationException(string.Format("Währung {0}", waehrung));
 			return new NonEuro(faktor);
 			}
 		public override string ToString()
