@@ -22,6 +22,7 @@ namespace norlebex.KreditSpiegel
 				{
 				TotalLength = TotalLength,
 				PeriodLength = PeriodLength,
+				ProjectionPeriods = ProjectionPeriods,
 				Zinssatz = Zinssatz.Clone()
 				};
 			}
@@ -63,7 +64,7 @@ namespace norlebex.KreditSpiegel
 
 				// The first part keeps the full original period count so its payment stays the
 				// same as the unsplit annuity.
-				tmp.ProjectionPeriods = TotalPeriods();
+				tmp.ProjectionPeriods = ProjectedPeriods();
 				tmp.TotalLength = L1;
 				tmp2.TotalLength = L2;
 				tmp.PeriodLength = PeriodLength;
