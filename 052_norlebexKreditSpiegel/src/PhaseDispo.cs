@@ -23,7 +23,9 @@ namespace norlebex.KreditSpiegel
 				{
 				TotalLength = TotalLength,
 				PeriodLength = PeriodLength,
-				zins = zins.Clone()
+				zins = zins.Clone(),
+				uezins = uezins.Clone(),
+				Gewicht = Gewicht
 				};
 			}
 		public override bool HasZinsReference(string zins)
