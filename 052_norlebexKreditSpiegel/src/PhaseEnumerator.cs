@@ -67,6 +67,8 @@ namespace norlebex.KreditSpiegel
         {
             if( m_index >= m_kr.Length )
             { // hier enden wir, wenn nach der letzten Phase gefragt wird.
+                if( m_pa.Phase == null )
+                    return false;
                 DateTime datum;
                 if( m_pa.Phase.TotalLength.IsEmpty )
                     // es wird nach der letzten Phase gefragt
