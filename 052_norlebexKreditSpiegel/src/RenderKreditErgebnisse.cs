@@ -52,7 +52,7 @@ namespace norlebex.KreditSpiegel
                 if (kredit.IsDispo)
                 {
                     row.AddCell(curr.Format(zp.ConvertToEUR((kredit.Phasen[0] as PhaseDispo).Gewicht, 0, kredit.waehrung), false), false);
-                    sum[0] += (kredit.Phasen[0] as PhaseDispo).Gewicht;
+                    sum[0] += zp.ConvertToEUR((kredit.Phasen[0] as PhaseDispo).Gewicht, 0, kredit.waehrung);
                     for (int j = 0; j < sim.MaxPeriods; j++)
                     {
                         Result data = sim.Result[string.Format(kredit.IsDispo ? "{0}_Inanspruchnahme" : "{0}_Rest", kredit.id), j, 0];
