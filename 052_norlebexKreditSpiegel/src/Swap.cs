@@ -62,8 +62,9 @@ namespace norlebex.KreditSpiegel
 
         public override bool HasZinsReference(string zins)
         {
-            // Only the in-leg rate is checked; a reference held solely by SwapZinsOut gives false.
-            return zins.Equals(this.SwapZins.Varzins);
+            // Both the in-leg and the out-leg rate are checked.
+            return zins.Equals(this.SwapZins.Varzins)
+                || (m_SwapZinsOut != null && zins.Equals(m_SwapZinsOut.Varzins));
         }
 
         public virtual bool IsValid()
