@@ -165,6 +165,8 @@ namespace norlebex.KreditSpiegel
         {
             if (disposing)
             {
+                if (m_kredit != null)
+                    m_kredit.Modified -= new BaseKredit.ModifiedEventHandler(OnKreditChanged);
                 if (components != null)
                 {
                     components.Dispose();
@@ -367,6 +369,8 @@ namespace norlebex.KreditSpiegel
         {
             // The settlement choice only applies when the swap and the loan use different
             // currencies.
+            if (m_instrument == null)
+                return;
             PanelAbrechnung.Enabled = kredit.waehrung != m_instrument.Waehrung;
         }
 
