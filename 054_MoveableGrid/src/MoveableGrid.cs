@@ -136,9 +136,9 @@ namespace MoveableGrid
         {
             Size s = Rectangles.Size;
             // Adding 2 covers the cell at the largest index plus one spare cell. With 100x100
-            // cells and a largest index of (3,1), the minimum scroll size becomes 500x300.
+            // cells and a largest index of (3,1), the minimum scroll size becomes 500x300 at zoom 1.
             PointF p = GridToPixel(new Point(s.Width + 2, s.Height + 2));
-            AutoScrollMinSize = new Size((int)p.X, (int)p.Y);
+            AutoScrollMinSize = new Size((int)(p.X * m_zoom), (int)(p.Y * m_zoom));
         }
 
         public void Clear()
@@ -159,6 +159,7 @@ namespace MoveableGrid
             set
             {
                 m_zoom = value;
+                UpdateScrollSize();
                 Invalidate();
             }
         }
@@ -277,7 +278,7 @@ namespace MoveableGrid
                     if (r.Contains(new Point(p.X - (int)BoundingRect(r).X, p.Y - (int)BoundingRect(r).Y)))
                     {
                         moveRect = r;
-                        movePosition = GridToPixel(new Point(r.X, r.Y));
+                        movePosition = BoundingRect(r).Location;
 
                         // Stops a slide that is still running, since timer1_Tick acts on moveRect
                         // and would otherwise move the box just grabbed.
@@ -314,12 +315,12 @@ namespace MoveableGrid
                 // MouseUp uses the same rule, so the drop cell matches the highlight.
                 GridPen = Pens.Cyan;
                 //get the rectangle depent on the cell
-                gridRect.Location = GridCell;
+                gridRect = new Rectangle(GridCell, GridSize);
 
                 Invalidate();
             }
 
-            PositionLable.Text = string.Format("{0}/{1}", e.Y / GridSize.Height, e.X / GridSize.Width);
+            PositionLable.Text = string.Format("{0}/{1}", MousePt.Y / GridSize.Height, MousePt.X / GridSize.Width);
 
             // The first box in list order whose bounds contain the point supplies the tip.
             IRectangular r = Rectangles.List.Where(x => BoundingRect(x).Contains(MousePt)).FirstOrDefault();
@@ -381,6 +382,12 @@ namespace MoveableGrid
                     timer1.Interval = TimerInt;
                     timer1.Start();
                 }
+            }
+            else if (moveRect != null && !timer1.Enabled)
+            {
+                GridPen = Pens.Transparent;
+                moveRect = null;
+                Invalidate();
             }
         }
 
