@@ -258,16 +258,21 @@ namespace MoveableGrid
 
             g.DrawPath(Pens.Black, b);
             g.FillPath(backgroundBrush, b);
+            backgroundBrush.Dispose();
+            b.Dispose();
 
             if (!string.IsNullOrEmpty(Text))
             {
-                g.DrawString(Text, DefaultFont, Brushes.Black,
-                           new RectangleF(textPosition, this.size),
-                           new StringFormat()
+                using (StringFormat format = new StringFormat()
                            {
                                Alignment = StringAlignment.Center, //Horizontal Center
                                LineAlignment = StringAlignment.Center //Vertical Center
-                           });
+                           })
+                {
+                    g.DrawString(Text, DefaultFont, Brushes.Black,
+                               new RectangleF(textPosition, this.size),
+                               format);
+                }
             }
 
             //dispose the DefaultFont
