@@ -76,6 +76,7 @@ namespace Dravonix
             this.Size = new global::System.Drawing.Size(114, 20);
             this.flowLayoutPanel1.ResumeLayout(false);
             this.flowLayoutPanel1.PerformLayout();
+            ((global::System.ComponentModel.ISupportInitialize)(this.errorProvider1)).EndInit();
             this.ResumeLayout(false);
             this.PerformLayout();
         }
