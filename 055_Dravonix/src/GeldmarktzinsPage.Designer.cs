@@ -17,6 +17,8 @@ namespace Dravonix
 
         private void InitializeComponent()
         {
+            this.components = new Container();
+            this.errorProvider1 = new ErrorProvider(this.components);
             this.tableLayoutPanel2 = new TableLayoutPanel();
             this.label1 = new Label();
             this.LSimulationen = new Label();
