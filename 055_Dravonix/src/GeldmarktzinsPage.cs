@@ -21,21 +21,24 @@ namespace Dravonix
         }
 
         /// <summary>
-        /// Each validated entry is written straight into the shared data object.
+        /// Each validated entry is written straight into the shared data object, when one was given.
         /// </summary>
         private void BoxMax_ValueValidated(double newvalue)
         {
-            m_data.Max = newvalue;
+            if (m_data != null)
+                m_data.Max = newvalue;
         }
 
         private void BoxMod_ValueValidated(double newvalue)
         {
-            m_data.Mod = newvalue;
+            if (m_data != null)
+                m_data.Mod = newvalue;
         }
 
         private void BoxMin_ValueValidated(double newvalue)
         {
-            m_data.Min = newvalue;
+            if (m_data != null)
+                m_data.Min = newvalue;
         }
 
         Dravonix.GeldmarktzinsData m_data;
