@@ -138,8 +138,8 @@ namespace Dravonix
             // Inverse of StrToInt for at most two letters: 27 gives "AB", 3 gives "D".
             if (pt.X > 25)
             {
-                sb.Append(Convert.ToChar((byte)pt.X / 26 + 65 - 1));
-                sb.Append(Convert.ToChar((byte)pt.X % 26 + 65));
+                sb.Append(Convert.ToChar(pt.X / 26 + 65 - 1));
+                sb.Append(Convert.ToChar(pt.X % 26 + 65));
             }
             else
             {
