@@ -150,6 +150,7 @@ namespace RemoteControl
                 switch (command)
                 {
                     case "open":
+                        m_nodes = null;
                         m_messages.Add("trying to open file '" + argument + "'");
                         if (m_mainwindow.InvokeRequired)
                         {
