@@ -163,14 +163,13 @@ namespace RemoteControlClient
             if (idx < 0)
             {
                 OpenPort(NewPort());
-                commandline = commandline + " -r" + RemotePort;
-                Process.Start(commandline);
+                Process.Start(Unquote(commandline), "-r" + RemotePort);
             }
             else
             {
-                // The split is on single spaces only, so a quoted path containing spaces is broken
-                // into pieces here, even though NextBreak respects quotes.
-                var parameters = commandline.Split(' ');
+                // Only the arguments after the program path are split, on single spaces; the
+                // program path itself is cut off at the break found by NextBreak.
+                var parameters = commandline.Substring(idx).Trim().Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
 
                 // A "-r" argument given by the user wins; its text after "-r" becomes the port,
                 // and nothing is appended to the command line.
@@ -185,10 +184,10 @@ namespace RemoteControlClient
                     commandline = commandline + " -r" + RemotePort;
                 }
 
-                // Skips the program path and takes the first argument not starting with "-" as the
+                // Takes the first argument not starting with "-" as the
                 // file the application will open, so LastOpenedFile is known without a separate
                 // "open".
-                var firstFile = parameters.Skip(1).FirstOrDefault(x => !x.StartsWith("-"))?.Trim();
+                var firstFile = parameters.FirstOrDefault(x => !x.StartsWith("-"))?.Trim();
                 if (!string.IsNullOrEmpty(firstFile))
                 {
                     LastOpenedFile = Unquote(firstFile);
