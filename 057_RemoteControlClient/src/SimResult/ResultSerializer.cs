@@ -112,8 +112,9 @@ namespace RemoteControlClient.SimResult
                 for (int i = 0; i < vcount; i++)
                 {
                     var cluster = new histogramcluster();
-                    // The leading a bytes of each record are skipped, so absolute stays at its
-                    // default and frequence below comes out as 0 / total.
+                    // The leading a bytes of each record hold absolute, least significant byte first.
+                    for (int k = 0; k < a; k++)
+                        cluster.absolute |= bytes[pos + k] << (8 * k);
                     cluster.lowerlimit = BitConverter.ToSingle(bytes, pos + a);
                     cluster.upperlimit = BitConverter.ToSingle(bytes, pos + a + 4);
                     cluster.center = BitConverter.ToSingle(bytes, pos + a + 8);
