@@ -30,17 +30,21 @@ namespace Evdavik.AppComposition.Markup
         public static void FromAppIcon(IEnumerable<AppIcon> icons, ImageList imagelist)
         {
             foreach (var icon in icons)
-                imagelist.Images.Add(icon.name, _FromAppIcon(icon));
+            {
+                var image = _FromAppIcon(icon);
+                if (image != null)
+                    imagelist.Images.Add(icon.name, image);
+            }
         }
 
         private static Image _FromAppIcon(AppIcon ai)
         {
             if (string.IsNullOrEmpty(ai.ImageCode)) return null;
 
-            // The stream is disposed right after loading; GDI+ expects the stream to stay open
+            // The stream is left open; GDI+ expects the stream to stay open
             // while the image is used.
-            using (var ms = new MemoryStream(Convert.FromBase64String(ai.ImageCode)))
-                return Image.FromStream(ms);
+            var ms = new MemoryStream(Convert.FromBase64String(ai.ImageCode));
+            return Image.FromStream(ms);
         }
     }
 }
