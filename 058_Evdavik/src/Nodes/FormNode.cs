@@ -272,7 +272,7 @@ namespace Evdavik.Nodes
 
         string HistNav.INavigateTarget.ShortName { get { return NavigationName; } }
 
-        string HistNav.INavigateTarget.ImageKey { get { return ImageKey; } }
+        string HistNav.INavigateTarget.ImageKey { get { return XImageKey; } }
 
         /// <summary>
         /// Recordingname is unique within the document
@@ -439,8 +439,8 @@ namespace Evdavik.Nodes
                     try
                     {
                         // Each switch writes a public field or property with the same name,
-                        // converted to that member's type. The first failing switch ends the loop
-                        // silently, and the remaining switches are not applied.
+                        // converted to that member's type. The first failing switch ends creation;
+                        // the error is reported below and no node is returned.
                         foreach (AppNodeSwitch sw in a.Switches)
                         {
                             FieldInfo fi = node.GetType().GetField(sw.MemberName, BindingFlags.Instance | BindingFlags.Public);
@@ -459,6 +459,7 @@ namespace Evdavik.Nodes
                     }
                     catch (Exception)
                     {
+                        throw;
                     }
 
                     // InCreation stays set while the Document setter runs, so OnSetDocument
