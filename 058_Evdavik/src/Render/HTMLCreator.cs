@@ -124,8 +124,8 @@ namespace Evdavik.Render
             // Showing is skipped unless WriteFile has finished for the current file.
             if (m_created)
             {
-                var html = new HTMLBrowser(m_filename);
-                html.ShowDialog();
+                using (var html = new HTMLBrowser(m_filename))
+                    html.ShowDialog();
             }
         }
 
@@ -133,13 +133,14 @@ namespace Evdavik.Render
         {
             m_htmlOutput = CreateHtmlOutput();
             // The html file is overwritten, not appended, and written as UTF-8.
-            var sw = new StreamWriter(m_filename, false, System.Text.Encoding.UTF8);
+            using (var sw = new StreamWriter(m_filename, false, System.Text.Encoding.UTF8))
+            {
+                sw.WriteLine("<body>");
+                sw.WriteLine(m_htmlOutput.htmltext.ToString());
+                sw.WriteLine("</body>");
 
-            sw.WriteLine("<body>");
-            sw.WriteLine(m_htmlOutput.htmltext.ToString());
-            sw.WriteLine("</body>");
-
-            sw.Close();
+                sw.Close();
+            }
             // Images go next to the html file, matching the bare file names the page refers to.
             foreach (var image in m_htmlOutput.images)
                 image.image.Save(Path.Combine(Path.GetDirectoryName(m_filename), image.filename), System.Drawing.Imaging.ImageFormat.Png);
