@@ -129,12 +129,13 @@ namespace Evdavik.Render
                         hs.AddAttribute("border", "0");
                         hs.AddAttribute("width", bmp.Width.ToString());
                         hs.AddAttribute("height", bmp.Height.ToString());
+                        bmp.Dispose();
 
                         hs.RenderBeginTag(HtmlTextWriterTag.Img);
                         hs.RenderEndTag();
                         hs.WriteLine();
                     }
-                    else return;
+                    else continue;
                 }
             }
         }
@@ -374,8 +375,8 @@ namespace Evdavik.Render
             foreach (object o in cb.Items)
             {
                 hs.RenderBeginTag(HtmlTextWriterTag.Option);
-                // Option texts are written without encoding, unlike the Write helper.
-                hs.Write(o.ToString());
+                // Option texts are encoded through the Write helper.
+                Write(o.ToString());
                 hs.RenderEndTag();
                 hs.WriteLine();
             }
@@ -432,9 +433,8 @@ namespace Evdavik.Render
                 }
                 else
                 {
-                    // Height anchored top and bottom also uses RelativeWidth, so it is the width
-                    // ratio, not a height ratio.
-                    hs.AddStyleAttribute("height", RelativeWidth(ctrl));
+                    // Height anchored top and bottom uses the height ratio to the parent.
+                    hs.AddStyleAttribute("height", ctrl.Parent != null ? ((float) ctrl.Height / ctrl.Parent.Height).ToString("0%") : "100%");
                 }
             }
             else
@@ -632,8 +632,8 @@ namespace Evdavik.Render
         protected void RenderTextBox(TextBoxBase textbox)
         {
             RenderCommon(textbox);
-            // The text-align style takes the textbox's ToString text as its value.
-            hs.AddStyleAttribute("text-align", textbox.ToString());
+            // The text-align style takes the textbox's alignment as its value.
+            hs.AddStyleAttribute("text-align", textbox is TextBox t ? t.TextAlign.ToString().ToLowerInvariant() : "left");
             // Single-line boxes become input elements with the value as attribute; multiline boxes
             // become textarea elements with the text as content.
             if (!textbox.Multiline)
