@@ -51,9 +51,11 @@ namespace Evdavik.Render
           SizeF innersize)
         {
             // Vertical gradient that runs from the top edge down to innersize.Height.
-            var linearGradientBrush = new LinearGradientBrush(new PointF(0.0f, 0.0f), new PointF(0.0f, innersize.Height), FromColor, tocolor);
-            linearGradientBrush.GammaCorrection = true;
-            g.FillRectangle(linearGradientBrush, 0.0f, 0.0f, innersize.Width, innersize.Height);
+            using (var linearGradientBrush = new LinearGradientBrush(new PointF(0.0f, 0.0f), new PointF(0.0f, innersize.Height), FromColor, tocolor))
+            {
+                linearGradientBrush.GammaCorrection = true;
+                g.FillRectangle(linearGradientBrush, 0.0f, 0.0f, innersize.Width, innersize.Height);
+            }
         }
 
         public void DrawFrame(Graphics g, Color FrameColor, SizeF innersize)
@@ -62,7 +64,8 @@ namespace Evdavik.Render
             // afterwards.
             g.SmoothingMode = SmoothingMode.None;
             if (!FrameEmpty(FrameColor))
-                g.DrawRectangle(new Pen(FrameColor), 0.0f, 0.0f, innersize.Width + 1f, innersize.Height + 1f);
+                using (var pen = new Pen(FrameColor))
+                    g.DrawRectangle(pen, 0.0f, 0.0f, innersize.Width + 1f, innersize.Height + 1f);
             g.SmoothingMode = SmoothingMode.AntiAlias;
         }
 
@@ -74,13 +77,17 @@ namespace Evdavik.Render
             // leaves an L-shaped strip at the right and bottom.
             var rectangleF = new RectangleF(0.0f, 0.0f, innersize.Width + 1f, innersize.Height + 1f);
             rectangleF.Offset(2f, 2f);
-            Region region = new Region(rectangleF);
-            rectangleF.Offset(-2f, -2f);
-            region.Exclude(rectangleF);
-            g.FillRegion(new SolidBrush(Color.FromArgb(40, FrameColor)), region);
-            // A second, fainter pass one pixel further out softens the shadow edge.
-            region.Translate(1, 1);
-            g.FillRegion(new SolidBrush(Color.FromArgb(20, FrameColor)), region);
+            using (Region region = new Region(rectangleF))
+            {
+                rectangleF.Offset(-2f, -2f);
+                region.Exclude(rectangleF);
+                using (var brush = new SolidBrush(Color.FromArgb(40, FrameColor)))
+                    g.FillRegion(brush, region);
+                // A second, fainter pass one pixel further out softens the shadow edge.
+                region.Translate(1, 1);
+                using (var brush = new SolidBrush(Color.FromArgb(20, FrameColor)))
+                    g.FillRegion(brush, region);
+            }
         }
 
         public void EndRender(RenderLayoutArgs r)
