@@ -54,7 +54,7 @@ namespace Evdavik.Render
             if (BottomFrame != null)
                 g.DrawLine(BottomFrame, rect.X, rect.Bottom, rect.Right, rect.Bottom);
             // The pen is cloned so that widening it leaves the shared palette pen unchanged.
-            var pen = (Pen)RenderLineChart.colors[colorindex].Clone();
+            using var pen = (Pen)RenderLineChart.colors[colorindex].Clone();
             pen.Width = 2f;
             // The line is inset by 2 on each side and centred vertically.
             g.DrawLine(pen, rect.X + 2f, rect.Y + rect.Height / 2f, rect.Right - 2f, rect.Y + rect.Height / 2f);
