@@ -116,9 +116,9 @@ namespace Evdavik.Render
                     m_items[index].DrawSelection(g);
                 if (index < m_items.Length - 1)
                     num = m_items[index + 1].padding.Left;
-                // Every step advances by the first item's width, so the spacing is right only when
-                // the items are equally wide.
-                var num2 = m_items[0].size.Width + m_items[0].padding.Right + num;
+                // Every step advances by the current item's width and the paddings between it and
+                // the next item.
+                var num2 = m_items[index].size.Width + m_items[index].padding.Right + num;
                 g.TranslateTransform(num2, 0.0f);
                 dx += num2;
             }
