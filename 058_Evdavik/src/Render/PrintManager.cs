@@ -118,6 +118,7 @@ namespace Evdavik.Render
                     UseAntiAlias = true
                 };
                 printPreviewDialog.ShowDialog();
+                printPreviewDialog.Dispose();
             }
             catch (Exception ex)
             {
