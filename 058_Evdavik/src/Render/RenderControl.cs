@@ -147,6 +147,11 @@ public class RenderControl : UserControl, IHTMLFormatable
 
     protected override void Dispose(bool disposing)
     {
+        if (disposing && RenderInfo != null)
+        {
+            RenderInfo.SelectedChanged -= OnSelectedChanged;
+        }
+
         if (disposing && components != null)
         {
             components.Dispose();
