@@ -103,8 +103,13 @@ public class RenderedForm : BaseCtrl.BaseControl
 
     protected void ClearCharts()
     {
+        var old = m_charts.ToArray();
         m_charts.Clear();
         m_tab.Controls.Clear();
+        foreach (var c in old)
+        {
+            c.Dispose();
+        }
         m_tab.RowStyles.Clear();
         m_tab.RowCount = 0;
         m_selection.Clear();
@@ -194,8 +199,14 @@ public class RenderedForm : BaseCtrl.BaseControl
             // CollectPromptConsole that wraps the current one. It is restored afterwards.
             var cp = new ServiceStack<IConsole>(Central.Instance, Sole.Console,
                 new CollectPromptConsole(Central.Instance.Console()));
-            render();
-            cp.Restore();
+            try
+            {
+                render();
+            }
+            finally
+            {
+                cp.Restore();
+            }
         }
 
         base.OnSizeChanged(e);
@@ -253,6 +264,7 @@ public class RenderedForm : BaseCtrl.BaseControl
         RenderInfo[] stmts = Report.Statements();
         for (var n = 0; n <= stmts.Length - 1; n++)
         {
+            stmts[n].SelectedChanged -= OnSelectionChanged;
             stmts[n].SelectedChanged += OnSelectionChanged;
             var ctrl = stmts[n].CreateControl();
             ctrl.BackgroundImage = DefaultBackgroundImage;
@@ -282,6 +294,7 @@ public class RenderedForm : BaseCtrl.BaseControl
 
     protected virtual void rendercharts(Graphics g)
     {
+        if (m_report == null || !m_report.Paragraphs.Any()) return;
         if (m_report.Paragraphs[0].Statements().Length == 0) return;
 
         // The available size is the client size minus 4, minus padding and margins, and the width
