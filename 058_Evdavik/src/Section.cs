@@ -30,9 +30,10 @@ namespace Evdavik
 
         public void Insert(int index, Paragraph paragraph)
         {
-            // Unlike Add and Merge, this does not subscribe to the paragraph's Refresh, so changes
-            // in it are not forwarded.
+            // Like Add and Merge, this subscribes to the paragraph's Refresh, so changes
+            // in it are forwarded.
             m_paragraphs.Insert(index, paragraph);
+            paragraph.Refresh += new Evdavik.Render.Paragraph.RefreshEventHandler(OnRefreshParagraph);
         }
 
         public void Merge(Section section)
