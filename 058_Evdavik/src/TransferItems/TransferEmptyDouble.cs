@@ -23,8 +23,8 @@ namespace Evdavik.TransferItems {
                 }
             } else {
                 // Zero shows as an empty box.
-                if ((double)data != 0d) {
-                    formitem.Text = formatstring.Format((double)data, false);
+                if (Convert.ToDouble(data) != 0d) {
+                    formitem.Text = formatstring.Format(Convert.ToDouble(data), false);
                 } else {
                     formitem.Text = "";
                 }
