@@ -20,9 +20,9 @@ namespace Evdavik.TransferItems {
                     formitem.Text = (string)data;
                 }
             } else {
-                // Unboxing to Single throws when the data holds a Double.
-                if ((Single)data != 0f) {
-                    formitem.Text = formatstring.Format((double)(Single)data, false);
+                // The data may hold either a Double or a Single.
+                if (Convert.ToDouble(data) != 0d) {
+                    formitem.Text = formatstring.Format(Convert.ToDouble(data), false);
                 } else {
                     formitem.Text = "";
                 }
@@ -40,14 +40,13 @@ namespace Evdavik.TransferItems {
             double olddata = 0d;
             if (!double.TryParse(data as string, NumberStyles.Any, null, out olddata))
                 olddata = 0d;
-            // An old Single value is not read here, so olddata stays 0 and any non-zero entry
-            // counts as changed.
+            // An old Single value is compared at Single precision below.
             if (data is Double) {
                 olddata = (double)data;
             }
 
             // Stored as Single, which can lose digits: 0.1 becomes about 0.100000001.
-            if (temp != olddata) data = (Single)temp;
+            if (data is Single ? (Single)temp != (Single)data : temp != olddata) data = (Single)temp;
         }
 
         public override bool validate(ref string comment) {
