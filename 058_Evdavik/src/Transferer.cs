@@ -75,6 +75,16 @@ namespace Evdavik {
                 return items[index];
             }
             set {
+                TransferItem old = items[index];
+                if (old != null) {
+                    old.validated -= OnItemValidated;
+                    old.DataChanged -= OnDataChanged;
+                }
+                if (value != null) {
+                    value.errorprovider = this.errorprovider;
+                    value.validated += OnItemValidated;
+                    value.DataChanged += OnDataChanged;
+                }
                 items[index] = value;
             }
         }
