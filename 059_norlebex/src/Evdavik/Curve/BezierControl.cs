@@ -152,7 +152,10 @@ namespace Evdavik.Curve
 				pl.Add(new PointF(P0.X + ((s3.Width * i + s2.Width) * i + s1.Width) * i, P0.Y + ((s3.Height * i + s2.Height) * i + s1.Height) * i));
 			}
 			pl.Add(new PointF(pts[3].X, pts[3].Y));
-			e.Graphics.DrawLines(new Pen(Brushes.Green, 3), pl.ToArray());
+			using (Pen greenPen = new Pen(Brushes.Green, 3))
+			{
+				e.Graphics.DrawLines(greenPen, pl.ToArray());
+			}
 			e.Graphics.DrawBeziers(Pens.Red, pts);
 			e.Graphics.DrawLines(Pens.Black, pts);
 			DrawMarkers(e);
