@@ -231,7 +231,7 @@ namespace Evdavik.Curve
 				if (m_amplitude != value)
 				{
 					m_amplitude = value;
-					OnPropertyChanged("amplitude");
+					OnPropertyChanged("Amplitude");
 				}
 			}
 		}
