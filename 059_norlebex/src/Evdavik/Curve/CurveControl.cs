@@ -20,6 +20,7 @@ namespace Evdavik.Curve
 			InitializeComponent();
 
 			m_curve	=	new Curve();
+			m_curve.PropertyChanged += m_curve_PropertyChanged;
 		}
 
 		protected override void OnSizeChanged(EventArgs e)
@@ -140,7 +141,7 @@ namespace Evdavik.Curve
 				grenze.AddRange(Enumerable.Reverse(top));
 				grenze.AddRange(bottom);
 				e.Graphics.DrawLines(Pens.Green,grenze.ToArray());
-				e.Graphics.FillPolygon(new SolidBrush(Color.FromArgb(50, Color.Green)), grenze.ToArray());
+				using (SolidBrush brush = new SolidBrush(Color.FromArgb(50, Color.Green))) e.Graphics.FillPolygon(brush, grenze.ToArray());
 				e.Graphics.DrawLines(Pens.Blue,line);
 			}
 			catch(Exception ) {}
