@@ -45,8 +45,21 @@ namespace Evdavik.Curve
 					if (m_Curve != null)
 					{
 						m_Curve.PropertyChanged += m_Curve_PropertyChanged;
+
+						for (int i = 0; i < 4; i++)
+						{
+							PointF pt = m_Curve.Point[i];
+							bezierControl1.Points[i] = new Point((int)Math.Round(pt.X), (int)Math.Round(pt.Y * 100));
+						}
+						bezierControl1.Invalidate();
+						sinusControl1.Amplitude = m_Curve.Amplitude;
+						sinusControl1.Cycle = m_Curve.Cycle;
+						sinusControl1.Phase = m_Curve.Phase;
+						epsilonControl1.Sigma = m_Curve.Sigma * (epsilonControl1.CenterY - epsilonControl1.chart.Top);
+						epsilonControl1.Growth = m_Curve.SigmaGrowth;
 					}
 
+					bindingSource1.DataSource = value;
 					aggregateControl1.Curve = value;
 				}
 			}
