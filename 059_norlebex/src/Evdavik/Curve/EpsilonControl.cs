@@ -96,7 +96,10 @@ namespace Evdavik.Curve
 			}
 
 			e.Graphics.DrawLines(Pens.Green, quantil);
-			e.Graphics.FillPolygon(new SolidBrush(Color.FromArgb(50, Color.Green)), quantil);
+			using (SolidBrush bandBrush = new SolidBrush(Color.FromArgb(50, Color.Green)))
+			{
+				e.Graphics.FillPolygon(bandBrush, quantil);
+			}
 
 			DrawMarkers(e);
 		}		
