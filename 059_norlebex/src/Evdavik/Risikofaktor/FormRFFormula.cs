@@ -63,6 +63,7 @@ namespace Evdavik.Risikofaktor
       public void OnCultureChanged()
          {
          Central.Instance.Translator();
+         if (m_paramset != null) this.TranslatedFormula = (string)m_paramset["Formula", ParamType.String];
          }
 
       void m_paramset_PropertyChanged(object sender, System.ComponentModel.PropertyChangedEventArgs e)
@@ -149,12 +150,18 @@ namespace Evdavik.Risikofaktor
             SetProcess(new List<RFProcess>(new RFProcess[] { new RFFormulaProcess() }));
             // Paired with LockUpdate(false) below, around the process and parameter changes.
             Faktor.LockUpdate(true);
-            Faktor.ProcessIDs = m_processes.Select(x => x.ID).ToArray();
-            if (m_paramset != null) m_processes.Validate(m_paramset);
-            m_set = true;
-            this.TranslatedFormula = (string)m_paramset["Formula", ParamType.String];
-            m_set = false;
-            Faktor.LockUpdate(false);
+            try
+               {
+               Faktor.ProcessIDs = m_processes.Select(x => x.ID).ToArray();
+               if (m_paramset != null) m_processes.Validate(m_paramset);
+               m_set = true;
+               this.TranslatedFormula = (string)m_paramset["Formula", ParamType.String];
+               }
+            finally
+               {
+               m_set = false;
+               Faktor.LockUpdate(false);
+               }
             m_controls.SetParamSet(m_paramset);
             }
          finally
@@ -227,8 +234,9 @@ namespace Evdavik.Risikofaktor
                }
             UpdateChart();
             }
-         catch (Exception)
+         catch (Exception ex)
             {
+            Central.Instance.ErrorHandler().ReportError(ex);
             }
          finally
             {
@@ -241,6 +249,10 @@ namespace Evdavik.Risikofaktor
 
       protected override void Dispose(bool disposing)
          {
+         if (disposing && (m_faktor != null))
+            {
+            m_faktor.PropertyChanged -= new System.ComponentModel.PropertyChangedEventHandler(m_paramset_PropertyChanged);
+            }
          if (disposing && (components != null))
             {
             components.Dispose();
