@@ -114,7 +114,7 @@ namespace norlebex.Risikofaktor
                     }
                 }
 
-                if (m_exe.HasErrors()) throw new InvalidOperationException(string.Join(",", m_exe.GetErrors()));
+                if (m_exe != null && m_exe.HasErrors()) throw new InvalidOperationException(string.Join(",", m_exe.GetErrors()));
                 // Only a trailing ResultExOperator gives a value; without it every sample is
                 // written as NaN.
                 m_result = m_exe?.Operators?.LastOrDefault() as ResultExOperator;
