@@ -38,11 +38,10 @@ namespace norlebex.Risikofaktor
 				foreach (var e in value)
 				{
 					// Each unknown element is renamed to RFDef with its own element name kept as
-					// the group attribute. Replace swaps every occurrence of the name in the outer
-					// XML, closing tag included.
+					// the group attribute. Only the opening and closing tags of the root are renamed.
 					var h = (Evdavik.TimeSeries.RFDef)
 						Evdavik.Documents.XmlConverter.XMLRootToObject(
-							e.OuterXml.Replace(e.Name, string.Format("RFDef group=\"{0}\" ", e.Name))
+							RenameRoot(e)
 							, typeof(Evdavik.TimeSeries.RFDef));
 
 					m_sysdefined.Add(h);
@@ -51,6 +50,15 @@ namespace norlebex.Risikofaktor
 				// across the whole set is caught.
 				Validate();
 			}
+		}
+
+		private static string RenameRoot(XmlElement e)
+		{
+			var body = e.OuterXml.Substring(e.Name.Length + 1);
+			var close = "</" + e.Name + ">";
+			if (body.EndsWith(close, StringComparison.Ordinal))
+				body = body.Substring(0, body.Length - close.Length) + "</RFDef>";
+			return string.Format("<RFDef group=\"{0}\" ", e.Name) + body;
 		}
 
         [System.Xml.Serialization.XmlIgnore]
