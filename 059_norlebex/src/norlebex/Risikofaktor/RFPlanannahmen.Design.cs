@@ -57,7 +57,7 @@ namespace norlebex.Risikofaktor
 
 		private void dataGridView1_DataError(object sender, DataGridViewDataErrorEventArgs e)
 		{
-			if ((e.Context | DataGridViewDataErrorContexts.Parsing) != 0)
+			if ((e.Context & DataGridViewDataErrorContexts.Parsing) != 0)
 				e.Cancel = false;
 		}
 		
