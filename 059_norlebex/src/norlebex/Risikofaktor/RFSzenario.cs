@@ -30,6 +30,11 @@ namespace norlebex.Risikofaktor
 
 		public void CopyFrom(RFSzenario refe)
 		{
+			foreach (var old in m_faktoren.Values)
+			{
+				old.PropertyChanged -= RFSzenario_PropertyChanged;
+				old.TempResult = null;
+			}
 			m_faktoren.Clear();
 			foreach (var x in refe.faktoren)
 			{
@@ -75,7 +80,9 @@ namespace norlebex.Risikofaktor
 					m_faktoren[value.id].PropertyChanged -= RFSzenario_PropertyChanged;
                     m_faktoren[value.id].TempResult = null;
                 }
-				// The new value is stored without subscribing to its events or setting TempResult.
+				// The new value is subscribed and shares this scenario's results.
+				value.PropertyChanged += RFSzenario_PropertyChanged;
+				value.TempResult = m_results;
 				m_faktoren[value.id] = value;
 			}
 		}
