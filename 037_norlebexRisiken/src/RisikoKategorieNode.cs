@@ -367,14 +367,18 @@ namespace norlebex.Risiken
 			base.OnSetDocument();
 
 			m_inventar = RI.Risikoinventar.Wrap(m_document);
-			m_inventar.Content.RiskInsert += InsertRisk;
-			m_inventar.Content.RiskDelete += DeleteRisk;
 
 			if (m_inventar.Content != null)
 			{
+				m_inventar.Content.RiskInsert += InsertRisk;
+				m_inventar.Content.RiskDelete += DeleteRisk;
 				foreach (var risk in m_inventar.Content.Risiken)
 				{
-					this.Nodes.Add(this.CreateNode(risk));
+					var node = this.CreateNode(risk);
+					if (node != null)
+					{
+						this.Nodes.Add(node);
+					}
 				}
 			}
 		}
