@@ -48,8 +48,8 @@ namespace StratNav.Tests
 		{
 			var r = new RenderSollIst();
 			r.SetData(si, katalog);
-			// bedeutung 2, soll 5, ist 2; thresholds both 0 and no reading give red (2): 2 * (3 + 2 + (2 + 1) * 0.5) = 13
-			var t = Text(r); Assert.True(t.Contains("Kundenzufriedenheit erhöhen|5|2|-3||13"), t);
+			// bedeutung 2, soll 5, ist 2; no reading gives no light (-1): 2 * (3 - 1 + (2 + 1) * 0.5) = 7
+			var t = Text(r); Assert.True(t.Contains("Kundenzufriedenheit erhöhen|5|2|-3||7"), t);
 		}
 	}
 }
