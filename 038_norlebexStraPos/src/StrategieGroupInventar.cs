@@ -88,13 +88,13 @@ namespace norlebex.StraPos
 		/// <param name="strat"></param>
 		public bool Delete(StrategieDimension strat)
 		{
-			// RiskDelete subscribers still see the dimension in the list. A dimension that is not
-			// contained raises no event.
+			// The dimension is removed before RiskDelete fires, so subscribers that rebuild from the
+			// list no longer show it. A dimension that is not contained raises no event.
 			if (m_dimensionen.Contains(strat))
 			{
+				m_dimensionen.Remove(strat);
 				if (RiskDelete != null)
 					RiskDelete(strat);
-				m_dimensionen.Remove(strat);
 				return true;
 			}
 			return false;
