@@ -51,5 +51,40 @@ namespace StratNav.Tests
 			// bedeutung 2, soll 5, ist 2; no reading gives no light (-1): 2 * (3 - 1 + (2 + 1) * 0.5) = 7
 			var t = Text(r); Assert.True(t.Contains("Kundenzufriedenheit erhöhen|5|2|-3||7"), t);
 		}
+
+		[Fact]
+		public void RiskPageKeepsRisksAndRemarksWhenSavedAndShownAgain()
+		{
+			var d = si.groups(katalog).SelectMany(g => g.dimensionen).Single(x => x.nr == "K1");
+			d.risikoinventar.list.Add(new Risiko("R1", "Lieferausfall") { Bemerkung = "Zweitlieferant" });
+			d.risikoinventar.list.Add(new Risiko("R2", "Preisdruck"));
+			using (var page = new norlebex.StraPos.forms.StrategieRisiken(new[] { "Risiken" }, 0))
+			{
+				// the node's Refresh: FromForm (GetData), then ToForm (SetData) on the same inventory
+				page.SetData(d.risikoinventar, d);
+				page.GetData(d.risikoinventar);
+				page.SetData(d.risikoinventar, d);
+				page.GetData(d.risikoinventar);
+			}
+			Assert.Equal("Lieferausfall|Zweitlieferant,Preisdruck|", string.Join(",", d.risikoinventar.list.Select(r => r.Bezeichnung + "|" + r.Bemerkung)));
+		}
+
+		[Fact]
+		public void MeasuresPageShowsAndSavesTheMeasuresOfTheDimensionShownNext()
+		{
+			Massnahmen Measures(string p) { var m = new Massnahmen(); m.Add(new Massnahme { bezeichnung = p + "1" }); m.Add(new Massnahme { bezeichnung = p + "2" }); return m; }
+			Massnahmen a = Measures("A"), b = Measures("B");
+			using (var page = new norlebex.StraPos.forms.RisikoPraeventiveMassnahme(new[] { "Maßnahmen" }, 0))
+			{
+				page.ToForm(teldarel.common.currency.general, a, null);
+				((System.Windows.Forms.ListBox)page.Controls.Find("ListBoxMassnahmen", true)[0]).SelectedIndex = 1;
+				// the shared page: FromForm of the first dimension's node, then ToForm of the next one's
+				page.fromform();
+				page.ToForm(teldarel.common.currency.general, b, null);
+				Assert.Equal("B2", page.Controls.Find("Bezeichnung", true)[0].Text);
+				page.fromform();
+			}
+			Assert.Equal("A1,A2,B1,B2", string.Join(",", a.list.Concat(b.list).Select(m => m.bezeichnung)));
+		}
 	}
 }
