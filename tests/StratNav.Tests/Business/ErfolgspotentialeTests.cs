@@ -49,5 +49,25 @@ namespace StratNav.Tests
             Assert.True(spider.size.Width > 200);
             Assert.True(spider.size.Height > 200);
         }
+
+        [Fact]
+        public void WeightOutsideTheScaleCountsAsIrrelevant()
+        {
+            var def = Definition();
+            var ep = new Erfolgspotential();
+            ep.SetDefinition(def);
+            foreach (var p in def.perspektiven) ep.set_antwort(p.fragen[0].nr, p.nr == "10" ? 0 : 2);
+            // an old quick check's weight 3 (EPExtension migrates it): the answer counts as irrelevant
+            ep.set_wichtung("11", 3);
+            Assert.Equal(0, ep.get_wichtung("11"));
+            Assert.Equal(3, ep.GesamtratingErfolgspotentiale(), 5);
+        }
+
+        [Fact]
+        public void OldQuickCheckResultGivesBackItsOption()
+        {
+            var def = Definition();
+            Assert.Equal(3, def.ResultToOption("21", def.OptionToResult("21", 3).ToString()));
+        }
     }
 }
