@@ -87,6 +87,8 @@ namespace norlebex.uprofil
 		{
 			base.Activate();
 			m_transfer.Disabled = false;
+			myform.ForceDataToForm -= OnForceUpdate;
+			myform.ForceDataToForm += OnForceUpdate;
 		}
 		public override Control control()
 		{
@@ -122,6 +124,7 @@ namespace norlebex.uprofil
 		{
 			base.Deactivate();
 			m_transfer.Disabled = true;
+			myform.ForceDataToForm -= OnForceUpdate;
 		}
 		/// <summary>
 		/// Refreshes the form only while this node is selected in the tree.
