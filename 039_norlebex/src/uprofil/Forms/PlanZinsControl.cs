@@ -235,11 +235,12 @@ namespace norlebex.uprofil.Forms
         [System.Diagnostics.DebuggerStepThrough]
         private void InitializeComponent()
         {
+            this.components = new System.ComponentModel.Container();
             this.ApplyButton = new Button();
             this.LabelProzent = new Label();
             this.VorgabeControl = new Label();
             this.ProzentControl = new PercentBox();
-            this.ErrorProvider1 = new ErrorProvider();
+            this.ErrorProvider1 = new ErrorProvider(this.components);
             this.CurrencyControl = new Label();
             this.InputControl = new DoubleBox();
             this.LabelControl = new Label();
