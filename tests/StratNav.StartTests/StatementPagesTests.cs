@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using Evdavik.Services;
 using Xunit;
 
 namespace StratNav.Tests
@@ -29,6 +30,25 @@ namespace StratNav.Tests
 			P.Answer(ProgramHost.FileDialog(file));
 			Assert.Empty(P.Command("FileOpen"));
 			TreeWalkTests.Walk(@"Risikokompass\Planjahre");
+		}
+
+		/// <summary>A favourite of an actual year's GuV page leads to that year's page (each year's page has its own id).</summary>
+		[Fact]
+		public void StatementPages_AFavouriteLeadsToItsYearsGuV() => F.Run(typeof(StatementPagesTests), nameof(Favourite_));
+		static void Favourite_()
+		{
+			TreeWalkTests.DocumentWithData();
+			var (pages, found) = P.Ui(() =>
+			{
+				var ist = NavBase.Program.CurrentDocument.IstJahresabschluesse();
+				ist.Add(ist.CreateJahresabschluss());
+				var guv = P.Window.TreeView1.Nodes.Cast<Evdavik.Nodes.FormNode>().SelectMany(n => n.FindChild<norlebex.uprofil.IstGuVNode>(true)).ToArray();
+				var favourite = new HistNav.Favorite(guv.Last());
+				favourite.Validate(new Evdavik.Nodes.NodeResolver(P.Window.TreeView1, NavBase.Program.CurrentDocument));
+				return (guv.Length, ReferenceEquals(favourite.Target, guv.Last()));
+			});
+			Assert.True(pages > 1);
+			Assert.True(found);
 		}
 	}
 }
