@@ -430,7 +430,10 @@ namespace Evdavik.Graph
     {
       get
       {
-        // Union with an empty rectangle; an empty layer gives an empty rectangle.
+        // An empty list is left out of the union, as its empty rectangle would add the point (0,0);
+        // an empty layer gives an empty rectangle.
+        if (m_edges.Count == 0) return m_nodes.TotalArea();
+        if (m_nodes.Count == 0) return m_edges.TotalArea();
         return System.Drawing.RectangleF.Union(m_nodes.TotalArea(), m_edges.TotalArea());
       }
     }
