@@ -263,6 +263,8 @@ namespace StratNav.Tests
 				var model = (ImmoDoc)doc["NORLEBEX.IMMO"];
 				var building = Assert.Single(model.Layers[0].NodeList);
 				Assert.Equal("Building", building.SpeciesName);
+				// a click without dragging puts the node where the mouse was pressed
+				Assert.Equal(graph.ControlToDoc(new PointF(20, 20)), building.Location);
 				// the building carries the data the simulation reads (costs, risks)
 				Assert.True(building.HasTemplate("BuildingCosts") && building.HasTemplate("BuildingRisks"));
 				// the new node is selected: the property pane edits its costs with the building cost editor
