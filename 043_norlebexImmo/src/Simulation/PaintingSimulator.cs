@@ -72,7 +72,7 @@ namespace norlebex.Immo.Simulation
             m_prices.Reset();
             foreach (Building building in this.buildings)
             {
-                if (building.endmonth >= year * 12 && building.startmonth < 12 * (year + 1))
+                if ((year == 0 ? building.endmonth >= 0 : building.endmonth > year * 12) && building.startmonth < 12 * (year + 1))
                 {
                     trm.StepStart = Math.Max(year * 12, building.startmonth);
                     trm.StepEnd = Math.Min((year + 1) * 12, building.endmonth);
