@@ -565,9 +565,10 @@ namespace Evdavik.TimeSeries
             m_dict.Add("omega", "ω");
             m_dict.Add("thetasym", "ϑ");
             m_dict.Add("upsih", "ϒ");
-            m_dict.Add("piv", " ϖ");
+            m_dict.Add("piv", "ϖ");
             m_dict.Add("bull", "•");
             m_dict.Add("hellhip", "…");
+            m_dict.Add("hellip", "…");
             m_dict.Add("prime", "′");
             m_dict.Add("Prime", "″");
             m_dict.Add("oline", "‾");
