@@ -128,6 +128,20 @@ namespace StratNav.Tests
 			Assert.Equal(0, sim.Price.Verkehrswert, 6);
 		}
 
+		[Theory]
+		[InlineData(6)]
+		[InlineData(12)]
+		public void BuildingSoldInTheFirstYearBringsTheYearlyValueOnce(int month)
+		{
+			var start = new DateTime(2026, 1, 1);
+			var sim = new norlebex.Immo.Simulation.Simulator(Model(Document(), start, start.AddMonths(month)), null, start);
+			sim.Step();
+			// the rent of the months before the sale, taken for a whole year
+			Assert.Equal(240000, sim.Price.Verkaufserloes, 6);
+			sim.Step();
+			Assert.Equal(0, sim.Price.Verkaufserloes, 6);
+		}
+
 		[Fact]
 		public void ALineMustNotBranch()
 		{
