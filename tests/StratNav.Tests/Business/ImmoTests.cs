@@ -143,6 +143,19 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void AQuarterlyCostPerSquareMetreAndMonthIsPaidForThreeMonths()
+		{
+			var start = new DateTime(2026, 1, 1);
+			var model = Model(Document(), start);
+			model.costdefinitions.Add(new CostDef { cid = "Verwaltung", scale = ReferenceScale.QMMonth, recurrence = Recurrence.quarterly });
+			model.prototypes[0].Costs.Add(new Cost { cid = "Verwaltung", price = new Evdavik.Distribution.Cabinet { FixedValue = 1 } });
+			var sim = new norlebex.Immo.Simulation.Simulator(model, null, start);
+			sim.Step();
+			// 1 EUR/m² a month on 100 m²: 1,200 a year for each unit
+			Assert.All(sim.Units, u => Assert.Equal(1200, Enumerable.Range(0, 12).Sum(m => u.months[m].expenses.Sum()), 6));
+		}
+
+		[Fact]
 		public void ALineMustNotBranch()
 		{
 			var start = new DateTime(2026, 1, 1);
