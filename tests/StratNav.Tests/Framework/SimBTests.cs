@@ -213,11 +213,12 @@ namespace StratNav.Tests
 
 		class Position : Article
 		{
+			public DateTime second = new DateTime(2021, 6, 1);
 			public Position() { Preview.Spots = CreateSpots(Template, null); }
 			public override void RebuildEvents(Trajectory p, EventContext ec)
 			{
 				p.Events.Clear();
-				p.Events.Add(new Buy { Label = "b2", amount = 5, Time = new DateTime(2021, 6, 1) });
+				p.Events.Add(new Buy { Label = "b2", amount = 5, Time = second });
 				p.Events.Add(new Buy { Label = "b1", amount = 10, Time = new DateTime(2020, 6, 1) });
 			}
 		}
@@ -251,6 +252,22 @@ namespace StratNav.Tests
 			Assert.Equal(2, years.Length);
 			foreach (var period in years[0]) period.Action();
 			Assert.Equal(10, inv.TrajectoryInventar.Single().Spots.Current()["Marktwert"]);
+		}
+
+		[Fact]
+		public void PeriodCreatorKeepsAPlanYearWithoutEvents()
+		{
+			var inv = new Inventar { Name = "A" };
+			inv.List.Add(new Position { second = new DateTime(2022, 6, 1) });
+			var ec = new EventContext { trajectory = inv };
+			ec.plan = new[] { new Plan { enddate = new DateTime(2020, 12, 31) }, new Plan { enddate = new DateTime(2021, 12, 31) }, new Plan { enddate = new DateTime(2022, 12, 31) } };
+			foreach (var tr in inv.TrajectoryInventar) tr.Article.RebuildEvents(tr, ec);
+
+			var years = new PeriodCreator(ec, true, Template).Years;
+
+			// the purchase of 2022 falls in the third year, none in the second
+			Assert.Equal(3, years.Length);
+			Assert.Empty(years[1]);
 		}
 	}
 }
