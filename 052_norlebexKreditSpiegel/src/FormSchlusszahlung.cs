@@ -71,7 +71,7 @@ namespace norlebex.KreditSpiegel
 		[System.Diagnostics.DebuggerStepThrough]
 		private void InitializeComponent() {
 			this.components = new System.ComponentModel.Container();
-			this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider();
+			this.ErrorProvider1 = new System.Windows.Forms.ErrorProvider(this.components);
 			this.Schlusszahlung = new Evdavik.BaseCtrl.DoubleBox(){ErrorProvider = this.ErrorProvider1, Location = new System.Drawing.Point(120, 16), MaxValue = double.MaxValue, MinValue = double.MinValue, Name = "Schlusszahlung", TabIndex = 7, Text = "", TextAlign =  System.Windows.Forms.HorizontalAlignment.Right, NumberFormat = teldarel.common.currency.N2};
 			this.ToolTip1 = new System.Windows.Forms.ToolTip(this.components);
 			this.SuspendLayout();
