@@ -363,6 +363,7 @@ namespace norlebex.KreditSpiegel {
 			this.ErtraegeBox.PerformLayout();
 			this.ZahlungenBox.ResumeLayout(false);
 			this.ZahlungenBox.PerformLayout();
+			((System.ComponentModel.ISupportInitialize)(this.errorProvider1)).EndInit();
 			this.ResumeLayout(false);
 			this.PerformLayout();
 
