@@ -294,6 +294,7 @@ namespace norlebex.Sanierung.Kredite
             this.GroupBox1.PerformLayout();
             this.TableLayoutPanel1.ResumeLayout(false);
             this.TableLayoutPanel1.PerformLayout();
+            ((ISupportInitialize)this.errorProvider1).EndInit();
             this.ResumeLayout(false);
             this.PerformLayout();
         }
