@@ -32,7 +32,7 @@ namespace norlebex.KreditSpiegel
 			{
 			// Non-short-circuit OR, so both checks are always evaluated.
 			return base.HasZinsReference(zins)
-				| uezins.Equals (Zinssatz.Varzins);
+				| zins.Equals (uezins.Varzins);
 			}
 		public override IPhaseControl PhaseControl(BaseKredit k, IDocument doc)
 			{
