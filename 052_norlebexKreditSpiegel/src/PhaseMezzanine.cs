@@ -23,9 +23,9 @@ namespace norlebex.KreditSpiegel
 
 		public override bool HasZinsReference(string zins)
 		{
-			// Compares the cash coupon with the base rate definition, not with the passed name;
-			// the base result is combined with a non-short-circuit or.
-			return base.HasZinsReference(zins) | CashCoupon.Equals(Zinssatz.Varzins);
+			// Both the base rate and the cash coupon are checked; the base result is combined
+			// with a non-short-circuit or.
+			return base.HasZinsReference(zins) | zins.Equals(CashCoupon.Varzins);
 		}
 
 		/// <summary>
