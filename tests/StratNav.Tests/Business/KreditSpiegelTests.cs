@@ -67,6 +67,45 @@ namespace StratNav.Tests
             Assert.Equal(0, neu.Restschuld(neu.ende, null), 4);
         }
 
+        [Fact]
+        public void EditedPhasesAreComputedAfterAFirstRead()
+        {
+            var k = Kredit(100000, new PhaseAnnuitaet { TotalLength = new DaySpan(5, 0, 0), Zinssatz = new ZinsDefinition(0.05) });
+            Assert.Equal(new DateTime(2024, 12, 31), k.Kreditphasen.ende);
+
+            k.Phasen = new KreditPhase[] { new PhaseAnnuitaet { TotalLength = new DaySpan(3, 0, 0), Zinssatz = new ZinsDefinition(0.05) } };
+
+            Assert.Equal(new DateTime(2022, 12, 31), k.Kreditphasen.ende);
+        }
+
+        [Fact]
+        public void RateChangeOnAPhaseBoundaryKeepsTheOtherPhases()
+        {
+            var k = Kredit(100000, new PhaseAnnuitaet { TotalLength = new DaySpan(2, 0, 0), Zinssatz = new ZinsDefinition(0.05) },
+                                   new PhaseAnnuitaet { TotalLength = new DaySpan(3, 0, 0), Zinssatz = new ZinsDefinition(0.05) });
+            var aenderung = new InstrumentKreditzins { AnfangWirkung = new DateTime(2022, 1, 1), Span = new DaySpan(1, 0, 0), Zins = new ZinsDefinition(0.03) };
+
+            var neu = aenderung.ModifyKredit(k.Kreditphasen, null);
+
+            Assert.Equal(k.Kreditphasen.ende, neu.ende);
+            Assert.Equal(k.Kreditphasen.Rate(Jahr(2020), null), neu.Rate(Jahr(2020), null), 4);
+            Assert.Equal(k.Kreditphasen.Restschuld(new DateTime(2021, 12, 31), null), neu.Restschuld(new DateTime(2021, 12, 31), null), 4);
+        }
+
+        [Fact]
+        public void RateChangeKeepsTheProjectedPeriodsOfAnAnnuity()
+        {
+            // paid as if over 10 years, ending after 5
+            var k = Kredit(100000, new PhaseAnnuitaet { TotalLength = new DaySpan(5, 0, 0), ProjectionPeriods = 10, Zinssatz = new ZinsDefinition(0.05) });
+            double rate = k.Kreditphasen.Rate(Jahr(2020), null);
+
+            foreach (int jahr in new[] { 2020, 2022 }) // on the phase's begin (clone) and within it (split)
+            {
+                var aenderung = new InstrumentKreditzins { AnfangWirkung = new DateTime(jahr, 1, 1), Span = new DaySpan(1, 0, 0), Zins = new ZinsDefinition(0.05) };
+                Assert.Equal(rate, aenderung.ModifyKredit(k.Kreditphasen, null).Rate(Jahr(2020), null), 4);
+            }
+        }
+
         static TDispo Linie(string name, double limit, double zins, double uezins)
         {
             var d = new Dispo(name, new ZinsDefinition(zins), limit, new ZinsDefinition(uezins), "EUR", name, false, 0, new Recovery()).ToTDispo(0, null);
