@@ -44,8 +44,8 @@ namespace Evdavik.DropZone.Results.Serialization
         }
 
         /// <summary>
-        /// The reader skips the first n2 bytes of each record and leaves absolute at its default.
-        /// Frequence is computed from that default.
+        /// The reader takes absolute from the first n2 bytes of each record, least significant
+        /// byte first, and computes frequence from it.
         /// </summary>
         public IEnumerable<histogramcluster> ReadXml(XmlNode node, double total)
         {
@@ -66,6 +66,8 @@ namespace Evdavik.DropZone.Results.Serialization
                         upperlimit = BitConverter.ToSingle(buf, m + n2 + 4),
                         center = BitConverter.ToSingle(buf, m + n2 + 8)
                     };
+                    for (int k = 0; k < n2; k++)
+                        x.absolute |= buf[m + k] << (8 * k);
                     x.frequence = x.absolute / total;
                     yield return x;
                     m += n;
