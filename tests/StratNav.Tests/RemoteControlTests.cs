@@ -64,5 +64,28 @@ namespace StratNav.Tests
 			Assert.Equal(10, rows["Feuer"].Left.mwabw);
 			Assert.Equal(CompareResult.RightOnly, rows["Wasser"].Flags);
 		}
+
+		[Fact]
+		public void SavedPackedHistogramKeepsItsCounts()
+		{
+			var doc = new XmlDocument();
+			var result = (XmlElement)doc.AppendChild(doc.CreateElement("Simulationsergebnisse")).AppendChild(doc.CreateElement("result"));
+			new Result(new ResultName("Feuer", 0, 0)) { regularsamples = 4 }.WriteXml(result);
+			// m="2": a record per cluster, its count in a = 1 byte, then lower, upper and center limit
+			var bytes = new[] { 3, 1 }.SelectMany((a, i) => new[] { (byte)a }.Concat(new[] { i, i + 1f, i + 0.5f }.SelectMany(System.BitConverter.GetBytes))).ToArray();
+			var histogram = (XmlElement)result.AppendChild(doc.CreateElement("Histogram"));
+			histogram.SetAttribute("m", "2");
+			var c64 = (XmlElement)histogram.AppendChild(doc.CreateElement("c64cluster"));
+			c64.SetAttribute("a", "1");
+			c64.InnerText = System.Convert.ToBase64String(bytes);
+			var file = Path.Combine(Path.GetDirectoryName(typeof(RemoteControlTests).Assembly.Location), "remote-packed.xml");
+			doc.Save(file);
+
+			var cluster = new ResultSerializer().LoadFindings(file).results.Single().Histogram.cluster;
+
+			Assert.Equal(new[] { 3, 1 }, cluster.Select(c => c.absolute));
+			Assert.Equal(new[] { 0.75, 0.25 }, cluster.Select(c => c.frequence));
+			Assert.Equal(1.5f, cluster[1].center);
+		}
 	}
 }
