@@ -63,13 +63,13 @@ namespace MoveableGrid
 
         /// <summary>
         /// Rectangles.Size is the furthest visible cell, and 2 cells are added as margin. For
-        /// example, cell (4,3) with 100x100 cells gives a minimum of 600x500 px.
+        /// example, cell (4,3) with 100x100 cells gives a minimum of 600x500 px at zoom 1.
         /// </summary>
         public void UpdateScrollSize()
         {
             Size sSize = Rectangles.Size;
             PointF pt = this.GridToPixel(new Point(sSize.Width + 2, sSize.Height + 2));
-            this.AutoScrollMinSize = new Size((int)pt.X, (int)pt.Y);
+            this.AutoScrollMinSize = new Size((int)(pt.X * m_zoom), (int)(pt.Y * m_zoom));
         }
 
         public void Clear()
@@ -83,7 +83,7 @@ namespace MoveableGrid
             get { return this.m_zoom; }
             set
             {
-                this.m_zoom = value; this.Invalidate();
+                this.m_zoom = value; this.UpdateScrollSize(); this.Invalidate();
             }
         }
 
@@ -119,8 +119,8 @@ namespace MoveableGrid
                     rect.Draw(e.Graphics, this.BoundingRect(rect).Location, this);
                     if (rect.Expandable)
                     {
-                        var bmp = (rect.Expanded ? Resources.minus : Resources.plus);
-                        e.Graphics.DrawImage(bmp, new Point((int)br.X + rect.Width - bmp.Width, (int)br.Y));
+                        using (var bmp = (rect.Expanded ? Resources.minus : Resources.plus))
+                            e.Graphics.DrawImage(bmp, new Point((int)br.X + rect.Width - bmp.Width, (int)br.Y));
                     }
                 }
             }
@@ -152,7 +152,8 @@ namespace MoveableGrid
         Rectangle ExpandRect(IRectangular r)
         {
             RectangleF br = this.BoundingRect(r);
-            return new Rectangle(new Point((int)(br.X + br.Width - Resources.plus.Width), (int)br.Y), Resources.plus.Size);
+            using (var plus = Resources.plus)
+                return new Rectangle(new Point((int)(br.X + br.Width - plus.Width), (int)br.Y), plus.Size);
         }
         private void MoveableGrid_MouseDown(object sender, MouseEventArgs e)
         {
@@ -184,7 +185,7 @@ namespace MoveableGrid
                     {
 
                         this.moveRect = rect;
-                        this.movePosition = this.GridToPixel(new Point(rect.X, rect.Y));
+                        this.movePosition = br.Location;
                         // Stops any glide still running so its ticks don't keep moving
                         // movePosition for the newly grabbed box.
                         this.timer1.Stop();
@@ -216,10 +217,10 @@ namespace MoveableGrid
 
                 this.GridPen = Pens.Cyan;
 
-                this.gridRect.Location = pt2;
+                this.gridRect = new Rectangle(pt2, this.GridSize);
                 this.Invalidate();
             }
-            this.PositionLable.Text = string.Format("{0}/{1}", e.Y / this.GridSize.Height, e.X / this.GridSize.Width);
+            this.PositionLable.Text = string.Format("{0}/{1}", MousePt.Y / this.GridSize.Height, MousePt.X / this.GridSize.Width);
 
             // Only NodeBox items can supply a tooltip.
             var hoveredNode = this.Rectangles.List.Where(x => BoundingRect(x).Contains(MousePt)).FirstOrDefault() as NodeBox;
@@ -282,6 +283,12 @@ namespace MoveableGrid
 
                 this.timer1.Interval = TimerInt;
                 this.timer1.Start();
+            }
+            else if (this.moveRect != null && !this.timer1.Enabled)
+            {
+                this.GridPen = Pens.Transparent;
+                this.moveRect = null;
+                this.Invalidate();
             }
         }
 
