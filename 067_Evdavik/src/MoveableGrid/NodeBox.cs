@@ -147,16 +147,19 @@ namespace MoveableGrid
 
             g.DrawPath(Pens.Black, roundRect);
             g.FillPath(brush , roundRect);
+            brush.Dispose();
+            roundRect.Dispose();
 
 
             if (!String.IsNullOrEmpty(Text))
-                g.DrawString(Text, font, Brushes.Black,
-                    new RectangleF(position, size),
-                    new StringFormat()
+                using (var format = new StringFormat()
                     {
                         Alignment = StringAlignment.Center,
                         LineAlignment = StringAlignment.Center
-                    });
+                    })
+                    g.DrawString(Text, font, Brushes.Black,
+                        new RectangleF(position, size),
+                        format);
             font.Dispose();
 
             if (Expandable)
