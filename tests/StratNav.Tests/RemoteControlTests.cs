@@ -41,6 +41,22 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void ClientStartsAProgramGivenWithoutArguments()
+		{
+			var host = Path.Combine(Path.GetDirectoryName(typeof(RemoteControlTests).Assembly.Location), "RemoteHost.exe");
+			var sender = new Sender();
+			var lines = new List<Line>();
+			sender.AddNewLine = lines.Add;
+
+			sender.NextCommand("start " + host);
+			sender.NextCommand("iteratenodes");
+			sender.NextCommand("stop");
+
+			Assert.Equal("Risiken", lines[0].Site);
+			Assert.Equal("OK", lines[0].Message);
+		}
+
+		[Fact]
 		public void SavedResultIsLoadedAndComparedWithASimulatedOne()
 		{
 			var saved = new Findings();
