@@ -269,6 +269,7 @@ namespace norlebex.Assets
       this.Controls.Add(this.ImportButton);
       this.Name = "QuantilDefinedRisk";
       this.Size = new System.Drawing.Size(584, 301);
+      ((System.ComponentModel.ISupportInitialize)(this.errorProvider1)).EndInit();
       this.ResumeLayout(false);
       this.PerformLayout();
     }
