@@ -473,6 +473,7 @@ namespace norlebex.Risiken
       this.flowLayoutPanel1.PerformLayout();
       this.tableLayoutPanel2.ResumeLayout(false);
       this.tableLayoutPanel2.PerformLayout();
+      ((ISupportInitialize)(this.errorProvider1)).EndInit();
       this.ResumeLayout(false);
       this.PerformLayout();
     }
