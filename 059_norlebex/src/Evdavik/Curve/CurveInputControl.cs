@@ -45,18 +45,7 @@ namespace Evdavik.Curve
 					if (m_Curve != null)
 					{
 						m_Curve.PropertyChanged += m_Curve_PropertyChanged;
-
-						for (int i = 0; i < 4; i++)
-						{
-							PointF pt = m_Curve.Point[i];
-							bezierControl1.Points[i] = new Point((int)Math.Round(pt.X), (int)Math.Round(pt.Y * 100));
-						}
-						bezierControl1.Invalidate();
-						sinusControl1.Amplitude = m_Curve.Amplitude;
-						sinusControl1.Cycle = m_Curve.Cycle;
-						sinusControl1.Phase = m_Curve.Phase;
-						epsilonControl1.Sigma = m_Curve.Sigma * (epsilonControl1.CenterY - epsilonControl1.chart.Top);
-						epsilonControl1.Growth = m_Curve.SigmaGrowth;
+						ShowCurve();
 					}
 
 					bindingSource1.DataSource = value;
@@ -161,19 +150,7 @@ namespace Evdavik.Curve
 			//binding objects
 			bindingSource1.DataSource = m_Curve;
 
-			//bezier control position
-			for (int i = 0; i < 4; i++)
-			{
-				PointF pt = m_Curve.Point[i];
-				bezierControl1.Points[i] = new Point((int)Math.Round(pt.X), (int)Math.Round(pt.Y * 100));
-			}
-			//sinus control position
-			sinusControl1.Amplitude = m_Curve.Amplitude;
-			sinusControl1.Cycle = m_Curve.Cycle;
-			sinusControl1.Phase = m_Curve.Phase;
-			//epsilon control position
-			epsilonControl1.Sigma = m_Curve.Sigma * (epsilonControl1.CenterY - epsilonControl1.chart.Top);
-			epsilonControl1.Growth = m_Curve.SigmaGrowth;
+			ShowCurve();
 
 			//aggregate presentation
 			aggregateControl1.Curve = m_Curve;
@@ -183,6 +160,27 @@ namespace Evdavik.Curve
 			epsilonControl1.PropertyChanged += epsilonControl1_PropertyChanged;
 			sinusControl1.PropertyChanged += sinusControl1_PropertyChanged;
 			bezierControl1.PointChanged += bezierControl1_PointChanged;			
+		}
+
+		/// <summary>
+		///  Puts the curve's values into the child controls.
+		/// </summary>
+		private void ShowCurve()
+		{
+			//bezier control position
+			for (int i = 0; i < 4; i++)
+			{
+				PointF pt = m_Curve.Point[i];
+				bezierControl1.Points[i] = new Point((int)Math.Round(pt.X), (int)Math.Round(pt.Y * 100));
+			}
+			bezierControl1.Invalidate();
+			//sinus control position
+			sinusControl1.Amplitude = m_Curve.Amplitude;
+			sinusControl1.Cycle = m_Curve.Cycle;
+			sinusControl1.Phase = m_Curve.Phase;
+			//epsilon control position
+			epsilonControl1.Sigma = m_Curve.Sigma * (epsilonControl1.CenterY - epsilonControl1.chart.Top);
+			epsilonControl1.Growth = m_Curve.SigmaGrowth;
 		}
 	}
 }
