@@ -94,8 +94,8 @@ namespace norlebex.Risikofaktor
             if (label != null)
             {
                 m_attributes = new GenericAttributes();
-                // The stored label has the member appended directly.
-                m_attributes.SetAttribute(AttributeRegister<Prop>.IDOf<string>("label"), label + m_member);
+                // The stored label is the label alone, as with the other constructor.
+                m_attributes.SetAttribute(AttributeRegister<Prop>.IDOf<string>("label"), label);
             }
 
             if (member == null)
