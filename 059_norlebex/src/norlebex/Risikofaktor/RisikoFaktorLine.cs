@@ -109,10 +109,12 @@ namespace norlebex.Risikofaktor
         public bool IsValid { get => _row?.DataGridView != null; }
 
         /// <summary>
-        /// Only the factor events are removed; the manager event handlers stay attached.
+        /// Removes the factor events and the manager event handlers.
         /// </summary>
         public void Dispose()
         {
+            m_manager.ManualPreview -= M_manager_ManualPreview;
+            m_manager.AutoPreviewChanged -= Manager_AutoPreviewChanged;
             Unsubscribe();
         }
 
