@@ -147,7 +147,7 @@ namespace norlebex.Risikofaktor.Simplified
         public override void CreateFormula(FormulaCoder fc)
         {
             fc.Declare("@w=@w[-1]*$a4+@epsilon");
-            fc.Declare("@Y=$Bez + $w");
+            fc.Declare("@Y=$Bez + @w");
         }
 
     }
