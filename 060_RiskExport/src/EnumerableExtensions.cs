@@ -33,8 +33,8 @@ namespace RiskExport
                 if (first)
                 {
                     yield return elem;
-                    // prev is set only for the first element, so every generator call receives the
-                    // first element, not the immediate predecessor.
+                    // prev holds the immediate predecessor, so every generator call receives the
+                    // neighbouring pair.
                     prev = elem;
                     first = false;
                 }
@@ -47,6 +47,7 @@ namespace RiskExport
                     }
 
                     yield return elem;
+                    prev = elem;
                 }
             }
         }
