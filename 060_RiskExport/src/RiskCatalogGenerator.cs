@@ -394,7 +394,7 @@ namespace RiskExport
                         Val = TableVerticalAlignmentValues.Top
                     },
                     GridSpan = widths.Length == 1 ? null : new GridSpan() { Val = widths.Length },
-                    VerticalMerge = new VerticalMerge { Val = merge ? MergedCellValues.Continue : MergedCellValues.Restart }
+                    VerticalMerge = new VerticalMerge { Val = merge ? MergedCellValues.Restart : MergedCellValues.Continue }
                 };
 
                 return cell;
