@@ -51,7 +51,7 @@ namespace RiskExport {
 			case teldarel.data.VersicherungSollIstVergleich.AChtSCHUTZ_VERSTAERKEN:
 				return WordGenerator.WTable.GeneratePlaingShading("92D050");
 			case teldarel.data.VersicherungSollIstVergleich.BDECKUNG_VOLLSTAENDIG_NICHT_GEPRUEFT:
-				return WordGenerator.WTable.GeneratePlaingShading("#ffc000");
+				return WordGenerator.WTable.GeneratePlaingShading("FFC000");
 			case teldarel.data.VersicherungSollIstVergleich.CUEBERDECKUNG_ABBAUEN:
 				return WordGenerator.WTable.GeneratePlaingShading("FF0000");
 			case teldarel.data.VersicherungSollIstVergleich.DUNTERDECKUNG_GESCHLOSSEN:
