@@ -383,7 +383,7 @@ namespace RiskExport
 
         static bool ExcludeTableOfContentsHits(Paragraph t)
         {
-            return !t.Ancestors<Hyperlink>().Any();
+            return !t.Descendants<Hyperlink>().Any();
         }
 
         /// <summary>
