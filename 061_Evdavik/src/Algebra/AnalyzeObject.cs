@@ -37,7 +37,8 @@ namespace Evdavik.Algebra
             var prevent = new RecursionPreventer(filter,memberfilter,ignoreTypes);
             // The root has an empty name, so child paths start from the root's path.
             var treedata = new AnalyzedItem(string.Empty, source?.GetType(), source);
-            return treedata.SelectTree(prevent.ChildFunc);
+            foreach (var item in treedata.SelectTree(prevent.ChildFunc))
+                yield return item;
         }
 
 
@@ -143,7 +144,7 @@ namespace Evdavik.Algebra
                     // Array elements are named by index, e.g. "[0]", "[1]", and typed by the
                     // declared element type rather than the runtime type.
                     return (from x in ((Array)root.value).Cast<object>().Select((x, i) => new AnalyzedItem(root.path, 
-                        string.Format("[{0}]", i), root.MemberInfo, t.GetElementType(), x, new ArrayContainer() { ArrayItem = root as IList, nIndex = i })) 
+                        string.Format("[{0}]", i), root.MemberInfo, t.GetElementType(), x, new ArrayContainer() { ArrayItem = root.value as IList, nIndex = i })) 
                             where CheckRecursion(x) select x);
                 }
                 else if (typeof(IEnumerable).IsAssignableFrom(t))
@@ -151,7 +152,7 @@ namespace Evdavik.Algebra
                     // Other enumerables use each item's runtime type, so a null item has a null
                     // ActualType and is dropped by CheckRecursion.
                     return (from x in ((IEnumerable)root.value).Cast<object>().Select((x, i) => new AnalyzedItem(root.path, 
-                        string.Format("[{0}]", i), root.MemberInfo, x?.GetType(), x, new ArrayContainer() { ArrayItem = root as IList, nIndex = i })) 
+                        string.Format("[{0}]", i), root.MemberInfo, x?.GetType(), x, new ArrayContainer() { ArrayItem = root.value as IList, nIndex = i })) 
                             where CheckRecursion(x) 
                             select x);
                 }
