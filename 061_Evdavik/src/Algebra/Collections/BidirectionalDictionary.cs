@@ -53,13 +53,21 @@ namespace Evdavik.Algebra.Collections
         }
 
         /// <summary>
-        /// Both keys and elements must be unique. A duplicate element makes line 50 throw after
-        /// line 49 has already stored the key, so the two maps then disagree.
+        /// Both keys and elements must be unique. A duplicate element makes the second Add throw;
+        /// the key already stored is then removed again, so the two maps still agree.
         /// </summary>
         public void Add(TKey key, TElement element)
         {
             this.m_elements.Add (key, element);
-            this.m_keys.Add (element, key);
+            try
+            {
+                this.m_keys.Add (element, key);
+            }
+            catch
+            {
+                this.m_elements.Remove (key);
+                throw;
+            }
         }
 
         public void Clear()
