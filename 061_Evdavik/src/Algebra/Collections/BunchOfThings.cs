@@ -118,9 +118,9 @@ namespace Evdavik.Algebra.Collections
         }
         private void CommonInitialize()
         {
-            // Subscribes to a static event, so the static registry keeps this instance referenced.
-            // This class never unsubscribes.
-            IDType<TID>.Added += new IDDictionary<String>.AddedEventHander (MyDict_Added);
+            // Subscribes to a static event through a weak reference, so the static registry does
+            // not keep this instance alive. The handler removes itself once the instance is collected.
+            SubscribeWeakly (this);
             // Sized for every registered ID, and at least for the number of stored names.
             int len = Math.Max (this.m_member.Count, IDType<TID>.IDCount);
             this.m_commonMember = new BaseThing[len];
@@ -137,6 +137,18 @@ namespace Evdavik.Algebra.Collections
         {
             this.EnsureIndex (args.Index);
             m_commonMember [args.Index] = m_member [args.Item];
+        }
+
+        private static void SubscribeWeakly (BunchOfThings<TID,BaseThing> self)
+        {
+            WeakReference weak = new WeakReference (self);
+            IDDictionary<String>.AddedEventHander handler = null;
+            handler = args => {
+                BunchOfThings<TID,BaseThing> target = weak.Target as BunchOfThings<TID,BaseThing>;
+                if (target != null) target.MyDict_Added (args);
+                else IDType<TID>.Added -= handler;
+            };
+            IDType<TID>.Added += handler;
         }
 
 
