@@ -9,6 +9,34 @@ using Evdavik.Properties;
 namespace Evdavik.Algebra.Collections;
 
 /// <summary>
+/// Hands IDType&lt;T&gt;.Added on to a dictionary held through a weak reference, so the static event
+/// does not keep the dictionary alive; the handler leaves the event once the dictionary is collected.
+/// </summary>
+internal sealed class WeakAddedHandler<TTarget, T> where TTarget : class
+{
+    private readonly WeakReference<TTarget> m_target;
+    private readonly Action<TTarget, AddedIDHandlerArguments<string>> m_added;
+
+    public WeakAddedHandler(TTarget target, Action<TTarget, AddedIDHandlerArguments<string>> added)
+    {
+        this.m_target = new(target);
+        this.m_added = added;
+    }
+
+    public void OnAdded(AddedIDHandlerArguments<string> args)
+    {
+        if (this.m_target.TryGetTarget(out var target))
+        {
+            this.m_added(target, args);
+        }
+        else
+        {
+            IDType<T>.Added -= this.OnAdded;
+        }
+    }
+}
+
+/// <summary>
 /// Stores values for names registered with IDType&lt;T&gt; in an array indexed by their ID. Other
 /// names go into a case-insensitive fallback table, which stays null while empty. A slot that
 /// equals default(TElement) counts as absent when listing, counting and testing.
@@ -27,7 +55,7 @@ public class HybridIndexedDictionary<TElement, T> : IReadOnlyHybridDictionary<TE
     {
         // Subscribing here lets a name registered after construction pull its fallback entry into
         // the array.
-        IDType<T>.Added += this.MyDict_Added;
+        IDType<T>.Added += new WeakAddedHandler<HybridIndexedDictionary<TElement, T>, T>(this, (d, args) => d.MyDict_Added(args)).OnAdded;
         this.m_commonIDElements = new TElement[IDType<T>.IDCount];
     }
 
@@ -312,7 +340,7 @@ public class HybridIndexedDictionary2<TElement, T> : IReadOnlyHybridDictionary<T
 
     private void CommonInitialize()
     {
-        IDType<T>.Added += this.MyDict_Added;
+        IDType<T>.Added += new WeakAddedHandler<HybridIndexedDictionary2<TElement, T>, T>(this, (d, args) => d.MyDict_Added(args)).OnAdded;
         this.m_common = new(IDType<T>.IDCount);
     }
 
