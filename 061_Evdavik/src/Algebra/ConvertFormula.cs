@@ -90,11 +90,19 @@ namespace Evdavik.Algebra
         /// </summary>
         public ConversionResult FormulaCultureTranslation<T>(string formula, DisplayFormatter formatter)
         {
-            // This also changes the shared parser's setting for later calls.
+            // The shared parser's setting is changed for this call only and restored afterwards.
+            var preCompute = this.ep.GeneralPreCompute;
             this.ep.GeneralPreCompute = false;
-            // The formatter needs the parser's constants to write them back as names.
-            formatter.ParserConstants = this.ep.vocabulary.parserconstants;
-            return FormulaTranslation<T>(formula, formatter);
+            try
+            {
+                // The formatter needs the parser's constants to write them back as names.
+                formatter.ParserConstants = this.ep.vocabulary.parserconstants;
+                return FormulaTranslation<T>(formula, formatter);
+            }
+            finally
+            {
+                this.ep.GeneralPreCompute = preCompute;
+            }
         }
 
         /// <summary>
