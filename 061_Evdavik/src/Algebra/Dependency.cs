@@ -47,9 +47,9 @@ namespace Evdavik.Algebra
 
         public override int GetHashCode()
         {
-            // Both parts are lowercased before hashing so that values that are equal ignoring case
+            // Both parts are uppercased with the invariant culture before hashing so that values that are equal ignoring case
             // hash alike. Null and empty hash the same, although Equals tells them apart.
-            return ((Item ?? string.Empty).ToLower() + (Group ?? string.Empty).ToLower()).GetHashCode();
+            return ((Item ?? string.Empty).ToUpperInvariant() + (Group ?? string.Empty).ToUpperInvariant()).GetHashCode();
         }
     }
 
