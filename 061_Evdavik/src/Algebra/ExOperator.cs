@@ -79,7 +79,7 @@ namespace Evdavik.Algebra
             {
                 return Expression.Call(orgvalue, toStringMethod);
             }
-            return Expression.Convert(Expression.Call(convertMethod, orgvalue,Expression.Constant(requested)), requested);
+            return Expression.Convert(Expression.Call(convertMethod, Expression.Convert(orgvalue, typeof(object)),Expression.Constant(requested)), requested);
         }
     }
 }
