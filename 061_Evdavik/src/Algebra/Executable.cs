@@ -108,15 +108,15 @@ namespace Evdavik.Algebra
 
         public void AddOperation(ExOperator op, int line, string file)
         {
-            // This stores the constant 1, not Operators.Count, so the entry does not point at the
+            // This stores Operators.Count, so the entry points at the
             // position where op is added.
-            DebugInfo.Add(new Debug(1, line, file));
+            DebugInfo.Add(new Debug(Operators.Count, line, file));
             Operators.Add(op);
         }
 
         public void AddOperations(IEnumerable<ExOperator> op, int line, string file)
         {
-            DebugInfo.Add(new Debug(1, line, file));
+            DebugInfo.Add(new Debug(Operators.Count, line, file));
             Operators.AddRange(op);
         }
 
