@@ -170,6 +170,8 @@ namespace Evdavik.Algebra.Parsing
                                 // before the argument list is read.
                                 if(lit.IsSubscript)
                                 {
+                                    if(p+1>=Count)
+                                        throw new CalcException(CalcResult.cr_missingop_after, f.Name);
                                     f.AddOp(m_list[p+1]);
                                     m_list.RemoveAt(p+1);
                                 }
