@@ -63,7 +63,7 @@ namespace Evdavik.Algebra
 
         public override string ToString()
         {
-            return root.ToString();
+            return root?.ToString() ?? string.Empty;
         }
 
         public ExOperator[] Run(string line, object custom, out string error, Type requestedType)
