@@ -26,16 +26,16 @@ namespace Evdavik.Algebra.Formatter {
 					else if (double.IsNegativeInfinity(dbl))
 						return "Double.NegativeInfinity";
 					else
-						return dbl.ToString(CultureInfo.NumberFormat);
+						return dbl.ToString(CultureInfo.NumberFormat) + "d";
 				}
 				else if (constant is float) {
 					float flt = (float)constant;
 					if (float.IsNaN(flt))
-						return "Float.NaN";
+						return "float.NaN";
 					else if (float.IsPositiveInfinity(flt))
-						return "Float.PositiveInfinity";
+						return "float.PositiveInfinity";
 					else if (float.IsNegativeInfinity(flt))
-						return "Float.NegativeInfinity";
+						return "float.NegativeInfinity";
 					else
 						return flt.ToString(this.CultureInfo.NumberFormat);
 				}
