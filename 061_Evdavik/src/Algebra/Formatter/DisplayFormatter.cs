@@ -11,7 +11,7 @@ namespace Evdavik.Algebra.Formatter {
 		
 
 		public override string  FormatConstant(object constant) {
-			if (constant.GetType().IsValueType) {
+			if (constant.GetType().IsValueType || constant is string) {
 				//Special cases for floats and doubles
 				if (constant is double) {
 					double dbl = (double)constant;
@@ -36,8 +36,7 @@ namespace Evdavik.Algebra.Formatter {
 						return flt.ToString(this.CultureInfo.NumberFormat);
 				}
 				else if (constant is string) {
-					// Without parser constants strings are written bare; a string is not a value
-					// type, so this branch is never reached.
+					// Without parser constants strings are written bare.
 					if (this.ParserConstants != null) {
 						//Constant strings in the result are enclosed by the string delimiters
 						return string.Format("{0}{1}{2}", ParserConstants.stringdelimiter.opening, constant, ParserConstants.stringdelimiter.closing);
