@@ -123,7 +123,7 @@ namespace Evdavik.Algebra.Formatter {
 				// Other constant functions are evaluated now, and the value they leave on the
 				// stack is written out.
 				ex.Execute(stack);
-				return stack.Pop().ToString();
+				return Convert.ToString(stack.Pop(), this.CultureInfo);
 			}
 		}
 
