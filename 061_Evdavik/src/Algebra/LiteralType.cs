@@ -65,9 +65,9 @@ namespace Evdavik.Algebra
         public bool IsNumber { get { return (Style & LiteralType.Number) != 0; } }
 
         /// <summary>
-        /// Compares the Number bit alone, so it holds for Float and Exponent as well.
+        /// Requires the Number bit with the Float bit clear, so it does not hold for Float and Exponent.
         /// </summary>
-        public bool IsIntNumber { get { return (Style & LiteralType.Number) == LiteralType.Number; } }
+        public bool IsIntNumber { get { return (Style & LiteralType.Float) == LiteralType.Number; } }
 
         #endregion Public Properties
 
