@@ -35,11 +35,11 @@ namespace Evdavik.Algebra
         }
 
         /// <summary>
-        /// Pops no operand here, unlike the base class, even though StackUse consumes one.
+        /// Pops the single operand that StackUse consumes and collects its dependencies.
         /// </summary>
         public override void Dependencies(Stack<ExOperator> operands, DependencyList dependsfrom)
         {
-            
+            operands.Pop().Dependencies(operands, dependsfrom);
         }
     }
 }
