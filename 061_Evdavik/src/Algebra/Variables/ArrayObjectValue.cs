@@ -78,8 +78,8 @@ namespace Evdavik.Algebra.Variables {
 		}
 		public int[] DimensionLength {
 			get {
-				// The array holds one more entry than the rank, and the last entry stays 0.
-				int[] sizes = new int[m_object.Rank+1];
+				// The array holds one entry for each dimension of the rank.
+				int[] sizes = new int[m_object.Rank];
 				for(int i = 0; i < m_object.Rank; i++) {
 					sizes[i] = m_object.GetLength(i);
 				}
