@@ -34,7 +34,7 @@ namespace Evdavik.Algebra.Variables
 
         public string ValueToString(object custom)
         {
-            return this[custom].ToString();
+            return this[custom]?.ToString() ?? string.Empty;
         }
 
         /// <summary>
