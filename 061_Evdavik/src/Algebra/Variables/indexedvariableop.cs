@@ -72,8 +72,8 @@ namespace Evdavik.Algebra.Variables
 
             // A double read as int must be whole, e.g. 3.0 passes and 3.5 throws.
             if (m_variable.VariableType == typeof(double) & m_requested == typeof(int))
-                if (Math.IEEERemainder((double)m_variable[operands.custom], 1) != 0)
-                    throw new InvalidCastException(String.Format("{0} cannot be converted to integer", m_variable[operands.custom]));
+                if (Math.IEEERemainder((double)m_variable[sv, operands.custom], 1) != 0)
+                    throw new InvalidCastException(String.Format("{0} cannot be converted to integer", m_variable[sv, operands.custom]));
 
             // When the variable itself is requested, the index that was already popped is ignored.
             if (m_requested == typeof(IVariable)) {
