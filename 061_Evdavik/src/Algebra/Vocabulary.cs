@@ -214,7 +214,7 @@ namespace Evdavik.Algebra
 					new Arity.ExpressionCreator(LinqExpression.LessThan),
 					"<"),
 				new Function("=",4,
-					ValueOperators.Methods(nameof(ValueOperators.IntEqual),nameof(ValueOperators.DoubleEqual)),
+					ValueOperators.Methods(nameof(ValueOperators.IntEqual),nameof(ValueOperators.DoubleEqual),nameof(ValueOperators.BoolEqual)),
 					Function.FunctionStyle.infix,
 					new Arity.ExpressionCreator(LinqExpression.Equal),
 					new FnLangParam(CSharpFormatter.ID, "=="),
