@@ -322,7 +322,7 @@ namespace Evdavik.Compiler
 
         foreach (PropertyValueTemplate part in parts)
         {
-          bw.writer.WriteLine(formatstring, cp.CurrentClass.classname, Synonym(part).Name, cp.cga.CodeCalling.Convention(part), this.UnlockDependencies(part.Name, cp));
+          bw.writer.WriteLine(formatstring, cp.CurrentClass.classname, Synonym(part).Name, Calling(part, cp), this.UnlockDependencies(part.Name, cp));
         }
       }
     }
