@@ -42,7 +42,7 @@ namespace Evdavik.Compiler
             cp.BeginBlock(105, "public " + WrapperClass + "(ProviderTemplate t)");
             cp.writer.WriteLine("m_template = t.Name;");
             foreach (var sec in regular)
-                cp.writer.WriteLine("{0} = t.{2}<{1}>(\"{0}\");", CasingFunction(sec.Name), sec.CodeTypeName, DefaultAccessor);
+                cp.writer.WriteLine("{0} = t.{2}<{1}>(\"{3}\");", CasingFunction(sec.Name), sec.CodeTypeName, DefaultAccessor, sec.Name);
             cp.EndBlock(105);
 
             cp.BeginBlock(108, "public virtual void Copy(PropertyProvider src, " + cp.CurrentClass.classname + " target)");
@@ -69,7 +69,7 @@ namespace Evdavik.Compiler
                 cp.BeginBlock(105, "public " + WrapperClass + "Unsafe(ProviderTemplate t) : base()");
                 cp.writer.WriteLine("m_template = t.Name;");
                 foreach (var sec in regular)
-                    cp.writer.WriteLine("{0} = t.{2}<{1}>(\"{0}\");", CasingFunction(sec.Name), sec.CodeTypeName, AlternativeAccessor);
+                    cp.writer.WriteLine("{0} = t.{2}<{1}>(\"{3}\");", CasingFunction(sec.Name), sec.CodeTypeName, AlternativeAccessor, sec.Name);
                 cp.EndBlock(105);
 
                 cp.BeginBlock(108, "public override void Copy(PropertyProvider src, " + cp.CurrentClass.classname + " target)");
