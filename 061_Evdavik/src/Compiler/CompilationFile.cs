@@ -17,9 +17,11 @@ namespace Evdavik.Compiler
 			// Files without a name are never written to disk.
 			if (!string.IsNullOrEmpty(FileName))
 			{
-				var sw = new StreamWriter(FileName);
-				sw.Write(Source);
-				sw.Close();
+				using (var sw = new StreamWriter(FileName))
+				{
+					sw.Write(Source);
+					sw.Close();
+				}
 			}
 		}
 
