@@ -25,7 +25,7 @@ namespace Evdavik.Compiler
             if (ParentSection == "Member")
             {
                 cp.BeginBlock(0, "public override void SetJAManager(teldarel.data.IJAManager manager, "
-                    + "Jahresabschluss vorjahr = null, bool bIsFirstYear)");
+                    + "Jahresabschluss vorjahr, bool bIsFirstYear)");
 
                 // A null manager skips all checks and nested code.
                 cp.BeginBlock(2, "if (manager!=null)");
