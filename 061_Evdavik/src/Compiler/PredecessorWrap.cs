@@ -181,6 +181,9 @@ namespace Evdavik.Compiler
 			cp.writer.WriteLine("m_target = pp;");
 			cp.EndBlock(32);
 			cp.writer.WriteLine("public bool IsNull { get { return false;}}");
+			cp.BeginBlock(33,"T IPrevious.GetValue<T>(string key)");
+			cp.writer.WriteLine("throw new NotImplementedException();");
+			cp.EndBlock(33);
 			cp.EndBlock(31);
 		}
 		public void DefineForeignConstClassImplementation(CodingParameter cp,string foreignclassname,ICallMethod foreignclasstemplate)
