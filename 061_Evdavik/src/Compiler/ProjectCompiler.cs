@@ -63,8 +63,7 @@ namespace Evdavik.Compiler
 					int nfile=0;
 					if(!string.IsNullOrEmpty(err.FileName))
 					{if (err.FileName.Length <= 5 ) continue;
-					var b=err.FileName.Substring(err.FileName.Length-5);
-					var intIndex=Array.IndexOf(exts,b);
+					var intIndex=Array.FindIndex(exts, e => err.FileName.EndsWith(e, StringComparison.Ordinal));
 					if(intIndex>=0) nfile=intIndex;
 					}
 					if(sb.Length==0)
