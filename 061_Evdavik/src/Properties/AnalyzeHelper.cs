@@ -54,9 +54,9 @@ namespace Evdavik.Properties
                             {
                                 var ppvor = ppprop.Previous;
                                 if (ppvor != null)
-                                    list.Add(indent + inspect + "[-1] = " + ppvor.GetValue<double>(k.Item).ToString("#,##0.##"));
+                                    list.Add(indent + k.Item + "[-1] = " + ppvor.GetValue<double>(k.Item).ToString("#,##0.##"));
                                 else
-                                    list.Add(indent + inspect + "[-1] = does not exist");
+                                    list.Add(indent + k.Item + "[-1] = does not exist");
                             }
                     }
                 }
