@@ -19,9 +19,10 @@ namespace Evdavik.Properties
             // below, to learn the ID later.
             ID = new IDType<Prop>(IDType<Prop>.TryGet(name));
 
-            // The static event holds a reference to this instance for as long as the subscription
-            // lasts.
-            IDType<Prop>.Added += IDType_Added;
+            // The static event holds only a weak reference to this instance, so the subscription
+            // does not keep it alive.
+            if (ID.IsEmpty)
+                IDType<Prop>.Added += new WeakAddedHandler(this).Handle;
         }
         GenericPosition(string name, bool bAutoCreate)
         {
@@ -32,7 +33,27 @@ namespace Evdavik.Properties
                 ID = IDType<Prop>.RegisterExplicit(name);
             else
                 ID = new IDType<Prop>(IDType<Prop>.TryGet(name));
-            IDType<Prop>.Added += IDType_Added;
+            if (ID.IsEmpty)
+                IDType<Prop>.Added += new WeakAddedHandler(this).Handle;
+        }
+
+        private sealed class WeakAddedHandler
+        {
+            readonly WeakReference<GenericPosition> target;
+
+            public WeakAddedHandler(GenericPosition position)
+            {
+                target = new WeakReference<GenericPosition>(position);
+            }
+
+            public void Handle(Collections.AddedIDHandlerArguments<string> args)
+            {
+                GenericPosition position;
+                if (target.TryGetTarget(out position))
+                    position.IDType_Added(args);
+                if (position == null || !position.ID.IsEmpty)
+                    IDType<Prop>.Added -= Handle;
+            }
         }
 
 
