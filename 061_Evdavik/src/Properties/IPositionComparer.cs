@@ -39,14 +39,14 @@ namespace Evdavik.Properties
         }
 
         /// <summary>
-        /// The hash follows Equals: caseless name when the ID is empty, index otherwise. A null obj
-        /// throws.
+        /// The hash is the caseless name, so it stays the same when the ID is registered later. A
+        /// null obj throws.
         /// </summary>
         public int GetHashCode(IPosition obj)
         {
-            if (obj.ID.IsEmpty)
-                return StringComparer.OrdinalIgnoreCase.GetHashCode(obj.Name);
-            return obj.ID.Index;
+            if (obj.Name == null)
+                return 0;
+            return StringComparer.OrdinalIgnoreCase.GetHashCode(obj.Name);
         }
     }
 }
