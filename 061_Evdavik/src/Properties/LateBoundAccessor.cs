@@ -31,10 +31,13 @@ namespace Evdavik.Properties
         {
             // Fills the gap with nulls up to the new index; for example, if Count is 3 and index 5
             // is added, three nulls are appended, leaving Count at 6.
-            while (args.Index >= m_items.Count)
+            lock (Sync)
             {
-                
-                m_items.Add(null);
+                while (args.Index >= m_items.Count)
+                {
+                    
+                    m_items.Add(null);
+                }
             }
         }
         /// <summary>
@@ -49,9 +52,10 @@ namespace Evdavik.Properties
             lock (Sync)
             {
                 var rego = IDType<Prop>.RegisterExplicit(name);
-                // Depends on the Added handler having already grown m_items during
-                // RegisterExplicit; if the index still falls outside the list, registration is
-                // treated as failed.
+                // Names registered before this class was first used never reached the Added
+                // handler, so m_items is grown here too; a negative index means registration failed.
+                while (rego.Index >= 0 && rego.Index >= m_items.Count)
+                    m_items.Add(null);
                 if (rego.Index < 0 || rego.Index >= m_items.Count)
                     throw new InvalidOperationException("registration failed");
                 
