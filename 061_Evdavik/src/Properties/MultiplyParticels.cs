@@ -64,6 +64,7 @@ namespace Evdavik.Properties
             // Appends only the parts not already present, so merging overlapping groups leaves no
             // duplicates and keeps the original order first.
             this.parts.AddRange(newparts.Except(this.parts, mycomparer));
+            this.UpdateMulParts();
         }
 
         public void ChangeTemplate(IReadonlyTemplate newTemplate)
