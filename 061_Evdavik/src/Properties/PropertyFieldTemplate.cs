@@ -224,7 +224,7 @@ namespace Evdavik.Properties
                 var setLambdaExpr =
                 Expression.Lambda<Action<TProvider, TField>>(
                     
-                    Expression.Assign(Expression.MakeMemberAccess(objPointerSet, field), newValue),objPointerSet,newValue);
+                    Expression.Assign(Expression.MakeMemberAccess(field.IsStatic ? null : objPointerSet, field), newValue),objPointerSet,newValue);
                 m_setaccessor = setLambdaExpr.Compile();
                 // Mul and Add exist only for double fields; for other types these delegates stay
                 // null.
@@ -234,7 +234,7 @@ namespace Evdavik.Properties
                         var factor = Expression.Parameter(typeof(double), "value");
                     var mulLambdaExpr =
                     Expression.Lambda<Action<TProvider, double>>(
-                        Expression.MultiplyAssign(Expression.MakeMemberAccess(objPointerMul, field), factor), objPointerMul, factor);
+                        Expression.MultiplyAssign(Expression.MakeMemberAccess(field.IsStatic ? null : objPointerMul, field), factor), objPointerMul, factor);
                     m_mulaccessor = mulLambdaExpr.Compile();
 
                         objPointerMul = Expression.Parameter(typeof(TProvider), "p");
@@ -246,9 +246,9 @@ namespace Evdavik.Properties
                     // outside 0 to 15.
                     var mulPrecLambdaExpr =
                     Expression.Lambda<Action<TProvider, double, int>>(
-                        Expression.Assign(Expression.MakeMemberAccess(objPointerMul, field),
+                        Expression.Assign(Expression.MakeMemberAccess(field.IsStatic ? null : objPointerMul, field),
                         Expression.Call(typeof(Math).GetMethod("Round", new Type[2] { typeof(double), typeof(int) }),
-                        Expression.Multiply(Expression.MakeMemberAccess(objPointerMul, field), factor), precision)),
+                        Expression.Multiply(Expression.MakeMemberAccess(field.IsStatic ? null : objPointerMul, field), factor), precision)),
                         objPointerMul, factor, precision);
                     m_mulaccessorprec = mulPrecLambdaExpr.Compile();
 
@@ -258,7 +258,7 @@ namespace Evdavik.Properties
                         factor = Expression.Parameter(typeof(TField), "value");
                     var addLambdaExpr =
                     Expression.Lambda<Action<TProvider, double>>(
-                        Expression.AddAssign(Expression.MakeMemberAccess(objPointerMul, field), factor), objPointerMul, factor);
+                        Expression.AddAssign(Expression.MakeMemberAccess(field.IsStatic ? null : objPointerMul, field), factor), objPointerMul, factor);
                     m_addaccessor = addLambdaExpr.Compile();
                 }
             }
