@@ -123,7 +123,7 @@ namespace Evdavik.Properties
                             {
                                 if (DefaultValue != null)
                                 {
-                                    set_Value(obj, conv.ConvertFrom(DefaultValue));
+                                    set_Value(obj, DefaultValue);
                                 }
                                 else
                                 {
@@ -136,7 +136,7 @@ namespace Evdavik.Properties
                                 // as root, matching what ToXML writes.
                                 if (!DataType.IsValueType) // Class or interface
                                 {
-                                    var ser = new XmlSerializer(DataType, new XmlRootAttribute(XmlName));
+                                    var ser = GetSerializer(DataType, XmlName);
                                     var reader = new XmlNodeReader(e);
                                     object value = ser.Deserialize(reader);
                                     set_Value(obj, value);
@@ -160,16 +160,17 @@ namespace Evdavik.Properties
                                     switch (Type.GetTypeCode(DataType))
                                     {
                                         case TypeCode.Boolean: set_Value(obj, reader.ReadElementContentAsBoolean()); break;
-                                        // Integers are read as double and floored, so "3.7" gives
+                                        // Fractional integer text is floored, so "3.7" gives
                                         // 3 and "-0.5" gives -1.
                                         case TypeCode.Int32: set_Value(obj, (int)Math.Round( Math.Floor(reader.ReadElementContentAsDouble()))); break;
-                                        case TypeCode.Int64: set_Value(obj, (long)Math.Round(Math.Floor(reader.ReadElementContentAsDouble()))); break;
+                                        case TypeCode.Int64: { var ltext = reader.ReadElementContentAsString(); set_Value(obj, long.TryParse(ltext, System.Globalization.NumberStyles.Integer, System.Globalization.NumberFormatInfo.InvariantInfo, out var lvalue) ? lvalue : (long)Math.Round(Math.Floor(XmlConvert.ToDouble(ltext)))); } break;
                                         case TypeCode.Single: set_Value(obj, reader.ReadElementContentAsFloat()); break;
                                         case TypeCode.Double:
                                             // Double uses invariant parsing, and unparsable text
                                             // falls back to DefaultValue, which must then be a
                                             // boxed double.
-                                            if (!double.TryParse(reader.ReadElementString(), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, out var value))
+                                            var dtext = reader.ReadElementString().Replace("INF", "Infinity");
+                                            if (!double.TryParse(dtext, System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, out var value))
                                                 value = (double)DefaultValue;
                                             set_Value(obj, value);
                                             break;
@@ -333,7 +334,7 @@ namespace Evdavik.Properties
                     }
                     else
                     {
-                        var ser = new XmlSerializer(DataType, new XmlRootAttribute(XmlName));
+                        var ser = GetSerializer(DataType, XmlName);
                         var swt = new StringWriter();
                         ser.Serialize(swt, value);
                         var nodedoc = new XmlDocument();
@@ -409,6 +410,22 @@ namespace Evdavik.Properties
         [Flags]
         enum Flags { xmlignore = 0x1, lockattributes = 0x2 }
 
+        private static readonly Dictionary<Tuple<Type, string>, XmlSerializer> s_serializers = new Dictionary<Tuple<Type, string>, XmlSerializer>();
+
+        private static XmlSerializer GetSerializer(Type type, string root)
+        {
+            lock (s_serializers)
+            {
+                var key = Tuple.Create(type, root);
+                if (!s_serializers.TryGetValue(key, out var ser))
+                {
+                    ser = new XmlSerializer(type, new XmlRootAttribute(root));
+                    s_serializers.Add(key, ser);
+                }
+                return ser;
+            }
+        }
+
         #region internal helper
         /// <summary>
         /// Builds and caches one constructor per data type, so the reflection lookup runs once per
@@ -436,10 +453,9 @@ namespace Evdavik.Properties
 
             public static IPropertyAccessor<T> Create<T>(PropertyValueTemplate pvt)
             {
-                // The cache key is the property's DataType, not T, so the accessor is typed by
-                // DataType and the cast to IPropertyAccessor<T> only succeeds when T is that same
-                // type.
-                return (IPropertyAccessor<T>)constructOptimistic[pvt.DataType].Create(pvt);
+                // The cache key is T, so the accessor is typed by T and the cast to
+                // IPropertyAccessor<T> succeeds for DataType and its base types.
+                return (IPropertyAccessor<T>)constructOptimistic[typeof(T)].Create(pvt);
             }
         }
 
