@@ -248,7 +248,7 @@ namespace Evdavik.Properties
                         {
                             // Wraps any read failure with the property name; the original
                             // exception is passed on only as message text.
-                            throw new InvalidOperationException(string.Format("Fehler beim Lesen des terms {0}\r\n" + ex.Message, t.Name));
+                            throw new InvalidOperationException(string.Format("Fehler beim Lesen des terms {0}\r\n{1}", t.Name, ex.Message));
                         }
                     }
                 }
