@@ -79,7 +79,7 @@ namespace Evdavik.Properties
       {
          // Fails once the counter reaches int.MaxValue instead of wrapping.
          if (nNextHash == int.MaxValue)
-            throw new OverflowException("Overflow in number of StringId<{typeof(T)}. {nNextHash:#,##0} instances allocated");
+            throw new OverflowException($"Overflow in number of StringId<{typeof(T)}. {nNextHash:#,##0} instances allocated");
          return sid;
       }
 
