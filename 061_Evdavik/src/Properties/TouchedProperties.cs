@@ -26,6 +26,12 @@ namespace Evdavik.Properties
          this.m_order = order;
       }
 
+      internal EffectedPosition(EffectedPosition other)
+         : this(other.position, other.operation, other.m_order)
+      {
+         m_orderlocked = other.m_orderlocked;
+      }
+
       public void MergeWith(EffectedPosition position)
       {
          MergeWith(position.operation, position.m_order);
@@ -119,7 +125,7 @@ namespace Evdavik.Properties
             if (m_effected.TryGetValue(either.position, out epos) == true)
                epos.MergeWith(either);
             else
-               m_effected.Add(either.position, either);
+               m_effected.Add(either.position, new EffectedPosition(either));
          }
       }
 
