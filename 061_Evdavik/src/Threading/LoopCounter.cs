@@ -57,7 +57,7 @@ namespace Evdavik.Threading
                 {
                     for (int i = 0; i < m_loopcount; i++)
                     {
-                        m_nextloop = i;
+                        m_nextloop = i + 1;
                         looper.RunLoop(i);
                     }
                 }
@@ -65,7 +65,7 @@ namespace Evdavik.Threading
                 {
                     for (int i = 0; i < m_loopcount; i++)
                     {
-                        m_nextloop = i;
+                        m_nextloop = i + 1;
                         looper.RunLoop(i);
                         if (termination.IsAbortRequested)
                             return;
@@ -74,10 +74,11 @@ namespace Evdavik.Threading
             }
             catch (Exception e)
             {
-                // Without a termination manager the exception is swallowed and the run simply
-                // stops.
+                // Without a termination manager the exception is passed on to the caller.
                 if (termination != null)
                     termination.SetError(e);
+                else
+                    throw;
             }
         }
         #endregion
