@@ -213,7 +213,7 @@ namespace Evdavik.Algebra.Optimization
             while (found && counter < 10) {
                 found = false; counter++;
                 foreach (var item in rankjobs) {
-                    var parents = item.Item.DependsFrom.Where (x => (x.Used & UsedParts.Predecessor | UsedParts.Member) != UsedParts.Predecessor);
+                    var parents = item.Item.DependsFrom.Where (x => (x.Used & (UsedParts.Predecessor | UsedParts.Member)) != UsedParts.Predecessor);
                     int rank = 0;
                     if (parents.Any ()) {
                         rank = parents.Max (x => All [x.name].Rank) + 1;
@@ -649,7 +649,8 @@ namespace Evdavik.Algebra.Optimization.Terms
                 throw new InvalidOperationException();
             if (list.Count == 2)
             { // there are two arguments anyway
-                return Join(list[0], list[1]).argument;
+                list[0] = Join(list[0], list[1]);
+                list.RemoveAt(1);
             }
             else if (list.Count > 2)
             {
