@@ -193,9 +193,9 @@ namespace Evdavik.Algebra.Optimization
                     return CheckFunction(ft.arguments[0], comments);
                 }
             }
-            else if (PVTClass.IsConstant(minuend, out var d3))
+            else if (PVTClass.IsConstant(minuend, out var d3) && d3 == 0)
             {
-                // c - x becomes Minus(x), and the value of c is not kept.
+                // 0 - x becomes Minus(x).
                 FunctionTree ft2 = new FunctionTree(new FuncExOperator(new Arity(typeof(Operator).GetMethod("Minus", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic))));
                 ft2.arguments.Add(ft.arguments[1]);
                 comments.bModified = true;
