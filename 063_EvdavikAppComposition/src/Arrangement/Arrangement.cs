@@ -67,10 +67,12 @@ namespace Evdavik.AppComposition.Arrangement
 			{
 				// Common prefix length, ignoring case. For "C:\app\x.dll" and "C:\app\y.dll", n is
 				// 7, so dir is "C:\app\" and the entries become "x.dll" and "y.dll". The prefix
-				// can end partway through a name.
+				// is cut back to end at a directory separator.
 				int   n	= int.MaxValue;
 				for(int m=1; m < value.Length; m++)
 					n = Math.Min(n, value[0].FirstDifference(value[m]));
+				if (n > 0)
+					n = value[0].LastIndexOfAny(new[] { Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar }, Math.Min(n, value[0].Length) - 1) + 1;
 				
 				string dir = value[0].Substring(0, n);
 				for(int m=0; m < value.Length; m++)
