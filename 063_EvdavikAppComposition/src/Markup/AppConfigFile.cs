@@ -5,7 +5,7 @@ namespace Evdavik.AppComposition.Markup
     /// <summary>
     /// Serialized as the key and typename attributes. Keys are not checked for uniqueness.
     /// </summary>
-    [System.Diagnostics.DebuggerDisplay("AppConfigFile {key}")]
+    [System.Diagnostics.DebuggerDisplay("AppConfigFile {Key}")]
     public class AppConfigFile
     {
         [XmlAttribute("key")]
