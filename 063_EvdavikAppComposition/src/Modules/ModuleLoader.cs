@@ -209,12 +209,18 @@ namespace Evdavik.AppComposition.Modules
                 // The chain of names currently being walked. It feeds the "A=>B=>C" trace in the
                 // error messages.
                 stack.referencestack.Push(dll);
-                foreach (AssemblyName x in ass.GetReferencedAssemblies())
-                    LoadDLL(stack, new AssName(x));
-                // Types are scanned only after all references are loaded, so GetTypes can resolve
-                // them.
-                CheckAssembly(dll, ass.GetTypes());
-                stack.referencestack.Pop();
+                try
+                {
+                    foreach (AssemblyName x in ass.GetReferencedAssemblies())
+                        LoadDLL(stack, new AssName(x));
+                    // Types are scanned only after all references are loaded, so GetTypes can resolve
+                    // them.
+                    CheckAssembly(dll, ass.GetTypes());
+                }
+                finally
+                {
+                    stack.referencestack.Pop();
+                }
             }
             catch (ReflectionTypeLoadException ex)
             {
