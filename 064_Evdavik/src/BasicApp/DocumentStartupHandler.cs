@@ -74,10 +74,10 @@ namespace Evdavik.BasicApp
                     // "reportX.txt"; only names with a parenthesised number count.
                     foreach (string file in Directory.EnumerateFiles(location, AppendToFileName(originalFileName, "*"), SearchOption.TopDirectoryOnly))
                     {
-                        // The pattern runs on the full path and catches the last "(digits)"
-                        // directly before a dot, so "report(3).txt" yields 3 and "report.txt"
-                        // yields no match.
-                        Match m = Regex.Match(file, @".*\((\d+)\)\..*");
+                        // The pattern runs on the full path and only accepts a name that is exactly
+                        // the base name, "(digits)" and the extension, so "report(3).txt" yields 3
+                        // while "report.txt" and "reportX(3).txt" yield no match.
+                        Match m = Regex.Match(file, @"(?:^|[\\/])" + Regex.Escape(Path.GetFileNameWithoutExtension(originalFileName)) + @"\((\d+)\)" + Regex.Escape(Path.GetExtension(originalFileName)) + "$", RegexOptions.IgnoreCase);
                         if (m.Success)
                         {
                             // A run of digits too long for an int makes Parse throw an
