@@ -407,6 +407,12 @@ namespace Evdavik.BasicApp
 				}
 				catch (Exception)
 				{
+					if (m_crpt.CanWrite)
+					{
+						m_crpt = null;
+						m_base.Close(bPhysical);
+						throw;
+					}
 				}
 				m_crpt = null;
 			}
