@@ -138,6 +138,7 @@ namespace Evdavik.BasicApp
         if ( OptionsCancel != null )
           OptionsCancel();
       }
+      fopt.Dispose();
     }
     public void OnAddOptions( System.Windows.Forms.TabControl tc, IFormOptions form )
     {
