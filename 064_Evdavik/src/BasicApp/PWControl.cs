@@ -30,6 +30,7 @@ namespace Evdavik.BasicApp
 			// Applies that rule once on load, so the initial state matches the checkbox before its
 			// first toggle.
 			EnablePassword();
+			base.OnLoad(e);
 		}
 
 		private void usepassword_CheckedChanged(
