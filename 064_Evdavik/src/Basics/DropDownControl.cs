@@ -38,6 +38,8 @@ namespace Evdavik.Basics
       n.Margin = Padding.Empty;
       m_tool.DropDownItems.Add(n);
 
+      m_tool.DropDownOpening -= new EventHandler(OnDropDownOpening);
+      m_tool.DropDownClosed -= new EventHandler(OnDropDownClosed);
       m_tool.DropDownOpening += new EventHandler(OnDropDownOpening);
       m_tool.DropDownClosed += new EventHandler(OnDropDownClosed);
     }
