@@ -24,7 +24,7 @@ namespace Evdavik.Basics
     private void OnSetStatus(StatusMessage msg)
     {
 
-      if(m_label != null)
+      if(m_label != null && msg != null)
       {
         m_label.Visible = !string.IsNullOrEmpty(msg.Text);
         m_label.Text = msg.Text;
