@@ -77,8 +77,10 @@ namespace Evdavik.Undo
                 if (pd != null && m_UndoStack != null)
                 {
                     int ndx = m_dgv.Rows[e.RowIndex].Index;
+                    object newvalue = pd.GetValue(m_bs[ndx]);
                     // Added as already executed because the grid has written the new value.
-                    m_UndoStack.AddExecutedCommand("Edit", new ValueCommand<object>(m_bs[ndx], pd.Name, m_oldvalue, pd.GetValue(m_bs[ndx])));
+                    if (!object.Equals(m_oldvalue, newvalue))
+                        m_UndoStack.AddExecutedCommand("Edit", new ValueCommand<object>(m_bs[ndx], pd.Name, m_oldvalue, newvalue));
                 }
                 Trace.WriteIf(pd == null, string.Format("DataGridView {0} Column {1} Cannot Map Propertname\"{2}\"", m_dgv.Name, m_dgv.Columns[e.ColumnIndex].Name, m_dgv.Columns[e.ColumnIndex].Name));
             }
