@@ -20,10 +20,16 @@ namespace Evdavik
 			StreamWriter l = new System.IO.StreamWriter(logfile, true);
 			if (l != null)
 			{
-				DateTime date = DateTime.Now;
-				l.WriteLine(string.Format("-- Exception -- {0} - {1}", date.ToShortDateString(), date.ToShortTimeString()));
-				l.WriteLine(ex.ToString());
-				l.Close();
+				try
+				{
+					DateTime date = DateTime.Now;
+					l.WriteLine(string.Format("-- Exception -- {0} - {1}", date.ToShortDateString(), date.ToShortTimeString()));
+					l.WriteLine(ex.ToString());
+				}
+				finally
+				{
+					l.Close();
+				}
 			}
 		}
 
