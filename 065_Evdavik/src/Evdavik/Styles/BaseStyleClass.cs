@@ -164,8 +164,8 @@ namespace Evdavik.Styles
 					StyleValue sval;
 					if (m_items.TryGetValue(key,out sval))
 					{
-						// Compares the StyleValue object to the new value, not its Value.
-						if (sval.Equals(value))
+						// Compares the stored Value to the new value.
+						if (Equals(sval.Value, value))
 							return;
 						sval.Value = value;
 					}
@@ -187,7 +187,14 @@ namespace Evdavik.Styles
 		{
 			foreach (KeyValuePair<string,StyleValue> kvp in values)
 			{
-				this[new Style{key=kvp.Key}] = kvp.Value;
+				Style s = new Style{key=kvp.Key};
+				this[s] = kvp.Value?.Value;
+				StyleValue sv = StoredValue(s);
+				if ((sv != null) && (kvp.Value != null))
+				{
+					sv.locked = kvp.Value.locked;
+					sv.hidden = kvp.Value.hidden;
+				}
 			}
         }
 
