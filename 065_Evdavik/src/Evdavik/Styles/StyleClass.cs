@@ -24,7 +24,7 @@ namespace Evdavik.Styles
 		{
 			StyleType st = GetStyleType(s);
 			if (st == null)
-				throw new ArgumentException(string.Format("Style '{0}' undefined", s));
+				throw new ArgumentException(string.Format("Style '{0}' undefined", s.key));
 			return st.DefaultValue;
 		}
 		#endregion
