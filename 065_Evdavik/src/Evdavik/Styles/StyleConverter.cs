@@ -82,7 +82,10 @@ namespace Evdavik.Styles
 				// Invalid Base64 throws FormatException here.
 				byte[] rawImageData = Convert.FromBase64String(text);
 				MemoryStream ms = new MemoryStream(rawImageData);
-				i = Image.FromStream(ms);
+				using (Image source = Image.FromStream(ms))
+				{
+					i = new Bitmap(source);
+				}
 				ms.Close();
 			}
 			return i;
