@@ -207,9 +207,9 @@ namespace teldarel.common
         ParseUnitAndExponent(ref value, out exponent);
       else
         ParseUnit(ref value, out exponent);
-      // Runs the parsed number back through the scale, e.g. "12.5" on a percent format becomes
-      // 0.125.
-      return m_scale.ViewToStorage(double.Parse(value));
+      // Multiplies the parsed number by base^exponent, e.g. "12.5" on a percent format becomes
+      // 0.125 and "12 T€" becomes 12000.
+      return double.Parse(value) * Math.Pow(m_base, exponent);
     }
     float INumberConvertible<float>.Parse(string value, bool allowUnitAndExponent)
     {
@@ -337,7 +337,7 @@ namespace teldarel.common
         if (value != m_exponentText)
         {
           m_exponentText = value;
-          PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("exponentText"));
+          PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(exponenttext)));
         }
       }
     }
