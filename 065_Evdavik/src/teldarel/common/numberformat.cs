@@ -372,7 +372,7 @@ namespace teldarel.common
     {
       get
       {
-        NumberFormatInfo n = NumberFormatInfo.CurrentInfo;
+        NumberFormatInfo n = (NumberFormatInfo)NumberFormatInfo.CurrentInfo.Clone();
         n.NaNSymbol = NaNSymbol;
         return n;
       }
