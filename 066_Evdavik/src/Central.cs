@@ -80,6 +80,9 @@ namespace Evdavik
 			// lock.
 			lock (Sync)
 			{
+				T myExisting = m_services.Get<T>(key);
+				if (myExisting != null)
+					return myExisting;
 				// A key already in creation on this thread means a creator asked for its own
 				// service, directly or through a chain. The lock is reentrant, so without this
 				// check it would recurse until the stack overflows.
@@ -225,7 +228,7 @@ namespace Evdavik
 		}
 		internal void OnNotifyPropertyChanged(object sender, PropertyChangedEventArgs args)
 		{
-			foreach (var caller in subscribers)
+			foreach (var caller in subscribers.ToList())
 			{
 				caller.Handler.Invoke(Central.Instance, ID);
 			}
