@@ -33,9 +33,9 @@ namespace Evdavik.Numerics
 		}
 		public static unsafe bool IsNaNOrInfinityOrMinOrMax(this double d)
 		{
-			// Signed compare: 0x7FEFFFFFFFFFFFFF is double.MaxValue. Negative values are negative
-			// longs and never match, including MinValue.
-			return (*(long*)&d) >= 0x7FEFFFFFFFFFFFFF;
+			// Sign bit cleared: 0x7FEFFFFFFFFFFFFF is double.MaxValue, so MinValue, negative
+			// infinity and NaN with either sign match as well.
+			return (*(long*)&d & 0x7FFFFFFFFFFFFFFF) >= 0x7FEFFFFFFFFFFFFF;
 		}
 		public static unsafe bool IsNumber(this double d)
 		{
