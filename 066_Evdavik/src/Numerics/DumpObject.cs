@@ -28,7 +28,7 @@ namespace Evdavik.Numerics
 		{
 			if (array == null)
 				return "(null)";
-			return string.Join(delimiter, array.Select(t => t.ToString()).ToArray());
+			return string.Join(delimiter, array.Select(t => t == null ? "(null)" : t.ToString()).ToArray());
 		}
 
 		public static IEnumerable<T> UnionRange<R, T>(this IEnumerable<R> items, Func<R, IEnumerable<T>> selector)
@@ -114,7 +114,7 @@ namespace Evdavik.Numerics
 							nResult += 16;
 							break;
 						case TypeCode.DateTime:
-							nResult += 4;
+							nResult += 8;
 							break;
 						default:
 							nResult += 4;
@@ -134,7 +134,7 @@ namespace Evdavik.Numerics
 		public static string ReplaceIgnoreCase(string item, string oldstring, string newstring)
 		{
 			int pos = item.ToLower().IndexOf(oldstring.ToLower());
-			if (pos >= 0)
+			if (pos >= 0 && oldstring.Length > 0)
 				item =
 						item.Substring(0, pos) +
 						newstring +
