@@ -156,6 +156,7 @@ namespace DDT
         /// delete its node after a failed drop.
         /// </summary>
         protected override void OnDragDrop(DragEventArgs drgevent) {
+            base.OnDragDrop(drgevent);
             drgevent.Effect = DragDropEffects.None;
             DragDropEffects ddeffect = DDE;
             if (DropTarget != null) {
@@ -262,6 +263,8 @@ namespace DDT
             return Array.IndexOf(data.GetFormats(), "appnode") >= 0;
         }
         public void ParentInsertChildBefore(DropData drop) {
+            // a node dropped next to itself stays where it is
+            if (ReferenceEquals(drop.element, drop.oldchild)) { drop.SourceDeleted = true; return; }
             PrepareMove(drop);
             // Index is looked up after PrepareMove, because removing the moved node from this same
             // collection can shift the target's position. If the target is no longer in the root
@@ -270,6 +273,7 @@ namespace DDT
             if (i >= 0) Nodes.Insert(i, (TreeNode)(object)drop.element);
         }
         public void ParentInsertChildAfter(DropData drop) {
+            if (ReferenceEquals(drop.element, drop.oldchild)) { drop.SourceDeleted = true; return; }
             PrepareMove(drop);
             int i = Nodes.IndexOf((TreeNode)drop.oldchild);
             if (i >= 0) Nodes.Insert(i + 1, (TreeNode)(object)drop.element);
