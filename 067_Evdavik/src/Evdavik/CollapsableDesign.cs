@@ -46,7 +46,7 @@ namespace Evdavik {
             r.Y += c.HeaderRectangle.Height;
             r.Width -= 1;
             r.Height -= c.HeaderRectangle.Height;
-            GraphicsPath gp = rr.Path(r);
+            using (GraphicsPath gp = rr.Path(r))
             using (Pen p = new Pen(Color.FromArgb(64, Color.Blue))) {
                 e.Graphics.DrawPath(p, gp);
                 // Resizable boxes get a short line 2 pixels below the frame, from 10% to 90% of
