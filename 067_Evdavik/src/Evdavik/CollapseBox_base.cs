@@ -145,13 +145,15 @@ namespace Evdavik
             Designer.DrawCollapseIcon(CollapseIconRectangle, m_state, e);
             // draw text
             if (Text != "") {
-                StringFormat format = new StringFormat();
-                format.LineAlignment = StringAlignment.Center;
-                if ((m_state & CollapseBoxState.wrapText) != 0)
-                    format.FormatFlags &= ~StringFormatFlags.NoWrap;
-                else
-                    format.FormatFlags |=StringFormatFlags.NoWrap;
-                e.Graphics.DrawString(Text, new System.Drawing.Font("Arial", 8.25f), Brushes.White, new RectangleF(CollapseIconRectangle.Right + 3, HeaderRectangle.Top, HeaderRectangle.Width, HeaderRectangle.Height), format);
+                using (StringFormat format = new StringFormat())
+                using (System.Drawing.Font headerFont = new System.Drawing.Font("Arial", 8.25f)) {
+                    format.LineAlignment = StringAlignment.Center;
+                    if ((m_state & CollapseBoxState.wrapText) != 0)
+                        format.FormatFlags &= ~StringFormatFlags.NoWrap;
+                    else
+                        format.FormatFlags |=StringFormatFlags.NoWrap;
+                    e.Graphics.DrawString(Text, headerFont, Brushes.White, new RectangleF(CollapseIconRectangle.Right + 3, HeaderRectangle.Top, HeaderRectangle.Right - (CollapseIconRectangle.Right + 3), HeaderRectangle.Height), format);
+                }
             }
         }
 
