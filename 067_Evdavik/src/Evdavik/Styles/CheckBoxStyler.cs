@@ -31,9 +31,11 @@ namespace Evdavik.Styles
 				pts.Add(new Point(m_owner.Width - 7, 0));
 				pts.Add(new Point(m_owner.Width + 0, 0));
 				pts.Add(new Point(m_owner.Width, 7));
-				GraphicsPath gp = new GraphicsPath();
-				gp.AddPolygon(pts.ToArray());
-				return new Region(gp);
+				using (GraphicsPath gp = new GraphicsPath())
+				{
+					gp.AddPolygon(pts.ToArray());
+					return new Region(gp);
+				}
 			}
 		}
 
@@ -59,7 +61,9 @@ namespace Evdavik.Styles
 
 		protected override void OnMouseClick(object sender, MouseEventArgs e)
 		{
-			if (InfoRegion.IsVisible(e.Location))
+			bool hit;
+			using (Region info = InfoRegion) hit = info.IsVisible(e.Location);
+			if (hit)
 			{
 				(m_owner as CheckBox).Checked = !((m_owner as CheckBox).Checked);
 				ContextMenu cmenu = MyContextMenu;
