@@ -19,16 +19,15 @@ namespace Evdavik.Styles
 				if (m.Msg == 0xF || m.Msg == 0x85 || m.Msg == 0x14)
 				{
 					// The control paints itself first, then InternalPaint draws over the result.
-					DefWndProc(ref m);
 					base.WndProc(ref m);
 					if (InternalPaint != null)
 					{
 						using (var g = CreateGraphics())
 							InternalPaint(this, new PaintEventArgs(g, Bounds));
-						// Returning here stops the message from being passed to base.WndProc a
-						// second time.
-						return;
 					}
+					// Returning here stops the message from being passed to base.WndProc a
+					// second time.
+					return;
 				}
 			base.WndProc(ref m);
 		}
