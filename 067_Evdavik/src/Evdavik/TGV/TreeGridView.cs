@@ -185,7 +185,7 @@ namespace Evdavik.TGV
 				if (IsCollapsable(Row.Index))
 					r = ShowGroupLines(Row.Index, bShow && !IsCollapsed(Row.Index));
 			}
-			return grouprow;
+			return Rows.Count - 1;
 		}
 
 		/// <summary>
