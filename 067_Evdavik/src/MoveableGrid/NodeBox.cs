@@ -145,8 +145,8 @@ namespace MoveableGrid
             var rect = new RectangleF(position.X, position.Y, size.Width, size.Height);
             GraphicsPath roundRect = new RoundRectangle().Path(rect);
 
-            g.DrawPath(Pens.Black, roundRect);
             g.FillPath(brush , roundRect);
+            g.DrawPath(Pens.Black, roundRect);
             brush.Dispose();
             roundRect.Dispose();
 
@@ -274,10 +274,10 @@ namespace MoveableGrid
         {
             get
             {
-                // Hidden or collapsed children add no columns.
+                // Hidden children add no columns.
                 int max = 0;
                 foreach (var child in Childs)
-                    if (child.Visible && child.Expanded)
+                    if (child.Visible)
                         max = Math.Max(max, child.TreeWidth);
 
                 return 1 + max;
@@ -289,11 +289,12 @@ namespace MoveableGrid
         {
             get
             {
-                // Only visible, expanded children add rows, but the parity test below uses the
-                // full child count. A leaf gives 1, and two leaf children give 3.
+                // Only visible children add rows, but the parity test below uses the full child
+                // count. A node takes at least its own row: a leaf gives 1, and two leaf children
+                // give 3.
                 int max = 0;
                 foreach (var child in Childs)
-                    if (child.Visible && child.Expanded)
+                    if (child.Visible)
                         max += child.TreeHeight;
 
 
@@ -302,7 +303,7 @@ namespace MoveableGrid
                     max++;
 
 
-                return max;
+                return Math.Max(1, max);
             }
         }
 
