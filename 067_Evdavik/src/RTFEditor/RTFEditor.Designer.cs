@@ -4,6 +4,7 @@ namespace RTFEditor
     public partial class RTFEditor : UserControl, Evdavik.ICultureChanged
     {
         protected bool m_baselineset = false;
+        private bool m_syncingSelection = false;
         ToolStrip toolStrip1;
         private System.ComponentModel.IContainer components;
         System.Windows.Forms.RichTextBox TextBox;
@@ -50,6 +51,7 @@ namespace RTFEditor
 
             if (TextBox.SelectionFont != null)
             {
+                m_syncingSelection = true;
                 m_Bold.Checked = TextBox.SelectionFont.Bold;
                 m_Italic.Checked = TextBox.SelectionFont.Italic;
                 m_Underline.Checked = TextBox.SelectionFont.Underline;
@@ -62,6 +64,7 @@ namespace RTFEditor
                     m_FontSize.Text = size.ToString();
                 idx = m_FontName.Items.IndexOf(TextBox.SelectionFont.FontFamily.Name);
                 m_FontName.SelectedIndex = idx;
+                m_syncingSelection = false;
             }
             else
             {
@@ -75,6 +78,8 @@ namespace RTFEditor
 
         private void UpdateTextStyles()
         {
+            if (m_syncingSelection)
+                return;
             System.Drawing.FontStyle newFontStyle = System.Drawing.FontStyle.Regular;
             if (m_Bold.Checked) newFontStyle |= System.Drawing.FontStyle.Bold;
             if (m_Italic.Checked) newFontStyle |= System.Drawing.FontStyle.Italic;
@@ -89,7 +94,7 @@ namespace RTFEditor
         }
         private void UpdateTextFont()
         {
-            if( m_FontName.SelectedIndex == -1 || m_FontSize.SelectedIndex == -1 )
+            if( m_syncingSelection || m_FontName.SelectedIndex == -1 || m_FontSize.SelectedIndex == -1 )
                 return;
             System.Drawing.FontStyle oldStyle = TextBox.SelectionFont != null ? TextBox.SelectionFont.Style : System.Drawing.FontStyle.Regular;
             string fontFamily = m_FontName.Text;
@@ -170,15 +175,16 @@ namespace RTFEditor
                 baseline = 4;
             else if (m_SubScript.Checked) 
                 baseline = -4;
-            if (TextBox.SelectionFont != null)
+            float stdSize;
+            if (TextBox.SelectionFont != null && float.TryParse(m_FontSize.Text, out stdSize))
             {
-                bool notBig = (TextBox.SelectionFont.Size == float.Parse(m_FontSize.Text));
+                bool notBig = (TextBox.SelectionFont.Size == stdSize);
                 if( notBig && baseline != 0 ) 
                     TextBox.SelectionFont = new System.Drawing.Font( TextBox.SelectionFont.FontFamily, 
                     TextBox.SelectionFont.Size - 4, TextBox.SelectionFont.Style );
                 if( !notBig && baseline == 0 ) 
                     TextBox.SelectionFont = new System.Drawing.Font( TextBox.SelectionFont.FontFamily, 
-                        float.Parse(m_FontSize.Text), TextBox.SelectionFont.Style );
+                        stdSize, TextBox.SelectionFont.Style );
             }
             TextBox.SelectionCharOffset = baseline;
         }
@@ -310,9 +316,16 @@ namespace RTFEditor
         {
             System.Drawing.Image image = btn.Image;
             System.Drawing.Graphics graph = System.Drawing.Graphics.FromImage(image);
-                graph.FillRectangle(new System.Drawing.SolidBrush(newColor), 
-                    0, 12, 16, 4);
-            graph.Dispose();
+            try
+            {
+                using (System.Drawing.SolidBrush brush = new System.Drawing.SolidBrush(newColor))
+                    graph.FillRectangle(brush, 
+                        0, 12, 16, 4);
+            }
+            finally
+            {
+                graph.Dispose();
+            }
             btn.Image = image;
             btn.Invalidate();
 
