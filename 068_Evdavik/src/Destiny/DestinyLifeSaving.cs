@@ -43,9 +43,8 @@ namespace Evdavik.Destiny {
                 // Each loop record starts with byte 240 and the loop number.
                 m_writer.Write((byte) 240);
                 m_writer.Write(param.Loop);
-                // Negative periods are skipped at the front and the same count is cut from the
-                // end.
-                for (int i = param.NegPeriods; i < param.PeriodicPolls.Count - param.NegPeriods; i++)
+                // Negative periods are skipped at the front; all later periods are written.
+                for (int i = param.NegPeriods; i < param.PeriodicPolls.Count; i++)
                 {
                     var pset = param.PeriodicPolls[i].RandomSample;
                     for (int j = 0; j < pset.Count; j++)
