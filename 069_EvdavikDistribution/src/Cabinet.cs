@@ -68,7 +68,7 @@ namespace Evdavik.Distribution
                     IllustrateFix fx = m_distributions[0] as IllustrateFix;
                     if (fx != null)
                     {
-                        m_text = fx.hoehe.ToString(System.Globalization.NumberFormatInfo.InvariantInfo);
+                        m_text = fx.hoehe.ToString("R", System.Globalization.NumberFormatInfo.InvariantInfo);
                         return null;
                     }
                 }
