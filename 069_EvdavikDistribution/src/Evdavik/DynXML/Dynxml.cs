@@ -183,11 +183,11 @@ namespace Evdavik.DynXML
 		public static System.Xml.XmlElement[] DynXmlSave (Evdavik.DynXML.IDynXML objects)
 		{
 			// Clears the text first, so text is written only when exactly one object fits the
-			// default spec. In that case no child elements are emitted, not even unknown ones.
+			// default spec and no unknown elements are kept. In that case no child elements are emitted.
 			objects.xmltext = null;
 			List<XmlElement> temp = new List<XmlElement> ();
 			temp.AddRange (objects.unknown);
-			if (objects.dynobjects.Count == 1) {
+			if (objects.dynobjects.Count == 1 && objects.unknown.Count == 0) {
 				IDynXMLSpecification spec = null;
 				foreach (IDynXMLSpecification specification in objects.specs) {
 					if (specification.IsDefault) {
