@@ -91,7 +91,7 @@ namespace Evdavik.Distribution
 
         public override string HtmlFormula()
         {
-            return string.Format("[{0};{1}]", Min, Max);
+            return string.Format("[{0};{1}]", CMin(), CMax());
         }
 
         /// <summary>
