@@ -76,10 +76,10 @@ namespace Evdavik.Distribution
         }
 
         /// <summary>
-        /// Plain mean of the three points, and lambda does not enter it. Example: Min 10, Mod 20,
-        /// Max 60 gives 90 / 3 = 30.
+        /// Mean of the three points with Mod weighted by lambda. Example: Min 10, Mod 20,
+        /// Max 60 and lambda 4 give 150 / 6 = 25.
         /// </summary>
-        public override double Erwartungswert() =>(Min + Mod + Max) / 3.0;
+        public override double Erwartungswert() =>(Min + lambda * Mod + Max) / (lambda + 2.0);
 
         /// <summary>
         /// lambda is not considered: the model counts as empty as soon as all three points are 0.
