@@ -51,7 +51,7 @@ namespace Evdavik.Distribution
 			VerteilungMetaParetoNormal p = (VerteilungMetaParetoNormal)fd;
 			// All four parameters are distributions themselves, so the blend is built with
 			// uncertain parameters. Empty yields zero.
-			if (p.IsEmpty())
+			if (p.IsEmpty() || p.potenz == null || p.grenze == null)
 				return Evdavik.Destiny.Constant.Zero;
 
 			return new MetaParetoNormalDistribution(p.ew.CreateDistribution(), p.DevAbsolute.CreateDistribution(), p.potenz.CreateDistribution(), p.grenze.CreateDistribution());
