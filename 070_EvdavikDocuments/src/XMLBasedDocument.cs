@@ -380,11 +380,11 @@ namespace Evdavik.Documents
                     }
                     else
                     {
-                        m_xmlrepresentation.RemoveAll();
-                        // The old content is removed before the check. On a mismatch the element
-                        // is left empty when the exception is thrown.
+                        // The document is checked before the old content is removed. On a mismatch
+                        // the element keeps its content when the exception is thrown.
                         if (doc != m_xmlrepresentation.OwnerDocument)
                             throw new InvalidOperationException("document mismatch");
+                        m_xmlrepresentation.RemoveAll();
                     }
                     InnerObjectToXml(m_xmlrepresentation);
                 }
@@ -470,7 +470,7 @@ namespace Evdavik.Documents
 
             public T TObject
             {
-                get => (T)DataObject;
+                get => DataObject is T t ? t : default(T);
                 set => DataObject = value;
             }
 
