@@ -54,7 +54,7 @@ namespace Evdavik.Documents
 		    if (string.IsNullOrEmpty(xml?.InnerXml))
 			    return null;
 
-		    return XMLToObject(xml.InnerXml, ElementType);
+		    return XMLToObject(ElementType == typeof(string) ? xml.InnerText : xml.InnerXml, ElementType);
 	    }
 
 	    public static T XMLToObject<T>(XmlElement xml) where T : class
@@ -123,7 +123,7 @@ namespace Evdavik.Documents
         public static string XMLTypeName(System.Type T)
         {
             var methodInfos = T.GetCustomAttributes(typeof(XmlRootAttribute),false);
-            if (methodInfos.Length > 0)
+            if (methodInfos.Length > 0 && !string.IsNullOrEmpty(((XmlRootAttribute) methodInfos[0]).ElementName))
                 return ((XmlRootAttribute) methodInfos[0]).ElementName;
             methodInfos = T.GetCustomAttributes(typeof(XmlTypeAttribute),false);
             if (methodInfos.Length > 0)
