@@ -110,6 +110,9 @@ namespace Evdavik.DropZone
 					vector[index_q].data[index] = m_rows[index][IndexInBuf[index_q]];
 				}
 			}
+
+			for (int index_q = 0; index_q < length; index_q++)
+				vector[index_q].IsSorted = false;
 		}
 
 		public void GetVectors(int StartInRow, int count, BufVector[] vector)
@@ -124,6 +127,9 @@ namespace Evdavik.DropZone
 					vector[index_q].data[index] = m_rows[index][StartInRow + index_q];
 				}
 			}
+
+			for (int index_q = 0; index_q < count; index_q++)
+				vector[index_q].IsSorted = false;
 		}
 
 		public void GetRow(int loop, ref BufRow row)
