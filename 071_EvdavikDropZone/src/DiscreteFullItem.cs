@@ -111,7 +111,7 @@ namespace Evdavik.DropZone
                     v = 1;
                 }
             }
-            if (v == 1) list.Add(data.data.Last());
+            if (v == 1 && data.data.Length > 0) list.Add(data.data.Last());
             return list;
         }
 
