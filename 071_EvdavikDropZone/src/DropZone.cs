@@ -292,6 +292,8 @@ namespace Evdavik.DropZone
 				targetList.InsertRange(index, other);
 
 				m_target = targetList.ToArray();
+				m_BeforeSequence = (from x in targetList where x.RequiredInvocation.HasFlag(TargetInvocation.BeforeSequence) select (ITarget)x).ToArray();
+				m_AfterSequence = (from x in targetList where x.RequiredInvocation.HasFlag(TargetInvocation.AfterSequence) select (ITarget)x).ToArray();
 				return;
 			}
 
