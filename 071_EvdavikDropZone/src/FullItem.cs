@@ -102,7 +102,7 @@ namespace Evdavik.DropZone
 
             for (int i = 0; i < count; i++)
             {
-                var m = Mean(vector, i * count, size);
+                var m = Mean(vector, i * size, size);
                 if (Math.Abs(m - summary.mw) > max)
                 {
                     max = Math.Abs(m - summary.mw);
