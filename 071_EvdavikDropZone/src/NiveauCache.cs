@@ -126,7 +126,8 @@ namespace Evdavik.DropZone
         {
             // 0.5 gets no time-adjusted copy. The result keeps the original levels as well and has
             // the same orientation.
-            return new NiveauCache(niveaus.Concat(from x in niveaus where x != 0.5 select Summary.TimeAdjustdedNiveau(x, period)).ToArray(), m_Reversed);
+            double[] source = m_Reversed ? m_original : niveaus;
+            return new NiveauCache(source.Concat(from x in source where x != 0.5 select Summary.TimeAdjustdedNiveau(x, period)).ToArray(), m_Reversed);
 
         }
         public NiveauCache IncludeTimeAdjusted(int period)
