@@ -314,6 +314,7 @@ namespace Evdavik.DropZone
             var newsize = big.Count;
             
             if (originalsize != newsize) toobigtohash = true;
+            if ((a == StreamBig.smallest_big_number - 1) || (b == StreamBig.smallest_big_number - 1) || (c == StreamBig.smallest_big_number - 1)) toobigtohash = true;
             if (toobigtohash) return UInt32.MaxValue;
             return toTupel.RegisterABC(a, b, c);
         }
