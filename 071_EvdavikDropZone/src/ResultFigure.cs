@@ -51,6 +51,6 @@ public class ResultFigure : System.IEquatable<ResultFigure>
 
     public override int GetHashCode()
     {
-        return value.GetHashCode() | (int)key;
+        return (int)key;
     }
 }
