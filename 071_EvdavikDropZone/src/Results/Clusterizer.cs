@@ -269,7 +269,7 @@ namespace Evdavik.DropZone.Results
 				{
 					//add cluster to result
 					var cluster = new histogramcluster();
-					cluster.upperlimit = cluster.lowerlimit = (float)r.dMin;
+					cluster.center = cluster.upperlimit = cluster.lowerlimit = (float)r.dMin;
 					cluster.frequence = (float)(r.nCount / dTotal);
 					cluster.absolute = r.nCount;
 					result.Add(cluster);
