@@ -59,7 +59,7 @@ namespace Evdavik.DropZone.Results.Serialization
             for (int n = 0; n < cluster.Length; n++)
             {
                 histogramcluster c = cluster[n];
-                writer.WriteString(rc.ToIntDiff(c.absolute).ToInvariant());
+                writer.WriteString(c.absolute.ToInvariant());
                 writer.WriteString(";");
                 writer.WriteString(rc.ToIntDiff(c.lowerlimit).ToInvariant());
                 writer.WriteString(";");
