@@ -8,15 +8,15 @@ namespace Evdavik.DropZone.Shared
         public int current { get; set; }
 
         public bool IsAborted { get; set; }
-        public int CountAborted { get; }
-        public int CountNonAborted { get; }
+        public int CountAborted { get; protected set; }
+        public int CountNonAborted { get; protected set; }
     }
 
     public class CommonJoin : CommonCount
     {
         /// <summary>
-        /// The totals are summed into locals only, so the CountAborted and CountNonAborted of this
-        /// object are not changed.
+        /// The totals are summed into locals and then stored in the CountAborted and CountNonAborted
+        /// of this object.
         /// </summary>
         public CommonJoin(CommonCount[] cc)
         {
@@ -27,6 +27,8 @@ namespace Evdavik.DropZone.Shared
                 aborted += cc[i].CountAborted;
                 nonaborted += cc[i].CountNonAborted;
             }
+            CountAborted = aborted;
+            CountNonAborted = nonaborted;
         }
     }
 }
