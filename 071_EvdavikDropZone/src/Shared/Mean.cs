@@ -150,7 +150,7 @@ namespace Evdavik.DropZone.Shared
                 double factorialsum = m_dsumsquared + m_countAborted * m_abortedValue * m_abortedValue;
                 // Sample variance (N·Σx² − (Σx)²)/(N(N−1)). With N = 1 it divides by zero, giving
                 // infinity or NaN rather than 0.
-                double v = (Nf * factorialsum - m_dsum * m_dsum) / Nf / (Nf - 1);
+                double v = (Nf * factorialsum - (m_dsum + m_countAborted * m_abortedValue) * (m_dsum + m_countAborted * m_abortedValue)) / Nf / (Nf - 1);
 
                 // Tiny or negative values from rounding are treated as no spread.
                 if (v < 1e-12) return 0;
