@@ -14,7 +14,7 @@ namespace Evdavik.DropZone.Shared
 	/// Fans every push and result call out to several targets that must all share one result name;
 	/// it stands in for them as a single target.
 	/// </summary>
-	[DebuggerDisplay("TargetList Count={m_targets.Length} {Resultname}")]
+	[DebuggerDisplay("TargetList Count={m_targets.Length} {ResultName}")]
 	public class TargetList<T> : IValueTarget<T>
 	{
 		IValueTarget<T>[] m_targets;
