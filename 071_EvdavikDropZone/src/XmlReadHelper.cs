@@ -162,7 +162,7 @@ namespace Evdavik.DropZone
             var node = elem.SelectSingleNode(member);
             if (node != null)
             {
-                var xs = new XmlSerializer(typeof(T), new XmlRootAttribute(member));
+                var xs = new XmlSerializer(typeof(T), new XmlRootAttribute(node.LocalName) { Namespace = node.NamespaceURI });
 
                 return (T)xs.Deserialize(new XmlNodeReader(node));
             }
