@@ -26,11 +26,11 @@ namespace Evdavik.Fluctuation
         public override FaktorCombination Combination => FaktorCombination.Mul;
 
         /// <summary>
-        /// Returns the factor itself, not factor - 1 as ElasticityImpactMul does.
+        /// Returns factor - 1, as ElasticityImpactMul does.
         /// </summary>
         public override double FaktorZeroBased()
         {
-            return m_elast ;
+            return m_elast - 1;
         }
 
         public override string ToCodeString()
