@@ -201,7 +201,7 @@ namespace Evdavik.Fluctuation{
 
         public override string ToString()
         {
-            return "SimWirkung " + m_fluctuation.Name + " " + string.Join("*", m_mul.Select(x => x.ToCodeString())) + " " + string.Join(" *", m_mul.Select(x => x.ToCodeString()));
+            return "SimWirkung " + m_fluctuation.Name + " " + string.Join("*", m_mul.Select(x => x.ToCodeString())) + " " + string.Join("+", m_add.Select(x => x.ToCodeString()));
         }
     }
     public interface IActivity{
