@@ -262,8 +262,8 @@ namespace Evdavik.Sim
       // output.
       writer.Indent += 1;
       writer.Indent -= 1;
-      // Throws if Final never ran, because m_dropzone is still null then.
-      if (m_dropzone.PostSimulationResults.Count > 0)
+      // Nothing is listed if Final never ran, because m_dropzone is still null then.
+      if (m_dropzone != null && m_dropzone.PostSimulationResults.Count > 0)
       {
         writer.WriteLine("Angeforderte Ergebnisse, die Konstant sind oder aus externen Quellen stammen (werden nicht berechnet)");
         writer.Indent++;
