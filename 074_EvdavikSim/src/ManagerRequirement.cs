@@ -84,9 +84,9 @@ namespace Evdavik.Sim
 
     public override string ToString()
     {
-      // The enum is formatted by flag names, such as "X=mean, quantil", which FromString cannot
+      // The options are written as their int value, such as "X=3", which FromString can
       // read back.
-      return string.Format("{0}={1}", m_Name, m_Options);
+      return string.Format("{0}={1}", m_Name, (int)m_Options);
     }
 
     [XmlAttribute("Options"), Browsable(false)]
