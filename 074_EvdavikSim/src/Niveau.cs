@@ -142,7 +142,7 @@ namespace Evdavik.Sim
 			{
 				// A null or empty array is ignored, so at least one level is kept.
 				if (value != null && value.Length >= 1)
-					m_Niveaus = value;
+					CopyFrom(value);
 			}
 		}
 
