@@ -121,8 +121,7 @@ namespace Evdavik.Sim
       // stage vector
       cp.writer.WriteLine("public readonly " + StageIDDataType + "[] m_stage;");
       // blob vector
-      var blobType = (m_blobFields.Length > 0 ? DataType(m_blobFields[0]) : "double");
-      cp.writer.WriteLine("public readonly " + blobType + "[][] m_vectors;");
+      cp.writer.WriteLine("public readonly System.Array[] m_vectors;");
 
       // matrix vector
       cp.writer.WriteLine("public readonly " + ConditionDataType.First().Key + "[][] m_cvectors;");
@@ -142,7 +141,7 @@ namespace Evdavik.Sim
       cp.BeginBlock(401, "public ResultBlob" + cp.CurrentClass.classname + "(int loops)");
       cp.writer.WriteLine("m_stage = new " + StageIDDataType + "[loops];");
       // number vector
-      cp.writer.WriteLine(string.Format("m_vectors = new {0}[{1}][];", blobType, (m_blobFields.Length)));
+      cp.writer.WriteLine(string.Format("m_vectors = new System.Array[{0}];", (m_blobFields.Length)));
       for (int i = 0; i < m_blobFields.Length; i++)
       {
         cp.writer.WriteLine(string.Format("m_vectors[{0}] = {1} = new {2}[loops];", i, m_blobFields[i].MemberRequested.Name, DataType(m_blobFields[i])));
@@ -178,7 +177,7 @@ namespace Evdavik.Sim
         }
         // Each true condition adds its bit, and the OR of the terms is cast to the field type, so
         // 8 conditions fit a byte.
-        cp.writer.WriteLine(x.Value + "[loop] = (" + x.Key + ")(" + string.Join("|\n", condbits) + ");");
+        cp.writer.WriteLine(x.Value + "[loop] = (" + x.Key + ")(" + (condbits.Count == 0 ? "0" : string.Join("|\n", condbits)) + ");");
         b++;
       }
 
@@ -217,7 +216,7 @@ namespace Evdavik.Sim
       cp.EndBlock(404);
 
       cp.BeginBlock(405, "public double[] GetVector(int index)");
-      cp.writer.WriteLine("return m_vectors[index];");
+      cp.writer.WriteLine("return m_vectors[index] as double[] ?? System.Array.ConvertAll((float[])m_vectors[index], x => (double)x);");
       cp.EndBlock(405);
 
       cp.BeginBlock(407, "public double CountTrueCondition(int index)");
@@ -258,7 +257,7 @@ namespace Evdavik.Sim
       cp.EndBlock(408);
 
       cp.BeginBlock(409, "public int StageCount(int stageID)");
-      cp.writer.WriteLine("int count = 1;");
+      cp.writer.WriteLine("int count = 0;");
       cp.writer.WriteLine(StageIDDataType + " stage = (" + StageIDDataType + ")stageID;");
       cp.writer.WriteLine("for(int i=0;i<m_stage.Length;i++)");
       cp.writer.WriteLine("	if (m_stage[i]==stage) count++;");
