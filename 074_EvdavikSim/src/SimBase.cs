@@ -269,10 +269,12 @@ namespace Evdavik.Sim
 
 				if (Termination.Termination == TerminationFlag.CanceledByQuestion)
 				{
+					m_dropzone.Dispose();
 					throw new UserCancelException();
 				}
 				if (Termination.Termination == TerminationFlag.ThreadException)
 				{
+					m_dropzone.Dispose();
 					throw new InvalidOperationException("Thread Exception", Termination.Exception);
 				}
 
