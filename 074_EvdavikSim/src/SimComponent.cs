@@ -294,14 +294,14 @@ namespace Evdavik.Sim
         }
 
         /// <summary>
-        /// The deletion request is added to AddTemplates, so DeleteTemplates stays empty and the
-        /// NotImplementedException below is never reached through this method.
+        /// The deletion request is added to DeleteTemplates, whose values FinalizeTemplate removes
+        /// from the clone before the additions.
         /// </summary>
         public void DeleteTemplate(PropertyValueTemplate template)
         {
             if (m_Finalized)
                 throw new InvalidOperationException("object is finalized");
-            AddTemplates.Add(template);
+            DeleteTemplates.Add(template);
         }
 
         public ProviderTemplate FinalizeTemplate()
@@ -313,8 +313,8 @@ namespace Evdavik.Sim
             // unchanged.
             var sim = m_SimTemplate.SourceTemplate.Clone();
             sim.Name = "SimSetup-Final/SimBase-Start Clone of " + m_SimTemplate.SourceTemplate.Name;
-            if (DeleteTemplates.Count > 0)
-                throw new NotImplementedException();
+            foreach (var template in DeleteTemplates)
+                sim.RemoveValue(template.Name);
             sim.AddValues(AddTemplates);
             CompileParam cp = sim.CreateCompileParam();
             var x = sim.GetTemplates();
