@@ -277,10 +277,10 @@ namespace Evdavik.Sim
 			// Only techniques with neither of the two lowest computation flags set need an index
 			// buffer; which flags these are follows from the ResultComputation enum values.
 			int NumIndexBuffers = techniques.Count(x => (x.Computation & (ResultComputation)3) == 0);
-			// Buffer estimate is loops times buffers, scaled by 4 when bHalfPrec is set. The
+			// Buffer estimate is loops times buffers, scaled by 4 when bHalfPrec is not set. The
 			// operands are widened to ulong so that, for example, 10,000,000 loops times 500
 			// buffers does not overflow int.
-			ulong total = (ulong)loops * (uint)NumIndexBuffers * (ulong)(bHalfPrec ? 4 : 1);
+			ulong total = (ulong)loops * (uint)NumIndexBuffers * (ulong)(bHalfPrec ? 1 : 4);
 			// Dividing before multiplying keeps the 80 percent limit from overflowing ulong. With
 			// 16 GB available the limit is 12.8 GB; integer division drops at most 4 bytes.
 			return c.AvailablePhysicalMemory / 5ul * 4 > total;
