@@ -78,7 +78,7 @@ namespace Evdavik.Sim {
         /// Gets a persudo-unique id.
         /// </summary>
         /// <returns>The hashcode.</returns>
-        public override int GetHashCode() => Name?.ToLower().GetHashCode() ?? ( Period | ( Alternative << 8 ) );
+        public override int GetHashCode() => Name != null ? StringComparer.OrdinalIgnoreCase.GetHashCode(Name) : ( Period | ( Alternative << 8 ) );
 
         /// <summary>
         /// Determines whether two resultnames are equals.
