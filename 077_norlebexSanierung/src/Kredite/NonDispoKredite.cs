@@ -55,10 +55,11 @@ namespace norlebex.Sanierung.Kredite
 
 				// The lambda reads the static instance when the template asks for the value, so it
 				// uses whatever document is current then, not the one registered here.
+				JAData langprop = ndkprop;
 				yield return new TemplateOverwrite(() =>
 				{
 					PropertyDelegateTemplate ret = new PropertyDelegateTemplate("langfristigeBankverbindlichkeiten", ndk.LangfristigeBankverbindlichkeiten);
-					ndkprop.ToTemplate(ret);
+					langprop.ToTemplate(ret);
 					return ret;
 				});
 			}
@@ -76,10 +77,11 @@ namespace norlebex.Sanierung.Kredite
 				if (cd != null)
 					SetCurrentDocument(cd);
 
+				JAData kurzprop = ndkprop;
 				yield return new TemplateOverwrite(() =>
 				{
 					PropertyDelegateTemplate ret = new PropertyDelegateTemplate("kurzfristigeBankverbindlichkeiten", ndk.KurzfristigeBankverbindlichkeiten);
-					ndkprop.ToTemplate(ret);
+					kurzprop.ToTemplate(ret);
 					return ret;
 				});
 			}
@@ -174,11 +176,13 @@ namespace norlebex.Sanierung.Kredite
 		}
 
 		/// <summary>
-		/// Calling this again with the same document adds the handler a second time, so the rewrap
-		/// runs once per registration.
+		/// The handler is removed from the previous document and registered at most once on the
+		/// new one, so the rewrap runs once per change.
 		/// </summary>
 		public static void SetCurrentDocument(IDocumentInformation CurrentDocument)
 		{
+			if (cd != null && ndk != null)
+				cd.DocumentChanged -= new DocumentChangedHandler(ndk.OnDocumentChanged);
 			cd = CurrentDocument;
 
 			if (cd != null && ndk != null)
@@ -186,6 +190,7 @@ namespace norlebex.Sanierung.Kredite
 				// With no document loaded yet, wrapping waits for the DocumentChanged event.
 				if (cd.Document != null)
 					ndk.OnDocumentChanged(cd);
+				cd.DocumentChanged -= new DocumentChangedHandler(ndk.OnDocumentChanged);
 				cd.DocumentChanged += new DocumentChangedHandler(ndk.OnDocumentChanged);
 			}
 		}
