@@ -163,7 +163,7 @@ namespace norlebex.Sanierung.Kredite
 			}
 			else
 			{
-				aufsl = ergneu / bk.Kreditphasen.RestschuldEUR( zp.Bilanzstichtage[0], zp);
+				aufsl = ergneu / bk.Kreditphasen.RestschuldEUR( DateTime.Compare( zp.Bilanzstichtage[0], bk.anfang) < 0 ? bk.anfang : zp.Bilanzstichtage[0], zp);
 			}
 			tr.AddCell(String.Format("{0:0.#%}", aufsl), false);
 
