@@ -55,7 +55,7 @@ namespace norlebex.Sanierung.Kredite
                 return (FullItem)temp;
             var l = temp.Elements;
             // A single element that is not a FullItem falls through to the exception as well.
-            if (l.Length > 1)
+            if (l.Length >= 1)
             {
                 // The cast to FullItem throws if no element or more than one element is a
                 // FullItem.
