@@ -46,7 +46,7 @@ namespace norlebex.Sanierung.Kredite
 			}
 
 			if (pr == null)
-				pr = new SaniSchwankungen(m_set, new SaniSchwankungenDoc(rdoc.doc), ini.FindEffect<FluctuationImpactEffect>());
+				pr = new SaniSchwankungen(m_set, new SaniSchwankungenDoc(rdoc.doc), ini.FindEffect<FluctuationImpactEffect>(x => x.SetName == "SaniSchwankung"));
 			if (ini.Alternative == 1)
 				ini.AddEffect(pr);
 			ini.AddEffect(m_var);
