@@ -146,6 +146,8 @@ namespace norlebex.Sanierung.Kredite
             get
             {
                 int i;
+                if (m_sim == null)
+                    return Double.NaN;
                 double[] wertohn = new double[m_sim.MaxPeriods + 1];
                 double[] wertmit = new double[m_sim.MaxPeriods + 1];
 
