@@ -118,13 +118,15 @@ namespace norlebex.Sanierung
         #region IAction Members
 
         /// <summary>
-        /// Runs concurrently across threads. The lock also guards the shared alternativen array,
-        /// which makes the per-loop bookkeeping depend on the order in which the threads call this.
+        /// Runs concurrently across threads. The lock also guards the per-thread state, which is
+        /// selected for the calling thread before the per-loop bookkeeping.
         /// </summary>
         void IAction.Action(ActionParameter param)
         {
             lock (combos.SyncRoot)
             {
+                currentYear = m_buffers[param.simperiod];
+                alternativen = m_alternativen[param.Thread];
                 if (param.Period == 0)
                 {
                     alternativen[param.alternative] = -1;
@@ -168,13 +170,22 @@ namespace norlebex.Sanierung
         #region IAction Members
 
         /// <summary>
-        /// Reads the condition's value for the current period on the thread given at
-        /// initialization.
+        /// Reads the condition's value for the current period, alternative and thread.
         /// </summary>
         protected IConditionValue currentYear;
+        private readonly Dictionary<object, IConditionValue> m_buffers = new Dictionary<object, IConditionValue>();
+        private readonly Dictionary<object, int[]> m_alternativen = new Dictionary<object, int[]>();
         void IAction.Initialize(ActionParameter param)
         {
-            currentYear = new ConditionValueBufferS(param.simperiod, m_condition, param.Thread);
+            IConditionValue buffer = new ConditionValueBufferS(param.simperiod, m_condition, param.Thread);
+            lock (combos.SyncRoot)
+            {
+                m_buffers[param.simperiod] = buffer;
+                if (!m_alternativen.ContainsKey(param.Thread))
+                {
+                    m_alternativen[param.Thread] = new int[2];
+                }
+            }
         }
 
         #endregion
