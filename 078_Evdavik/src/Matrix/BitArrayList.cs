@@ -174,9 +174,9 @@ namespace Evdavik.Matrix
 
         public void Add(bool enabled)
         {
-            // A length that is a multiple of 32 means every existing block is full, so one more
-            // block is added.
-            if ((this.m_bitlength & 0x1F) == 0)
+            // A nonzero length that is a multiple of 32 means every existing block is full, so one
+            // more block is added.
+            if (this.m_bitlength != 0 && (this.m_bitlength & 0x1F) == 0)
             {
                 int[] new_data = new int[this.data.Length + 1];
                 Array.Copy(this.data, new_data, this.data.Length);
@@ -251,6 +251,10 @@ namespace Evdavik.Matrix
                     }
 
                     this.m_bitlength = value;
+                    if (value > 0)
+                    {
+                        this.data[(value - 1) >> 5] &= this.UppermostMask;
+                    }
 
                 }
             }
