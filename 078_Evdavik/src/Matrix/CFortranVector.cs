@@ -49,8 +49,8 @@ namespace Evdavik.Matrix
 			if (shallow) {
 				target.m_data=this.m_data;
 			} else {
-				target.Create(this.m_data.Length);
-				Array.Copy(this.m_data, target.m_data, this.m_data.Length);
+				target.Create(this.Length);
+				if (this.m_data!=null) Array.Copy(this.m_data, target.m_data, this.m_data.Length);
 			}
 		}
 	}
