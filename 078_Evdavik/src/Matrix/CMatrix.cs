@@ -391,7 +391,7 @@ namespace Evdavik.Matrix
 				double* pa1 = pa;
 
 				for (i1 = 0; i1 < rows; i1++)
-					for (i = i1; i < rows; i++)
+					for (i = 0; i <= i1; i++)
 					{
 						if (i1 != i)
 							off += (*pa1) * (*pa1);
@@ -514,9 +514,10 @@ namespace Evdavik.Matrix
 		/// </summary>
 		public void RightMultiplyWithTransposeOf(CMatrix refm)
 		{
-			if (Mode == matrixmode.general && refm.Mode == matrixmode.general)
+			if (Mode == matrixmode.general && refm.Mode == matrixmode.general &&
+				Rows == Columns && refm.Rows == refm.Columns && Rows == refm.Rows)
 				gmprd_mult_tright(this, refm);
-			else if (Mode == matrixmode.symmetric && refm.Mode == matrixmode.general)
+			else if ((Mode == matrixmode.symmetric || Mode == matrixmode.general) && refm.Mode == matrixmode.general)
 			{
 				CMatrix m = new CMatrix(), right = refm.CloneDeep();
 				right.Transpose();
@@ -561,8 +562,9 @@ namespace Evdavik.Matrix
 		// this = thisT * ref
 		public void LeftMultiplyTransposeWith(CMatrix refm)
 		{
-			if (Mode == matrixmode.general && refm.Mode == matrixmode.general)
-				gtprd_mult_left(this, refm);
+			if (Mode == matrixmode.general && refm.Mode == matrixmode.general &&
+				Rows == Columns && refm.Rows == refm.Columns && Rows == refm.Rows)
+				gtprd_mult_right(this, refm);
 			else
 				gtprd(CloneDeep(), refm, this);
 		}
@@ -782,9 +784,9 @@ namespace Evdavik.Matrix
 			}
 			else
 			{
-				// The shallow clone keeps the old buffer alive while this gets a new buffer, so
-				// source elements are still readable during the copy.
-				CMatrix refm = CloneShallow();
+				// Create keeps the buffer, as rows * columns stays the same, so a deep clone keeps the
+				// source elements readable during the copy.
+				CMatrix refm = CloneDeep();
 				Create(m_columns, m_rows, matrixmode.general);
 
 				// m_rows and m_columns already hold the new, swapped shape.
