@@ -27,6 +27,7 @@ namespace Evdavik.Sim
         public ActionStageManager()
         {
             stages.Add(StageID.regular);
+            istages.Add(StageID.regular.Index);
             Locked = false;
         }
 
@@ -36,6 +37,7 @@ namespace Evdavik.Sim
         {
             if (Locked) throw new System.InvalidOperationException("ActionStageManager Locked, cannot Add new keyword");
             stages.Add(stage);
+            istages.Add(stage.Index);
         }
 
         public void Close()
@@ -44,8 +46,7 @@ namespace Evdavik.Sim
         }
 
         /// <summary>
-        /// Only the index set is queried, but Register never fills it, so this returns false for
-        /// every stage.
+        /// Only the index set is queried; the constructor and Register add each stage's index to it.
         /// </summary>
         public bool HasStage(IDType<Stage> key) => istages.Contains(key.Index);
 
