@@ -171,9 +171,8 @@ namespace Evdavik.Sim
       : base(acc)
     {
       m_paired = pair;
-      // Without a cast the pair is not an IAdd, so m_sub can be null, and a booking onto the pair
-      // then throws.
-      m_sub = pair as IAdd;
+      // If the pair is not an IAdd, a plain read-add-write on the pair is used, so m_sub is never null.
+      m_sub = (pair as IAdd) ?? new AdditivePositionAllowNegative(pair);
     }
     public override HashSet<string> EffectedItems()
     {
