@@ -22,7 +22,7 @@ namespace Evdavik.Sim
           {
             // Counter in the low 16 bits keeps adding order within a rank; after 65536 entries it
             // runs into the next rank.
-            Add((uint)(effect.Rank << 16) | (m_next++), effect);
+            Add((uint)(effect.Rank << 16) | (++m_next), effect);
           }
           else
           {
