@@ -236,7 +236,7 @@ namespace Evdavik.Sim
                 eqg.AddRange(group.Select(x => new EqualResult()
                 {
                     Group = nGroup,
-                    Member = group.Key.Name,
+                    Member = x.Name,
                     Result = x
                 }));
                 nGroup++;
