@@ -52,6 +52,7 @@ namespace Evdavik.Framework.Snapshot
 				}
 
 			}
+			reader.Skip();
 		}
 
 		public void WriteXml(XmlWriter writer)
