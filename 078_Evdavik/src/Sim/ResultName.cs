@@ -38,9 +38,9 @@ namespace Evdavik.Sim
 
         public override int GetHashCode()
         {
-            // With a Name, only its lowercased hash counts, so keys differing just in period or
+            // With a Name, only its case-insensitive hash counts, so keys differing just in period or
             // alternative collide. A null Name hashes period | alternative << 8 instead.
-            return Name?.ToLower()?.GetHashCode() ?? (0 | period | (alternative << 8));
+            return Name != null ? StringComparer.OrdinalIgnoreCase.GetHashCode(Name) : (0 | period | (alternative << 8));
         }
 
         public bool Equals(ResultName other)
