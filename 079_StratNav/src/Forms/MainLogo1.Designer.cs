@@ -14,6 +14,7 @@ namespace StratNav.Forms
 		// UserControl überschreibt den Löschvorgang zum Bereinigen der Komponentenliste.
 		protected override void Dispose(bool disposing)
 		{
+			if (disposing) HomeImageChanged -= OnHomeImageChanged;
 			if (disposing && components != null) components.Dispose(); base.Dispose(disposing);
 		}
 
@@ -83,8 +84,9 @@ namespace StratNav.Forms
 
 		protected void OnHomeImageChanged()
 		{
+			int extraHeight = ClientSize.Height - PictureBox1.Height;
 			PictureBox1.Image = HomeImage;
-			ClientSize = PictureBox1.Size;
+			ClientSize = new Size(PictureBox1.Width, PictureBox1.Height + extraHeight);
 		}
 
 		public void SetTheme(Color backgroundColor, Color textColor, string textFontName, bool splashLogoCentered)
