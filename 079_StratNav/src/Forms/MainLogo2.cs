@@ -99,6 +99,8 @@ namespace StratNav.Forms
 			if (disposing && components != null) {
 				components.Dispose ();
 			}
+			if (disposing)
+				MainLogo1.HomeImageChanged -= OnHomeImageChanged;
 			base.Dispose (disposing);
 		}
 
