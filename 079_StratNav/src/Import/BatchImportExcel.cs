@@ -113,9 +113,9 @@ namespace StratNav.Import
                     var res = new double[fs.Content.MaxPeriods][];
                     maxyears = Math.Max(maxyears, fs.Content.MaxPeriods);
                     var rf = new Risikokennzahlen(unt);
-                    // The last period gets no row, so res[MaxPeriods-1] stays null. The CSV writer
-                    // skips null rows, which shortens that line compared with the header.
-                    for (int ye = 0; ye < fs.Content.MaxPeriods - 1; ye++)
+                    // Every period gets a row, so no entry of res stays null. The CSV writer
+                    // skips null rows, which would shorten that line compared with the header.
+                    for (int ye = 0; ye < fs.Content.MaxPeriods; ye++)
                     {
                         // rf reads year and alternative as state, so they are set before each RAC,
                         // RORACE and equity-coverage call.
@@ -172,7 +172,7 @@ namespace StratNav.Import
                     object[,] table2 = luw.ImportedTable();
                     // Each row needs all report lines plus a name column and the payout-ratio and
                     // growth columns read below.
-                    if (table2.GetLength(1) >= relist.Count + 2)
+                    if (table2.GetLength(1) >= relist.Count + 3)
                     {
                         // If column 1 of the first row is not numeric, that row is treated as a
                         // header and skipped.
@@ -200,7 +200,7 @@ namespace StratNav.Import
                                         {
                                             // The text is taken from two characters before the
                                             // first dot, so "per 31.12.2020" becomes "31.12.2020".
-                                            string txt1 = Conversions.ToString(table2[row, 1]).Substring((Conversions.ToString(table2[row, 1]).IndexOf(".") - 2));
+                                            string txt1 = Conversions.ToString(table2[row, 1]).Substring(Math.Max(0, Conversions.ToString(table2[row, 1]).IndexOf(".") - 2));
                                             ja.Stichtag = Conversions.ToDate(txt1);
                                         }
                                     }
@@ -216,10 +216,10 @@ namespace StratNav.Import
                                     string range_end = range[1];
                                     var strToPoint = SplitRange(range_start);
                                     SplitRange(range_end);
-                                    // Rows map to X and offsets map to Y, matching the transposed
+                                    // Rows map to Y and offsets map to X, matching the transposed
                                     // layout in which each company occupies one row.
-                                    pt.X = strToPoint.X + row;
-                                    pt.Y = strToPoint.Y + res;
+                                    pt.X = strToPoint.X + res;
+                                    pt.Y = strToPoint.Y + row;
                                     string sign = PointToStr(pt);
                                     MessageBox.Show(
                                         string.Format("Es ist im Bereich {0} in Zelle {1} Kein oder ein ungültiger Inhalt gefunden worden. " +
@@ -318,7 +318,7 @@ namespace StratNav.Import
             }
             else
             {
-                sign.Append(Convert.ToChar((int)((byte)(Math.Round((double)pt.X / 26.0) + (double)Strings.AscW(Conversions.ToString(Conversions.ToDouble("A") - 1.0))))));
+                sign.Append(Convert.ToChar(pt.X / 26 + 64));
                 sign.Append(Convert.ToChar((int)((byte)(pt.X % 26) + 65)));
             }
             return sign.ToString();
@@ -341,10 +341,10 @@ namespace StratNav.Import
             string str1 = string.Empty;
             string str2 = string.Empty;
             var pt = new Point();
-            for (int i = 0; i <= range.Length; i++)
+            for (int i = 0; i < range.Length; i++)
             {
-                // The loop stops at the first digit. A range with no digits runs past the end and
-                // throws.
+                // The loop stops at the first digit. A range with no digits leaves both parts
+                // empty and gives an empty point.
                 if (char.IsNumber(range[i]))
                 {
                     str1 = range.Substring(0, i);
