@@ -61,8 +61,9 @@ namespace StratNav.Import
         private void OnTimerCallback(object sender, ElapsedEventArgs args)
         {
             // Skips ticks already queued after stop, and ticks after StopIt has cleared m_sim.
-            if (((System.Timers.Timer)sender).Enabled && m_sim != null)
-                OnProgress(m_sim.ProgressPercent);
+            var sim = Volatile.Read(ref m_sim);
+            if (((System.Timers.Timer)sender).Enabled && sim != null)
+                OnProgress(sim.ProgressPercent);
         }
 
         public void StartIt()
