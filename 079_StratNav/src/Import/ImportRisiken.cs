@@ -38,12 +38,13 @@ namespace StratNav.Import
             OpenFileDialog ofd = new OpenFileDialog() { Multiselect = true };
             var dh = Evdavik.Central.Instance.Get<Evdavik.BasicApp.DocumentHandler>(NavBase.Program.DocumentHandlerKey);
 
+            using (ofd)
             if (dh.FileOpenDialog(ofd) && !string.IsNullOrEmpty(ofd.FileName))
             {
                 // Declared outside the loop so the catch blocks can close a stream that was opened
                 // before the failure.
                 IBaseStream crn = null; // just for catching in catch!
-                RisikoInventar.ImportFilter form = new RisikoInventar.ImportFilter() { Flags = RisikoInventar.ImportFilterFlags.All };
+                using (RisikoInventar.ImportFilter form = new RisikoInventar.ImportFilter() { Flags = RisikoInventar.ImportFilterFlags.All })
                 if (form.ShowDialog() == DialogResult.OK)
                 {
                     int count = 0;
