@@ -100,10 +100,10 @@ namespace StratNav
                 table.Columns[2].fixedwidth = table.Columns[1].fixedwidth;
 
                 int nofNiveaus = _Framework.NiveausRequested(Central.Instance).Length;
-                // Level columns are at indexes 3 to 2 + n, yet the loop also reaches index 3 + n.
-                for (int i = 3; i <= 3 + nofNiveaus; i++)
+                // Level columns are at indexes 3 to 2 + n.
+                for (int i = 3; i < 3 + nofNiveaus; i++)
                     maxwith = Math.Max(maxwith, table.Columns[i].realwidth);
-                for (int i = 3; i <= 3 + nofNiveaus; i++)
+                for (int i = 3; i < 3 + nofNiveaus; i++)
                     table.Columns[i].fixedwidth = maxwith;
 
                 table.KeepAllTogether(); // dazu duerfen keine fixedwidth Parameter gesetzt sein, die mehr als 100% des Platzes einnehmen
