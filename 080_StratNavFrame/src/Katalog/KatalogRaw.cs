@@ -364,7 +364,7 @@ namespace StratNav.Frame.Katalog
         private static string XMLTypeName(Type T)
         {
             var attrs = T.GetCustomAttributes(typeof(XmlRootAttribute), false);
-            if (attrs.Length > 0) return ((XmlRootAttribute)attrs[0]).ElementName;
+            if (attrs.Length > 0 && !string.IsNullOrEmpty(((XmlRootAttribute)attrs[0]).ElementName)) return ((XmlRootAttribute)attrs[0]).ElementName;
 
             attrs = T.GetCustomAttributes(typeof(XmlTypeAttribute), false);
             if (attrs.Length > 0) return ((XmlTypeAttribute)attrs[0]).TypeName;
