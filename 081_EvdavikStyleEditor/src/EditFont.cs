@@ -68,7 +68,7 @@ namespace Evdavik.StyleEditor
 			// as it is.
 			if (values.ContainsKey("FontSize"))
 			{
-				m_FontSize.Text = values["FontSize"].ToString();
+				m_FontSize.Text = values["FontSize"].Value?.ToString();
 			}
 			else
 			{
@@ -76,7 +76,7 @@ namespace Evdavik.StyleEditor
 			}
             if (values.ContainsKey("LabelItem"))
             {
-                DataItemBox.SelectedItem = values["LabelItem"];
+                DataItemBox.SelectedItem = values["LabelItem"].Value;
             }
 		}
 
