@@ -12,6 +12,7 @@ namespace Evdavik.StyleEditor
         /// </summary>
         public static List<PaintFont> m_Favourites;
         public static int m_maxfavourites = 5;
+        private int m_ShownFavourites;
 
         static FontNameBox()
         {
@@ -26,6 +27,7 @@ namespace Evdavik.StyleEditor
         {
             Items.Add(new PaintFont(null));
             Items.AddRange(m_Favourites.ToArray());
+            m_ShownFavourites = m_Favourites.Count;
             FontFamily[] fonts = FontFamily.Families;
             foreach (FontFamily fontfamily in fonts)
             {// add only those fonts which have regular style available
@@ -39,10 +41,10 @@ namespace Evdavik.StyleEditor
         }
         protected void RemoveAllFavourites()
         {
-            for (int i = 0; i < m_Favourites.Count; i++)
+            for (int i = 0; i < m_ShownFavourites; i++)
             {
                 // Index 0 holds the blank entry and the recent fonts fill the slots right after
-                // it, so removing at index 1 once per favourite strips exactly that block.
+                // it, so removing at index 1 once per shown favourite strips exactly that block.
                 Items.RemoveAt(1);
             };
         }
@@ -55,6 +57,7 @@ namespace Evdavik.StyleEditor
                 m_Favourites[i].UnderlineItem = i == m_Favourites.Count - 1;
                 Items.Insert(1, m_Favourites[i]);
             }
+            m_ShownFavourites = m_Favourites.Count;
         }
         public void AddFavourite(string fontfamilyname)
         {
@@ -68,8 +71,8 @@ namespace Evdavik.StyleEditor
                 if ((string)fav.Value == fontfamilyname)
                     return;
             }
-            // The old block must leave the box while m_Favourites still has its old count, since
-            // RemoveAllFavourites uses that count.
+            // The old block must leave the box before m_Favourites changes; RemoveAllFavourites
+            // uses the count this box shows.
             RemoveAllFavourites();
             while (m_Favourites.Count >= m_maxfavourites)
             {// remove last
