@@ -354,7 +354,7 @@ namespace Evdavik.Survey
 
         public void SetAnswer(SurveyAnswers answers)
         {
-            m_answers = answers;
+            m_answers = null;
             foreach (DataGridViewRow row in treeGridView1.Rows)
             {
                 if (row.Cells["qid"].Value != null)
@@ -366,7 +366,10 @@ namespace Evdavik.Survey
                         if (index >= 0)
                         { 
                             // A negative index leaves the radio cells as they are.
-                            row.Cells[min_radio + index].Value = true;
+                            for (int i = min_radio; i <= max_radio; i++)
+                            {
+                                row.Cells[i].Value = (i == min_radio + index);
+                            }
                         }
                         row.Cells[m_significance].Value = ans.significance;
                         row.Cells[m_comment].Value = ans.comment;
@@ -383,6 +386,11 @@ namespace Evdavik.Survey
                         row.Cells[m_comment].Value = string.Empty;
                     }
                 }
+            }
+            m_answers = answers;
+            foreach (DataGridViewRow row in treeGridView1.Rows)
+            {
+                UpdateWeight((string)row.Cells["fid"].Value);
             }
             // Results are recomputed only after every row holds its loaded values.
             UpdateAllResults();
@@ -511,13 +519,13 @@ namespace Evdavik.Survey
                 double weightSum = m_root.WeightSum(parent, m_answers);
 
                 SurveyFolder folder;
-                foreach (var item in m_root.FindChilds(parent, out folder))
+                var childs = m_root.FindChilds(parent, out folder).ToList();
+                foreach (var item in childs)
                 {
                     var grow = FindRow(item.id);
 
-                    // With a total of zero or less, only folder children get a value, 1/n of their
-                    // own item count. An empty folder gets Infinity, since double division does
-                    // not throw. Question rows keep their old value.
+                    // With a total of zero or less, only folder children get a value, 1/n of the
+                    // sibling count. Question rows keep their old value.
                     if (weightSum > 0)
                     {
                         var i2 = m_root.FindItem(item.id, out folder);
@@ -525,7 +533,7 @@ namespace Evdavik.Survey
                     }
                     else if (item is SurveyFolder)
                     {
-                        grow.Cells["weight"].Value = 1.0 / (item as SurveyFolder).Items().Count();
+                        grow.Cells["weight"].Value = 1.0 / childs.Count;
                     }
                 }
             }
