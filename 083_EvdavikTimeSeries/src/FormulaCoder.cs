@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Text.RegularExpressions;
 using Evdavik.Algebra;
 
 namespace Evdavik.TimeSeries
@@ -36,7 +37,7 @@ namespace Evdavik.TimeSeries
             int pos = equation.IndexOf("=");
             if (pos < 0)
                 throw new FormatException("Declare requires a format like @X= @y+1");
-            Equation(equation.Substring(0, pos), equation.Substring(pos + 1).Trim());
+            Equation(equation.Substring(0, pos).Trim(), equation.Substring(pos + 1).Trim());
         }
 
         /// <summary>
@@ -52,7 +53,7 @@ namespace Evdavik.TimeSeries
                 string longName = RFArg.rfid + "_" + name;
                 string tmp = m_variables[longName];
                 m_variables.Remove(longName);
-                code = code.Replace("@" + name, tmp);
+                code = Regex.Replace(code, "@" + Regex.Escape(name) + @"(?!\w)", m => tmp);
             }
             else if (variablename[0] != '@')
                 throw new InvalidOperationException("invalid variable name " + variablename);
