@@ -59,7 +59,7 @@ namespace Evdavik.TimeSeries
             else if (type.HasFlag(AllocationType.Initial))
                 return new AllocationSkill(AllocationType.Initial, DrawSample);
             else if (type.HasFlag(AllocationType.PreSample))
-                return new AllocationSkill(AllocationType.Initial, ModifySample);
+                return new AllocationSkill(AllocationType.PreSample, ModifySample);
             else
                 throw new InvalidOperationException();
         }
