@@ -110,7 +110,7 @@ namespace Evdavik.TimeSeries
 
                     // Only years that cannot be edited take the simulated mean, so typed values
                     // are never overwritten.
-                    if (res != null && (m_param.Editable(jahr - ViewStartYear) == false))                  
+                    if (res != null && jahr - ViewStartYear < DataGridView.Columns.Count && (m_param.Editable(jahr) == false))                  
                             DataGridView.Rows[RowIndex].Cells[jahr - ViewStartYear].Value = ((DropZone.Summary)res).mw.ToString(FormatString);
  
                 }
