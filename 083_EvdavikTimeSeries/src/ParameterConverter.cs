@@ -125,7 +125,7 @@ namespace Evdavik.TimeSeries
 			{
 				min = (pa as IndexOffsetArray<double>).lowerbound;
 				var a = doc.CreateAttribute("startindex");
-				a.Value = min.ToString();
+				a.Value = min.ToString(NumberFormatInfo.InvariantInfo);
 				xml.Attributes.Append(a);
 			}
 			foreach(var d in pa)
@@ -144,7 +144,7 @@ namespace Evdavik.TimeSeries
 			{
 				min = (pa as IndexOffsetArray<bool>).lowerbound;
 				var a = doc.CreateAttribute("startindex");
-				a.Value = min.ToString();
+				a.Value = min.ToString(NumberFormatInfo.InvariantInfo);
 				xml.Attributes.Append(a);
 			}
 			foreach(var d in pa)
@@ -163,7 +163,7 @@ namespace Evdavik.TimeSeries
 			{
 				min = (pa as IndexOffsetArray<string>).lowerbound;
 				var a = doc.CreateAttribute("startindex");
-				a.Value = min.ToString();
+				a.Value = min.ToString(NumberFormatInfo.InvariantInfo);
 				xml.Attributes.Append(a);
 			}
 			foreach(var d in pa)
@@ -182,7 +182,7 @@ namespace Evdavik.TimeSeries
 			{
 				min = (pa as IndexOffsetArray<Cabinet>).lowerbound;
 				var a = doc.CreateAttribute("startindex");
-				a.Value = min.ToString();
+				a.Value = min.ToString(NumberFormatInfo.InvariantInfo);
 				xml.Attributes.Append(a);
 			}
 			foreach(var d in pa)
