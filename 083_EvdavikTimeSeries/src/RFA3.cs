@@ -34,9 +34,8 @@ namespace Evdavik.TimeSeries
 				for(int t = 0; t < arg.MaxYears; t++)
 				{
 					double m = (double)arg.param["m",t,ParamType.Double];
-					// The exponent here is T, while the other YBar formulas in this class use T -
-					// t.
-					this.YBar.Add(YBar[t-1]*(1+wybar) + m + ay * Math.Pow((YBar[t-1] - YDoubleBar),arg.param["T"]));
+					// The exponent here is T - t, as in the other YBar formulas in this class.
+					this.YBar.Add(YBar[t-1]*(1+wybar) + m + ay * Math.Pow((YBar[t-1] - YDoubleBar),arg.param["T"] - t));
 				}
 			}
 		}
