@@ -23,8 +23,8 @@ namespace Evdavik.TimeSeries
 			RFParameter a2 = this.Parameters.AddNamed("a2",Sequences.Index("a","2"));
 			RFParameter a3 = this.Parameters.AddNamed("a3",Sequences.Index("a","3"));
 			RFParameter a4 = this.Parameters.AddNamed("a4",Sequences.Index("a","4"));
-			// a5 is registered and displayed in the formula, but the sampling code here has no a5
-			// term.
+			// a5 is registered and displayed in the formula, and the draws and the formula code
+			// apply its term.
 			RFParameter a5 = this.Parameters.AddNamed("a5",Sequences.Index("a","5"));
 			this.Parameters.AddNamed("epsilon",Sequences.Index(Sequences.Symbol("epsilon"),"-1"));
 			this.Parameters.Add(RFYProcess.TParam);
@@ -53,7 +53,7 @@ namespace Evdavik.TimeSeries
 
 		protected class LocalParam : A3LocalParam
 		{
-			private readonly double a0, a1, a2, a3, a4;
+			private readonly double a0, a1, a2, a3, a4, a5;
 			public LocalParam(RFProcessArg arg) : base(arg)
 			{
 				this.a0 = arg.param["a0"];
@@ -61,13 +61,16 @@ namespace Evdavik.TimeSeries
 				this.a2=arg.param["a2"];
 				this.a3=arg.param["a3"];
 				this.a4=arg.param["a4"];
+				this.a5=arg.param["a5"];
 			}
 			public override void DrawSample(IDispensation disp)
 			{
 				disp[Y]= a0 + a1*disp[disp.Period-1,Y] 
 					+ (disp.Period<2 ? 0 : (a2*disp[disp.Period-2,Y]))
 					+ a3*(YBar[disp.Period-1]-disp[disp.Period-1,Y])
-					+ a4*disp[disp.Period-1,epsilon] + disp[epsilon];
+					+ a4*disp[disp.Period-1,epsilon]
+					+ (disp.Period<2 ? 0 : (a5*(YBar[disp.Period-2]-disp[disp.Period-2,Y])))
+					+ disp[epsilon];
 			}
 		}
 		public override ProcessLocalParam PrivateAllocation(RFProcessArg arg, IDispensation disp)
@@ -82,6 +85,7 @@ namespace Evdavik.TimeSeries
 				+(sample.Period<2 ? 0 : (arg.param["a2"]*arg[sample, "Y",-2]))
 				+arg.param["a3"]*((double)arg.param["YBar",sample.Period-1,ParamType.Double]-arg[sample, "Y",-1])
 				+arg.param["a4"]*arg[sample, "epsilon",-1]
+				+(sample.Period<2 ? 0 : (arg.param["a5"]*((double)arg.param["YBar",sample.Period-2,ParamType.Double]-arg[sample, "Y",-2])))
 				+arg[sample, "epsilon"];
 		}
 		public override void CreateFormula(FormulaCoder fc)
@@ -90,7 +94,8 @@ namespace Evdavik.TimeSeries
 			fc.Declare("@Y=$a0+$a1*@Y[-1]+ "+
 				"IF(@t<2;0;$a2*@Y[-2]) + "+
 				"$a3*(@YBar[-1] - @Y[-1]) + " +
-				"$a4 * @epsilon[-1] +  @epsilon");
+				"$a4 * @epsilon[-1] + " +
+				"IF(@t<2;0;$a5*(@YBar[-2] - @Y[-2])) + @epsilon");
 		}
 	}
 }
