@@ -325,7 +325,7 @@ namespace Evdavik.TimeSeries
             process.Parameters["grenze"].MaxValue = 0.999999;
 
             // When a parameter is skipped, a plain fallback label is used in its place.
-            return "<symbol>epsilon</symbol>=NPar(0,<symbol>" + (pSigma?.labelhtml ?? "sigma".Symbol()) + ">sigma</symbol>, " + (pPotenz?.labelhtml ?? "Potenz") + ", " + pGrenze.labelhtml + ")";
+            return "<symbol>epsilon</symbol>=NPar(0," + (pSigma?.labelhtml ?? "sigma".Symbol()) + ", " + (pPotenz?.labelhtml ?? "Potenz") + ", " + pGrenze.labelhtml + ")";
         }
 
         public static string EpsilonMetaNormalPareto(this RFProcess process)
@@ -341,7 +341,7 @@ namespace Evdavik.TimeSeries
             process.Parameters["potenz"].paramtype = ParamType.Cabinet;
             process.Parameters["grenze"].paramtype = ParamType.Cabinet;
 
-            return "epsilon".Symbol() + "=NPar(0," + "sigma".Symbol("sigma") + pPotenz.labelhtml + pGrenze.labelhtml + ")";
+            return "epsilon".Symbol() + "=NPar(0," + "sigma".Symbol("sigma") + ", " + pPotenz.labelhtml + ", " + pGrenze.labelhtml + ")";
         }
 
         public static string S123Garch(this RFProcess process)
