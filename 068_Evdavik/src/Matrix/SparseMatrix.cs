@@ -118,8 +118,8 @@ namespace Evdavik.Matrix {
 
         public class WertComparer : IEqualityComparer<Wert>, IComparer<Wert> {
             public Int32 Compare(Wert rf1, Wert rf2) {
-                // Ordering is case-insensitive while the constructor sorted ordinally, so keys
-                // differing only in case still compare equal here.
+                // Ordering is case-insensitive like the constructor's, so keys differing only in
+                // case compare equal here.
                 Int32 name_vers = String.Compare(rf1.col1, rf2.col1, StringComparison.OrdinalIgnoreCase);
                 if (name_vers == 0)
                     name_vers = String.Compare(rf1.col2, rf2.col2, StringComparison.OrdinalIgnoreCase);
