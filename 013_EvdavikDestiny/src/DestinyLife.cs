@@ -108,8 +108,8 @@ namespace Evdavik.Destiny
 				m_writer.Write((byte) 0xF0);
 				m_writer.Write(param.Loop);
 
-				// NegPeriods periods are skipped at both ends of PeriodicPolls.
-				for (int j = param.NegPeriods; j < param.PeriodicPolls.Count - param.NegPeriods; j++)
+				// NegPeriods periods are skipped at the front; all later periods are written.
+				for (int j = param.NegPeriods; j < param.PeriodicPolls.Count; j++)
 				{
 					var pi = param.PeriodicPolls[j];
 					var row = pi.RandomSample;
