@@ -123,5 +123,21 @@ namespace StratNav.Tests
 			pp["A"] = 1.5;
 			Assert.Equal(9.0, pp["C"], 9);
 		}
+
+		[Fact]
+		public void OptimiserKeepsTheReciprocalOfAProduct()
+		{
+			var t = Template(new PropertyDataTemplate<double>("A"), new PropertyFormulaTemplate<double>("C", "1/(A*A)"));
+			var curator = new Curator { Authorities = new Authorities { authorities = new IAuthority[] { new Step() }, Parameter = Template().CreateProvider(true) } };
+			var ce = new GeneratedClass("RecItem", typeof(PropertyProvider)) { template = t };
+			ce.AddSection(new MemberCodeSection());
+			curator.classes.Add(ce);
+
+			var ca = new ConstantAnalysis(new Observer(), ce, new ICodeGenerator[0], false, ConstantAnalysis.OptFunctions, curator, false, null);
+
+			var pp = ca.OptimizedTemplate.CreateProvider(true);
+			pp["A"] = 2;
+			Assert.Equal(0.25, pp["C"], 9);
+		}
 	}
 }
