@@ -316,7 +316,7 @@ namespace RiskExport
                 StyleName = new StyleName { Val = "Risikonavigator Risiko Überschrift" },
                 StyleParagraphProperties = new StyleParagraphProperties
                 {
-                    Shading = WTable.GeneratePlaingShading("#4682b4"),
+                    Shading = WTable.GeneratePlaingShading("4682B4"),
                     SpacingBetweenLines = new SpacingBetweenLines { Before = "240", Line = "240", LineRule = LineSpacingRuleValues.Auto }
                 },
                 StyleRunProperties = new StyleRunProperties
