@@ -1,6 +1,7 @@
 using System.IO;
 using System.Linq;
 using DocumentFormat.OpenXml.Packaging;
+using DocumentFormat.OpenXml.Wordprocessing;
 using Evdavik;
 using Evdavik.Documents;
 using norlebex.Risiken;
@@ -30,7 +31,7 @@ namespace StratNav.Tests
         }
 
         /// <summary>The program's current document with these risks (the export reads NavBase.Program.CurrentDocument).</summary>
-        static void AktuellesDokument(params Risiko[] risiken)
+        static XMLBasedDocument AktuellesDokument(params Risiko[] risiken)
         {
             var t = new DocTemplate();
             t.RegisterExtension(new RisikoExtension());
@@ -41,6 +42,7 @@ namespace StratNav.Tests
             doc[RI.Risikoinventar] = ri;
             doc[RI.Versicherungen] = new Versicherungen();
             Central.Instance.Set(Only.CurrentDocumentInformation, (IDocumentInformation)new Evdavik.BasicApp.CurrentDocument { Document = doc });
+            return doc;
         }
 
         static Risiko NeuesRisiko(string titel, string cat, double wkt, double schaden)
@@ -75,6 +77,34 @@ namespace StratNav.Tests
             var report = Path.Combine(Path.GetTempPath(), "RiskExportTestsEmpty.docx");
 
             Assert.Equal(QueryExportDataResult.EmptyResult, WordExport.CreateReport(Template, report));
+        }
+
+        [Fact]
+        public void TheSollIstComparisonIsShadedWithHexColours()
+        {
+            var risiko = NeuesRisiko("Brand im Lager", "BETRIEB", 0.1, 1000000);
+            var v = new Versicherung { police = "Feuer", Soll = VersicherungSoll.versichernundselbsttragen, Ist = VersicherungIst.vorhanden };
+            AktuellesDokument(risiko).Get(RI.Versicherungen).Add(v);
+            risiko.praeventiv.Add(new PraeventiveMassnahme { Art = Massnahme.ArtVersicherung, versicherung = v.vid });
+            var report = Path.Combine(Path.GetTempPath(), "RiskExportTestsSollIst.docx");
+            var kategorien = Risikokategorien.Instance;
+            Risikokategorien.Instance = new Risikokategorien { katalog = new[] { new Risikokategorie { sign = "BETRIEB", bezeichnung = "Betrieb" } } };
+            try
+            {
+                Assert.Equal(QueryExportDataResult.Success, WordExport.CreateReport(Template, report));
+            }
+            finally
+            {
+                Risikokategorien.Instance = kategorien;
+            }
+
+            using (var word = WordprocessingDocument.Open(report, false))
+            {
+                var fills = word.MainDocumentPart.Document.Body.Descendants<Shading>().Concat(word.MainDocumentPart.StyleDefinitionsPart.Styles.Descendants<Shading>())
+                    .Select(s => s.Fill.Value).ToList();
+                Assert.Contains("FFC000", fills);
+                Assert.All(fills, f => Assert.Matches("^[0-9A-Fa-f]{6}$", f));
+            }
         }
     }
 }
