@@ -105,7 +105,7 @@ namespace Evdavik.Properties
 
         public virtual string ValueToString(object custom)
         {
-            return this[custom].ToString();
+            return this[custom]?.ToString() ?? string.Empty;
         }
 
         #region IVariable Member
