@@ -38,6 +38,14 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void FormulaDependsOnTheOperandsOfAConvertedComparison()
+		{
+			var t = Template(new PropertyDataTemplate<double>("A"), new PropertyDataTemplate<double>("B"),
+				new PropertyFormulaTemplate<double>("C", "A>B"));
+			Assert.Equal(new[] { "A", "B" }, t.GetTemplate("C").DependsFrom().Select(d => d.Item).OrderBy(x => x));
+		}
+
+		[Fact]
 		public void NumericAttributeKeepsNaNAcrossTextForm()
 		{
 			var pvt = new PropertyDataTemplate<double>("A");
