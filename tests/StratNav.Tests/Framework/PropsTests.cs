@@ -55,6 +55,17 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void InfiniteValueIsKeptAcrossXml()
+		{
+			var t = Template(new PropertyDataTemplate<double>("A"));
+			var pp = t.CreateProvider(true);
+			pp["A"] = double.PositiveInfinity;
+			var copy = t.CreateProvider(true);
+			copy.otherElements = pp.XmlElements(ProviderTemplate.SavingOptions.all);
+			Assert.Equal(double.PositiveInfinity, copy["A"]);
+		}
+
+		[Fact]
 		public void TemplateIsCompiledAtRunTime()
 		{
 			var t = Template(new PropertyDataTemplate<double>("A"), new PropertyDataTemplate<double>("B"),
@@ -108,6 +119,17 @@ namespace StratNav.Tests
 			public bool HasInitialValue(string name) => false;
 			public void AddLock(string name, int rank) { }
 			public void AddUnlock(string name, int rank) { }
+		}
+
+		[Fact]
+		public void UnionLeavesTheOtherClaimsUnchanged()
+		{
+			var claims = new EffectedPositions();
+			claims.Add("A", op.Read);
+			var ep = new EffectedPositions();
+			ep.UnionWith(claims);
+			ep.Add("A", op.Write, 1);
+			Assert.False(claims.Contains("A", op.Write));
 		}
 
 		[Fact]
