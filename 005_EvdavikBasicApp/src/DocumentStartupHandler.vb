@@ -101,8 +101,9 @@ Friend Module DocumentStartupHandler
     End Function
 
     ''' <summary>
-    ''' Overwrite 1 keeps the name if it is free, else takes the highest "(n)" among files starting
-    ''' with the base name and adds one: with "a(1).txt" and "a(3).txt" present it gives "a(4).txt".
+    ''' Overwrite 1 keeps the name if it is free, else takes the highest "(n)" among files named
+    ''' base name, "(n)" and extension and adds one: with "a(1).txt", "a(3).txt" and "aX(5).txt"
+    ''' present it gives "a(4).txt".
     ''' A number beyond Int32 range makes Parse throw.
     ''' </summary>
     Private Function HandleExistingFile(originalFileName As String, location As String, overwrite As Integer) As String
@@ -118,7 +119,7 @@ Friend Module DocumentStartupHandler
                 Dim maxMatch As Match = Nothing
                 Dim maxPath As String = Nothing
                 For Each maybeExisting In Directory.EnumerateFiles(location, AppendToFileName(originalFileName, "*"), SearchOption.TopDirectoryOnly)
-                    Dim match = Regex.Match(maybeExisting, ".*\((\d+)\)\..*")
+                    Dim match = Regex.Match(maybeExisting, "(?:^|[\\/])" + Regex.Escape(Path.GetFileNameWithoutExtension(originalFileName)) + "\((\d+)\)" + Regex.Escape(Path.GetExtension(originalFileName)) + "$", RegexOptions.IgnoreCase)
                     If Not match.Success Then Continue For
                     Dim current = Int32.Parse(match.Groups(1).Value)
                     If current <= maxValue Then Continue For
