@@ -260,6 +260,11 @@ Public Class EncryptedNetworkFile
 			Try
 				m_crpt.FlushFinalBlock()
 			Catch e As Exception
+				If m_crpt.CanWrite Then
+					m_crpt = Nothing
+					m_base.Close(bPhysical)
+					Throw
+				End If
 			End Try
 			m_crpt = Nothing
 		End If
