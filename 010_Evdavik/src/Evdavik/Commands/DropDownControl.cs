@@ -21,8 +21,7 @@ namespace Evdavik.Commands
 			SetButton(tool, null);
 		}
 		/// <summary>
-		/// Each call creates a new drop-down and subscribes the events again, so call it once per
-		/// tool.
+		/// Each call creates a new drop-down; the events are subscribed once per tool.
 		/// </summary>
 		public virtual void SetButton(ToolStripDropDownItem tool, Control client)
 		{
@@ -40,6 +39,8 @@ namespace Evdavik.Commands
 			m_tool.DropDownItems.Add(host);
 
 			// Events
+			m_tool.DropDownOpening -= OnDropDownOpening;
+			m_tool.DropDownClosed -= OnDropDownClosed;
 			m_tool.DropDownOpening += OnDropDownOpening;
 			m_tool.DropDownClosed += OnDropDownClosed;
 		}
