@@ -1138,7 +1138,7 @@ namespace Evdavik.Undo
 					{
 						// datagrid index can have the row header, bindingsource index will not
 						int item = m_dgv.Rows[e.RowIndex].Index;
-						if (m_UndoStack != null)
+						if (m_UndoStack != null && !object.Equals(m_oldvalue, pd.GetValue(m_bs[item])))
 							m_UndoStack.AddExecutedCommand("Edit", new ValueCommand<object>(m_bs[item], pd.Name, m_oldvalue, pd.GetValue(m_bs[item]), 0));
 					}
 					System.Diagnostics.Trace.WriteIf(pd == null, string.Format("DataGridView {0} Column {1} Cannot Map Propertname\"{2}\"", m_dgv.Name, m_dgv.Columns[e.ColumnIndex].Name, m_dgv.Columns[e.ColumnIndex].DataPropertyName));
