@@ -81,4 +81,30 @@ Public Class EvdavikBasicAppTests
         Next
         Assert.Equal(files.Reverse(), dh.recentfiles.MRU.Take(3))
     End Sub
+
+    <Fact>
+    Public Sub TemplateOpensAsTheNextNumberedCopyBesideIt()
+        Dim streamer As New Streamer
+        Dim current As New CurrentDocument
+        Dim dh As New DocumentHandler("Neu", "rsk", streamer, current, New Window, "Test")
+        Dim dir = Path.Combine(Path.GetTempPath(), "h-vb005-copy")
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Directory.CreateDirectory(dir)
+        Dim template = Path.Combine(dir, "plan.rsk")
+        Dim doc = CType(streamer.DoFileNew(), XMLBasedDocument)
+        doc.XmlDocument.AppendChild(doc.XmlDocument.CreateElement("Unternehmen"))
+        current.Document = doc
+        Assert.True(dh.DoFileSave(template, Nothing))
+        dh.CmdFileNew()
+        File.WriteAllText(Path.Combine(dir, "planB(3).rsk"), "")
+        With dh.FileHandling
+            .OnStartup = 2
+            .OpenTemplateFile = template
+            .OpenCopySaveMode = 1
+            .OpenCopySaveOverwrite = 1
+        End With
+
+        dh.ProcessCommandline(New String() {})
+        Assert.Equal(Path.Combine(dir, "plan(1).rsk"), current.CurrentFileInfo.FullName)
+    End Sub
 End Class
