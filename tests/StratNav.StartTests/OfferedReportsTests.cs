@@ -72,7 +72,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The base typed on the page "Relevanzskala" (issue 72: no page set it) gives the page's and the report's amounts and a risk's
-		/// class: a loss of 150,000 on the base 2,000,000 lies between 5% and 10%, class 3. "3x" typed over it then is no amount: the base stays,
+		/// class: a loss of 150,000 on the base 2,000,000 (also typed as "2 M€") lies between 5% and 10%, class 3. "3x" typed over it then is no amount: the base stays,
 		/// the box is marked (issue 76: the "3" typed before the "x" was taken).</summary>
 		[Fact]
 		public void Relevanzskala_TypedBaseGivesTheAmountsAndTheRisksClass() => F.Run(GetType(), nameof(RelevanzBasis_));
@@ -84,6 +84,8 @@ namespace StratNav.Tests
 			void Type(string box, string text) => P.Ui(() => { var b = Find<System.Windows.Forms.TextBox>(Page(), box); b.Focus(); b.SelectAll(); ProgramHost.TypeKeys(text, System.Windows.Forms.Keys.Tab); });
 			Type("Basisgroesse", "Umsatz");
 			Type("Basiswert", "2000000");
+			Assert.Equal("20.000,00 €", P.Ui(() => Find<System.Windows.Forms.DataGridView>(Page()).Rows[0].Cells[2].Value));
+			Type("Basiswert", "2 M€");
 			Assert.Equal("20.000,00 €", P.Ui(() => Find<System.Windows.Forms.DataGridView>(Page()).Rows[0].Cells[2].Value));
 			Type("Basiswert", "3x");
 			Assert.NotEqual("", P.Ui(() => ((System.Windows.Forms.ErrorProvider)typeof(norlebex.Risiken.RelevanzSkala).GetField("m_fehler", Hidden).GetValue(Page()))
