@@ -14,7 +14,7 @@ namespace MoveableGrid
     /// and it is drawn centred in its cell. A dragged box is drawn at movePosition, in pixels,
     /// until its glide ends.
     /// </summary>
-    public class MoveableGrid : UserControl, IGridConverter
+    public partial class MoveableGrid : UserControl, IGridConverter
     {
         private Rectangle gridRect;
         private PointF movePosition = PointF.Empty;
@@ -74,7 +74,12 @@ namespace MoveableGrid
 
         public void Clear()
         {
+            this.timer1.Stop();
             this.Rectangles.Clear();
+            this.moveRect = null;
+            this.GridPen = Pens.Transparent;
+            this.UpdateScrollSize();
+            this.Invalidate();
         }
 
 
@@ -242,11 +247,12 @@ namespace MoveableGrid
 
             MousePt.X = (int)Math.Round(MousePt.X / Zoom);
             MousePt.Y = (int)Math.Round((MousePt.Y / Zoom));
+            bool wasDown = this.Down;
             this.Down = false;
 
             // A drop only happens when movePosition rounds to a different cell than the one
             // stored.
-            if (this.moveRect != null && !(new Point(this.moveRect.X, this.moveRect.Y) == this.PixelToGrid(this.movePosition)))
+            if (wasDown && this.moveRect != null && !(new Point(this.moveRect.X, this.moveRect.Y) == this.PixelToGrid(this.movePosition)))
             {
                 this.GridPen = Pens.Transparent;
                 PointF pt = new PointF(MousePt.X, MousePt.Y) - this.DragOffset +
