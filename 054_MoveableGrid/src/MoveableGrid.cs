@@ -143,7 +143,12 @@ namespace MoveableGrid
 
         public void Clear()
         {
+            timer1.Stop();
             Rectangles.Clear();
+            moveRect = null;
+            GridPen = Pens.Transparent;
+            UpdateScrollSize();
+            Invalidate();
         }
 
 
@@ -345,10 +350,11 @@ namespace MoveableGrid
             p.Offset(new Point(-AutoScrollPosition.X, -AutoScrollPosition.Y));
             p.X = (int)Math.Round(p.X / Zoom);
             p.Y = (int)Math.Round(p.Y / Zoom);
+            bool wasDown = Down;
             Down = false;
             // Only a drop that would change the stored cell starts placement. PixelToGrid rounds
             // movePosition to the nearest cell.
-            if (moveRect != null && new Point(moveRect.X, moveRect.Y) != PixelToGrid(movePosition))
+            if (wasDown && moveRect != null && new Point(moveRect.X, moveRect.Y) != PixelToGrid(movePosition))
             {
                 GridPen = Pens.Transparent;
 
