@@ -256,8 +256,8 @@ namespace MoveableGrid
 
             GraphicsPath b = new Evdavik.RoundRectangle().Path(r);
 
-            g.DrawPath(Pens.Black, b);
             g.FillPath(backgroundBrush, b);
+            g.DrawPath(Pens.Black, b);
             backgroundBrush.Dispose();
             b.Dispose();
 
@@ -405,14 +405,13 @@ namespace MoveableGrid
         [XmlIgnore]
         public int TreeWidth
         {
-            // Levels of the subtree, counting only children that are visible and expanded. A leaf
-            // gives 1.
+            // Levels of the subtree, counting only children that are visible. A leaf gives 1.
             get
             {
                 int Result = 0;
 
                 foreach (NodeBox c in Childs)
-                    if (c.Visible && c.Expanded)
+                    if (c.Visible)
                         Result = Math.Max(Result, c.TreeWidth);
 
                 return 1 + Result;
@@ -424,19 +423,19 @@ namespace MoveableGrid
         {
             get
             {
-                // Rows of the subtree in the GetTreeSize layout, summing only visible, expanded
-                // children, while the extra row follows the full child count. Two expanded leaf
-                // children give 1+1+1 = 3.
+                // Rows of the subtree in the GetTreeSize layout, summing only visible children,
+                // while the extra row follows the full child count. A node takes at least its own
+                // row. Two leaf children give 1+1+1 = 3.
                 int Result = 0;
 
                 foreach (NodeBox c in Childs)
-                    if (c.Visible && c.Expanded)
+                    if (c.Visible)
                         Result += c.TreeHeight;
 
                 if (Childs.Count % 2 == 0)
                     Result++;
 
-                return Result;
+                return Math.Max(1, Result);
             }
         }
 
