@@ -59,7 +59,7 @@ namespace Evdavik.Distribution
 					var ill = m_distributions[0] as IllustrateFix;
 					if( ill!=null)
 					{
-						m_text = ill.hoehe.ToString(System.Globalization.NumberFormatInfo.InvariantInfo);
+						m_text = ill.hoehe.ToString("R", System.Globalization.NumberFormatInfo.InvariantInfo);
 						return null;
 					}
 				}
