@@ -269,9 +269,9 @@ namespace Evdavik.DynXML
 			List<XmlElement> elements = new List<XmlElement>();
 			// Unknown elements are written first, ahead of the known objects.
 			elements.AddRange(objects.unknown);
-			// single default handler produces plain text
+			// single default handler produces plain text, unless unknown elements are kept
 			// find default
-			if (objects.dynobjects.Count == 1)
+			if (objects.dynobjects.Count == 1 && objects.unknown.Count == 0)
 			{
 				IDynXMLSpecification specdefault = null;
 				foreach (IDynXMLSpecification spec in objects.specs)
@@ -290,7 +290,7 @@ namespace Evdavik.DynXML
 				{
 					objects.xmltext = specdefault.SaveText(objects.dynobjects[0]);
 					// Returning null means no child elements, so the serializer writes only the
-					// text; unknown elements are dropped in this case.
+					// text.
 					return null;
 				}
 			}
