@@ -96,7 +96,7 @@ namespace Evdavik.Distribution
 		/// </summary>
 		public override string HtmlFormula()
 		{
-			return string.Format("[{0};{1}]", Min, Max);
+			return string.Format("[{0};{1}]", CMin(), CMax());
 		}
 
 		public override double Erwartungswert()
