@@ -133,12 +133,12 @@ using BaseData.teldarel.common;
 
 
         /// <summary>
-        /// Plain mean of the three points. Lambda is not used, so Min 0, Mod 3, Max 9 gives 4
-        /// whatever lambda is.
+        /// Mean of the three points with Mod weighted by lambda, so Min 0, Mod 3, Max 9 and lambda
+        /// 4 give 21 / 6 = 3.5.
         /// </summary>
         public override double Erwartungswert()
         {
-            return (Min + Mod + Max)/3;
+            return (Min + lambda * Mod + Max) / (lambda + 2.0);
         }
 
         public override bool IsEmpty()
