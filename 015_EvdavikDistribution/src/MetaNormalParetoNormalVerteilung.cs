@@ -23,8 +23,8 @@ namespace Evdavik.Distribution
             // Each of the four parameters holds its own distribution, created separately so every
             // one can vary while sampling.
             VerteilungMetaParetoNormal p = (VerteilungMetaParetoNormal)fd;
-            // Empty parameters give the shared zero constant.
-            if (p.IsEmpty()) return Constant.Zero;
+            // Empty parameters, or a missing power or limit, give the shared zero constant.
+            if (p.IsEmpty() || p.potenz == null || p.grenze == null) return Constant.Zero;
             return new MetaParetoNormalDistribution(p.ew.CreateDistribution(), p.DevAbsolute.CreateDistribution(), p.potenz.CreateDistribution(), p.grenze.CreateDistribution());
         }
 
