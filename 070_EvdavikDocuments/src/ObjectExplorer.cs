@@ -26,6 +26,10 @@ namespace Evdavik.Documents
             var c = TypeDescriptor.GetConverter(typeof(T));
             if (v != null)
             {
+                if (v is T)
+                {
+                    return (T)v;
+                }
                 if (c.CanConvertFrom(v.GetType()))
                 {
                     return (T)c.ConvertFrom(v);
