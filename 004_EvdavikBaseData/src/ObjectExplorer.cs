@@ -25,6 +25,8 @@ namespace Evdavik.BaseData
 		{
 			var result = PathResolve(m_object, new List<string> { name }, BindingFlags.Public | BindingFlags.Instance);
 			var conv = TypeDescriptor.GetConverter(typeof(T));
+			if (result is T)
+				return (T)result;
 			if (result != null && conv.CanConvertFrom(result.GetType()))
 				return (T)(conv.ConvertFrom(result));
 			else
