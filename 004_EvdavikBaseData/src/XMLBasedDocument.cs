@@ -509,13 +509,13 @@ namespace Evdavik.BaseData
                     }
                     else
                     {
-                        m_xmlrepresentation.RemoveAll();
-                        // The element is cleared before the owner check, so on a mismatch it is
-                        // already empty when the exception is thrown.
+                        // The owner is checked before the element is cleared, so on a mismatch it
+                        // keeps its content when the exception is thrown.
                         if (doc != m_xmlrepresentation.OwnerDocument)
                         {
                             throw new InvalidOperationException("document mismatch");
                         }
+                        m_xmlrepresentation.RemoveAll();
                     }
                     InnerObjectToXml(m_xmlrepresentation);
                 }
@@ -637,7 +637,7 @@ namespace Evdavik.BaseData
             /// </summary>
             public T TObject
             {
-                get { return (T)this.DataObject; }
+                get { return this.DataObject is T t ? t : default(T); }
                 set { this.DataObject = value; }
             }
         }
