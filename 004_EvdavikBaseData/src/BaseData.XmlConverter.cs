@@ -124,7 +124,7 @@ namespace Evdavik.Documents
             {
                 return null;
             }
-            return XMLToObject(xml.InnerXml, ElementType);
+            return XMLToObject(ElementType == typeof(string) ? xml.InnerText : xml.InnerXml, ElementType);
         }
         /// <summary>
         /// try to deserialize and try to deserialize
