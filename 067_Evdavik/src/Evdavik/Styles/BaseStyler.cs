@@ -158,7 +158,8 @@ namespace Evdavik.Styles
 		}
 		protected void OnPaint(object sender, PaintEventArgs e)
 		{
-			e.Graphics.FillRegion(System.Drawing.Brushes.Red, InfoRegion);
+			using (Region info = InfoRegion)
+				e.Graphics.FillRegion(System.Drawing.Brushes.Red, info);
 		}
 	}
 }
