@@ -48,9 +48,11 @@ namespace Evdavik.Styles
 				pts.Add(new Point(m_owner.Width - 23, 0));
 				pts.Add(new Point(m_owner.Width - 16, 0));
 				pts.Add(new Point(m_owner.Width - 16, 7));
-				GraphicsPath gp = new GraphicsPath();
-				gp.AddPolygon(pts.ToArray());
-				return new Region(gp);
+				using (GraphicsPath gp = new GraphicsPath())
+				{
+					gp.AddPolygon(pts.ToArray());
+					return new Region(gp);
+				}
 			}
 		}
 
@@ -58,7 +60,8 @@ namespace Evdavik.Styles
 
 		protected override void OnMouseClick(object sender, MouseEventArgs e)
 		{
-			if (InfoRegion.IsVisible(e.Location)) MyContextMenu.Show(m_owner, MenuLocation);
+			using (Region info = InfoRegion)
+				if (info.IsVisible(e.Location)) MyContextMenu.Show(m_owner, MenuLocation);
 		}
 		protected override void SetData(object value)
 		{
