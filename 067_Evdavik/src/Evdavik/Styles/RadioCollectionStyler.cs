@@ -34,13 +34,16 @@ namespace Evdavik.Styles
 		{
 			// The marker is drawn on the first button only, matching InfoRegion.
 			if (sender.Equals(m_owner.Buttons.First()))
-				e.Graphics.FillRegion(Brushes.Red, InfoRegion);
+				using (Region info = InfoRegion)
+					e.Graphics.FillRegion(Brushes.Red, info);
 		}
 
 
 		private void button_MouseClick(object sender, MouseEventArgs e)
 		{
-			if (InfoRegion.IsVisible(e.Location))
+			bool hit;
+			using (Region info = InfoRegion) hit = info.IsVisible(e.Location);
+			if (hit)
 			{
 				ContextMenu cmenu = MyContextMenu;
 				cmenu.MenuItems["SetDefaultValue"].Enabled = !m_data.stylevalue.inherited;
@@ -67,9 +70,11 @@ namespace Evdavik.Styles
 				pts.Add(new Point(m_owner.Buttons.First().Width - 7, 0));
 				pts.Add(new Point(m_owner.Buttons.First().Width + 0, 0));
 				pts.Add(new Point(m_owner.Buttons.First().Width, 7));
-				GraphicsPath gp = new GraphicsPath();
-				gp.AddPolygon(pts.ToArray());
-				return new Region(gp);
+				using (GraphicsPath gp = new GraphicsPath())
+				{
+					gp.AddPolygon(pts.ToArray());
+					return new Region(gp);
+				}
 			}
 		}
 
