@@ -89,6 +89,25 @@ namespace StratNav.Tests
             Assert.Equal(new Size(2, 3), root.GetTreeSize());
         }
 
+        [Fact]
+        public void CollapsedChildKeepsItsOwnRow()
+        {
+            var root = new NodeBox();
+            var c1 = new NodeBox();
+            var c2 = new NodeBox();
+            var c3 = new NodeBox();
+            c1.Childs.Add(new NodeBox());
+            root.Childs.Add(c1);
+            root.Childs.Add(c2);
+            root.Childs.Add(c3);
+            c1.Expanded = false;
+
+            root.TreeLocation = new Point(0, 0);
+
+            Assert.Equal(new[] { 0, 1, 2 }, new[] { c1.Location.Y, c2.Location.Y, c3.Location.Y });
+            Assert.Equal(new Point(0, 1), root.Location);
+        }
+
         class Plain : IRectangular
         {
             public int X { get; set; } public int Y { get; set; } public int Width { get; set; } public int Height { get; set; }
