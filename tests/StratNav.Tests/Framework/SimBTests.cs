@@ -88,6 +88,24 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void PertMeanWeightsTheModeByLambda()
+		{
+			Assert.Equal(25, new IllustratePert { Min = 10, Mod = 20, Max = 60 }.Erwartungswert());
+		}
+
+		[Fact]
+		public void MetaParetoNormalWithoutPowerAndLimitDoesNotThrow()
+		{
+			var reg = (Distributions)Evdavik.Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("fix") == null) reg.Register(new Evdavik.Distribution.Fix());
+			var f = new MetaNormalParetoNormalVerteilung();
+			var p = (VerteilungMetaParetoNormal)f.CreateIllustration();
+			p.ew = new Cabinet { FixedValue = 100 };
+			p.DevAbsolute = new Cabinet { FixedValue = 10 };
+			Assert.NotNull(f.CreateDistribution(p));
+		}
+
+		[Fact]
 		public void ParetoEditorBuildsParetoAndRefusesNegativeExponent()
 		{
 			var f = new ParetoVerteilung();
@@ -128,6 +146,18 @@ namespace StratNav.Tests
 			p.ew = 5;
 			Assert.IsType<Constant>(c.CreateDistribution());
 			Assert.Throws<InvalidOperationException>(() => c.GetIllustration("nosuch", true));
+		}
+
+		[Fact]
+		public void FixedCabinetValueSurvivesSaveAndLoad()
+		{
+			var reg = (Distributions)Evdavik.Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("fix") == null) reg.Register(new Evdavik.Distribution.Fix());
+			var ser = new System.Xml.Serialization.XmlSerializer(typeof(Cabinet));
+			var w = new System.IO.StringWriter();
+			ser.Serialize(w, new Cabinet { FixedValue = 1.0 / 3 });
+			var c = (Cabinet)ser.Deserialize(new System.IO.StringReader(w.ToString()));
+			Assert.Equal(1.0 / 3, c.FixedValue);
 		}
 
 		[Fact]
