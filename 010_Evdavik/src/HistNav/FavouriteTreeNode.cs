@@ -56,6 +56,8 @@ namespace HistNav
         }
         public void ParentInsertChildBefore(DropData drop)
         {
+            // a node dropped next to itself stays where it is
+            if (ReferenceEquals(drop.element, drop.oldchild)) { drop.SourceDeleted = true; return; }
             PrepareMove(drop);
             // Looked up after the dragged node was removed, so the index counts positions without
             // it.
@@ -70,6 +72,7 @@ namespace HistNav
         }
         public void ParentInsertChildAfter(DropData drop)
         {
+            if (ReferenceEquals(drop.element, drop.oldchild)) { drop.SourceDeleted = true; return; }
             PrepareMove(drop);
             int index = Nodes.IndexOf(drop.oldchild as FavouriteTreeNode);
             if (index >= 0)
