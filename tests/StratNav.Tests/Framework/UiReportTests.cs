@@ -106,5 +106,24 @@ namespace StratNav.Tests
             Assert.Same(b, gov.Current);
             Assert.Equal("b", new Favorite(b).NodeTitle);
         }
+
+        [Fact]
+        public void FavouriteDroppedNextToItselfStays()
+        {
+            var folder = new FavoriteFolder("f");
+            var a = new FavoriteFolder("a");
+            folder.AddItem(a);
+            folder.AddItem(new FavoriteFolder("b"));
+            var root = new FavouriteTreeNode(folder);
+            var node = new FavouriteTreeNode(a);
+            root.Nodes.Add(node);
+            root.Nodes.Add(new FavouriteTreeNode(folder.Favourites[1]));
+
+            root.ParentInsertChildBefore(new DDT.DropData(node, System.Windows.Forms.DragDropEffects.Move, node));
+
+            Assert.Same(node, root.Nodes[0]);
+            Assert.Equal(2, root.Nodes.Count);
+            Assert.Same(a, folder.Favourites[0]);
+        }
     }
 }
