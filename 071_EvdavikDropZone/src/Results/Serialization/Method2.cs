@@ -18,16 +18,16 @@ namespace Evdavik.DropZone.Results.Serialization
             // Max throws on an empty array, so the cluster array must hold at least one element.
             int n2 = cluster.Max((histogramcluster x) => x.absolute);
             // n is the number of bytes needed for the largest count. For example, n2 = 300 gives
-            // log256 of about 1.03, floor 1, so n = 2. A maximum of 0 gives log of negative
-            // infinity, and the int cast of that does not yield a usable width.
-            int n = 1 + (int)Math.Floor(Math.Log(n2, 256.0));
+            // log256 of about 1.03, floor 1, so n = 2. A maximum of 0 is treated as 1,
+            // which gives a width of one byte.
+            int n = 1 + (int)Math.Floor(Math.Log(Math.Max(n2, 1), 256.0));
             byte[] buf = new byte[cluster.Length * (12 + n)];
             int m = 0;
             for (int i = 0; i < cluster.Length; i++)
             {
-                // BitConverter is little-endian on the usual platforms. Copying from offset 4 - n
-                // therefore takes the high-order bytes of the int.
-                Array.Copy(BitConverter.GetBytes(cluster[i].absolute), 4 - n, buf, m, n);
+                // BitConverter is little-endian on the usual platforms. Copying from offset 0
+                // therefore takes the low-order bytes of the int.
+                Array.Copy(BitConverter.GetBytes(cluster[i].absolute), 0, buf, m, n);
                 Array.Copy(BitConverter.GetBytes(cluster[i].lowerlimit), 0, buf, m + n, 4);
                 Array.Copy(BitConverter.GetBytes(cluster[i].upperlimit), 0, buf, m + n + 4, 4);
                 Array.Copy(BitConverter.GetBytes(cluster[i].center), 0, buf, m + n + 8, 4);
