@@ -9,7 +9,7 @@ namespace Evdavik.DropZone
     /// Fans every pushed value out to all contained targets; all of them must share one result name
     /// and at most one may be an ILoopValue.
     /// </summary>
-    [System.Diagnostics.DebuggerDisplay("TargetList Count={m_targets.Length} {Resultname}")]
+    [System.Diagnostics.DebuggerDisplay("TargetList Count={m_targets.Length} {ResultName}")]
     public class TargetList<T> : IValueTarget<T>
     {
         IValueTarget<T>[] m_targets;   // muß mindestens eins enthalten!
