@@ -219,9 +219,8 @@ namespace Evdavik.Matrix
 
 			int IEqualityComparer<Wert>.GetHashCode(Wert rf)
 			{
-				// The hash lowercases both ids to agree with the case-insensitive Equals; a null
-				// id throws here.
-				return (rf.col1.ToLower() + rf.col2.ToLower()).GetHashCode();
+				// The hash ignores case as the case-insensitive Equals does, whatever the culture.
+				return StringComparer.OrdinalIgnoreCase.GetHashCode(rf.col1 + rf.col2);
 			}
 
 			bool IEqualityComparer<Wert>.Equals(Wert x, Wert y)
