@@ -127,9 +127,8 @@ namespace Evdavik.Matrix {
                 }
 
             Int32 IEqualityComparer<Wert>.GetHashCode(Wert rf) {
-                // Hash lower-cases both ids to stay consistent with the case-insensitive Equals;
-                // null ids would throw here.
-                return (rf.col1.ToLower() + rf.col2.ToLower()).GetHashCode();
+                // Hash ignores case as the case-insensitive Equals does, whatever the culture.
+                return StringComparer.OrdinalIgnoreCase.GetHashCode(rf.col1 + rf.col2);
                 }
 
             Boolean IEqualityComparer<Wert>.Equals(Wert x, Wert y) {
