@@ -140,6 +140,18 @@ namespace StratNav.Tests
 			Assert.Equal(full.CVar(0.99), shortened.CVar(0.99), 6);
 		}
 
+		/// <summary>A histogram with a wide gap, saved with a result and read back, keeps its counts.</summary>
+		[Fact]
+		public void SavedHistogramWithAGapKeepsItsCounts()
+		{
+			var values = Enumerable.Range(0, 400).Select(i => i % 4 == 3 ? 100 + i / 100.0 : i / 100.0).ToArray();
+			var saved = new Result(new ResultName("X", 0, 0)) { regularsamples = values.Length, Histogram = new histogram(values, false) };
+			var doc = new System.Xml.XmlDocument();
+			saved.WriteXml((System.Xml.XmlElement)doc.AppendChild(doc.CreateElement("result")));
+			var read = new Result(doc.DocumentElement).Histogram.cluster;
+			Assert.Equal(saved.Histogram.cluster.Select(c => c.absolute), read.Select(c => c.absolute));
+		}
+
 		[Fact]
 		public void BetaDrawsComeFromTwoGammaDraws()
 		{
