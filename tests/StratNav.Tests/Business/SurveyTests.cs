@@ -1,4 +1,6 @@
 using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 using System.Xml.Serialization;
 using Evdavik.Survey;
 using Xunit;
@@ -34,6 +36,25 @@ namespace StratNav.Tests
 			Assert.Equal("rot", def.scales[0].Classify(obj.Score(def)).rating);
 			// on the qualitative rating's points, the best choice (8) 9, the worst (2) 155: 9 + 146*(8-3)/6
 			Assert.Equal(9 + 146 * 5 / 6.0, results.Total(def), 9);
+		}
+
+		/// <summary>The survey page loaded with Q1 answered "gut", then with Q1 "schlecht": the other rows' cleared comments add no answers,
+		/// and only the loaded choice shows as checked.</summary>
+		[Fact]
+		public void LoadedAnswersAreKeptAsStoredAndShowOneChoice()
+		{
+			var def = (SurveyDefinition)new XmlSerializer(typeof(SurveyDefinition)).Deserialize(new StringReader(Katalog));
+			var control = new SurveyControl();
+			control.SetData(def, def.surveys[0], null);
+			control.CreateControl();
+			var answers = new SurveyAnswers();
+			answers.answers["Q1"] = new SurveyAnswer { id = "Q1", value = def.IndexToChoice(1) };
+			control.SetAnswer(answers);
+			Assert.Equal(new[] { "Q1" }, answers.answers.Keys);
+			answers.answers["Q1"].value = def.IndexToChoice(0);
+			control.SetAnswer(answers);
+			var row = control.Controls.OfType<DataGridView>().Single().Rows.Cast<DataGridViewRow>().Single(r => "Q1".Equals(r.Cells["qid"].Value));
+			Assert.Equal(new object[] { true, false }, new[] { row.Cells["X0"].Value, row.Cells["X1"].Value });
 		}
 	}
 }
