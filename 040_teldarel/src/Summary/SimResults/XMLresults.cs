@@ -142,7 +142,7 @@ namespace Summary.SimResults {
                     new EqualResult()
                     {
                         Group = nGroup,
-                        Member = (ResultName)group.Key.Name,
+                        Member = (ResultName)x.Name,
                         Result = x
                     }));
                 nGroup++;
