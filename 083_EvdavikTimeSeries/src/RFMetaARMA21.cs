@@ -90,7 +90,9 @@ namespace Evdavik.TimeSeries
                 arg[sample, "a1"]*arg[sample, "Y", -1] +
                 ((sample.Period < 2)? 0 : arg[sample, "a2"] * arg[sample, "Y", -2])  +
                 arg[sample, "a3"]*(arg[sample, "YBar", -1] - arg[sample, "Y", -1])+
-                arg[sample, "a4"]*arg[sample, "epsilon", -1]+ arg[sample, "epsilon"];
+                arg[sample, "a4"]*arg[sample, "epsilon", -1]+
+                ((sample.Period < 2)? 0 : arg[sample, "a5"] * (arg[sample, "YBar", -2] - arg[sample, "Y", -2])) +
+                arg[sample, "epsilon"];
         }
     }
 }
