@@ -20,6 +20,7 @@ namespace StratNav.Tests
 
         class NormComponent : Evdavik.Sim.SimComponent
         {
+            public bool LockAtNormalizerRank;
             public override void CreateComponent(Evdavik.Sim.SimSetup setup) => ZinsaufwandMitSchwankung.OnCreateComponent(setup);
             public override void CreateEffects(Evdavik.Sim.SimSetup setup, Evdavik.Sim.AlternativePeriod ini)
             {
@@ -28,11 +29,12 @@ namespace StratNav.Tests
                     ComputeZinsaufwand = new ZinsaufwandMitTilgung(new[] { 0.05 }, null, 100),
                     NegativeBankverbindlichkeiten = new GeneralNegativeBankverbindlichkeiten(new NegativeBVJARelation())
                 };
+                if (LockAtNormalizerRank) ini.AddEffect(new Evdavik.Sim.LockEffect { Rank = 700 });
                 ini.AddResult(new Evdavik.Sim.AllResultsUncompiled(ini.Competence));
             }
         }
 
-        static Evdavik.Sim.Findings Simulate(double liquideMittel, double bankverbindlichkeiten)
+        static Evdavik.Sim.Findings Simulate(double liquideMittel, double bankverbindlichkeiten, bool lockAtNormalizerRank = false)
         {
             var t = new PropertyTemplate<PropertyProvider>("Plan");
             t.AddValues(new PropertyValueTemplate[] { new PropertyDataTemplate<double>("liquideMittel"), new PropertyDataTemplate<double>("verbindlichkeitenBanken"), new PropertyDataTemplate<double>("zinsaufwendungen") });
@@ -44,7 +46,7 @@ namespace StratNav.Tests
             setup.SetTemplate(t, t);
             setup.PrevPeriods = new[] { plan };
             setup.AddAlternative(1, new[] { plan });
-            setup.AddComponent(new NormComponent { name = "Normalizer" });
+            setup.AddComponent(new NormComponent { name = "Normalizer", LockAtNormalizerRank = lockAtNormalizerRank });
             setup.CreateComponents();
             var sim = new SimBase2(setup) { Problems = new Evdavik.DropZone.Problems() };
             sim.Start();
@@ -60,6 +62,14 @@ namespace StratNav.Tests
             Assert.Equal(100, f.Result["liquideMittel"].mw, 6);
             Assert.Equal(800, f.Result["verbindlichkeitenBanken"].mw, 6);
             Assert.Equal(40, f.Result["zinsaufwendungen"].mw, 6);
+        }
+
+        [Fact]
+        public void ALockEffectOfTheNormalizersRankFollowsIt()
+        {
+            // the normalizer is the period's first effect, then a lock effect of its rank 700
+            var f = Simulate(300, 1000, true);
+            Assert.Equal(800, f.Result["verbindlichkeitenBanken"].mw, 6);
         }
 
         [Fact]
