@@ -39,6 +39,23 @@ namespace StratNav.Tests
 			return new RFProcessArg(id, param, chain, -4, Years);
 		}
 
+		/// <summary>An ARMA(2,1) factor with mean reversion (RFARMA21) without noise: Y is 1 and YBar 2 in the years -2 and -1, the
+		/// other parameters 0 unless given.</summary>
+		static RFProcessArg Arma21(string id, params (string name, double value)[] values)
+		{
+			var chain = new RFProcessChain(new RFARMA21(), new RFNormal());
+			chain.Add(new RFProcessDirect());
+			chain.Add(new RFNoFormula());
+			chain.Add(new RFLimitUnlimited());
+			var param = new RFParameterSet();
+			chain.Validate(param);
+			foreach (var name in new[] { "sigma", "a0", "a1", "a2", "a3", "a4", "a5", "wybar", "ay", "YDoubleBar", "epsilon" }) param[name] = 0.0;
+			for (int t = -2; t < 0; t++) { param["Y", t, ParamType.Double] = 1.0; param["YBar", t, ParamType.Double] = 2.0; }
+			for (int t = 0; t < Years; t++) param["m", t, ParamType.Double] = 0.0;
+			foreach (var v in values) param[v.name] = v.value;
+			return new RFProcessArg(id, param, chain, -4, Years);
+		}
+
 		/// <summary>A factor following a curve given by its four Bezier control points (year, value), without noise.</summary>
 		static RFProcessArg Kurve(string id, params (float year, float value)[] points)
 		{
@@ -99,7 +116,7 @@ namespace StratNav.Tests
 			}
 		}
 
-		static Result Zinsaufwand(RFEffect rf)
+		static Result Zinsaufwand(RFEffect rf, int period = 0)
 		{
 			Central.Instance.Get(Randomizer.Key).Seed = "4711";
 			var t = new PropertyTemplate<PropertyProvider>("Plan");
@@ -111,14 +128,14 @@ namespace StratNav.Tests
 			var setup = new SimSetup(2000, 1, Evdavik.DropZone.SimOptions.none, new RequestedNiveaus(new[] { 0.95 }), new ModelFrame());
 			setup.SetTemplate(t, t);
 			setup.PrevPeriods = new[] { plan };
-			setup.AddAlternative(1, new[] { plan });
+			setup.AddAlternative(period + 1, Enumerable.Repeat(plan, period + 1).ToArray());
 			setup.AddComponent(new ZinsComponent(rf) { name = "Zins" });
 			setup.CreateComponents();
 
 			var sim = new SimBase2(setup) { Problems = new Problems() };
 			sim.Start();
 			sim.run();
-			return sim.Ergebnisse.Result["Zinsaufwand"];
+			return sim.Ergebnisse.Result["Zinsaufwand", period, 0];
 		}
 
 		[Fact]
@@ -141,6 +158,22 @@ namespace StratNav.Tests
 			// independent: the difference spreads by 1000 * 0.01 * sqrt(2) = 14; correlated by 0.98 only by 2.8
 			Assert.InRange(Zinsaufwand(new RFEffect(Faktoren(), null, Years)).mabw, 12, 16);
 			Assert.InRange(Zinsaufwand(new RFEffect(Faktoren(), corr, Years)).mabw, 2, 3.6);
+		}
+
+		[Fact]
+		public void Arma21AppliesTheSecondMeanReversionTerm()
+		{
+			// Y(t) = Y(t-1) + a5 * (YBar(t-2) - Y(t-2)): 1 in years 0 and 1, 1 + (2 - 1) = 2 in year 2
+			var rf = new RFEffect(new[] { Arma21("Marge", ("a1", 1), ("a5", 1)) }, null, Years);
+			Assert.Equal(2000, Zinsaufwand(rf, 2).mw, 6);
+		}
+
+		[Fact]
+		public void Arma21TargetPathTakesTheExponentTMinusT()
+		{
+			// Y(t) = YBar(t-1); YBar(t) = YBar(t-1) + (YBar(t-1))^(T-t) with T = 3: 2 + 2^3 = 10 in year 0, 10 + 10^2 = 110 in year 1
+			var rf = new RFEffect(new[] { Arma21("Marge", ("a1", 1), ("a3", 1), ("ay", 1), ("T", 3)) }, null, Years);
+			Assert.Equal(110000, Zinsaufwand(rf, 2).mw, 6);
 		}
 	}
 }
