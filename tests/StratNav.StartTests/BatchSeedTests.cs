@@ -81,6 +81,7 @@ namespace StratNav.Tests
 				{
 					var cells = line.Split(';');
 					Assert.Equal(name, cells[0]);
+					Assert.Equal(csv[0].Split(';').Length, cells.Length); // every year of the header, the last one included
 					var values = cells.Skip(1).Select(c => double.Parse(c, CultureInfo.CurrentCulture)).ToArray();
 					Assert.False(double.IsNaN(values[2]), line); // the first year's probability of over-indebtedness in alternative 1
 					Assert.InRange(values[0], 1, 5); // the first year's financial rating (class 1..5) in alternative 1
