@@ -218,6 +218,13 @@ namespace norlebex.Risiken
         /// </summary>
         protected void FillColumn(PropertyProvider jahr, int column)
         {
+            // The cells are written on the grid's own thread: writing one repaints the grid, and
+            // painting from the fill thread races with the window's own painting.
+            if (treeGridView1.InvokeRequired)
+            {
+                treeGridView1.BeginInvoke(new System.Action(() => FillColumn(jahr, column)));
+                return;
+            }
             try
             {
                 var data = from DataGridViewRow x in treeGridView1.Rows
