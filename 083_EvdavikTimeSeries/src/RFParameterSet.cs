@@ -103,6 +103,7 @@ namespace Evdavik.TimeSeries {
                 foreach (var v in (p as IList<double>))
                   newlist.Add(v);
                 SetList(r.name, r.paramtype, newlist);
+                p = newlist;
               } else {
                 var lst = p as IndexOffsetArray<double>;
                 // An offset list that already starts at or before StartPeriod is left as it is.
@@ -115,6 +116,7 @@ namespace Evdavik.TimeSeries {
                   foreach (var v in (p as IList<double>))
                     newlist.Add(v);
                   SetList(r.name, r.paramtype, newlist);
+                  p = newlist;
                 }
               }
             }
@@ -127,7 +129,7 @@ namespace Evdavik.TimeSeries {
               while (lst.lowerbound + lst.Count < FormRFProcess.T)
                 lst.Add(r.DefaultValue);
             } else if (p is IList<double>) {
-              var lst = p as List<double>;
+              var lst = p as IList<double>;
               while (lst.Count < FormRFProcess.T)
                 lst.Add(r.DefaultValue);
 
