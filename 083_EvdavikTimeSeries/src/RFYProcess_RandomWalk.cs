@@ -117,8 +117,7 @@ namespace Evdavik.TimeSeries
     }
 
     /// <summary>
-    /// Drift a0 is drawn per sample. PrivateAllocation is inherited, so the LocalParam path keeps
-    /// the fixed parameter value.
+    /// Drift a0 is drawn per sample. The LocalParam path reads a0 from the sample's own slot as well.
     /// </summary>
     [YProcess("MetaRandomWalkDrift", "Meta Random Walk mit Drift")]
     public class RFMetaRandomWalkDrift : RFRandomWalkDrift
@@ -145,6 +144,29 @@ namespace Evdavik.TimeSeries
         public override void DrawSampleX(RFProcessArg arg, IDispensation sample)
         {
             arg[sample, "Y"] = arg[sample, "a0"] + arg[sample, "Y", -1] + arg[sample, "epsilon"];
+        }
+
+        public override ProcessLocalParam PrivateAllocation(RFProcessArg arg, IDispensation disp)
+        {
+            return new MetaDriftLocalParam(arg);
+        }
+
+        /// <summary>
+        /// Reads the drawn drift a0 of each sample instead of a fixed value.
+        /// </summary>
+        private class MetaDriftLocalParam : YProcessLocalParam
+        {
+            private readonly Int<Dispenser> a0;
+
+            public MetaDriftLocalParam(RFProcessArg arg) : base(arg)
+            {
+                a0 = arg.RandomIndex["a0"];
+            }
+
+            public override void DrawSample(IDispensation disp)
+            {
+                disp[Y] = disp[a0] + disp[disp.Period - 1, Y] + disp[epsilon];
+            }
         }
     }
 }
