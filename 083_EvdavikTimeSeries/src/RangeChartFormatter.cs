@@ -120,12 +120,12 @@ namespace Evdavik.TimeSeries
         public void UpdateData(Chart Chart, Risikofaktor.RFTempResults sim)
         {
             Series maxminPoints = Chart.Series["MW"];
-            Series series3 = Chart.Series["Primary"];
-            Series series1 = Chart.Series["Secondary"];
+            Series series3 = Chart.Series.FindByName("Primary");
+            Series series1 = Chart.Series.FindByName("Secondary");
 
             maxminPoints.Points.Clear();
-            series3.Points.Clear();
-            series1.Points.Clear();
+            if (series3 != null) series3.Points.Clear();
+            if (series1 != null) series1.Points.Clear();
 
             for (int i = 0; i < FormRFProcess.T; i++)
             {
