@@ -429,6 +429,7 @@ namespace Evdavik.TimeSeries
                     {
                         NegPeriods = negper;
                         Findings = findings;
+                        ts = TempState.computed;
                     }
                 }
                 catch (Exception e)
