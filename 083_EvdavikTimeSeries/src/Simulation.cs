@@ -145,7 +145,7 @@ namespace Evdavik.TimeSeries
 					list.Add(rf);
 				}
 			}
-			// Rank relaxation: each factor's rank becomes one more than its last dependency listed
+			// Rank relaxation: each factor's rank becomes one more than its highest-ranked dependency
 			// in the dictionary. Independent factors keep rank 0 and run first.
 			int cnt = 0;
 			bool mod;
@@ -161,7 +161,7 @@ namespace Evdavik.TimeSeries
 						if (d.Item == kv.Key) throw new InvalidOperationException("circular refence");
 						if (dep.ContainsKey(d.Item))
 						{
-							if (kv.Value.Rank != dep[d.Item].Rank + 1)
+							if (kv.Value.Rank < dep[d.Item].Rank + 1)
 							{
 								mod = true;
 								kv.Value.Rank = dep[d.Item].Rank + 1;
