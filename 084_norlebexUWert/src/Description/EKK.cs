@@ -126,7 +126,7 @@ namespace norlebex.UWert.Description
 
 		public void Description(DescriptionType type, List<string> content)
 		{
-			if (type.HasFlag(DescriptionType.math)) content.Add(Sequences.Index("f", "EK"));
+			if (type.HasFlag(DescriptionType.math)) content.Add(Sequences.Index("k", "EK"));
 			if (type.HasFlag(DescriptionType.latex)) content.Add("eigenkapitalkosten");
 		}
 
