@@ -25,7 +25,7 @@ namespace norlebex.UWert
 			param["Zahlung"] = zahlung;
 			// Only one of these three branches matches, so "Konstante" is set at most once.
 			if (fk.ParameterRequested() == EKKParameterRequested.FirstYear) param["Konstante"] = new DescriptionItem("FKK0", typeof(double), Sequences.Index("FKK","0"));
-			if (fk.ParameterRequested() == EKKParameterRequested.CurrentYear) param["Konstante"] = new DescriptionItem("FKKt", typeof(double), Sequences.Index("EKK", "t"));
+			if (fk.ParameterRequested() == EKKParameterRequested.CurrentYear) param["Konstante"] = new DescriptionItem("FKKt", typeof(double), Sequences.Index("FKK", "t"));
 			if (fk.ParameterRequested() == EKKParameterRequested.none) param["Konstante"] = new DescriptionItem("kFK", typeof(double), Sequences.Index("1+k", "FK"));
 			return fkk.Formula(DescriptionType.Symbolic | DescriptionType.Short, param, supplies);
 		}
