@@ -148,7 +148,7 @@ namespace norlebex.UWert
 					// price are applied.
 					DiversifizierteRisikomenge.Add(Math.Max(0, (1 - uw.Diversifikationsfaktor) * Risikomenge - uw.Diversifikationsfaktor * korrektur + uw.kaufpreis));
 				}
-				else if (DiversifizierteRisikomenge.Count >= 0)
+				else if (DiversifizierteRisikomenge.Count > 0)
 				{
 					// A certain abort in the last simulated year drops the extrapolated risk to 0.
 					if (PDLastSim == 1) DiversifizierteRisikomenge.Add(0);
