@@ -139,7 +139,7 @@ namespace norlebex.UWert
          ep.Add( Positionen.eigenkapitalquote, op.claim );
       }
 
-      public IValueSource<double> Clone()
+      public virtual IValueSource<double> Clone()
       {
          var xp = (KnownPosition<double>)m_position;
          const bool ohneFCF = false;
@@ -214,6 +214,12 @@ namespace norlebex.UWert
          base.Initialize( param );
          m_exitpreis = param.SimTemplate.SafeAccessorOf<double>( Positionen.Exitpreis );
       }
+
+      public override IValueSource<double> Clone()
+      {
+         var bg = new Bemessungsgrundlage( (KnownPosition<double>)m_position, false, m_OhneNBV, m_EquityBewertung, m_CorrectCEInvest, false, false );
+         return new RisikoprofilZahlungNachPslSteuer( bg, m_rlz1 - 1, m_w2, m_tvperiod, 1 - m_pslsteuer1, 1 - m_verkaufssteuer1, m_sellinyear );
+      }
    }
 
    /// <summary>
@@ -253,6 +259,12 @@ namespace norlebex.UWert
             return yp + m_ergebnis[param.alt.simperiods[m_tvperiod]]
                * m_verkaufssteuer1 / m_rlzw2 / d;
          return yp;
+      }
+
+      public override IValueSource<double> Clone()
+      {
+         var bg = new Bemessungsgrundlage( (KnownPosition<double>)m_position, false, m_OhneNBV, m_EquityBewertung, m_CorrectCEInvest, false, false );
+         return new RisikoprofilZahlungNachPslSteuerFiktiv( bg, m_rlz1 - 1, m_w2, m_tvperiod, 1 - m_pslsteuer1, 1 - m_verkaufssteuer1 );
       }
    }
 }
