@@ -103,9 +103,9 @@ namespace norlebex.UWert
 
       public override double Normal( double x, double ew, double stdabw )
       {
-         // With zero spread the quantile is degenerate, so the normal-distribution value is zero.
+         // With zero spread the quantile is degenerate and equals the mean, so the value is minus the mean.
          if( stdabw == 0 )
-            return 0;
+            return -ew;
 
          return -norm.qnorm( x, ew, stdabw );
       }
@@ -131,10 +131,10 @@ namespace norlebex.UWert
 
       public override double Normal( double x, double ew, double stdabw )
       {
-         // The deviation-based measure is the mean minus the quantile, which reduces to the mean
+         // The deviation-based measure is the mean minus the quantile, which reduces to zero
          // when there is no spread.
          if( stdabw == 0 )
-            return ew;
+            return 0;
 
          return ew - norm.qnorm( x, ew, stdabw );
       }
