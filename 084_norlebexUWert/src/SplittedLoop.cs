@@ -47,11 +47,12 @@ namespace norlebex.UWert
 
             // For each alternative, the inner run executes the split year's regular actions only
             // up to and including the last NormalizerAction. An alternative without one (042's group
-            // alternative only sums the others) gets -1 and is left out of the inner run.
+            // alternative only sums the others) or that has ended before the split year gets -1 and
+            // is left out of the inner run.
             m_actionlengths = new int[alt.Length];
             for (int alti = 0; alti < alt.Length; alti++)
             {
-                Evdavik.Sim.IAction[] actions = alt[alti].periods[SplitYear][Evdavik.Sim.StageID.regular].Actions;
+                Evdavik.Sim.IAction[] actions = SplitYear < alt[alti].periods.Length ? alt[alti].periods[SplitYear][Evdavik.Sim.StageID.regular].Actions : new Evdavik.Sim.IAction[0];
                 Evdavik.Sim.IAction lastnormalizeraction = actions.LastOrDefault(x => x is Evdavik.Aggr.NormalizerAction);
                 // Stores the index of that action, so the inner loop runs ai from 0 to this value
                 // inclusive.
