@@ -124,7 +124,7 @@ namespace norlebex.UWert{
 			if ((UWParameter.WACCTyp == WACCTyp.marktbasiert) && (UWParameter.fremdkapitalzins == 0.0))
 				content.Add(Central.Instance.Translator()["VC.Fremdkapitalzins=0"]);
 			w.comment = string.Join("\r\n", content.ToArray());
-			return norlebex.UWert.WACC.CreateWACC (this, w.alt, UWParameter, m_wachstum.Content, m_planungen.Length).wacc(new WACCParamPerYear(ekb, 0, w.j));
+			return norlebex.UWert.WACC.CreateWACC (this, w.alt, UWParameter, m_wachstum.Content, m_planungen.Length).wacc(new WACCParamPerYear(ekb, w.year, w.j));
 		}
 
 		public string WACCTypeText () {
