@@ -55,8 +55,8 @@ namespace norlebex.UWert
                     // With manual quantile valuation the quantile line is shown instead of the
                     // mean, labelled with the level formatted as a percentage, e.g. 0.95 gives
                     // "95% QuantilExitpreis".
-                    if (u.Risikoprofil.PESimBewertMethode == RisikoprofilMethode.BewertMethod.QuantilNiveauManual)
-                        ret.Add(new UWLine(string.Format("{0:0.#%} QuantilExitpreis", u.Risikoprofil.PESimQuantilNiveau), r.Quantilwert(u.Risikoprofil.PESimQuantilNiveau)));
+                    if (u.Endwert.PESimBewertMethode == RisikoprofilMethode.BewertMethod.QuantilNiveauManual)
+                        ret.Add(new UWLine(string.Format("{0:0.#%} QuantilExitpreis", u.Endwert.PESimQuantilNiveau), r.Quantilwert(u.Endwert.PESimQuantilNiveau)));
                     else
                         ret.Add(new UWLine("MW Exitpreis", r.mw));
                 }
