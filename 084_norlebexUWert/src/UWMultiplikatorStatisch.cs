@@ -75,7 +75,6 @@ namespace norlebex.UWert
             //Kreditfinanzierungsspielraum
             if (m_planungen[Mult.Year]["EBIT"] > 0)
                 faktor = Math.Max(0.0, ((m_planungen[Mult.Year]["EBIT"] / (Mult.ZDGMax * m_doc.UWParameter.fremdkapitalzins) - m_planungen[Mult.Year]["Nettobankverbindlichkeiten"]) / W));
-            else if (m_planungen[Mult.Year]["Nettobankverbindlichkeiten"] == 0.0) faktor = 1.0 / (Mult.ZDGMax * m_doc.UWParameter.fremdkapitalzins);
             else faktor = 0.0;
 
             // The sign of the value is checked after the factor is computed, and any negative
