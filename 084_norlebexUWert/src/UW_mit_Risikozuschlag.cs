@@ -74,7 +74,7 @@ namespace norlebex.UWert
 					l.Add(new UWLine(t["VC.UnternehmenswertNachWACC-Ansatz"], this.Unternehmenswert()) { style = "result" });
 				}
 				else
-					l.Add(new UWLine(t["VC.WertDerZahlungenNachWACC-Ansatz"], this.Unternehmenswert()) { style = "result" });
+					l.Add(new UWLine(t["VC.UnternehmenswertNachWACC-Ansatz"], this.Unternehmenswert()) { style = "result" });
 			}
 
 			// The after-personal-tax value is the company value times UnternehmensAnteil.
