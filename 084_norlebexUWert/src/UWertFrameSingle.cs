@@ -36,7 +36,9 @@ namespace norlebex.UWert
             JASequenceExtension.Apply(EK_ml, m.Sequence);
             // The horizon is at least 5 years; for example a phase-one length of 2 and a duration
             // of 4 gives 2 + 4 = 6.
-            int length = Math.Max(d.Wachstum.LaengePhase1 + Math.Max(d.UWParameter.Dauer, d.Wachstum.LaengePhase1), 5);
+            int length = d.Wachstum != null
+                ? Math.Max(d.Wachstum.LaengePhase1 + Math.Max(d.UWParameter.Dauer, d.Wachstum.LaengePhase1), 5)
+                : Math.Max(d.UWParameter.Dauer, 5);
             // The first extended period index counts the planning years plus the horizon.
             int first = d.Planungen.Length + length;
             //Wachstum
