@@ -59,11 +59,11 @@ namespace norlebex.UWert
 
 		public string Formula(DescriptionType type, Investigator.NamedMathParameters param, Supplys supply)
 		{
-			string eKK = (this.m_EKK is IMath) ? ((IMath)this.m_EKK).Formula(DescriptionType.math, param, supply) : "eigenkapitalkosten";
-            string prbvx = m_prbvx != null ? ((IMath)m_prbvx).Formula(DescriptionType.latex, param, supply) : "prbvx";
-			// Index {2} is filled with an empty string, so the risk-quantity factor appears blank
+			string eKK = (this.m_EKK is IMath) ? ((IMath)this.m_EKK).Formula(type, param, supply) : "eigenkapitalkosten";
+            string prbvx = m_prbvx != null ? ((IMath)m_prbvx).Formula(type, param, supply) : "prbvx";
+			// Index {2} is filled with the risk-quantity factor
 			// in the formula text.
-			return String.Format("(({2} * {0} + {1}) / (w.CE + m_Kaufpreis))", eKK, prbvx, String.Empty);
+			return String.Format("(({2} * {0} + {1}) / (w.CE + m_Kaufpreis))", eKK, prbvx, "w.mehrjahresrisikomenge");
 		}
 
 		public string Name
