@@ -23,6 +23,7 @@ namespace norlebex.UWert.Reports {
         // Only ever widens the column, so the widest cell in the column wins.
         width.realwidth = System.Math.Max(width.realwidth, this.size.Width);
       } catch (System.Exception) {
+        throw;
       }
       return size;
     }
