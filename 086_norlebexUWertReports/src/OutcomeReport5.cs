@@ -184,11 +184,11 @@ namespace norlebex.UWert.Reports
                 disk[i] = discountRate.CurrentDiskontFaktor(((UWDCF)f.Modell).Zahlung(i));
                 if (years == 1)
                 {
-                    disk[i] = 1.0 / ((UWDCF)f.Modell).TerminalValueMultiple()*nenner;
+                    disk[i] = 1.0 / ((UWDCF)f.Modell).TerminalValueMultiple();
                 }
                 else if (i == years - 1)
                 {
-                    disk[i] = (double)disk[i - 1] / ((UWDCF)f.Modell).TerminalValueMultiple()* nenner;
+                    disk[i] = (double)disk[i - 1] / ((UWDCF)f.Modell).TerminalValueMultiple();
                 }
                 disper[i] = ergebnis.ZahlungNachSteuer(i) / ((double)disk[i]) * nenner;
                 unternehmenswert += (double)disper[i];
