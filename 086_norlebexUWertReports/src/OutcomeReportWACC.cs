@@ -155,11 +155,11 @@ namespace norlebex.UWert.Reports
 		}
 
 		/// <summary>
-		/// Per-year rate from the cumulative PD, e.g. PDkum 0.21 over 2 periods gives 10%.
+		/// Per-year rate from the cumulative PD, e.g. PDkum 0.19 over 2 periods gives 10%.
 		/// </summary>
 		public double AverageDefault()
 		{
-			return Math.Pow(1.0 + PDkum, 1.0 / tvperiod)-1.0;
+			return 1.0 - Math.Pow(1.0 - PDkum, 1.0 / tvperiod);
 		}
 
 		/// <summary>
