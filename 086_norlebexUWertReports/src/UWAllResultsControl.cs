@@ -292,6 +292,8 @@ namespace norlebex.UWert.Reports
         /// </summary>
         private void dataGridView1_ColumnHeaderMouseClick(object sender, DataGridViewCellMouseEventArgs e)
         {
+            if (list == null)
+                return;
             var newColumn = dataGridView1.Columns[e.ColumnIndex];
             if(oldColumn != null)
             {
