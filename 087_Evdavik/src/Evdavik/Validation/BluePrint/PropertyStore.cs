@@ -100,7 +100,7 @@ namespace Evdavik.Validation.BluePrint
 			}
 			// SortedList.Add throws ArgumentException if the key is already present; the indexer
 			// setter overwrites instead.
-			List.Add(key, value);
+			List[key] = value;
 		}
 
 		/// <summary>
