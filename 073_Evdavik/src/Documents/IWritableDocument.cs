@@ -11,7 +11,7 @@ namespace Evdavik.Documents
         SingleValue,
         Complex,
         Warning=1000,
-        // shown, but the value is still accepted (ValidationBinding)
+        // shown, and the input is rejected (ValidationBinding)
         Critical
     }
 

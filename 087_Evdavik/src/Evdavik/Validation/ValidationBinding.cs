@@ -177,9 +177,9 @@ namespace Evdavik.Validation
 					var result = v.Validate(source);
 					if (result.State != ValidationState.OK)
 					{
-						// Every non-OK result is shown, but only non-Critical states reject the
-						// input; a Critical result is displayed while the value is still accepted.
-						if (result.State != ValidationState.Critical) fails = true;
+						// Every non-OK result is shown, but only Critical states reject the
+						// input; a milder result is displayed while the value is still accepted.
+						if (result.State == ValidationState.Critical) fails = true;
 						m_errorProvider?.ShowAtControl(this.Control, result);
 					}
 				}
