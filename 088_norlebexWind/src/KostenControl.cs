@@ -26,6 +26,13 @@ namespace norlebex.Wind
             m_triFix = new AscendingValidator<double>(dataGridView1, fixmin, fix, fixmax);
             m_triVar = new AscendingValidator<double>(dataGridView1, varmin, variable, varmax);
             m_ascValid = new AscendingValidator<int>(dataGridView1, validfrom, validto);
+            this.Disposed += (s, e) =>
+            {
+                if (m_struktur != null)
+                {
+                    m_struktur.positionen.ListChanged -= positionen_ListChanged;
+                }
+            };
         }
 
         public void SetData(FittingStructure<KostenDef> struktur, IList<Kosten> kosten, Scope scope)
@@ -99,7 +106,7 @@ namespace norlebex.Wind
                      select s.label).FirstOrDefault();
             }
 
-            if(e.ColumnIndex == this.varmin.Index || e.ColumnIndex == this.variable.Index || e.ColumnIndex == this.varmax.Index)
+            if((e.ColumnIndex == this.varmin.Index || e.ColumnIndex == this.variable.Index || e.ColumnIndex == this.varmax.Index) && e.RowIndex < m_kosten.Length)
             {
                 var po =
                     (from s in m_struktur.positionen.Where((s) => s.id == m_kosten[e.RowIndex].id)
