@@ -484,7 +484,7 @@ namespace norlebex.Wind
                     if (imm < 0) imm += MBIG;
 
                     ilocSeedArray[ilocnext] = imm;
-                    returnValues[c * nCount + s] = imm;
+                    returnValues[c * SeedArray.GetLength(0) + s] = imm;
                 }
             }
 
