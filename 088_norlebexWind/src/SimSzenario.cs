@@ -613,7 +613,7 @@ namespace norlebex.Wind
 			}
 			double sum = (aFrom + 1) / 2;   // mitten im Intervall
 
-			if (FestPreis > rf.RFPreis0)
+			if (FestPreis > rf.PreisAt(sum))
 				return FestPreis;
 			else
 				return rf.PreisAt(sum);
@@ -685,7 +685,7 @@ namespace norlebex.Wind
 				{
 					var p_nachher = IntervalPreisBis1(
 									m_MindestPreis[i],
-									m_ClusterShare[i],
+									1 - m_ClusterShare[i],
 									m_preis);
 					var p_vorher = IntervalPreisAIs0(
 									m_MindestPreisVorjahr[i],
