@@ -14,6 +14,7 @@ namespace norlebex.Wind
 		/// handler is attached once, to the node that created it.
 		/// </summary>
 		private static FormSzenario m_form;
+		private static SzenarioNode m_current;
 		private Szenario m_szenario;
 		private Windpark m_park;
 
@@ -74,14 +75,15 @@ namespace norlebex.Wind
 		{
 			// Compares references, so only the node holding this exact Cluster instance is
 			// selected.
-			foreach( ClusterNode cn in Nodes )
+			foreach( ClusterNode cn in m_current.Nodes )
 				if( (object)cn.Cluster == (object)cl )
-					TreeView.SelectedNode = cn;
+					cn.TreeView.SelectedNode = cn;
 		}
 
 		public override void ToForm()
 		{
 			// Relies on control() having created the form before this runs.
+			m_current = this;
 			m_form.SetData(m_park, m_szenario);
 		}
 	}
