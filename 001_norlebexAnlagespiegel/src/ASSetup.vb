@@ -306,8 +306,11 @@ Public Class AnlagenodeGeneric
 	Protected Sub OnDelete(k As Anlage)
 		RemoveHandler anlage.Activate, AddressOf OnSelfActivate
 		RemoveHandler anlage.Renamed, AddressOf OnRename
+		RemoveHandler anlage.Deleted, AddressOf OnDelete
 
-		Parent.Nodes.Remove(Me)
+		If Parent IsNot Nothing Then
+			Parent.Nodes.Remove(Me)
+		End If
 	End Sub
 
 	Public Overrides Function control() As System.Windows.Forms.Control
