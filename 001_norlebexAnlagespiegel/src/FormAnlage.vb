@@ -206,6 +206,7 @@ Partial Public Class FormAnlage: _
 
     Public Sub New()
         m_set = 0
+        Me.InitializeComponent()
         Basics.ResourceCulture.Handle(Me)
         AfaPercent.NumberFormat = teldarel.common.currency.percentoneoptionaldigit
     End Sub
