@@ -4,7 +4,7 @@ Public Class FormInstrumente
     Protected m_instrumente As Generic.List(Of norlebex.Anlagespiegel.Leasing)
 
     ''' <summary>
-    ''' The Leasing list starts empty and is filled only by ButtonNew_Click, not by SetAnlage.
+    ''' The Leasing list starts empty and is filled by SetAnlage and by ButtonNew_Click.
     ''' </summary>
     Public Sub New()
         MyBase.New()
@@ -98,6 +98,7 @@ Public Class FormInstrumente
 
         ' Clearing first keeps repeated calls from stacking duplicate rows.
         Me.Box.Clear()
+        Me.m_instrumente.Clear()
 
         leasings = a.Instrumente
         For Each leasing As norlebex.Anlagespiegel.Leasing In leasings
@@ -106,6 +107,8 @@ Public Class FormInstrumente
 
             lea.Width = Me.Box.Width - 15
             Me.Box.AddLine(lea, lea.Height + 5)
+            Me.m_instrumente.Add(leasing)
+            RemoveHandler leasing.DeleteRequested, AddressOf OnDeleteInstrument
             AddHandler leasing.DeleteRequested, AddressOf OnDeleteInstrument
         Next
         Me.Height = Me.Box.Bottom + 5
