@@ -137,6 +137,11 @@ Public Class FormKredite
         Me.m_form.render()
     End Sub
 
+    Private Sub OnFormKrediteDisposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        RemoveHandler Me.m_ki.AnlageAdded, AddressOf OnKreditAdded
+        RemoveHandler Me.m_ki.AnlageDeleted, AddressOf OnKreditDeleted
+    End Sub
+
 #End Region
 
 End Class
