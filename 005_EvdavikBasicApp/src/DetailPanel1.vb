@@ -13,6 +13,7 @@ Public Class DetailPanel1
         MyBase.New
         InitializeComponent()
         Me.formheading = formheading
+        m_program = program
         If formheading IsNot Nothing Then
             formheading.Margin = Windows.Forms.Padding.Empty
             formheading.Anchor = Windows.Forms.AnchorStyles.Left Or Windows.Forms.AnchorStyles.Top Or Windows.Forms.AnchorStyles.Right
@@ -90,6 +91,7 @@ Public Class DetailPanel1
         Dim helpurl As String
         current = Me
         While current.ContainsFocus
+            Dim previous As Windows.Forms.Control = current
             For Each child As Windows.Forms.Control In current.Controls
                 If child.ContainsFocus Then
                     If (child.Focused) Then
@@ -101,6 +103,7 @@ Public Class DetailPanel1
                     End If
                 End If
             Next
+            If current Is previous Then Exit While
         End While
         If Not (IsNothing(found)) Then
             current = found
