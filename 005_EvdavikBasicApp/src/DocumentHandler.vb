@@ -227,7 +227,7 @@ Public Class DocumentHandler
                 'Try to read the stream:
                 str = filetype.CreateStream(filename, OpenReadOnly, IO.FileMode.Open)
                 If Not OpenReadOnly And Not str.CanWrite Then
-                    If Central.Instance.Get(Of IConsole)(Sole.Console).Question(String.Format(Central.Instance.Get(Of ILocalizeString)(Sole.Translator)("FileOpenReadonly"), filename), ConsoleResult.YesNo, ConsoleCategory.Question) = ConsoleResult.Abort Then
+                    If Central.Instance.Get(Of IConsole)(Sole.Console).Question(String.Format(Central.Instance.Get(Of ILocalizeString)(Sole.Translator)("FileOpenReadonly"), filename), ConsoleResult.YesNo, ConsoleCategory.Question) = ConsoleResult.No Then
                         str.Close(True)
                         Exit Sub
                     End If
@@ -311,6 +311,7 @@ Public Class DocumentHandler
         ' the save had worked. No or Cancel return False.
         If PrepareSaveDocument() = False Then Return MessageBox.Show(Central.Instance.Get(Of ILocalizeString)(Sole.Translator)("DiscardChanges"), Message.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes
         Dim success As Boolean = False
+        Dim mys As IBaseStream = Nothing
         Try
             m_MainWindow.BeginWaitCursor()
             If (filetype Is Nothing) OrElse (TypeOf (filetype) Is GenericFileType) Then
@@ -339,7 +340,7 @@ Public Class DocumentHandler
                 End If
                 str = m_stream.Open(True)
             Else
-                Dim mys As IBaseStream = filetype.CreateStream(filename, False, IO.FileMode.Create)
+                mys = filetype.CreateStream(filename, False, IO.FileMode.Create)
                 str = mys.Open(True)
             End If
             Dim mydoc As Object = m_CurrentDocument.Document
@@ -363,6 +364,7 @@ Public Class DocumentHandler
             m_MainWindow.EndWaitCursor()
             m_MainWindow.HideSplash()
             Central.Instance.Get(Of IErrorHandler)(Sole.ErrorHandler).ReportError(New IO.IOException(filename, ex))
+            If mys IsNot Nothing Then mys.Close(True)
         Finally
             m_MainWindow.EndWaitCursor()
         End Try
