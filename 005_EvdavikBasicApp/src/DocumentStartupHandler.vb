@@ -62,7 +62,7 @@ Friend Module DocumentStartupHandler
     ''' <summary>
     ''' Returns the path to work on. When GetLocation gives an empty string, no copy is made and the
     ''' renamed path in the original folder may not exist. Otherwise the original is copied over any
-    ''' existing file; a failed copy is reported and the path is still returned.
+    ''' other existing file; a failed copy is reported and the path is still returned.
     ''' </summary>
     Private Function GenerateFilePath(originalFilePath As String, options As FileHandlingOptions) As String
         Dim originalFileName = Path.GetFileName(originalFilePath)
@@ -75,7 +75,9 @@ Friend Module DocumentStartupHandler
         Dim actualPath = Path.Combine(location, actualFile)
 
         Try
-            File.Copy(originalFilePath, actualPath, True)
+            If Not String.Equals(Path.GetFullPath(originalFilePath), Path.GetFullPath(actualPath), StringComparison.OrdinalIgnoreCase) Then
+                File.Copy(originalFilePath, actualPath, True)
+            End If
         Catch ex As Exception
             Instance.Get(Sole.ErrorHandler).ReportError(New LocalUserUIException(ex))
         End Try
