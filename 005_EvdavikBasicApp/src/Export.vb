@@ -19,28 +19,28 @@ Public Class Export
             m_program.BeginWaitCursor()
             Dim fnode = m_program.CurrentNode
             If fnode IsNot Nothing Then
-                Dim gr = NavBase.Program.MainWindow.CreateGraphics
-                ' When a table is selected only that table is exported; otherwise every table of
-                ' the node is.
-                If fnode.IsTableSelected Then
-                    excelexport.ExportTable(gr, fnode.GetSelectedTable, doc)
-                Else
-                    ' The first table's export returns the info that the later tables are added
-                    ' to; tables without rows are skipped.
-                    Dim tris = fnode.GetTables()
-                    If tris.Length > 0 Then
-                        Dim info As excelexport.ExportInfo = Nothing
-                        If tris(0).GetTable.rows.Count > 0 Then
-                            info = excelexport.ExportTable(gr, tris(0).GetTable, doc)
-                        End If
-                        For i = 1 To tris.Length - 1
-                            If tris(i).GetTable.rows.Count > 0 Then
-                                excelexport.ExportTable(info, gr, tris(i).GetTable, doc)
+                Using gr = NavBase.Program.MainWindow.CreateGraphics
+                    ' When a table is selected only that table is exported; otherwise every table of
+                    ' the node is.
+                    If fnode.IsTableSelected Then
+                        excelexport.ExportTable(gr, fnode.GetSelectedTable, doc)
+                    Else
+                        ' The first table's export returns the info that the later tables are added
+                        ' to; tables without rows are skipped.
+                        Dim tris = fnode.GetTables()
+                        If tris.Length > 0 Then
+                            Dim info As excelexport.ExportInfo = Nothing
+                            If tris(0).GetTable.rows.Count > 0 Then
+                                info = excelexport.ExportTable(gr, tris(0).GetTable, doc)
                             End If
-                        Next
+                            For i = 1 To tris.Length - 1
+                                If tris(i).GetTable.rows.Count > 0 Then
+                                    excelexport.ExportTable(info, gr, tris(i).GetTable, doc)
+                                End If
+                            Next
+                        End If
                     End If
-                End If
-                gr.Dispose()
+                End Using
             End If
         Catch ex As Exception
             Central.Instance.Get(Of IErrorHandler)(Sole.ErrorHandler).ReportError(ex)
@@ -59,15 +59,15 @@ Public Class Export
                 Dim r = fnode.GetTreeReport(ca)
                 r.SetDocument(fnode.Document)
                 r.SetData()
-                Dim g = NavBase.Program.MainWindow.CreateGraphics
-                Dim a = New RenderLayoutArgs(g, 600, 2000, 0, False, False)
+                Using g = NavBase.Program.MainWindow.CreateGraphics
+                    Dim a = New RenderLayoutArgs(g, 600, 2000, 0, False, False)
 
-                ' Each statement is rendered against the main window's graphics before DocxCreator
-                ' reads the report.
-                For Each s In r.Statements
-                    s.render(a)
-                Next
-                g.Dispose()
+                    ' Each statement is rendered against the main window's graphics before DocxCreator
+                    ' reads the report.
+                    For Each s In r.Statements
+                        s.render(a)
+                    Next
+                End Using
 
                 Dim word = New DocxCreator(r)
                 ' When NewFile returns False, no document is created or shown.
