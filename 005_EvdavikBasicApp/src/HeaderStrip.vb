@@ -29,18 +29,18 @@ Public Class HeaderStrip
         End If
         ' AppName already falls back to the program name, so this skips only when both are empty.
         If Not String.IsNullOrEmpty(AppName) Then
-            Using fnt As New Font("Verdana", 8.25!, FontStyle.Bold)
+            Using fnt As New Font("Verdana", 8.25!, FontStyle.Bold), br As New SolidBrush(m_AppNameForeground)
                 Dim size As SizeF = e.Graphics.MeasureString(AppName, fnt)
                 ' Right aligned 5 px from the edge, so a width of 380 and text 100 px wide put it
                 ' at x 275.
-                e.Graphics.DrawString(AppName, fnt, New SolidBrush(m_AppNameForeground), Me.ClientSize.Width - size.Width - 5, 0)
+                e.Graphics.DrawString(AppName, fnt, br, Me.ClientSize.Width - size.Width - 5, 0)
             End Using
         End If
 
-        Using fnt As New Font("Verdana", 10.0!, FontStyle.Bold)
+        Using fnt As New Font("Verdana", 10.0!, FontStyle.Bold), br As New SolidBrush(m_HeaderForeground)
             ' Until HeaderForeground is set, the color is Color.Empty with zero alpha, so the text
             ' stays invisible.
-            e.Graphics.DrawString(m_HeaderText, fnt, New SolidBrush(m_HeaderForeground), 16, 16)
+            e.Graphics.DrawString(m_HeaderText, fnt, br, 16, 16)
         End Using
     End Sub
     ''' <summary>
