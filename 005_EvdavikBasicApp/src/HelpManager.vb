@@ -94,6 +94,8 @@ Public Class HelpManager
          End If
       End If
 
+      If node Is Nothing Then Return
+
       ' No page from IHelpPage: fall back to a HelpAttribute declared on the node's own class, not
       ' inherited ones.
       If String.IsNullOrEmpty(page) Then
