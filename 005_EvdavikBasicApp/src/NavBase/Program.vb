@@ -352,7 +352,7 @@ Namespace Global.NavBase
 					' asked on every further failure. Answering NO stops the loop; any other
 					' answer starts the main window again. errorcount is never reset.
 					If errorcount > 3 Then
-						success = Not (Central.Instance.Get(Sole.LocaleConsole).Question("MultipleErrors", ConsoleResult.YES_NO, ConsoleCategory.QUESTION) = ConsoleResult.NO)
+						success = (Central.Instance.Get(Sole.LocaleConsole).Question("MultipleErrors", ConsoleResult.YES_NO, ConsoleCategory.QUESTION) = ConsoleResult.NO)
 					End If
 				End Try
 			Loop
@@ -485,7 +485,7 @@ Namespace Global.NavBase
 			End If
 			CType(MainWindow, PagedFrameWindow).SaveSettings()
 			Application.Exit()
-			Return False
+			Return True
 		End Function
 
 		''' <summary>
@@ -516,7 +516,7 @@ Namespace Global.NavBase
 		End Sub
 
 		Public Sub CmdRefresh()
-			CurrentNode.Refresh()
+			If CurrentNode IsNot Nothing Then CurrentNode.Refresh()
 		End Sub
 
 		''' <summary>
