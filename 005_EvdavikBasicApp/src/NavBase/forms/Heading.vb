@@ -26,6 +26,14 @@ Namespace Global.NavBase.forms
             AddHandler ImageStripChanged, AddressOf OnImageStripChanged
             AddHandler HomeImageChanged, AddressOf OnHomeImageChanged
             AddHandler PathControl1.PathClicked, AddressOf OnPathClicked
+            AddHandler HomeBox.Click, AddressOf PictureBoxDefault_Click
+            AddHandler Me.Disposed, AddressOf OnHeadingDisposed
+        End Sub
+
+        Private Sub OnHeadingDisposed(sender As Object, e As EventArgs)
+            RemoveHandler BaseColorChanged, AddressOf OnBaseColorChanged
+            RemoveHandler ImageStripChanged, AddressOf OnImageStripChanged
+            RemoveHandler HomeImageChanged, AddressOf OnHomeImageChanged
         End Sub
 
         <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
