@@ -14,8 +14,6 @@ Partial Public Class NumberFormatPage
 		'register apply clicked to save the data scanned here
 		AddHandler form.ApplyClicked, AddressOf OnApply
 
-		ListBox1.SelectedIndex = 0
-
 		Dim T = Central.Instance.Get(Of ILocalizeString)(Sole.Translator)
 		Text = T("Settings.Numberformats")
 		LCurrency.Text = T("Settings.Currency")
@@ -29,6 +27,8 @@ Partial Public Class NumberFormatPage
 		ExponentBox.Items.Add(T("Number.NoExponent"))
 		ExponentBox.Items.Add(T("Number.TExponent"))
 		ExponentBox.Items.Add(T("Number.MExponent"))
+
+		ListBox1.SelectedIndex = 0
 
 	End Sub
 
