@@ -58,6 +58,7 @@ Public Class OptionsPageManager
         Else
             RaiseEvent OptionsCancel()
         End If
+        form.Dispose()
     End Sub
 
     ''' <summary>
@@ -88,6 +89,7 @@ Public Class OptionsPageManager
         Else
             RaiseEvent OptionsCancel()
         End If
+        form.Dispose()
     End Sub
 
     Public Event AddOptions(ByVal tc As TabControl, ByVal form As Evdavik.Documents.IFormOptions)

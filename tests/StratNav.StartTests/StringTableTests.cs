@@ -134,21 +134,24 @@ namespace StratNav.Tests
 		static void ResultRequests_()
 		{
 			NewDocument();
-			DataGridView grid = null;
+			List<string> columns = null, labels = null, values = null;
 			P.Answer(f =>
 			{
 				var tabs = ProgramHost.All(f).OfType<TabControl>().First();
 				tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().Single(t => t.Text == "Ergebnisse");
 				Application.DoEvents();
-				grid = ProgramHost.All(tabs.SelectedTab).OfType<DataGridView>().Single();
+				var grid = ProgramHost.All(tabs.SelectedTab).OfType<DataGridView>().Single();
+				// read while the dialog is open: it is disposed when it closes
+				columns = grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.HeaderText).ToList();
+				labels = grid.Rows.Cast<DataGridViewRow>().Select(r => "" + r.Cells["Label"].Value).ToList();
+				values = grid.Rows.Cast<DataGridViewRow>().SelectMany(r => r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => "" + c.FormattedValue)).ToList();
 				f.DialogResult = DialogResult.Cancel;
 				return true;
 			});
 			P.Command("EditOptions");
-			var columns = P.Ui(() => grid.Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.HeaderText).ToList());
 			Assert.Empty(columns.Intersect(new[] { "__options__", "AnyStatic", "IsEmpty" }));
-			Assert.Contains("Ergebnis vor Steuern", P.Ui(() => grid.Rows.Cast<DataGridViewRow>().Select(r => "" + r.Cells["Label"].Value).ToList()));
-			Assert.DoesNotContain("ErgebnisVorSteuer", P.Ui(() => grid.Rows.Cast<DataGridViewRow>().SelectMany(r => r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => "" + c.FormattedValue)).ToList()));
+			Assert.Contains("Ergebnis vor Steuern", labels);
+			Assert.DoesNotContain("ErgebnisVorSteuer", values);
 		}
 	}
 
