@@ -36,7 +36,9 @@ Public Class TabbedControl
 #End Region
 
     Private Sub OnCultureChanged() Implements ICultureChanged.OnCultureChanged
-        Text = Central.Instance.Get(Of ILocalizeString)(Sole.Translator)(PageCreator.Text)
+        If Not PageCreator Is Nothing Then
+            Text = Central.Instance.Get(Of ILocalizeString)(Sole.Translator)(PageCreator.Text)
+        End If
     End Sub
 
     Public Sub OnTabFirstSelected(ByVal form As Evdavik.Documents.IFormOptions, ByVal doc As Evdavik.Documents.IDocument)
