@@ -14,7 +14,7 @@ Public Class ThrottledToolTipHandler
         _tooltipManager = tooltipManager
         _caption = caption
         _timer = New Timers.Timer
-        _timer.Enabled = True
+        _timer.Enabled = False
         ' Delay in milliseconds between the pointer entering and the tooltip being set.
         _timer.Interval = 500
         ' AutoReset reapplies the caption every 500 ms while the pointer stays, so a caption from
