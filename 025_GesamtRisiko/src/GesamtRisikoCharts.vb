@@ -58,7 +58,9 @@ Public Class GesamtRisikoChart
     End Sub
 
     Protected Overrides Sub DrawChartBackground(ByVal g As System.Drawing.Graphics)
-        g.FillRectangle(BlendBrush(blend, chartrect, LinearGradientMode.Vertical), chartrect)
+        Using bg As Brush = BlendBrush(blend, chartrect, LinearGradientMode.Vertical)
+            g.FillRectangle(bg, chartrect)
+        End Using
     End Sub
 
     Protected Overrides Function BarBrush(ByVal value As Double, ByVal r As RectangleF) As Brush
@@ -238,7 +240,9 @@ Public Class GesamtRisikoChart
                         g.FillRectangle(fillbrush, p_bar)
                         g.DrawRectangle(Pens.Black, Rectangle.Round(p_bar))
                         If m_chartrows(0).Text(CInt(f)) <> "" Then
-                            g.DrawString(m_chartrows(0).Text(CInt(f)), New Font("Verdana", 10, FontStyle.Bold), Brushes.Black, p_bar, sf)
+                            Using fbar As Font = New Font("Verdana", 10, FontStyle.Bold)
+                                g.DrawString(m_chartrows(0).Text(CInt(f)), fbar, Brushes.Black, p_bar, sf)
+                            End Using
 
                         End If
                     End If
@@ -270,9 +274,12 @@ Public Class GesamtRisikoChart
                     End If
 
                     lasttop = p_bar.Top
+                    fillbrush.Dispose()
                 Next
             End Using
         End Using
+        f60.Dispose()
+        sf.Dispose()
     End Sub
 
     Public Overrides Sub render(ByVal g As Graphics, ByVal pagewidth As Single, ByVal firstpageheight As Single, ByVal defaultpageheight As Single, Optional ByVal printing As Boolean = False)
@@ -328,7 +335,7 @@ Public Class RenderFinanzzahlen
 
     Private Sub RenderLine(ByVal table As Evdavik.Elements.Table.TableDef, ByVal name As String, ByVal content As String)
         If content Is Nothing Then content = String.Empty
-        content.Trim()
+        content = content.Trim()
 
         Dim tr As Evdavik.Elements.Table.TableRow = table.AddRow()
         tr.AddCell(name)
