@@ -63,6 +63,7 @@ Public Class FormVersion
       Me.DialogResult = DialogResult.Cancel
     End If
     m_filename = DLFrm.filename.FullName
+    DLFrm.Dispose()
     Me.Close()
   End Sub
 
