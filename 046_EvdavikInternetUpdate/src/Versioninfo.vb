@@ -71,6 +71,7 @@ Public Class Versioninfo
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Equal only when all four fields match.
+        If Not TypeOf obj Is Evdavik.InternetUpdate.Versioninfo Then Return False
         Return Me.CompareTo(obj) = 0
     End Function
 End Class
