@@ -235,26 +235,27 @@ Partial Public Class AnpassungLine
     ''' the first table column.
     ''' </summary>
     Private Sub Note_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Note.Click
-        Dim af As New AttachmentForm
-        af.links = New AttachmentListe
-        If Not m_att Is Nothing Then
-            For Each elem As String In m_att.items
-                af.links.Add(New EncString(elem))
-            Next
-        End If
-        Dim lrf As New AttachmentRowsetFormatter(af.links, af.HeadedTable1, af.toolbar)
-
-        If (af.ShowDialog() = Windows.Forms.DialogResult.OK) Then
-            ' If there were no attachments and none were added, m_att stays Nothing instead of
-            ' becoming an empty list.
-            If (m_att Is Nothing And lrf.Rowset.Count = 0) Then
-                Return
+        Using af As New AttachmentForm
+            af.links = New AttachmentListe
+            If Not m_att Is Nothing Then
+                For Each elem As String In m_att.items
+                    af.links.Add(New EncString(elem))
+                Next
             End If
-            m_att = New Evdavik.Attachments.AttList
-            For index As Integer = 0 To lrf.matrix.Rows - 1
-                m_att.Add(CType(CType(lrf.matrix, Evdavik.Elements.Table.BaseTableMatrix).item(index, 0).Value, String))
-            Next
-        End If
+            Dim lrf As New AttachmentRowsetFormatter(af.links, af.HeadedTable1, af.toolbar)
+
+            If (af.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                ' If there were no attachments and none were added, m_att stays Nothing instead of
+                ' becoming an empty list.
+                If (m_att Is Nothing And lrf.Rowset.Count = 0) Then
+                    Return
+                End If
+                m_att = New Evdavik.Attachments.AttList
+                For index As Integer = 0 To lrf.matrix.Rows - 1
+                    m_att.Add(CType(CType(lrf.matrix, Evdavik.Elements.Table.BaseTableMatrix).item(index, 0).Value, String))
+                Next
+            End If
+        End Using
     End Sub
 
     Public Property AttList() As Evdavik.Attachments.AttList
