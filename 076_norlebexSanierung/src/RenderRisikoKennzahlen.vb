@@ -162,6 +162,7 @@ Public Class RenderRisikoKennzahlen
                 ' Year 0 uses the equity of the last actual annual statement.
                 If years(i) > 0 Then
                     ekresult = finding.Result("Eigenkapital", years(i) - 1, alt(i))
+                    ek = Double.NaN
                     If ekresult IsNot Nothing Then
                         ek = CType(ekresult, Global.Evdavik.DropZone.Summary).mw
                     End If
@@ -171,7 +172,11 @@ Public Class RenderRisikoKennzahlen
 
                 ' Coverage is available equity divided by the capital need of the same column.
                 ' Example: 300,000 / 200,000 shows 150.0%.
-                c = r1.AddCell(String.Format("{0:0.0%}", ek / SaniDocument.RAC_(niveau, result)))
+                If Double.IsNaN(ek) Then
+                    c = r1.AddCell("")
+                Else
+                    c = r1.AddCell(String.Format("{0:0.0%}", ek / SaniDocument.RAC_(niveau, result)))
+                End If
             End If
             c.align = ContentAlignment.MiddleRight
         Next
