@@ -327,7 +327,7 @@ Public Class JahresabschlussNode
         Dim container As Evdavik.Properties.PropertyProvider = Me.CreatePlanErwartungswerte()
         ' The property-changed event can arrive before control() was ever called, so the form
         ' may not exist yet.
-        If form Is Nothing Then CreateForm()
+        If form Is Nothing Then control()
         Dim ja As Evdavik.BaseCtrl.GenericJABox
         For Each ja In form.m_boxes
             For Each c As Control In ja.Controls
