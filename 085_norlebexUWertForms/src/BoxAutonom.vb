@@ -44,10 +44,11 @@ Public Class BoxAutonom
         Me.CheckBox1.Checked = Me.m_data.ZEQAnpassen
     End Sub
     ''' <summary>
-    ''' Only stores the flag; unlike the percent fields, EKKChanged is not raised here.
+    ''' Stores the flag and, like the percent fields, raises EKKChanged.
     ''' </summary>
     Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         Me.m_data.ZEQAnpassen = Me.CheckBox1.Checked
+        RaiseEvent EKKChanged()
     End Sub
 
     ''' <summary>
