@@ -89,7 +89,7 @@ Public Class BoxKapitalkosten
         Label34.Text = tr("VC.Risikoprämie(PD)")
         Label35.Text = tr("VC.Risikoprämie(1)")
         Label28.Text = tr("VC.FaktorgewichtFremdkapitalkosten")
-        Label32.Text = tr("VC.FaktorgewichtFremdkapitalkosten")
+        Label32.Text = tr("VC.FaktorgewichtEigenkapitalkosten")
     End Sub
 
     Public Sub New()
