@@ -46,8 +46,8 @@ Partial Class BoxMultiplikator
         '
         'errorProvider1
         '
-        Dim component As New System.ComponentModel.Container()
-        Dim errorProvider1 As New System.Windows.Forms.ErrorProvider(component)
+        Me.components = New System.ComponentModel.Container()
+        Dim errorProvider1 As New System.Windows.Forms.ErrorProvider(Me.components)
         '
         'Multiplikatoransatz
         '
