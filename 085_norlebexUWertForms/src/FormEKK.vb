@@ -73,6 +73,7 @@ Public Class FormEKK
             Controls.Remove(m_editor)
             Dim box As IEKKBox = m_editor
             RemoveHandler box.EKKChanged, AddressOf OnEKKChanged
+            m_editor.Dispose()
             m_editor = Nothing
         End If
         Dim item As EKKItem = DirectCast(EKKTyp.SelectedItem, EKKItem)
