@@ -29,7 +29,9 @@ Public Class RRProfilChart
     CType(Me.YAxis, AxisDef).includezero = True
   End Sub
   Protected Overrides Sub DrawChart(g As System.Drawing.Graphics)
-    g.FillRectangle(New System.Drawing.SolidBrush(Drawing.Color.FromArgb(247, 232, 213)), Me.chartrect)
+    Using hintergrund As New System.Drawing.SolidBrush(Drawing.Color.FromArgb(247, 232, 213))
+      g.FillRectangle(hintergrund, Me.chartrect)
+    End Using
     g.DrawRectangle(Drawing.Pens.Black, chartrect.X, chartrect.Y, chartrect.Width, chartrect.Height)
     Dim linienFarbe As New Drawing.Pen(Drawing.Color.Gray)
     linienFarbe.DashStyle = Drawing.Drawing2D.DashStyle.Dash
@@ -41,6 +43,7 @@ Public Class RRProfilChart
     If Single.IsNaN(line2) = False And line2 < CType(Me.YAxis, AxisDef).maxvalue Then
       g.DrawLine(linienFarbe, chartrect.Left, chartrect.Top + Me.YAxis.ScaleValue(line2), chartrect.Right, chartrect.Top + Me.YAxis.ScaleValue(line2))
     End If
+    linienFarbe.Dispose()
     For Each pnt As pointdata In m_data
       ' The square is centred on the scaled point. Subtracting the radius moves its corner up and
       ' left by 7 pixels.
