@@ -20,8 +20,8 @@ Public Class RenderMarakonHelp
     _CentralServices.Translator(Central.Instance)("VC.FeldB_Text_1") & _CentralServices.Translator(Central.Instance)("VC.FeldB_Text_2"),
     _CentralServices.Translator(Central.Instance)("VC.FeldC_Text_1") & _CentralServices.Translator(Central.Instance)("VC.FeldC_Text_2"),
     _CentralServices.Translator(Central.Instance)("VC.FeldD_Text_1") & _CentralServices.Translator(Central.Instance)("VC.FeldD_Text_2"),
-    _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_1") & _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_2"),
-    _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_3") & _CentralServices.Translator(Central.Instance)("VC.FeldF_Text_1"),
+    _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_1") & _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_2") & _CentralServices.Translator(Central.Instance)("VC.FeldE_Text_3"),
+    _CentralServices.Translator(Central.Instance)("VC.FeldF_Text_1"),
     _CentralServices.Translator(Central.Instance)("VC.FeldG_Text_1")
     }
 
