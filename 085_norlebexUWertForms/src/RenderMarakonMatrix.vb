@@ -108,6 +108,7 @@ Public Class RMarakonChart
         g.Restore(gs)
         'MarktumfeldLineTextEnd
         Dim spc As SizeF = g.MeasureString("88", mfl)
+        mfl.Dispose()
         Dim sf As New StringFormat
         sf.Alignment = StringAlignment.Center
         Dim i As Integer = 0
@@ -117,7 +118,7 @@ Public Class RMarakonChart
             Dim px As Single = Math.Min(XAxis.maxvalue, Math.Max(XAxis.minvalue, p.x))
             Dim py As Single = Math.Min(YAxis.maxvalue, Math.Max(YAxis.minvalue, p.y))
 
-            Dim rec As New RectangleF(Me.chartrect.Left + Me.XAxis.ScaleValue(px) - p.radius, Me.chartrect.Top + Me.YAxis.ScaleValue(py) - p.radius, 3 * p.radius, 3 * p.radius)
+            Dim rec As New RectangleF(Me.chartrect.Left + Me.XAxis.ScaleValue(px) - p.radius, Me.chartrect.Top + Me.YAxis.ScaleValue(py) - p.radius, 2 * p.radius, 2 * p.radius)
             Dim b As New Ball(Color.Orange, Color.Red)
             b.Draw(g, rec)
             If (rec.Height > spc.Height) Then
@@ -298,6 +299,8 @@ Public Class RMarakonChart
             sf.LineAlignment = StringAlignment.Near
             g.DrawString("Modell langfristig nicht auswertbar, wenn die Quotient von WACC und Wachstum/Rendite-Verhältnis kleiner als Marktwachstum", f, Brushes.Red, Me.chartrect, sf)
         End If
+        f.Dispose()
+        p.Dispose()
 
     End Sub
 End Class
