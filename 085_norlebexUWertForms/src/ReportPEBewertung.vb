@@ -96,6 +96,7 @@ Public Class ReportPEBewertung
 	
 		Public Sub SetDocument(doc As Documents.IDocument) Implements Render.IRenderDocument.SetDocument
 			m_doc = New uwdocument(doc)
+			SetData(m_doc, CType(m_mix Mod 2, UWertAlternative))
 		End Sub
 	
 		Public Property Alternative As Integer Implements Aggr.IAlternativeChild.Alternative
