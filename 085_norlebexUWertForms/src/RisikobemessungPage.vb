@@ -95,6 +95,7 @@ Public Class RisikobemessungPage
     End Sub
 
     Public Sub OnApply(ByVal bok As Boolean)
+        If unt Is Nothing OrElse unt.doc Is Nothing OrElse unt.Wachstum Is Nothing Then Return
 
         ' A refused entry (marked on its box) leaves the stored value as it was.
         Dim v As Double
