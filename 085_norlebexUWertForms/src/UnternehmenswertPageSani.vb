@@ -30,7 +30,8 @@ Public Class UnternehmenswertPageSani
 
   Public Sub OnApply(ByVal bok As Boolean)
     ' Each box writes its current value into the matching field of the uw handed to the
-    ' constructor.
+    ' constructor, if one was given.
+    If uw Is Nothing Then Return
     S0.GetDoubleValue(uw.steuersatz0)
     S0b.GetDoubleValue(uw.steuersatz0b)
     Pensionskostensatz.GetDoubleValue(uw.pensionskostensatz)
