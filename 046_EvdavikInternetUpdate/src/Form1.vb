@@ -46,6 +46,7 @@ If pr.productversion IsNot Nothing Then
       If StartInstall(x.FileName) Then Application.Exit()
     End If
   End If
+  x.Dispose()
 Else
   MessageBox.Show(pr.message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
 End If
