@@ -175,5 +175,35 @@ namespace StratNav.Tests
 			var rf = new RFEffect(new[] { Arma21("Marge", ("a1", 1), ("a3", 1), ("ay", 1), ("T", 3)) }, null, Years);
 			Assert.Equal(110000, Zinsaufwand(rf, 2).mw, 6);
 		}
+
+		[Fact]
+		public void MetaRandomWalkAddsTheDrawnDriftEveryYear()
+		{
+			// Y(t) = a0 + Y(t-1) without noise, a0 drawn from a fixed distribution at 1%: 5% + 3 * 1% = 8% in year 2
+			var chain = new RFProcessChain(new RFMetaRandomWalkDrift(), new RFNormal());
+			chain.Add(new RFProcessDirect());
+			chain.Add(new RFNoFormula());
+			chain.Add(new RFLimitUnlimited());
+			var param = new RFParameterSet();
+			chain.Validate(param);
+			param["sigma"] = 0.0;
+			param["Y", -1, ParamType.Double] = 0.05;
+			var reg = (Evdavik.Distribution.Distributions)Central.Instance.Get(Evdavik.Distribution.Sole.Distributions);
+			if (reg.GetSafe("fix") == null) reg.Register(new Evdavik.Distribution.Fix());
+			param["a0", ParamType.Cabinet] = new Evdavik.Distribution.Cabinet { FixedValue = 0.01 };
+			var rf = new RFEffect(new[] { new RFProcessArg("Marge", param, chain, -4, Years) }, null, Years);
+			Assert.Equal(80, Zinsaufwand(rf, 2).mw, 6);
+		}
+
+		[Fact]
+		public void StoredYearlyListShorterThanTheYearsIsFilledUpToTheLastYear()
+		{
+			// a plain list of two years for Y, which the random walk starts in year -1
+			var param = new RFParameterSet();
+			param.SetList("Y", ParamType.Double, new System.Collections.Generic.List<double> { 1, 2 });
+			new RFProcessChain(new RFRandomWalk(), new RFNormal()).Validate(param);
+			Assert.Equal(2.0, (double)param["Y", 1, ParamType.Double]);
+			Assert.Equal(0.0, (double)param["Y", FormRFProcess.T - 1, ParamType.Double]);
+		}
 	}
 }
