@@ -212,5 +212,21 @@ namespace StratNav.Tests
             Assert.False(sd.MitNiveau());
             Assert.Equal(7, sd.Normal(0.05, 3, 7), 9);
         }
+
+        [Fact]
+        public void RiskMeasuresWithoutSpreadAreTheirLimit()
+        {
+            // the quantile is the mean: VaR is minus the mean, the distance of mean and quantile (DVaR) is 0
+            Assert.Equal(-3, Risikomass.CreateRisikomass(RisikomassTyp.var).Normal(0.05, 3, 0), 9);
+            Assert.Equal(0, Risikomass.CreateRisikomass(RisikomassTyp.dvar).Normal(0.05, 3, 0), 9);
+        }
+
+        [Fact]
+        public void RiskAmountsOfARiskBaseTheRunDidNotRecordAreUnknown()
+        {
+            var uw = new UWDocument(Simuliert());
+            uw.UWParameter.risikobezug = "Jahresueberschuss";
+            Assert.True(double.IsNaN(new Risikomengen(uw, uw.SimResultAlternative(0), false).EinjahresRisikomenge(0)));
+        }
     }
 }
