@@ -170,6 +170,18 @@ namespace StratNav.Tests
             Assert.NotEmpty(view.Graph.Edges);
         }
 
+        /// <summary>The static valuation's purchase price the EBIT finances: without EBIT and without net bank debt nothing is financed.</summary>
+        [Fact]
+        public void StaticFinancingWithoutEBITIsZero()
+        {
+            var doc = Dokument();
+            doc.Get(JA.ISTJAHRESABSCHLUESSE).letzter()["materialaufwand"] = 1000; // EBIT 0
+            var uw = new UWDocument(doc);
+            var m = uw.UWParameter.Multiplikator; m.MUmsatz = 1; m.MGewinnNachSteuern = 0; m.ZDGMax = 2; // value: the sales 1000
+            string msg = null;
+            Assert.Equal(0, new UWMultiplikatorStatisch(uw, 0).PEFinanzierungStatisch(ref msg));
+        }
+
         [Fact]
         public void ConstantDiscountCompoundsOverTheYears()
         {
