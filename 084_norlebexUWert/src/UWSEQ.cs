@@ -57,7 +57,7 @@ namespace norlebex.UWert
 
                 l.Add(new UWLine(c["VC.UnternehmenswertNachSicherheitsäquivalenz-Ansatz"], Unternehmenswert()) { style = "result" });
             } else
-                l.Add(new UWLine(c["VC.WertDerZahlungenNachSicherheitsäquivalenz-Ansatz"], Unternehmenswert()) { style = "result" });
+                l.Add(new UWLine(c["VC.UnternehmenswertNachSicherheitsäquivalenz-Ansatz"], Unternehmenswert()) { style = "result" });
 
             if (u.PersoenlicheSteuer.Enabled)
             {
