@@ -83,6 +83,23 @@ namespace StratNav.Tests
 			Assert.Equal(new[] { "Unternehmenswert", "WACC-Art", "Risikomaß", "Ergebnisbezug", "Risikobezug", "blockweise", "Pensionskosten", "PD-Anpassung" },
 				P.Ui(() => ProgramHost.All(Page()).OfType<DataGridView>().Single().Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText)));
 		}
+
+		/// <summary>"Bewertungsvarianten": a click on a column header before the run (nothing to sort yet) leaves the grid as it is.</summary>
+		[Fact]
+		public void Bewertungsvarianten_HeaderClickBeforeTheRun() => F.Run(GetType(), nameof(BewertungsvariantenHeaderClick_));
+		static void BewertungsvariantenHeaderClick_()
+		{
+			NewDocument();
+			P.Select("Bewertungsvarianten");
+			P.Ui(() =>
+			{
+				var grid = ProgramHost.All(Page()).OfType<DataGridView>().Single();
+				var source = grid.DataSource;
+				typeof(DataGridView).GetMethod("OnColumnHeaderMouseClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+					.Invoke(grid, new object[] { new DataGridViewCellMouseEventArgs(0, -1, 0, 0, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)) });
+				Assert.Same(source, grid.DataSource);
+			});
+		}
 	}
 
 	/// <summary>The second configuration's "Trendcharts" page takes the document's view settings (its charts are Mono's limit).</summary>

@@ -158,6 +158,27 @@ namespace StratNav.Tests
             Assert.DoesNotContain("NaN", Wert(3, "Variationskoeffizient"));
         }
 
+
+        /// <summary>Over-indebted in every run (abort condition "Ueberschuldung"): the WACC report's default probability up to the terminal value is 100 %, cumulated and per year.</summary>
+        [Fact]
+        public void CertainDefaultIsACertainDefaultEveryYear()
+        {
+            var doc = Dokument();
+            doc.Get(Evdavik.Aggr.SimResult.AC).AbortCondition = "Ueberschuldung";
+            foreach (var ja in doc.Get(JA.PLANJAHRESABSCHLUESSE)) ja["eigenkapital"] = -100;
+            new RunSimulation(new UWertFrame(), doc, new Evdavik.Framework.Simulation.SimSettings(100, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.95 }))).Run();
+            if (Central.Instance.Get(Sole.Catalog)?.ContainsElement("TELDAREL.RConst") != true) Central.Instance.Set(Sole.Catalog, (IReadOnlyCatalog)new RConst());
+            var uw = new UWDocument(doc);
+            var r = new norlebex.UWert.Reports.RenderOutcomeParameter(new norlebex.UWert.Reports.OutcomeReport1WACC(uw, new norlebex.UWert.Reports.FormulasWACC(uw, 0)));
+            r.SetData(uw, 0);
+            using (var bmp = new System.Drawing.Bitmap(10, 10))
+            using (var g = System.Drawing.Graphics.FromImage(bmp))
+                r.RenderTable(new Evdavik.Render.RenderLayoutArgs(g, 600, 800, 800, true));
+            var rows = r.table.TextString('|').Split('\n');
+            foreach (var label in new[] { "Kumulierte Ausfallwahrscheinlichkeit", "Durchschnittliche jährliche Ausfallwahrscheinlichkeit" })
+                Assert.Equal(1.0.ToString("0.0%"), rows.Single(l => l.StartsWith(label)).Split('|').Last().Trim());
+        }
+
         [Fact]
         public void InvestigateShowsTheCalculationGraphOfTheRiskPremium()
         {
