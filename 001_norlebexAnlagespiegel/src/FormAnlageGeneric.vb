@@ -18,6 +18,7 @@ Public Class FormAnlageGeneric
 
   Public Sub New()
     MyBase.New()
+    InitializeComponent()
     AfaPercent.NumberFormat = CType(teldarel.common.currency.percentoneoptionaldigit, INumberConvertible(Of Double))
   End Sub
 
