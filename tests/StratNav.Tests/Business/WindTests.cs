@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using Evdavik;
+using Evdavik.Destiny;
 using Evdavik.Documents;
 using Evdavik.Framework.Katalog;
 using norlebex.IZ;
@@ -106,6 +107,24 @@ namespace StratNav.Tests
 			Assert.Equal(0, InternerZinsfuss.Barwert(fcf, inv, iz, 0.25), 6);
 			// at 5 % discounting the project is worth 11.56
 			Assert.Equal(11.56, InternerZinsfuss.Barwert(fcf, inv, 0.05, 0.25), 2);
+		}
+
+		/// <summary>
+		/// A cluster commissioned on 1 April (0.75 of the year after it), the market price rising from 48 to 64 over the year past the
+		/// minimum price 50 at 0.125, one unit of capacity in both years, wind 1: before commissioning the mean of max(50, price) over
+		/// [0, 0.25] is 50.5, after it the market price's mean over [0.25, 1] is 58, so 0.25 * 50.5 + 0.75 * 58 = 56.125.
+		/// </summary>
+		[Fact]
+		public void TurnoverAfterMidYearCommissioningTakesTheHigherMarketPrice()
+		{
+			ISampler Capacity() { var c = new SchadensverteilungCluster.ClusterBuffer(1, null); c.PerCluster[0] = 1; return c; }
+			ISampler Value(double x) => new SimpleSampler(null) { number = x };
+			var rp = new RandomParameter { PeriodicPolls = new IPoll[]
+				{ new PeriodSample(new[] { Capacity(), Value(48), Value(1) }), new PeriodSample(new[] { Capacity(), Value(64), Value(1) }) } };
+			rp.SetPeriod(1);
+			var umsatz = new TurnoverDailyPerSzenario(1, new Int<Dispenser>(2), new Int<Dispenser>(0), new Int<Dispenser>(1),
+				new[] { 0.75 }, new[] { 50.0 }, new[] { 50.0 });
+			Assert.Equal(56.125, umsatz.Compute(rp), 6);
 		}
 	}
 }
