@@ -54,6 +54,23 @@ namespace StratNav.Tests
 			Assert.Equal("Nord", ((ClusterNode)node.Nodes[1].Nodes[0]).Cluster.name);
 		}
 
+		/// <summary>The scenarios share one page: a cluster double-clicked on the second scenario's page selects that cluster's node.</summary>
+		[Fact]
+		public void ClusterClickedOnTheSecondScenariosPageSelectsItsNode()
+		{
+			var doc = Document(null, new norlebex.Wind.WindExtension());
+			var node = new ParkNode { Document = doc };
+			var park = (Windpark)doc["NORLEBEX.Wind"];
+			park.Szenarien.Add(new Szenario { name = "Szenario 2", wkt = 0.5 });
+			park.Szenarien[1].cluster.Add(new Cluster { name = "Nord", NumberOfDevices = 4 });
+			var tree = new System.Windows.Forms.TreeView();
+			tree.Nodes.Add(node);
+			foreach (SzenarioNode sz in node.Nodes) { sz.control(); sz.ToForm(); }
+			var page = ((SzenarioNode)node.Nodes[1]).control();
+			typeof(FormSzenario).GetMethod("OnChildClicked", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(page, new object[] { park.Szenarien[1].cluster[0] });
+			Assert.Same(node.Nodes[1].Nodes[0], tree.SelectedNode);
+		}
+
 		[Fact]
 		public void ClusterFormTakesTheCostsOfTheClusterScope()
 		{
