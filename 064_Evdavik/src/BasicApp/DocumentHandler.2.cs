@@ -138,7 +138,7 @@ namespace Evdavik.BasicApp
                 if (filetype == null || filetype is GenericFileType) filetype = FindFileType(filename);
                 str = filetype.CreateStream(filename, OpenReadOnly, FileMode.Open);
                 if (!OpenReadOnly && !str.CanWrite() &&
-                    Central.Instance.Get<IConsole>(Sole.Console).Question(string.Format(Central.Instance.Get<ILocalizeString>(Sole.Translator)["FileOpenReadonly"], filename), ConsoleResult.YesNo, ConsoleCategory.Question) == ConsoleResult.Abort)
+                    Central.Instance.Get<IConsole>(Sole.Console).Question(string.Format(Central.Instance.Get<ILocalizeString>(Sole.Translator)["FileOpenReadonly"], filename), ConsoleResult.YesNo, ConsoleCategory.Question) == ConsoleResult.No)
                 {
                     str.Close(true);
                     return;
@@ -172,6 +172,7 @@ namespace Evdavik.BasicApp
             if (!PrepareSaveDocument())
                 return MessageBox.Show(Central.Instance.Get<ILocalizeString>(Sole.Translator)["DiscardChanges"], Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question) == DialogResult.Yes;
             bool success = false;
+            IBaseStream mys = null;
             try
             {
                 m_MainWindow.BeginWaitCursor();
@@ -194,7 +195,7 @@ namespace Evdavik.BasicApp
                     str = m_stream.Open(true);
                 }
                 else
-                    str = filetype.CreateStream(filename, false, FileMode.Create).Open(true);
+                    str = (mys = filetype.CreateStream(filename, false, FileMode.Create)).Open(true);
                 m_DocumentStreamer.DoFileWrite(m_CurrentDocument.Document, str, filename);
                 OnSuccessfullSave(new FileInfo(filename), filetype);
                 if (!lockfile)
@@ -215,6 +216,7 @@ namespace Evdavik.BasicApp
                 m_MainWindow.EndWaitCursor();
                 m_MainWindow.HideSplash();
                 Central.Instance.Get<IErrorHandler>(Sole.ErrorHandler).ReportError(new IOException(filename, ex));
+                mys?.Close(true);
             }
             finally
             {
