@@ -19,7 +19,8 @@ namespace Evdavik.BasicApp
             var actualPath = Path.Combine(location, HandleExistingFile(actualFileName, location, options.OpenCopySaveOverwrite));
             try
             {
-                File.Copy(originalFilePath, actualPath, true);
+                if (!string.Equals(Path.GetFullPath(originalFilePath), Path.GetFullPath(actualPath), StringComparison.OrdinalIgnoreCase))
+                    File.Copy(originalFilePath, actualPath, true);
             }
             catch (Exception ex)
             {
