@@ -249,7 +249,7 @@ namespace NavBase
 
         public void CmdRefresh()
         {
-            CurrentNode.Refresh();
+            CurrentNode?.Refresh();
         }
 
         public void CmdRequestExit()
@@ -477,9 +477,7 @@ namespace NavBase
             // Settings are saved before Application.Exit, which raises ApplicationExit and so
             // OnExit.
             Application.Exit();
-            // Returns false even after requesting exit, so callers cannot tell exit from refusal
-            // by the result.
-            return false;
+            return true;
         }
 
         public virtual void StartupStep(double percent, string name)
