@@ -333,11 +333,11 @@ namespace StratNav {
             // The report is laid out on the main window's graphics with a width of 600 and a
             // height of 2000 before the HTML is written, since the HTML creator works from the
             // rendered layout.
-            var gr = NavBase.Program.MainWindow.CreateGraphics();
-            var args = new Evdavik.Render.RenderLayoutArgs(gr, 600f, 2000f, 0f, false, false);
-            foreach(var rl in report.Statements())
-                rl.render(args);
-            gr.Dispose();
+            using(var gr = NavBase.Program.MainWindow.CreateGraphics()) {
+                var args = new Evdavik.Render.RenderLayoutArgs(gr, 600f, 2000f, 0f, false, false);
+                foreach(var rl in report.Statements())
+                    rl.render(args);
+            }
             var htmlc = new Evdavik.Render.HTMLCreator(report);
             // The file is written and shown only if the user confirmed a new file name.
             if(htmlc.NewFile()) {
