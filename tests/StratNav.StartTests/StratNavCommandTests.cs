@@ -127,6 +127,17 @@ namespace StratNav.Tests
 			Assert.True(pages.Length >= 5, string.Join(", ", pages));
 		}
 
+		/// <summary>The options dialog is disposed once it has closed, so its pages' windows and controls do not pile up per call.</summary>
+		[Fact]
+		public void EditOptions_TheClosedDialogIsDisposed() => F.Run(typeof(StratNavCommandTests), nameof(OptionsDisposed_));
+		static void OptionsDisposed_()
+		{
+			Form dialog = null;
+			P.Answer(f => { dialog = f; f.DialogResult = DialogResult.Cancel; return true; });
+			Assert.Empty(P.Command("EditOptions"));
+			Assert.True(P.Ui(() => dialog.IsDisposed));
+		}
+
 		[Fact]
 		public void EditNotes_OpensTheNotesFile() => F.Run(typeof(StratNavCommandTests), nameof(EditNotes_));
 		static void EditNotes_()
