@@ -45,8 +45,9 @@ Public Class BoxWertorientiert
     End Sub
 
     Private Sub CheckBox1_CheckedChanged(sender As Object, e As System.EventArgs) Handles CheckBox1.CheckedChanged
-        ' This is only stored; unlike the percent boxes, it raises no EKKChanged.
         m_data.ZEQAnpassen = Me.CheckBox1.Checked
+
+        RaiseEvent EKKChanged()
     End Sub
 
 
