@@ -69,6 +69,7 @@ Public Class FormFKK
                 Me.Controls.Remove(m_editor)
                 ' Unhook the old editor so a discarded box no longer refreshes this control.
                 RemoveHandler DirectCast(m_editor, IEKKBox).EKKChanged, AddressOf OnFKKChanged
+                m_editor.Dispose()
                 m_editor = Nothing
             End If
             Dim item As FKKItem = DirectCast(FKKTyp.SelectedItem, FKKItem)
