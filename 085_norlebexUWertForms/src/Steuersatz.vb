@@ -50,6 +50,8 @@ Public Class UnternehmenswertPage
             End If
         End If
 
+        If unt Is Nothing OrElse unt.doc Is Nothing Then Return
+
         ' A refused entry (marked on its box) leaves the stored value as it was.
         Dim v As Double
         If S0.GetPercentValue(v) Then unt.UWParameter.steuersatz0 = v
