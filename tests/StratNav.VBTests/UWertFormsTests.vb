@@ -75,4 +75,17 @@ Public Class UWertFormsTests
 		' rlz + beta * (market return - rlz) = 0.03 + 1.5 * 0.05
 		Assert.Equal(0.105, Box(Of Evdavik.BaseCtrl.DoubleBox)(ekk, "EKK").DoubleValue, 6)
 	End Sub
+
+	<Fact>
+	Public Sub FormEKKAutonomousMethodFollowsTheAdjustedRatio()
+		Dim doc = Dokument()
+		doc.Get(JA.PLANJAHRESABSCHLUESSE)(0)("eigenkapitalquote") = 0.5
+		Dim uwp = doc.Get(VC.UWPARAMETER)
+		uwp.autonom.EKKReference = 0.1 : uwp.autonom.EKQReference = 0.4 : uwp.autonom.ZEQ = 0.3
+		Dim ekk As New FormEKK()
+		ekk.setdata(uwp, doc)
+		Box(Of ComboBox)(ekk, "EKKTyp").SelectedIndex = 1 ' autonom
+		Box(Of CheckBox)(ekk, "CheckBox1").Checked = True ' "Zeitverlauf anpassen": the plan year's equity ratio 0.5 in place of ZEQ 0.3
+		Assert.Equal(uwp.EKKZ(doc, New EKKParamPerYear(0.5)), Box(Of Evdavik.BaseCtrl.DoubleBox)(ekk, "EKK").DoubleValue, 4)
+	End Sub
 End Class
