@@ -106,28 +106,9 @@ Public Class EvdavikBasicAppTests
 
         dh.ProcessCommandline(New String() {})
         Assert.Equal(Path.Combine(dir, "plan(1).rsk"), current.CurrentFileInfo.FullName)
-    End Sub
-
-    <Fact>
-    Public Sub TemplateOpensItselfWhenItsWorkingCopyWouldBeTheSameFile()
-        Dim streamer As New Streamer
-        Dim current As New CurrentDocument
-        Dim dh As New DocumentHandler("Neu", "rsk", streamer, current, New Window, "Test")
-        Dim dir = Path.Combine(Path.GetTempPath(), "h-vb005-same")
-        Directory.CreateDirectory(dir)
-        Dim template = Path.Combine(dir, "plan.rsk")
-        Dim doc = CType(streamer.DoFileNew(), XMLBasedDocument)
-        doc.XmlDocument.AppendChild(doc.XmlDocument.CreateElement("Unternehmen"))
-        current.Document = doc
-        Assert.True(dh.DoFileSave(template, Nothing))
+        ' without overwriting the working copy is the template itself, which opens as it is
         dh.CmdFileNew()
-        With dh.FileHandling
-            .OnStartup = 2
-            .OpenTemplateFile = template
-            .OpenCopySaveMode = 1
-            .OpenCopySaveOverwrite = 0
-        End With
-
+        dh.FileHandling.OpenCopySaveOverwrite = 0
         dh.ProcessCommandline(New String() {})
         Assert.Equal(template, current.CurrentFileInfo.FullName)
     End Sub
