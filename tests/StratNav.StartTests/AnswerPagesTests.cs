@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The pages that take the answers of the survey, the real-estate checklist and the Erfolgspotentiale (issue 55).</summary>
+	/// <summary>The pages that take the answers of the survey, the real-estate checklist and the Erfolgspotentiale.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The statement of type T on the current page, its table built as for printing.</summary>
@@ -96,7 +96,7 @@ namespace StratNav.Tests
 			Assert.Equal((2.0, 1.0), (answers["Kundennaehe"].significance, answers["Kaufkraft"].significance));
 		}
 
-		/// <summary>"Bedeutung" changed with the keyboard (issue 76): Kundennähe "hoch" and Kaufkraft "gering" picked by their letters, then Up on
+		/// <summary>"Bedeutung" changed with the keyboard: Kundennähe "hoch" and Kaufkraft "gering" picked by their letters, then Up on
 		/// Kundennähe's stores "mittel", the item above its own (the editor stood where the last edit left its list: Up from "gering" kept "gering");
 		/// Verkehr's, which has none, opens on none.</summary>
 		[Fact]

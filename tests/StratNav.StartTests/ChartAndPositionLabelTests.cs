@@ -6,7 +6,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>"Zufallszahlen Vorgabe" (first configuration): the Position list offers labelled positions by their texts (issue 42).</summary>
+	/// <summary>"Zufallszahlen Vorgabe" (first configuration): the Position list offers labelled positions by their texts.</summary>
 	[Collection("Program")]
 	public class PositionLabelTests
 	{
@@ -31,7 +31,7 @@ namespace StratNav.Tests
 	}
 
 	/// <summary>"Zinsergebnis" (sixth configuration): each distribution chart carries its heading, the rates under its bars and its
-	/// marker lines (issue 42).</summary>
+	/// marker lines.</summary>
 	[Collection("Program6")]
 	public class ZinsChartTests
 	{
@@ -53,7 +53,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>A second scenario of the same weight whose cluster has three turbines without costs (internal rate 59.5 %): the rates form two bars, the mean's line
-		/// stands between them (issue 48).</summary>
+		/// stands between them.</summary>
 		[Fact]
 		public void Simulate_TwoScenarios_TheMeanLiesBetweenTheBars() => F.Run(typeof(ZinsChartTests), nameof(TwoScenarios_));
 		static void TwoScenarios_()

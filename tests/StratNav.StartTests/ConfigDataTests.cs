@@ -9,7 +9,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The embedded resources, configuration data and culture that the pages and commands read (issue 17).</summary>
+	/// <summary>The embedded resources, configuration data and culture that the pages and commands read.</summary>
 	public partial class StratNavCommandTests
 	{
 		static Control Page() => P.Program.CurrentNode.control();

@@ -4,7 +4,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 79: new rows of bound grids and refused numbers, typed as a user does (first configuration).</summary>
+	/// <summary>New rows of bound grids and refused numbers, typed as a user does (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
 		static void Return(Control c)

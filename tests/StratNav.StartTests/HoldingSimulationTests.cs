@@ -30,7 +30,7 @@ namespace StratNav.Tests
 				return HoldingCommandTests.SaveAs();
 			}).ToList();
 			Assert.Empty(P.Command("FileNew"));
-			P.Select("Plan-GuV"); // the group's rate is typed beside its plan year's tax (issue 78)
+			P.Select("Plan-GuV"); // the group's rate is typed beside its plan year's tax
 			PlanYearInputTests.TypeRate("25");
 			P.Ui(() => { var hd = (norlebex.Holding.HoldingData)Doc["VC.Holding"]; hd.affiliates.AddNew().Filename = files[0]; var b = hd.affiliates.AddNew(); b.Filename = files[1]; b.Multiplier = 0.5; });
 			var results = P.Ui(() => Central.Instance.Settings().Get(Evdavik.Sim.QuantilManager.DefaultSettingsName));

@@ -136,7 +136,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>"Gebäude" pane, "Gebäudekosten": 1000 typed into a new cost's "Höhe" (the row a click on the grid's last row adds) is stored
-		/// as 1,000 (issue 76: under Mono the digits went before the cell's "0,0000 €", storing 10,000).</summary>
+		/// as 1,000 (under Mono the digits went before the cell's "0,0000 €", storing 10,000).</summary>
 		[Fact]
 		public void BuildingCost_PriceTypedIntoANewRowIsStoredAsTyped() => F.Run(typeof(ImmoBuildingTests), nameof(CostTyped_));
 		static void CostTyped_()

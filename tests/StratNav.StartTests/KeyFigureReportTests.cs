@@ -2,7 +2,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The key-figure reports (039 uprofil, JAConfig.xml report definitions) as report pages of "Finanzen und Rating" (issue 46).</summary>
+	/// <summary>The key-figure reports (039 uprofil, JAConfig.xml report definitions) as report pages of "Finanzen und Rating".</summary>
 	public partial class StratNavCommandTests
 	{
 		[Fact]

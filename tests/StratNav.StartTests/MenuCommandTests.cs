@@ -9,7 +9,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Menu commands and option pages of issue 19, run as the main menu runs them.</summary>
+	/// <summary>Menu commands and option pages, run as the main menu runs them.</summary>
 	public partial class StratNavCommandTests
 	{
 		[Fact]

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Module pages that failed or were not joined (issue 26), used as a user would.</summary>
+	/// <summary>Module pages that failed or were not joined, used as a user would.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Bankenrating" (beside "Branchenrating") takes the bank questions' answers (five options valued 1..5), which rate

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Registered reports the first configuration offers as report viewer nodes (issue 65).</summary>
+	/// <summary>Registered reports the first configuration offers as report viewer nodes.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Rating-Cockpit" (beside "Rating-Cockpit-Light"): every bank answer "gut" rates the bank 2, revenue (EBIT) 200,000 on equity 2,000,000, a return of 10 %, rates the finances 1.</summary>
@@ -71,9 +71,9 @@ namespace StratNav.Tests
 			Assert.Contains("5 >20% >400.000 bestandsgefährdend", page);
 		}
 
-		/// <summary>The base typed on the page "Relevanzskala" (issue 72: no page set it) gives the page's and the report's amounts and a risk's
+		/// <summary>The base typed on the page "Relevanzskala" (no page set it) gives the page's and the report's amounts and a risk's
 		/// class: a loss of 150,000 on the base 2,000,000 (also typed as "2 M€") lies between 5% and 10%, class 3. "3x" typed over it then is no amount: the base stays,
-		/// the box is marked (issue 76: the "3" typed before the "x" was taken).</summary>
+		/// the box is marked (the "3" typed before the "x" was taken).</summary>
 		[Fact]
 		public void Relevanzskala_TypedBaseGivesTheAmountsAndTheRisksClass() => F.Run(GetType(), nameof(RelevanzBasis_));
 		static void RelevanzBasis_()

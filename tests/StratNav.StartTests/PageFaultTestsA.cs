@@ -12,7 +12,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Pages that opened empty, threw or computed a wrong figure (issue 20), used as a user would.</summary>
+	/// <summary>Pages that opened empty, threw or computed a wrong figure, used as a user would.</summary>
 	public partial class StratNavCommandTests
 	{
 		static IEnumerable<Control> Visible => ProgramHost.All(P.Window).Where(c => c.Visible);

@@ -11,7 +11,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Figures typed into the plan and actual years' pages (issue 33): a second year of each, the plan's percent change.</summary>
+	/// <summary>Figures typed into the plan and actual years' pages: a second year of each, the plan's percent change.</summary>
 	[Collection("Program")]
 	public class PlanYearInputTests
 	{
@@ -88,7 +88,7 @@ namespace StratNav.Tests
 			Assert.Matches("Fondsveränderungen\\s+60,00 €", text);
 		}
 
-		/// <summary>The Plan-GuV's tax line (issue 78): the rate typed beside the tax, 30 %, taxes the pre-tax result 3,900 (sales 5,500 less
+		/// <summary>The Plan-GuV's tax line: the rate typed beside the tax, 30 %, taxes the pre-tax result 3,900 (sales 5,500 less
 		/// material 1,100 and other 500) at 1,170 and leaves the annual surplus 2,730; the document saved and opened keeps the rate.</summary>
 		[Fact]
 		public void PlanGuv_TheTypedTaxRate_TaxesThePlanYear_KeptAfterSaveAndOpen() => F.Run(GetType(), nameof(TaxRate_));

@@ -9,7 +9,7 @@ namespace StratNav.Tests
 {
 	public partial class StratNavCommandTests
 	{
-		/// <summary>Issue 53: "Risikofaktoren-Wirkung" edits the selected arrow's elasticity on the diagram's "Tools" page. An arrow from
+		/// <summary>"Risikofaktoren-Wirkung" edits the selected arrow's elasticity on the diagram's "Tools" page. An arrow from
 		/// USD (a random walk, sigma 10 %) to the fluctuation "Umsatz" leaves the simulated Umsatz fixed with its drawn elasticity 0 and spreads it with 1.</summary>
 		[Fact]
 		public void RFWirkung_AnArrowsElasticityMovesItsTargetInARun() => F.Run(typeof(StratNavCommandTests), nameof(RFWirkung_));
@@ -43,7 +43,7 @@ namespace StratNav.Tests
 			Assert.InRange(umsatz.mabw, 100, 1000);
 		}
 	
-		/// <summary>Issue 53: "Anwenderdefinierte Risikofaktoren" edits the selected factor's formula below its grid; a factor F = 2 · Zinssatz
+		/// <summary>"Anwenderdefinierte Risikofaktoren" edits the selected factor's formula below its grid; a factor F = 2 · Zinssatz
 		/// (the rate a random walk, sigma 10 %, from 3 %) draws twice the rate's values.</summary>
 		[Fact]
 		public void RFFormula_AFormulaFactorFollowsItsSource() => F.Run(typeof(StratNavCommandTests), nameof(RFFormula_));
@@ -75,7 +75,7 @@ namespace StratNav.Tests
 			for (int y = 0; y < 3; y++) Assert.Equal(2 * ew[1][y], ew[0][y], 9);
 		}
 
-		/// <summary>Issue 61: a document with the formula factor F = 2 · Zinssatz and an arrow from F saves (the formula's target Z, a non-public
+		/// <summary>A document with the formula factor F = 2 · Zinssatz and an arrow from F saves (the formula's target Z, a non-public
 		/// parameter, is not written) and opens with F's formula, the rate's start value (F's values twice the rate's) and the arrow.</summary>
 		[Fact]
 		public void RFFormula_ADocumentWithAFormulaFactorIsSavedAndOpened() => F.Run(typeof(StratNavCommandTests), nameof(RFFormulaSave_));

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The overall class of the self-assessment (issue 34): the PD rfaktor * r^rpotenz (0.04258 % * r^3.693) on the scale's bounds.</summary>
+	/// <summary>The overall class of the self-assessment: the PD rfaktor * r^rpotenz (0.04258 % * r^3.693) on the scale's bounds.</summary>
 	[Collection("Program")]
 	public class RatingClassTests
 	{
@@ -70,7 +70,7 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>The third configuration's plan years (issue 34): a figure typed on a plan year's page reaches FNav's IK rating.</summary>
+	/// <summary>The third configuration's plan years: a figure typed on a plan year's page reaches FNav's IK rating.</summary>
 	[Collection("Program3")]
 	public class PlanYears3Tests
 	{

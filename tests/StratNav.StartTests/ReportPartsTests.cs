@@ -5,7 +5,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Report parts their host pages now render (issue 65, items 5-8).</summary>
+	/// <summary>Report parts their host pages render.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The risk cockpit ends with the risk matrix: expected value (x) against highest loss (y), on the relevance scale's bands.</summary>
@@ -42,7 +42,7 @@ namespace StratNav.Tests
 		/// <summary>The stochastic multiplier's report ends with the static valuation: the value by the multiplier (here the actual year's sales),
 		/// the purchase price the EBIT can finance (300 / (2 * 5 %) - net bank debt 200, a factor 2.8 of the value 1000) and the rating's default probability
 		/// (the EBIT 300 over the capital employed 7,000, equity 6,700, pensions 100 and net bank debt 200, a return of 4.29 %, gives the financial rating
-		/// 5.5 - 50 * 4.29 % = 3.36: the options' 0.0004258 * 3.36^3.693 = 3.7 %, issues 69, 86 and 92).</summary>
+		/// 5.5 - 50 * 4.29 % = 3.36: the options' 0.0004258 * 3.36^3.693 = 3.7 %).</summary>
 		[Fact]
 		public void StochasticMultiplier_ShowsTheStaticValuation() => F.Run(GetType(), nameof(PEBewertung_));
 		static void PEBewertung_()

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Registered reports the configurations show as report viewer nodes (issue 46).</summary>
+	/// <summary>Registered reports the configurations show as report viewer nodes.</summary>
 	static class ReportViewerPages
 	{
 		/// <summary>The page at this path below the root, its entities decoded and its white space collapsed.</summary>

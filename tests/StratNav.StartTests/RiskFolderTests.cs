@@ -19,7 +19,7 @@ namespace StratNav.Tests
 			Assert.Equal(P.Ui(() => Doc.Risikoinventar().Risiken.Length), P.Ui(() => Nodes(root).OfType<norlebex.Risiken.IRisikoChild>().Select(c => c.Risiko).Distinct().Count()));
 		}
 
-		/// <summary>Issue 98: a folder dropped before the first risk goes after the last folder; deleting a folder deletes the risks of
+		/// <summary>A folder dropped before the first risk goes after the last folder; deleting a folder deletes the risks of
 		/// all its subfolders too.</summary>
 		[Fact]
 		public void RiskFolder_DropBeforeARisk_DeleteAFolder() => F.Run(typeof(StratNavCommandTests), nameof(FolderDropDelete_));

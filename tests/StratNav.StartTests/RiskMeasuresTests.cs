@@ -7,7 +7,7 @@ using Xunit;
 namespace StratNav.Tests
 {
 	/// <summary>A risk's measures page (037 RisikoMassnahme with MassnahmeListe and PraeventiveMassnahme): a new measure's name, its ticked
-	/// "Wirkungsweise" and its typed cost (issue 61: written as typed, so a click on the tree keeps it under Mono) are kept after save and open.</summary>
+	/// "Wirkungsweise" and its typed cost (written as typed, so a click on the tree keeps it under Mono) are kept after save and open.</summary>
 	public partial class StratNavCommandTests
 	{
 		[Fact]
@@ -34,7 +34,7 @@ namespace StratNav.Tests
 			Assert.Equal(new[] { "Sprinkleranlage|False|True|25000" }, P.Ui(() => Doc.Risikoinventar().Risiken[0].praeventiv.Select(m => $"{m.bezeichnung}|{m.vermeiden}|{m.reduzieren}|{m.Einfuehrungskosten}").ToArray()));
 		}
 
-		/// <summary>The summary grid below calls a preventive measure "präventiv" (issue 72: it tested the editor's type and called every measure "reaktiv").</summary>
+		/// <summary>The summary grid below calls a preventive measure "präventiv" (it tested the editor's type and called every measure "reaktiv").</summary>
 		[Fact]
 		public void RiskMeasures_SummaryCallsAPreventiveMeasurePreventive() => F.Run(typeof(StratNavCommandTests), nameof(MeasureKind_));
 		static void MeasureKind_()

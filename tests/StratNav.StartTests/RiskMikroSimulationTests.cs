@@ -15,7 +15,7 @@ namespace StratNav.Tests
 			RiskPage(1);
 			var ewhsw = P.Ui(() => norlebex.Risiken.RisikoBewertungNode.Form.Mikro.EWHSW);
 			Assert.Equal(new[] { 1000.0, 1000 }, P.Ui(() => new[] { ewhsw.EW, ewhsw.HSW })); // a loss of 1000 every year
-			P.Ui(() => Doc.Risikoinventar().Risiken[0].schaeden[0].Damage.FixedValue = 2000); // the loss edited on the page: the panel follows at once (issue 61)
+			P.Ui(() => Doc.Risikoinventar().Risiken[0].schaeden[0].Damage.FixedValue = 2000); // the loss edited on the page: the panel follows at once
 			Assert.Equal(new[] { 2000.0, 2000 }, P.Ui(() => new[] { ewhsw.EW, ewhsw.HSW }));
 		}
 	}

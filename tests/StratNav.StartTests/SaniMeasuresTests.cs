@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 45: the restructuring measures' uncertainty and quotes in the second configuration.</summary>
+	/// <summary>The restructuring measures' uncertainty and quotes in the second configuration.</summary>
 	[Collection("Program2")]
 	public class SaniMeasuresTests
 	{
@@ -60,7 +60,7 @@ namespace StratNav.Tests
 			Assert.Equal(cur.format(5775000), P.Ui(() => line.Controls["Erwartungswert"].Text));
 		}
 
-		/// <summary>A plan year's DuPont shows the plan with the measures (issue 70; they apply where the restructuring extension registers its
+		/// <summary>A plan year's DuPont shows the plan with the measures (they apply where the restructuring extension registers its
 		/// adjustments' expected value): the measures' quota 0.9 saves 210,000 material, the gain less 30 % tax (147,000) repays bank debt at 5 %, 7,350
 		/// less interest ("Sanierung Planung"): the pre-tax result 1,717,350, EBIT 1,717,350 − 7,350 = 1,710,000 and its margin 1,710,000 / 5,500,000.</summary>
 		[Fact]

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Settings that had no page (issue 81): a risk's monitoring cycle, the rating fine-tuning (Ctrl+Alt+P), the print options.</summary>
+	/// <summary>Settings that had no page: a risk's monitoring cycle, the rating fine-tuning (Ctrl+Alt+P), the print options.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A risk's "Überwachung": the cycle picked ("vierteljährlich", 90 days) and the last review's date are the risk's,

@@ -117,7 +117,7 @@ namespace StratNav.Tests
 			Assert.Equal(2, picked.Count(t => t != "(keine)" && t == P.Ui(() => Central.Instance.Translator()[t])));
 		}
 
-		/// <summary>Issue 57: "Risiko-Rendite-Profil" left open while the program simulates again shows the new run: the risk's fixed loss
+		/// <summary>"Risiko-Rendite-Profil" left open while the program simulates again shows the new run: the risk's fixed loss
 		/// raised from 1000 to 2000 lowers the ROCE at 95 % from (3500 - 1000) / 1000 to (3500 - 2000) / 1000.</summary>
 		[Fact]
 		public void Simulate_AnOpenResultPageShowsTheNewRun() => F.Run(typeof(StratNavCommandTests), nameof(OpenPage_));

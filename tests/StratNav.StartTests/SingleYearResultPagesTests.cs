@@ -20,7 +20,7 @@ namespace StratNav.Tests
 
 		/// <summary>"Rating-Prognose" rates the run's mean figures: empty before a run, then the simulated plan year's return on capital,
 		/// the pre-tax result 60 over the equity 1,200 (as entered: no risk or fluctuation changes them), 5.0 %, with its class beside it:
-		/// midway between the bounds 6 % and 4 % (ratings 1.5 and 2.5), class 2 + 1 = 3 (issue 95), and so rating 3.</summary>
+		/// midway between the bounds 6 % and 4 % (ratings 1.5 and 2.5), class 2 + 1 = 3, and so rating 3.</summary>
 		[Fact]
 		public void Simulate_RatingPrognoseShowsTheRunsMeans() => F.Run(typeof(SingleYearResultPagesTests), nameof(Simulate_));
 		static void Simulate_()

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 40: the buttons of the Plan-GuV's reference box (first configuration).</summary>
+	/// <summary>The buttons of the Plan-GuV's reference box (first configuration).</summary>
 	[Collection("Program")]
 	public class PlanReferenceBoxTests
 	{
@@ -61,7 +61,7 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>Issue 40: the Kreditspiegel's "Aus Istdaten berechnen" (second configuration).</summary>
+	/// <summary>The Kreditspiegel's "Aus Istdaten berechnen" (second configuration).</summary>
 	[Collection("Program2")]
 	public class KreditspiegelFromActualTests
 	{

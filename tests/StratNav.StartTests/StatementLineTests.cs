@@ -10,7 +10,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Lines of statement pages that showed zero (issue 40): the cash flow's provisions row, the restructuring plan's costs.</summary>
+	/// <summary>Lines of statement pages that showed zero: the cash flow's provisions row, the restructuring plan's costs.</summary>
 	[Collection("Program")]
 	public class StatementLineTests
 	{

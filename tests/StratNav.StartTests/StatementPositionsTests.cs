@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 82: statement positions the configuration computes from the statement (JAConfig.xml formulas).</summary>
+	/// <summary>Statement positions the configuration computes from the statement (JAConfig.xml formulas).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The equity ratio is the statement's (500 / 900): the covenants show it, and the value-oriented cost of equity with

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The statement pages and reports on the figures a user enters (issue 30, statements).</summary>
+	/// <summary>The statement pages and reports on the figures a user enters.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A new document whose actual and plan year hold: sales 1000, material 400, staff 200, other 50, depreciation 50,
@@ -81,9 +81,9 @@ namespace StratNav.Tests
 			Assert.Equal(errors, P.Rec.Errors.Count);
 		}
 
-		/// <summary>"Jahresabschlüsse und Planung" adds the version "Statische Massnahmen" (issue 63): material at the measures' quota 0.9 is 360,
+		/// <summary>"Jahresabschlüsse und Planung" adds the version "Statische Massnahmen": material at the measures' quota 0.9 is 360,
 		/// the result's gain (40 less 30 % tax, 28) repays bank debt at the valuation's debt rate of 5 %, 1.40 less interest.
-		/// Its heading row names each column: the actual year, the plan year's date with each version (issue 70).</summary>
+		/// Its heading row names each column: the actual year, the plan year's date with each version.</summary>
 		[Fact]
 		public void JAReport_ShowsThePlanWithTheStaticMeasures() => F.Run(GetType(), nameof(JAReportMeasures_));
 		static void JAReportMeasures_()
@@ -98,8 +98,8 @@ namespace StratNav.Tests
 				Assert.Matches(label + "\\s+" + values, text);
 		}
 
-		/// <summary>A risk's expected loss (probability 1, loss 100) enters "Adjustierte Planung"'s version "Erwartungswerte" (issue 70): the plan
-		/// year's pre-tax result 280 less 100, its line "Schäden aus Risiken" listed before the result (issue 78).</summary>
+		/// <summary>A risk's expected loss (probability 1, loss 100) enters "Adjustierte Planung"'s version "Erwartungswerte": the plan
+		/// year's pre-tax result 280 less 100, its line "Schäden aus Risiken" listed before the result.</summary>
 		[Fact]
 		public void Adjustierung_TheRisksExpectedLoss() => F.Run(GetType(), nameof(AdjustierungRisk_));
 		static void AdjustierungRisk_()
@@ -116,7 +116,7 @@ namespace StratNav.Tests
 		}
 
 		/// <summary>The JA-Editor fills its year columns on a thread of its own; rebuilding them meanwhile (each showing of the page does, ten
-		/// years here) must not end the fill thread or the program (issue 70): the columns end filled.</summary>
+		/// years here) must not end the fill thread or the program: the columns end filled.</summary>
 		[Fact]
 		public void JAEditor_ColumnsRebuiltWhileTheyFill() => F.Run(GetType(), nameof(JAEditor_));
 		static void JAEditor_()

@@ -27,7 +27,7 @@ namespace StratNav.Tests
 
 		static IEnumerable<TreeNode> TreeNodes(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(TreeNodes(n.Nodes)));
 
-		/// <summary>Nodes whose page fails for another issue's fault (issue 16, the reachable screens), left out of the walk:
+		/// <summary>Nodes whose page fails, left out of the walk:
 		/// the business fields, the value chain (employees, costs), and the monitoring and risk pages of each strategy dimension
 		/// (their table header paints past its columns: ArgumentOutOfRangeException in Evdavik.Elements.Table.ColumnHeader.OnPaint);
 		/// Unternehmenswert\Grafiken mit Streuung (NullReferenceException in 085 WachstumChartContent.SetData, and the page leaves

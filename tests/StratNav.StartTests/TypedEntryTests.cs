@@ -8,7 +8,7 @@ using K = System.Windows.Forms.Keys; // the class has a method Keys
 
 namespace StratNav.Tests
 {
-	/// <summary>Values typed into grids and duration boxes and left with Return, Tab or a click elsewhere reach the document (issue 79).</summary>
+	/// <summary>Values typed into grids and duration boxes and left with Return, Tab or a click elsewhere reach the document.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A key pressed in the control (WM_KEYDOWN, as the keyboard gives it).</summary>

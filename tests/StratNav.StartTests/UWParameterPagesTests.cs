@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The valuation's parameter pages (issue 51): what a user types there is what the valuation and its reports use.</summary>
+	/// <summary>The valuation's parameter pages: what a user types there is what the valuation and its reports use.</summary>
 	public partial class StratNavCommandTests
 	{
 		static double CompanyValue() => P.Ui(() => { var uw = new norlebex.UWert.UWDocument(Doc); return norlebex.UWert.UWRisikozuschlag.Create(uw, uw.SimResultAlternative(0)).Unternehmenswert(); });
@@ -70,7 +70,7 @@ namespace StratNav.Tests
 
 		/// <summary>"Parameter Multiplikator": the multiplier range typed there is the stochastic multiplier's (its report's Min / likely / Max);
 		/// after a run the report shows the exit year's findings (EBIT 3,000 times the multiple drawn from 4 / 6 / 9, on average about 6.33) and the value in t=0 the valuation (UWEndwert) takes;
-		/// without risks the sale price and the equity need bear none (issue 69).</summary>
+		/// without risks the sale price and the equity need bear none.</summary>
 		[Fact]
 		public void ParameterMultiplikator_TheRangeIsTheStochasticMultipliers() => F.Run(GetType(), nameof(Multiplikator_));
 		static void Multiplikator_()
@@ -98,8 +98,8 @@ namespace StratNav.Tests
 			Assert.Contains("Verkaufspreisrisiko 0,00 Eigenkapitalbedarf 0,00", page);
 		}
 
-		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks (issue 69): the report shows the payouts typed on
-		/// the plan year's page (issue 82), certain (the fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (the payout ratio 0.5 of the run's annual
+		/// <summary>The stochastic multiplier with the exit year 2027 (t=1, after the plan year) and two risks: the report shows the payouts typed on
+		/// the plan year's page, certain (the fixed payout 100 at the risk-free rate, 100 / 1.03) and uncertain (the payout ratio 0.5 of the run's annual
 		/// surplus, typed as 50 %, at the cost of equity over t+1 years, / 1.08²), the company value,
 		/// and the risks: the sale price's and the equity need, each the loss at the low 5 % end of its figure (exit price in t=1, profit in t=0).</summary>
 		[Fact]
@@ -149,7 +149,7 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>The second configuration's restructuring valuation parameters (issue 51).</summary>
+	/// <summary>The second configuration's restructuring valuation parameters.</summary>
 	[Collection("Program2")]
 	public class SaniParameterTests
 	{

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>The valuation's years after the plan and its options tab (issue 52).</summary>
+	/// <summary>The valuation's years after the plan and its options tab.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The first year after the plan grows the sales at phase 1's rate and depreciates the fixed assets and the investment (a quota of the sales) made at mid-year; the interest is the rate (5 % by default) of the bank debt.

@@ -7,7 +7,7 @@ namespace StratNav.Tests
 {
 	public partial class StratNavCommandTests
 	{
-		/// <summary>Issue 48: "Universelle Wirkung" offers the change positions by their labels, the node names stay the positions' names.</summary>
+		/// <summary>"Universelle Wirkung" offers the change positions by their labels, the node names stay the positions' names.</summary>
 		[Fact]
 		public void UniversalImpact_ThePickerListsLabels() => F.Run(typeof(StratNavCommandTests), nameof(UniversalImpactPicker_));
 		static void UniversalImpactPicker_()
@@ -23,7 +23,7 @@ namespace StratNav.Tests
 			Assert.Contains(("AbgaengeAV", "Abgänge Anlagevermögen"), nodes);
 		}
 
-		/// <summary>Issue 57: the target grid shows only its three columns, and a new document's second target (eigenkapitalwirtschaftlichbereinigt, Less) by the labels its columns list, not by its keys.</summary>
+		/// <summary>The target grid shows only its three columns, and a new document's second target (eigenkapitalwirtschaftlichbereinigt, Less) by the labels its columns list, not by its keys.</summary>
 		[Fact]
 		public void UniversalImpact_TheTargetGridShowsLabels() => F.Run(typeof(StratNavCommandTests), nameof(UniversalImpactTargets_));
 		static void UniversalImpactTargets_()

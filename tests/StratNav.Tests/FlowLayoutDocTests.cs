@@ -92,7 +92,7 @@ namespace StratNav.Tests
         [Fact]
         public void NestedLineKeepsRaisedTextOnTheOuterBaseline()
         {
-            // issue 98: a base line whose large text sits above its top shifted its baseline twice
+            // a base line whose large text sits above its top shifted its baseline twice
             var small = new FlowTextElement("a", new CellFormat());
             var big = new FlowTextElement("X", new CellFormat { fontsize = 20 });
             var inner = new FlowLine { big };
@@ -117,7 +117,7 @@ namespace StratNav.Tests
         [Fact]
         public void LongParagraphWrapsAtWordsAndFractionsAndBracketsLayOut()
         {
-            // issue 98: more than 32 words threw while wrapping; an empty fraction threw; a tall
+            // more than 32 words threw while wrapping; an empty fraction threw; a tall
             // angle bracket got a NaN width
             var cf = new CellFormat();
             var doc = new FlowLayoutDocument();

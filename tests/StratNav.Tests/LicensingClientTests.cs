@@ -73,7 +73,7 @@ namespace StratNav.Tests
             LicenseManager.Initialize();
         }
 
-        /// <summary>The licence list sorted by its version column (issue 98): "1.2.3" comes before "1.10.0", though both also read as
+        /// <summary>The licence list sorted by its version column: "1.2.3" comes before "1.10.0", though both also read as
         /// dates (1 Feb 2003, 1 Oct 2000).</summary>
         [Fact]
         public void LicenseList_SortsTheVersionColumnByVersion()

@@ -55,7 +55,7 @@ namespace StratNav.Tests
 			return position.Preview.Spots;
 		}
 
-		/// <summary>Issue 98: the price reserve at setup is the gain over the cost price (100 at rate 1 over 90 gives 10), and a
+		/// <summary>The price reserve at setup is the gain over the cost price (100 at rate 1 over 90 gives 10), and a
 		/// fund whose value rose (100 to 105) is not sold automatically.</summary>
 		[Fact]
 		public void SetupReserveIsTheGainAndARiseIsNotSold()

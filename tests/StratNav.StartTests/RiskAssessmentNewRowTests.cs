@@ -4,7 +4,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issues 91 and 95: losses and scenarios typed into the new row of a risk's "Bewertung" grid as a user does (first configuration).</summary>
+	/// <summary>Losses and scenarios typed into the new row of a risk's "Bewertung" grid as a user does (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A scenario typed cell by cell into the new row, then another cell clicked; another one typed and saved at once, its loss

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 92: the placeholders the print page lists are replaced in the print.</summary>
+	/// <summary>The placeholders the print page lists are replaced in the print.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A footer "Seite &amp;p von &amp;n – &amp;f" typed on "Drucken": each page of the "Risikocockpit" print shows its number, the count of pages printed and the document's file name.</summary>

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 91: a formula typed on a fresh document's "Anwenderdefinierte Risikofaktoren" (the factor pages not opened before).</summary>
+	/// <summary>A formula typed on a fresh document's "Anwenderdefinierte Risikofaktoren" (the factor pages not opened before).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>A new factor F3 "Dreifachzins" (a new row of the page's grid), the formula typed into its box and "Test": the error shown.</summary>

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 80: the pages of the first commit the tree now opens: insurances, currency hedges, plan uncertainties.</summary>
+	/// <summary>The pages the tree opens: insurances, currency hedges, plan uncertainties.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The user leaves a field: its bindings take its text (Validating, as a focus change raises it).</summary>
@@ -130,7 +130,7 @@ namespace StratNav.Tests
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 80: a currency hedge in the ninth configuration's run (026 RFFrame, whose statements book its result).</summary>
+	/// <summary>A currency hedge in the ninth configuration's run (026 RFFrame, whose statements book its result).</summary>
 	[Collection("Program9")]
 	public class HedgeRunTests
 	{
@@ -165,7 +165,7 @@ namespace StratNav.Tests
 			Assert.Null(run.Error);
 			var r = run.Ergebnisse.Result;
 			// the put is out of the money (the rate 1,25 USD per EUR is 0,8 EUR per USD, above 0,1), so the bundle's alternative pays its price,
-			// which lowers its pre-tax result (issue 85)
+			// which lowers its pre-tax result
 			Assert.Equal(0, r["aoaufwendungen", 0, 0].mw);
 			Assert.Equal(250, r["aoaufwendungen", 0, 1].mw, 6);
 			Assert.Equal(r["ErgebnisVorSteuer", 0, 0].mw - 250, r["ErgebnisVorSteuer", 0, 1].mw, 6);

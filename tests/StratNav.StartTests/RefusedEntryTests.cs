@@ -7,7 +7,7 @@ using K = System.Windows.Forms.Keys;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 88: entries typed as a user does, under Mono as on .NET (first configuration).</summary>
+	/// <summary>Entries typed as a user does, under Mono as on .NET (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Planungsunsicherheiten": "q" typed into a correlation and Return (refused, its editor stays), then another page: the grid keeps its cells.</summary>
@@ -58,12 +58,12 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>Issue 88: the building's "Gebäudekosten" typed as a user does (third configuration).</summary>
+	/// <summary>The building's "Gebäudekosten" typed as a user does (third configuration).</summary>
 	[Collection("Program3")]
-	public class Issue88Tests
+	public class BuildingCostEntryTests
 	{
 		readonly ProgramFixture3 F;
-		public Issue88Tests(ProgramFixture3 f) { F = f; }
+		public BuildingCostEntryTests(ProgramFixture3 f) { F = f; }
 		static ProgramHost P => ProgramHost.Current;
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 		static Evdavik.Graph.NodeObj Building => ((ImmoDoc)Doc["NORLEBEX.IMMO"]).Layers[0].NodeList.Single(n => n.SpeciesName == "Building");
@@ -86,19 +86,19 @@ namespace StratNav.Tests
 
 		/// <summary>1000 typed and the document saved at once (the entry still in its box): the building holds the cost.</summary>
 		[Fact]
-		public void BuildingCost_TypedAndSavedAtOnceIsKept() => F.Run(typeof(Issue88Tests), nameof(Saved_));
+		public void BuildingCost_TypedAndSavedAtOnceIsKept() => F.Run(typeof(BuildingCostEntryTests), nameof(Saved_));
 		static void Saved_()
 		{
 			CostGrid();
 			P.Ui(() => ProgramHost.TypeKeys("1000"));
-			P.Ui(() => NavBase.Program.CurrentDocumentInformation.CurrentFileInfo = new FileInfo(Path.Combine(Path.GetTempPath(), "issue88-" + System.Guid.NewGuid().ToString("N") + ".riko")));
+			P.Ui(() => NavBase.Program.CurrentDocumentInformation.CurrentFileInfo = new FileInfo(Path.Combine(Path.GetTempPath(), "gebaeudekosten-" + System.Guid.NewGuid().ToString("N") + ".riko")));
 			Assert.Empty(P.Command("FileSave"));
 			Assert.Equal(new[] { 1000.0 }, P.Ui(() => Building.ItemObject<BuildingCostList>("BuildingCosts")?.Select(c => c.price.FixedValue).ToArray()));
 		}
 
 		/// <summary>1000 + Return typed into the empty grid adds one row; a click into the new row below it throws nothing.</summary>
 		[Fact]
-		public void BuildingCost_TypedIntoTheEmptyGridAddsOneRow() => F.Run(typeof(Issue88Tests), nameof(NewRow_));
+		public void BuildingCost_TypedIntoTheEmptyGridAddsOneRow() => F.Run(typeof(BuildingCostEntryTests), nameof(NewRow_));
 		static void NewRow_()
 		{
 			var grid = CostGrid();

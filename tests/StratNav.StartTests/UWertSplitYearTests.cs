@@ -3,7 +3,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 95, 2: the valuation's detailed calculation, a split year after the plan and growth phase one (first configuration).</summary>
+	/// <summary>The valuation's detailed calculation, a split year after the plan and growth phase one (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The default detailed calculation and reference result, the free cash flow, with one risk, a loss of 100,000 at p = 0.5, and no sales or costs: the split year's

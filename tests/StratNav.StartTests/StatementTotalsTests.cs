@@ -9,7 +9,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 85: the statements' balance-sheet total, extraordinary positions and premiums.</summary>
+	/// <summary>The statements' balance-sheet total, extraordinary positions and premiums.</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Jahresabschlüsse und Planung" with a measure's residual cost of 50: the GuV lines of "Statische Maßnahmen" (sales less the
@@ -29,16 +29,16 @@ namespace StratNav.Tests
 	}
 
 	[Collection("Program2")]
-	public class Issue85Tests2
+	public class StatementTotalsTests2
 	{
 		readonly ProgramFixture2 F;
-		public Issue85Tests2(ProgramFixture2 f) { F = f; }
+		public StatementTotalsTests2(ProgramFixture2 f) { F = f; }
 		static ProgramHost P => ProgramHost.Current;
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>Equity 1,000, cash 1,000, net bank debt 800: the total is 2,800, the equity ratio (statement and economically adjusted) 1,000 / 2,800.</summary>
 		[Fact]
-		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(Issue85Tests2), nameof(EquityRatio_));
+		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(StatementTotalsTests2), nameof(EquityRatio_));
 		static void EquityRatio_()
 		{
 			SaniParameterTests.DocumentForTheRestructuring();
@@ -51,7 +51,7 @@ namespace StratNav.Tests
 		/// <summary>A risk (1,000 at p = 1) and an insurance "Feuer": the restructuring run ("Ohne" / "Mit Sanierung") ends, each alternative's
 		/// pre-tax result the one without the insurance (the run records a premium of 0 for an insurance no risk is assigned to).</summary>
 		[Fact]
-		public void Premium_TheRunWithAnInsuranceEnds() => F.Run(typeof(Issue85Tests2), nameof(Premium_));
+		public void Premium_TheRunWithAnInsuranceEnds() => F.Run(typeof(StatementTotalsTests2), nameof(Premium_));
 		static void Premium_()
 		{
 			SaniParameterTests.DocumentForTheRestructuring();
@@ -70,10 +70,10 @@ namespace StratNav.Tests
 	}
 
 	[Collection("Program3")]
-	public class Issue85Tests3
+	public class StatementTotalsTests3
 	{
 		readonly ProgramFixture3 F;
-		public Issue85Tests3(ProgramFixture3 f) { F = f; }
+		public StatementTotalsTests3(ProgramFixture3 f) { F = f; }
 		static ProgramHost P => ProgramHost.Current;
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
@@ -96,7 +96,7 @@ namespace StratNav.Tests
 
 		/// <summary>The total is equity, pensions, net bank debt and cash, 750,000: the equity ratio is 400,000 / 750,000.</summary>
 		[Fact]
-		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(Issue85Tests3), nameof(EquityRatio_));
+		public void EquityRatio_IsEquityOverTheTotal() => F.Run(typeof(StatementTotalsTests3), nameof(EquityRatio_));
 		static void EquityRatio_()
 		{
 			Document();
@@ -107,7 +107,7 @@ namespace StratNav.Tests
 
 		/// <summary>A building risk "Wasserschaden" (p = 1, 5,000) on the property's building: the run's pre-tax result of the first year is lower by 5,000.</summary>
 		[Fact]
-		public void BuildingRisk_LowersThePreTaxResultByItsLoss() => F.Run(typeof(Issue85Tests3), nameof(BuildingRisk_));
+		public void BuildingRisk_LowersThePreTaxResultByItsLoss() => F.Run(typeof(StatementTotalsTests3), nameof(BuildingRisk_));
 		static void BuildingRisk_()
 		{
 			Document();

@@ -6,7 +6,7 @@ using K = System.Windows.Forms.Keys;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 91: a risk factor's yearly parameter typed as a user does, under Mono as on .NET (first configuration).</summary>
+	/// <summary>A risk factor's yearly parameter typed as a user does, under Mono as on .NET (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Risikofaktoren-Definition", the interest rate's Y in year -1: 0,25 and Return, then "abc" and Return (refused, its editor

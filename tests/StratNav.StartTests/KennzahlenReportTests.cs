@@ -4,7 +4,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 92: the first configuration's "Kennzahlen" node shows the key-figure definition "Bonitaet".</summary>
+	/// <summary>The first configuration's "Kennzahlen" node shows the key-figure definition "Bonitaet".</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>The statement's year under the title "Jahresabschluss": sales, EBIT 280 + 20, the pre-tax result, equity, cash and net bank debt.</summary>
@@ -21,19 +21,19 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>Issue 92 in the second configuration: the restructuring valuation.</summary>
+	/// <summary>In the second configuration: the restructuring valuation.</summary>
 	[Collection("Program2")]
-	public class Issue92Tests2
+	public class EigenkapitaldeckungTests
 	{
 		readonly ProgramFixture2 F;
-		public Issue92Tests2(ProgramFixture2 f) { F = f; }
+		public EigenkapitaldeckungTests(ProgramFixture2 f) { F = f; }
 		static ProgramHost P => ProgramHost.Current;
 		static Evdavik.Documents.IDocument Doc => NavBase.Program.CurrentDocument;
 
 		/// <summary>Sales 5,000 against costs of 2,000: the pre-tax result 3,000 in every loop, no year needs capital (0,00 €);
 		/// its equity coverage is not negative; a loss in some loops is a need.</summary>
 		[Fact]
-		public void Eigenkapitaldeckung_AYearWithoutCapitalNeedIsNotNegative() => F.Run(typeof(Issue92Tests2), nameof(Deckung_));
+		public void Eigenkapitaldeckung_AYearWithoutCapitalNeedIsNotNegative() => F.Run(typeof(EigenkapitaldeckungTests), nameof(Deckung_));
 		static void Deckung_()
 		{
 			SaniParameterTests.DocumentForTheRestructuring();

@@ -4,7 +4,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 92: the return on capital GKR_ROCE is the financial rating's, EBIT over the capital employed; a rating table's figure
+	/// <summary>The return on capital GKR_ROCE is the financial rating's, EBIT over the capital employed; a rating table's figure
 	/// shows the class 1..5 the rating counts (first configuration).</summary>
 	public partial class StratNavCommandTests
 	{

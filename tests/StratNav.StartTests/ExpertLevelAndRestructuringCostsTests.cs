@@ -7,7 +7,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 87: the expert level filters "Expertenempfehlung" (the print page's footer in the print: Issue92PrintTests).</summary>
+	/// <summary>The expert level filters "Expertenempfehlung" (the print page's footer in the print: PrintFooterTests.cs).</summary>
 	public partial class StratNavCommandTests
 	{
 		/// <summary>"Experten" level 5: "Expertenempfehlung" lists the one risk of relevance 5, level 1 all risks.</summary>
@@ -40,7 +40,7 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>Issue 87 in the second configuration: the restructuring's costs and the "Kreditbewertung" pick.</summary>
+	/// <summary>In the second configuration: the restructuring's costs and the "Kreditbewertung" pick.</summary>
 	[Collection("Program2")]
 	public class SaniCostsTests
 	{

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 77: the valuation's default probability of the financial rating, its drawn multiple and its cost of debt "Zinsen".</summary>
+	/// <summary>The valuation's default probability of the financial rating, its drawn multiple and its cost of debt "Zinsen".</summary>
 	public partial class StratNavCommandTests
 	{
 		static void Commit(ComboBox box, int index)
@@ -106,7 +106,7 @@ namespace StratNav.Tests
 			Assert.NotEqual(ersterJahr, CompanyValue());
 		}
 	}
-	/// <summary>Issue 77 in the second configuration: the restructuring's "FinanzratingPD2" is each loop's default probability of its financial rating,
+	/// <summary>In the second configuration: the restructuring's "FinanzratingPD2" is each loop's default probability of its financial rating,
 	/// not 0 (at least the best rating's 0.0004258, at most 0.0004258 · 5^3.693 of the worst); the default rest "gemäß Finanzrating" takes it.</summary>
 	[Collection("Program2")]
 	public class SaniFinanzratingPDTests

@@ -6,7 +6,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Issue 86: the shipped financial rating grades the return on capital employed (GKR_ROCE, EBIT / capital employed, issue 92),
+	/// <summary>The shipped financial rating grades the return on capital employed (GKR_ROCE, EBIT / capital employed),
 	/// 5.5 - 50 · GKR_ROCE within 1..5, so a loss moves it.</summary>
 	public partial class StratNavCommandTests
 	{
@@ -40,7 +40,7 @@ namespace StratNav.Tests
 		}
 	}
 
-	/// <summary>Issue 86 in the second configuration: the restructuring's fresh equity (the investor's 300 less the 50 to the shareholders, no waivers),
+	/// <summary>In the second configuration: the restructuring's fresh equity (the investor's 300 less the 50 to the shareholders, no waivers),
 	/// which the restructuring books on the subscribed capital, is this configuration's equity "Mit Sanierung".</summary>
 	[Collection("Program2")]
 	public class SaniEquityTests
