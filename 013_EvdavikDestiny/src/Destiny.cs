@@ -5,7 +5,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using Evdavik.Basics;
-// using Evdavik.Basics.Adapter;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Basics.Adapter;  (nothing used from it)
 using Evdavik.Sim;
 using Math = System.Math;
 

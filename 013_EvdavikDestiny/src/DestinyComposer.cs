@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Evdavik.Basics;
-// using Evdavik.Basics.Adapter;  (namespace declared nowhere, nothing used from it)
-// using Evdavik.Destiny.Adapter;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Basics.Adapter;  (nothing used from it)
+// using Evdavik.Destiny.Adapter;  (nothing used from it)
 
 namespace Evdavik.Destiny
 {

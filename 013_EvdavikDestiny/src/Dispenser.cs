@@ -4,7 +4,7 @@ using System.Diagnostics;
 using System.Linq;
 using System.Text;
 using Evdavik.Basics;
-// using Evdavik.Basics.Adapter;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Basics.Adapter;  (nothing used from it)
 using Evdavik.Sim;
 
 namespace Evdavik.Destiny

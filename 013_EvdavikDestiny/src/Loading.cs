@@ -2,8 +2,8 @@ using System;
 using System.CodeDom.Compiler;
 using System.IO;
 using Evdavik.Basics;
-// using Evdavik.Basics.Adapter;  (namespace declared nowhere, nothing used from it)
-// using Evdavik.Destiny.Adapter;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Basics.Adapter;  (nothing used from it)
+// using Evdavik.Destiny.Adapter;  (nothing used from it)
 using Evdavik.Sim;
 using File = System.IO.File;
 

@@ -12,15 +12,15 @@ using Evdavik.Aggr;
 using static Evdavik.Aggr.PositionList;
 using Evdavik.Aggr.TreeHelper;
 using Evdavik.Sim;
-// (namespace declared nowhere) using DropZone.Attributes;
+// using DropZone.Attributes;
 using Evdavik.DropZone;
 using System.Drawing;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.SimBody.Results;
-// (namespace declared nowhere) using Evdavik.Service;
+// using Evdavik.SimBody.Results;
+// using Evdavik.Service;
 using Evdavik.Services;
 using ResultLabel = Evdavik.Formatting.ResultLabel;
-// (namespace declared nowhere) using Render;
+// using Render;
 
 namespace CorrChart
 {

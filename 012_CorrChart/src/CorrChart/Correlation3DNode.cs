@@ -1,5 +1,5 @@
 using System.Windows.Forms;
-// (namespace declared nowhere) using Render;
+// using Render;
 using Evdavik;
 using Evdavik.Aggr;
 using static Evdavik.Aggr.PositionList;

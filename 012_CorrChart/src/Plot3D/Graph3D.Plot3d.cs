@@ -1,6 +1,6 @@
 using static Plot3D.Graph3D;
 using Evdavik.Algebra;
-// (namespace declared nowhere) using Evdavik.Drawing;
+// using Evdavik.Drawing;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
