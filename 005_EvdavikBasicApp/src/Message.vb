@@ -1,5 +1,5 @@
-' Evdavik.Message: used (declared nowhere) by this part, 043 and 010's old PagedFrameWindow; written
-' from its callers. It lives here, not in the C# framework, where it would hide
+' Evdavik.Message: used by this part, 043 and 010's old PagedFrameWindow.
+' It lives here, not in the C# framework, where it would hide
 ' System.Windows.Forms.Message inside the Evdavik namespaces.
 Namespace Global.Evdavik
     ''' <summary>Message boxes captioned with the application name (set by NavBase.Program.AppName).</summary>

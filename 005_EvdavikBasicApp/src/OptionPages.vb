@@ -1,5 +1,5 @@
-' Option pages that NavBase.Program.OnAddOptions and FileOpenPageDefinition create; declared
-' nowhere in the sources, written from their callers: each shows its settings object in a
+' Option pages that NavBase.Program.OnAddOptions and FileOpenPageDefinition create:
+' each shows its settings object in a
 ' property grid and stores it under its settings key when OK or Apply is clicked.
 Imports Evdavik.Render
 

@@ -1,5 +1,5 @@
 ' Fills the navigation tree (NavBase.Program.DoBuildTree); applications override GetRootNode
-' (079 StratNav.TreeBuilder). Declared nowhere in the sources, written from its callers.
+' (079 StratNav.TreeBuilder).
 Imports Evdavik.Nodes
 
 Public Class TreeBuilder

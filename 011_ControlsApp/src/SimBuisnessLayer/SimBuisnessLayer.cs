@@ -1,4 +1,4 @@
-// The business layer the WPF views of 011 read (declared nowhere in the sources): the document
+// The business layer the WPF views of 011 read: the document
 // data handed over by 089's DocEnvironmentService, the lists the pickers offer, and view-model
 // helpers. Only the members the views and 089 use.
 using System;
