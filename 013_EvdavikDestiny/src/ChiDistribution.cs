@@ -125,8 +125,7 @@ namespace Evdavik.Destiny
                 ag += LanczosCoefficients[i] / (x + i);
             }
             var tmp = x + 5.5;
-            var g = (Math.Sqrt(2 * Math.PI) / x) * Math.Pow(tmp, x + 0.5) / Math.Exp(tmp) * ag;
-            return g;
+            return (Math.Sqrt(2 * Math.PI) / x) * Math.Pow(tmp, x + 0.5) / Math.Exp(tmp) * ag;
         }
 
 
