@@ -777,13 +777,13 @@ namespace ControlsApp.ViewModel
             List<Evdavik.Sim.Result> resultList = new List<Evdavik.Sim.Result>();
             double num1 = double.MaxValue;
             Evdavik.Sim.Result result = null;
-            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>((Func<Evdavik.Sim.Result, bool>)(x => x.Histogram != null && ((IEnumerable<histogramcluster>)x.Histogram.cluster).Any<histogramcluster>())))
+            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
             {
                 histogramcluster histogramcluster = result1.Histogram.cluster[result1.Histogram.cluster.Length / 2];
                 float num2 = histogramcluster.upperlimit - histogramcluster.lowerlimit;
-                if ((double)num2 < num1)
+                if (num2 < num1)
                 {
-                    num1 = (double)num2;
+                    num1 = num2;
                     result = result1;
                 }
             }
@@ -791,13 +791,13 @@ namespace ControlsApp.ViewModel
             // histogram, num1 stays MaxValue and the returned list is empty.
             if (num1 <= 0.0)
                 return original;
-            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>((Func<Evdavik.Sim.Result, bool>)(x => x.Histogram != null && ((IEnumerable<histogramcluster>)x.Histogram.cluster).Any<histogramcluster>())))
+            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
             {
                 // Only results with histograms are cloned into the returned list. The inputs are
                 // not modified.
                 Evdavik.Sim.Result result2 = result1.Clone(result1.Name);
                 resultList.Add(result2);
-                if ((object)result1 != (object)result)
+                if (result1 != result)
                 {
                     histogramcluster middleCluster = result2.Histogram.cluster[result1.Histogram.cluster.Length / 2];
                     float factor = (float)(num1 / (middleCluster.upperlimit - middleCluster.lowerlimit));
