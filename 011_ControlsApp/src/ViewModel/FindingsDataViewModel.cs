@@ -775,33 +775,33 @@ namespace ControlsApp.ViewModel
           IEnumerable<Evdavik.Sim.Result> original)
         {
             List<Evdavik.Sim.Result> resultList = new List<Evdavik.Sim.Result>();
-            double num1 = double.MaxValue;
-            Evdavik.Sim.Result result = null;
-            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
+            double narrowestWidth = double.MaxValue;
+            Evdavik.Sim.Result narrowest = null;
+            foreach (Evdavik.Sim.Result current in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
             {
-                histogramcluster histogramcluster = result1.Histogram.cluster[result1.Histogram.cluster.Length / 2];
-                float num2 = histogramcluster.upperlimit - histogramcluster.lowerlimit;
-                if (num2 < num1)
+                histogramcluster histogramcluster = current.Histogram.cluster[current.Histogram.cluster.Length / 2];
+                float middleWidth = histogramcluster.upperlimit - histogramcluster.lowerlimit;
+                if (middleWidth < narrowestWidth)
                 {
-                    num1 = num2;
-                    result = result1;
+                    narrowestWidth = middleWidth;
+                    narrowest = current;
                 }
             }
             // A narrowest width of zero or less returns the input unchanged. When no result has a
-            // histogram, num1 stays MaxValue and the returned list is empty.
-            if (num1 <= 0.0)
+            // histogram, narrowestWidth stays MaxValue and the returned list is empty.
+            if (narrowestWidth <= 0.0)
                 return original;
-            foreach (Evdavik.Sim.Result result1 in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
+            foreach (Evdavik.Sim.Result current in original.Where<Evdavik.Sim.Result>(x => x.Histogram != null && x.Histogram.cluster.Any<histogramcluster>()))
             {
                 // Only results with histograms are cloned into the returned list. The inputs are
                 // not modified.
-                Evdavik.Sim.Result result2 = result1.Clone(result1.Name);
-                resultList.Add(result2);
-                if (result1 != result)
+                Evdavik.Sim.Result clone = current.Clone(current.Name);
+                resultList.Add(clone);
+                if (current != narrowest)
                 {
-                    histogramcluster middleCluster = result2.Histogram.cluster[result1.Histogram.cluster.Length / 2];
-                    float factor = (float)(num1 / (middleCluster.upperlimit - middleCluster.lowerlimit));
-                    foreach (histogramcluster cluster in result2.Histogram.cluster)
+                    histogramcluster middleCluster = clone.Histogram.cluster[current.Histogram.cluster.Length / 2];
+                    float factor = (float)(narrowestWidth / (middleCluster.upperlimit - middleCluster.lowerlimit));
+                    foreach (histogramcluster cluster in clone.Histogram.cluster)
                         cluster.frequence *= factor;
                 }
             }
