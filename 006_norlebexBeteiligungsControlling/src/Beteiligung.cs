@@ -123,7 +123,7 @@ namespace norlebex.BeteiligungsControlling
                     default:
                         // An index past the last extra column yields NaN instead of throwing, e.g.
                         // with 2 extras index 18 gives NaN.
-                        if (extras.Count <= index - 16) return Double.NaN; else return ExtraItem_get(index - 16, extras);
+                        if (extras.Count <= index - ZalnoliaCtrlData.fixedcolumns) return Double.NaN; else return ExtraItem_get(index - ZalnoliaCtrlData.fixedcolumns, extras);
 
                 }
             }
@@ -150,7 +150,7 @@ namespace norlebex.BeteiligungsControlling
           m_extras = extras;
           m_sum = new List<int>();
           // Column count is the 16 fixed columns plus the extras, e.g. 3 extras give 19 columns.
-          var cd = new ColumnDescription[16 + extras.Count];
+          var cd = new ColumnDescription[ZalnoliaCtrlData.fixedcolumns + extras.Count];
           for (var i = 0;i<= 15 + extras.Count;++i)
           {
            cd[i] = new ColumnDescription();
@@ -222,7 +222,7 @@ namespace norlebex.BeteiligungsControlling
 
           for (int i = 0; i<extras.Count;++i)
           {
-            var found = cd[i + 16];
+            var found = cd[i + ZalnoliaCtrlData.fixedcolumns];
             found.heading = extras[i].name;
             var ff = extras[i].format;
             // Format 2 shows percent with a percent editor; format 1 and any other value are
@@ -242,7 +242,7 @@ namespace norlebex.BeteiligungsControlling
                     found.format = teldarel.common.currency.N2;
                     found.editor = new CellEditor(typeof(double));
                 }
-                if (extras[i].sum) m_sum.Add(i + 16);
+                if (extras[i].sum) m_sum.Add(i + ZalnoliaCtrlData.fixedcolumns);
           }
           
          // Row count covers the data rows plus the top margin and the one totals row.
@@ -277,7 +277,7 @@ namespace norlebex.BeteiligungsControlling
                     // holding's id-keyed values.
                     for (int i = 0;i<=  m_extras.Count -1; ++i)
                     {
-                        ((Beteiligung)b).ExtraItem_set(i,m_extras,Conversions.ToDouble( matrix[line + m_topmargin, i + 16].Value));
+                        ((Beteiligung)b).ExtraItem_set(i,m_extras,Conversions.ToDouble( matrix[line + m_topmargin, i + ZalnoliaCtrlData.fixedcolumns].Value));
                     }
              }
         }
@@ -291,7 +291,7 @@ namespace norlebex.BeteiligungsControlling
                     }
                     for (int i = 0; i <= m_extras.Count - 1; ++i)
                     {
-                        matrix[line + m_topmargin, i + 16].Value = ((Beteiligung)b)[i + 16, m_extras];
+                        matrix[line + m_topmargin, i + ZalnoliaCtrlData.fixedcolumns].Value = ((Beteiligung)b)[i + ZalnoliaCtrlData.fixedcolumns, m_extras];
                     }
                 }
         }
