@@ -717,29 +717,29 @@ namespace ControlsApp.ViewModel
         /// <summary>
         /// Rescales every result's frequencies to one common class width so that densities from
         /// differently binned results can be compared. Each histogram's width is taken from its
-        /// middle class (index Length/2, e.g. index 3 of 7 classes). The narrowest such width wins,
-        /// whatever the variable name says. Example: a narrowest width of 2 and another result's
+        /// middle class (index Length/2, e.g. index 3 of 7 classes). The narrowest such width wins.
+        /// Example: a narrowest width of 2 and another result's
         /// width of 5 give a factor of 0.4, so a frequency of 10 becomes 4.
         /// </summary>
         protected IEnumerable<Result> UpdateResults(IEnumerable<Result> original)
         {
             var adapted = new List<Result>();
             // die Verteilungen werden entsprechend der mittleren Breite ihrer Grauklassen korrigiert
-            double maxHistClassWidth = double.MaxValue;
-            Result maxHistClassWidthResult = null;
+            double minHistClassWidth = double.MaxValue;
+            Result minHistClassWidthResult = null;
             foreach (var result in original.Where(x => x.Histogram != null && x.Histogram.cluster.Length > 0))
             {
                 var cluster = result.Histogram.cluster[result.Histogram.cluster.Length / 2];
                 float grayClassWidth = cluster.upperlimit - cluster.lowerlimit;
-                if (grayClassWidth < maxHistClassWidth)
+                if (grayClassWidth < minHistClassWidth)
                 {
-                    maxHistClassWidth = grayClassWidth;
-                    maxHistClassWidthResult = result;
+                    minHistClassWidth = grayClassWidth;
+                    minHistClassWidthResult = result;
                 }
             }
             // A zero or negative reference width leaves all results unchanged. If no result has a
             // histogram, the width stays at double.MaxValue and an empty list is returned.
-            if (maxHistClassWidth <= 0)
+            if (minHistClassWidth <= 0)
                 return original;
             // Only results with a non-empty histogram reach the adapted list. Once a correction
             // applies, all other results drop out of the chart.
@@ -749,10 +749,10 @@ namespace ControlsApp.ViewModel
                 adapted.Add(res); // Immer hinzufügen, auch wenn es eine andere Korrektur gibt.
                 // The result that supplied the reference width keeps a factor of 1 and is left
                 // unscaled.
-                if (result != maxHistClassWidthResult)
+                if (result != minHistClassWidthResult)
                 {
                     var clusterResult = res.Histogram.cluster[result.Histogram.cluster.Length / 2];
-                    float klassenBreitenFaktor = (float)(maxHistClassWidth / (clusterResult.upperlimit - clusterResult.lowerlimit));
+                    float klassenBreitenFaktor = (float)(minHistClassWidth / (clusterResult.upperlimit - clusterResult.lowerlimit));
                     foreach (var cluster in res.Histogram.cluster)
                         cluster.frequence *= klassenBreitenFaktor;
                 }
