@@ -728,7 +728,7 @@ namespace ControlsApp.ViewModel
                 {
                     DateTime timeStamp = period1.Date(index);
                     Evdavik.Sim.Result result = findings.Result[position.Key, index | 0x40000000, ansatzItem.Nr | 0x40000000];
-                    if ((object)result != null)
+                    if (result != null)
                     {
                         // For "range" arts the value is the lower of the two quantiles. For
                         // example, quantiles 80 and 120 give 80.
