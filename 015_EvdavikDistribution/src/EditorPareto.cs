@@ -4,7 +4,7 @@ namespace Evdavik.Distribution
     using System.Drawing;
     using System.Windows.Forms;
     using Evdavik.BaseData;
-    // using Evdavik.BaseGUI;  (namespace declared nowhere)
+    // using Evdavik.BaseGUI;
 
     /// <summary>
     /// Edits the Pareto parameters: a threshold entered as a percentage from 0 to 100 inclusive,

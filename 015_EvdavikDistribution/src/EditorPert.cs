@@ -5,7 +5,7 @@ namespace Evdavik.Distribution
     using System.Drawing;
     using System.Windows.Forms;
     using Evdavik.BaseData;
-    // using Evdavik.BaseGUI;  (namespace declared nowhere)
+    // using Evdavik.BaseGUI;
 
     /// <summary>
     /// Edits the PERT parameters. Min, Mod and Max accept any double, and an empty box yields NaN;

@@ -1,5 +1,5 @@
 Imports System.Globalization
-' (namespace declared nowhere) Imports BaseData.Risk
+' Imports BaseData.Risk
 
 Public Class UmsatzInput
 

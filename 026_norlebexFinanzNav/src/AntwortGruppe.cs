@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Xml.Serialization;
 using System.Linq;
 
-// (namespace declared nowhere) using Evdavik.Presentation;
+// using Evdavik.Presentation;
 using Evdavik.Properties;
 using Microsoft.VisualBasic;
 

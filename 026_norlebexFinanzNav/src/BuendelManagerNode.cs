@@ -1,14 +1,14 @@
 using System.Windows.Forms;
 using Evdavik.Aggr;
 using Evdavik.AppComposition;
-// (namespace declared nowhere) using Evdavik.BaseModules;
-// (namespace declared nowhere) using Evdavik.Data;
-// (namespace declared nowhere) using Evdavik.Docs;
+// using Evdavik.BaseModules;
+// using Evdavik.Data;
+// using Evdavik.Docs;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
-// (namespace declared nowhere) using Evdavik.Presentation;
+// using Evdavik.Presentation;
 using Evdavik.Properties;
-// (namespace declared nowhere) using norlebex.DropZone;
+// using norlebex.DropZone;
 using teldarel.data;
 using teldarel.MJPlanung;
 

@@ -1,20 +1,20 @@
 using System.Windows.Forms;
-// (namespace declared nowhere) using Evdavik.Model;
+// using Evdavik.Model;
 using System.Resources;
 using System;
-// (namespace declared nowhere) using Evdavik.BaseModules;
-// (namespace declared nowhere) using Evdavik.Ratios;
-// (namespace declared nowhere) using Evdavik.Presentation;
+// using Evdavik.BaseModules;
+// using Evdavik.Ratios;
+// using Evdavik.Presentation;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Data;
+// using Evdavik.Data;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Docs;
+// using Evdavik.Docs;
 using Evdavik.Properties;
 using norlebex.Massnahmen;
 using teldarel.MJPlanung;
 using teldarel.data;
 using norlebex.uprofil;
-// (declared nowhere, unused) using rangeproperties = Evdavik.Utilities.Range;
+// (unused) using rangeproperties = Evdavik.Utilities.Range;
 
 
 namespace norlebex.FinanzNav

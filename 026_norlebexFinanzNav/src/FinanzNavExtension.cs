@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using Evdavik.Services;
-// (namespace declared nowhere) using Evdavik.Configuration;
+// using Evdavik.Configuration;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Properties;
@@ -19,7 +19,7 @@ namespace norlebex.FinanzNav
 	using norlebex.KreditSpiegel;
 	using Evdavik.Infrastructure.Attributes;
 	using Evdavik.AppComposition.Markup;
-	// (namespace declared nowhere) using Evdavik.ZZData;
+	// using Evdavik.ZZData;
 	using Evdavik.AppComposition.Modules;
 	using Evdavik.Sim;
 	using teldarel.data;
@@ -28,13 +28,13 @@ namespace norlebex.FinanzNav
 	using Evdavik.Aggr.Tools;
 	using Evdavik.Infrastructure;
 	using Evdavik.Commands;
-	// (namespace declared nowhere) using Evdavik.Flow;
-	// (namespace declared nowhere) using Evdavik.UI;
+	// using Evdavik.Flow;
+	// using Evdavik.UI;
 	using Evdavik.Compiler;
 	using Evdavik.Documents;
-	// (namespace declared nowhere) using BuroCanvasExtension;
+	// using BuroCanvasExtension;
 	using NavBase;
-	// (namespace declared nowhere) using ExcelImport;
+	// using ExcelImport;
 
 
 	[Extension ("FNav", "Finanznavigator")]

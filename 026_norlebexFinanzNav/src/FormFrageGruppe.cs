@@ -1,13 +1,13 @@
-// (namespace declared nowhere) using Elements.Table;
+// using Elements.Table;
 using Evdavik.BaseCtrl;
 using System.Collections.Generic;
 
-// (namespace declared nowhere) using Evdavik.Data;
+// using Evdavik.Data;
 
 
 using System.ComponentModel;
 using System.Windows.Forms;
-// (namespace declared nowhere) using Evdavik.Docs;
+// using Evdavik.Docs;
 using norlebex.FinanzNav.definition;
 
 namespace norlebex.FinanzNav

@@ -9,7 +9,7 @@ using Evdavik.Documents;
 using System.Windows.Forms;
 using Evdavik.Services;
 using static Evdavik.Central;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using teldarel.data;
 using Evdavik;
 using Evdavik.Aggr;

@@ -4,7 +4,7 @@ using Evdavik.Properties;
 using Evdavik.Services;
 using norlebex.Divers;
 using norlebex.KreditSpiegel;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using teldarel.data;
 using System;
 using System.Linq;

@@ -2,7 +2,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using norlebex.KreditSpiegel;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 
 namespace norlebex.FinanzNav
 {

@@ -2,16 +2,16 @@ using Evdavik.Documents;
 using Evdavik;
 using Evdavik.Algebra;
 using Evdavik.Formatting;
-// (namespace declared nowhere) using Evdavik.Banking;
+// using Evdavik.Banking;
 using Evdavik.Sim;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Framework.Expr;
+// using Evdavik.Framework.Expr;
 using teldarel.data;
 
-// (declared nowhere, unused) using p = norlebex.Risikofaktor.RFKeyProviderExtension;
-// (declared nowhere, unused) using IKindes = Evdavik.Utility.IInstanceCreator;
-// (declared nowhere, unused) using UPDokument = norlebex.uprofil.data.UProfilDoc;
-// (declared nowhere, unused) using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
+// (unused) using p = norlebex.Risikofaktor.RFKeyProviderExtension;
+// (unused) using IKindes = Evdavik.Utility.IInstanceCreator;
+// (unused) using UPDokument = norlebex.uprofil.data.UProfilDoc;
+// (unused) using RFResultsGlobal = norlebex.Risikofaktor.RFResultsGlobal;
 using norlebex.KreditSpiegel;
 
 namespace norlebex.FinanzNav

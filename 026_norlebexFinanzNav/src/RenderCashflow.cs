@@ -7,7 +7,7 @@ using Evdavik;
 using Evdavik.Render;
 using Evdavik.Aggr;
 using Evdavik.Properties;
-// (namespace declared nowhere) using Evdavik.Values;
+// using Evdavik.Values;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Infrastructure.Attributes;

@@ -4,7 +4,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Values;
+// using Evdavik.Values;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
 using teldarel.common;

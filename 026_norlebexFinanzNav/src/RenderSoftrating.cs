@@ -1,7 +1,7 @@
 using Evdavik;
 using System.Drawing;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Values;
+// using Evdavik.Values;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
 using Evdavik.Documents;

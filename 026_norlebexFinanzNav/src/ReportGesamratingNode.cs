@@ -7,7 +7,7 @@ using Evdavik.Elements.Table;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Values;
+// using Evdavik.Values;
 using teldarel.data;
 
 namespace norlebex.FinanzNav

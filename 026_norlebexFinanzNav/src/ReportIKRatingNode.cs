@@ -6,9 +6,9 @@ using Evdavik.Nodes;
 using Evdavik.Documents;
 using Evdavik.Render;
 using Evdavik.Services;
-// (declared nowhere, unused) using App = Evdavik.App;
+// (unused) using App = Evdavik.App;
 using teldarel.data;
-// (declared nowhere, unused) using SIDS = Evdavik.Infrastructure.Dynamics.Serialization;
+// (unused) using SIDS = Evdavik.Infrastructure.Dynamics.Serialization;
 using SAC = Evdavik.Aggr.Allg;
 
 namespace norlebex.FinanzNav

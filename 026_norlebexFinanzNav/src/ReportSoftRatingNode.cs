@@ -5,7 +5,7 @@ using Evdavik;
 using Evdavik.Nodes;
 using Evdavik.Documents;
 using Evdavik.Render;
-// (declared nowhere, unused) using Action=Evdavik.Actions.Action;
+// (unused) using Action=Evdavik.Actions.Action;
 using Evdavik.Elements.Table;
 
 namespace norlebex.FinanzNav

@@ -9,14 +9,14 @@ using teldarel.data;
 using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Properties;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using System.Windows.Forms;
-// (declared nowhere, unused) using ElementsChart = Elements.Chart;
-// (namespace declared nowhere) using norlebex.Risikofaktoren;
+// (unused) using ElementsChart = Elements.Chart;
+// using norlebex.Risikofaktoren;
 using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
-// (namespace declared nowhere) using Htmlizer;
-// (namespace declared nowhere) using norlebex.RatingBase;
+// using Htmlizer;
+// using norlebex.RatingBase;
 
 namespace norlebex.FinanzNav
 {

@@ -1,6 +1,6 @@
 using System.Xml.Serialization;
 
-// (namespace declared nowhere) using Evdavik.Presentation;
+// using Evdavik.Presentation;
 using Evdavik.Properties;
 
 

@@ -6,7 +6,7 @@ namespace norlebex.FinanzNav.IKRating {
 	using Evdavik.Documents;
 	using Evdavik.Formatting;
 	using Evdavik.Properties;
-	// (namespace declared nowhere) using Evdavik.Tags;
+	// using Evdavik.Tags;
 	using System;
 
 	/// <summary>
