@@ -35,7 +35,7 @@ namespace Evdavik.Aggr.TreeHelper
 		public IEnumerable<KeyValuePair<string, string>> Names() => Templates().Select(t => new KeyValuePair<string, string>(t.Name, Tools.TemplateAttributes.Label(t) ?? t.Name))
 			.OrderBy(p => p.Value, StringComparer.CurrentCultureIgnoreCase);
 
-		// (h-mods, for 012) a picker over given result positions: the tree follows their hierarchy
+		// a picker over given result positions: the tree follows their hierarchy
 		readonly IEnumerable<PositionList.DisplayPosition> m_positions;
 		readonly bool m_expand;
 
