@@ -82,8 +82,7 @@ namespace norlebex.GFAnalyse
 
 		private BranchenAntwort FindAnswer(int sgf, string nr)
 		{
-			var a = m_items.FirstOrDefault(f => (f.Nr == nr && f.SGF == sgf));
-			return a;
+			return m_items.FirstOrDefault(f => (f.Nr == nr && f.SGF == sgf));
 		}
 
 		public float FindAnswer(int sgf, string nr, BranchenAttraktivitaet katalog)
@@ -97,8 +96,7 @@ namespace norlebex.GFAnalyse
 		public BranchenAntwort FindGroupOption(int gruppe, int sgf)
 		{
 			// Group answers share the answer type, with the group index stored as a string in Nr.
-			var a = m_gruppen.FirstOrDefault(x => (x.Nr == gruppe.ToString() && x.SGF == sgf));
-			return a;
+			return m_gruppen.FirstOrDefault(x => (x.Nr == gruppe.ToString() && x.SGF == sgf));
 		}
 
 		public float GesamtSGF(BranchenAttraktivitaet katalog, SGF gf)

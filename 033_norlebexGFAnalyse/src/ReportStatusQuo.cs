@@ -24,8 +24,7 @@ namespace norlebex.GFAnalyse
 
 		public override Paragraph CreateRenderInfo(bool printing)
 		{
-			Paragraph ri = new Paragraph(new RenderInfo[] { new RenderErfolgspotentiale(), new StatusQuoChart(printing), new RenderMarktportfolio(printing), new RenderFVMatrix(printing) }, this);
-			return ri;
+			return new Paragraph(new RenderInfo[] { new RenderErfolgspotentiale(), new StatusQuoChart(printing), new RenderMarktportfolio(printing), new RenderFVMatrix(printing) }, this);
 		}
 
 		public override void SetData(Paragraph ri)
