@@ -148,7 +148,7 @@ namespace norlebex.GFAnalyse
 			{
 				// X is where the button columns start, with the columns right-aligned. For
 				// example, width 200 and three items give 140.
-				Point p = new Point(this.Width - this.Items.Length * 20, this.Items.Length * 20);
+				Point p = new Point(this.Width - this.Items.Length * columnwidth, this.Items.Length * 20);
 				if (p.Equals(this.ButtonTopLeft))
 				{
 					this.ResumeLayout(false);
@@ -175,10 +175,10 @@ namespace norlebex.GFAnalyse
 				int m2 = Options.Length;
 				for (i = 0; i < m2; i++)
 				{
-					this.RelocateLine(this.radios[i], new Point(this.ButtonTopLeft.X, this.ButtonTopLeft.Y + i * 20));
+					this.RelocateLine(this.radios[i], new Point(this.ButtonTopLeft.X, this.ButtonTopLeft.Y + i * lineheight));
 				}
 				// The height is the label block plus 20 px per option row.
-				Size s = new Size(this.Width, Y + this.Options.Length*20);
+				Size s = new Size(this.Width, Y + this.Options.Length*lineheight);
 				if (!s.Equals(this.Size))
 				{
 					this.Size = s;
@@ -186,7 +186,7 @@ namespace norlebex.GFAnalyse
 			}
 			else
 			{
-				this.ButtonTopLeft = new Point(this.Width - this.Items.Length * 20, this.Items.Length * 20);
+				this.ButtonTopLeft = new Point(this.Width - this.Items.Length * columnwidth, this.Items.Length * 20);
 				// The old buttons are removed before new rows are added, so none are left over.
 				this.Controls.Clear();
 				if (this.radios != null)
@@ -215,9 +215,9 @@ namespace norlebex.GFAnalyse
 				int m2 = Options.Length;
 				for (i = 0; i < m2; i++)
 				{
-					this.radios[i] = this.InitializeLine(Items.Length, new Point(this.ButtonTopLeft.X, this.ButtonTopLeft.Y + i * 20));
+					this.radios[i] = this.InitializeLine(Items.Length, new Point(this.ButtonTopLeft.X, this.ButtonTopLeft.Y + i * lineheight));
 				}
-				Size s = new Size(this.Width, Y + Options.Length * 20);
+				Size s = new Size(this.Width, Y + Options.Length * lineheight);
 				if (!s.Equals(this.Size))
 				{
 					this.Size = s;
