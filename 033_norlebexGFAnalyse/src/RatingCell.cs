@@ -71,7 +71,7 @@ namespace norlebex.GFAnalyse
                         (Value - minvalue) * (size.Width - LeftPadding - RightPadding - diameter)
                             / (maxvalue - minvalue);
 
-                    ball.Draw(g, new RectangleF((float)(positionX - diameter / 2), (float)(pos.Y + (size.Height - diameter) / 2), (float)diameter, (float)diameter));
+                    ball.Draw(g, new RectangleF(positionX - diameter / 2, pos.Y + (size.Height - diameter) / 2, diameter, diameter));
                 }
             }
         }
