@@ -46,7 +46,7 @@ namespace Evdavik.Elements.Chart
         public void Draw(Graphics g, PointF pt)
         {
 			if (pt.IsValid())
-				Draw(g, new RectangleF(pt.X - radius, pt.Y - radius, (float)(2 * radius), (float)(2 * radius)));
+				Draw(g, new RectangleF(pt.X - radius, pt.Y - radius, 2 * radius, 2 * radius));
         }
 
     }

@@ -111,7 +111,7 @@ namespace Evdavik.Elements.Chart
 			Titel.render(g, forcedwidth, false);
 			Overlap.Top = (int)Math.Round(Math.Max(Math.Ceiling(AxisDef.majortickwidth / 2.0), AxisDef.ArrowHeight));
 			RenderLabels(g, (int)Math.Round(forcedwidth));
-			size = new SizeF(forcedwidth, (float)(AxisDef.majortickwidth / 2 + labelheight + Titel.height));
+			size = new SizeF(forcedwidth, AxisDef.majortickwidth / 2 + labelheight + Titel.height);
 			Titel.Location = new System.Drawing.PointF(0, labelheight);
 		}
 

@@ -50,7 +50,7 @@ namespace Evdavik.Elements.Chart
 			foreach (KeyValuePair<double, string> kvp in ticklabels)
 			{
 				SizeF size = g.MeasureString(kvp.Value, tickfont);
-				g.DrawString(kvp.Value, tickfont, Brushes.Black, (float)(width + m_axisposition - (AxisDef.majortickwidth / 2) - size.Width), ScaleValue((float)kvp.Key) - size.Height / 2);
+				g.DrawString(kvp.Value, tickfont, Brushes.Black, width + m_axisposition - (AxisDef.majortickwidth / 2) - size.Width, ScaleValue((float)kvp.Key) - size.Height / 2);
 			}
 		}
 

@@ -109,7 +109,7 @@ namespace norlebex.FinanzNav
             teldarel.data.Risikoinventar ri = Evdavik.Services._RIServicesExtension.Risikoinventar(data.doc);
             // The risk probability is turned into the same 1–5 scale as the soft facts.
             rf = BaseRatingData.P_To_R15(new GesamtRating1().RRisikoGesamtrating(ri.Risiken, SimOptions.RisikoOptions(), data.planungen[0]));
-            row.AddCell(new RatingCell(ball, (float)(rf), 1f, 5f, true, 15f)).colspan = titles.Length;
+            row.AddCell(new RatingCell(ball, rf, 1f, 5f, true, 15f)).colspan = titles.Length;
             row.AddCell(" ").align = ContentAlignment.MiddleRight;
             row.BottomPadding = 20;
 

@@ -197,7 +197,7 @@ namespace norlebex.GFAnalyse
 				// group result into NaN.
 				if (w > 0)
 				{
-					result += ((float)(w / groupWeights)) * FindAnswer(gf.index, frage.Nr, katalog);
+					result += (w / groupWeights) * FindAnswer(gf.index, frage.Nr, katalog);
 				}
 				if (float.IsNaN(result)) return float.NaN;
 			}

@@ -113,10 +113,10 @@ namespace norlebex.GFAnalyse
                     2 * sgf.radius, 2 * sgf.radius);
                 DataCircle.DrawCircle(i, g, scaledpoint.Location, 2 * sgf.radius);
                 if (scaledpoint.Height > symbolsize.Height)
-                    scaledpoint.Y += (float)((scaledpoint.Height - symbolsize.Height) / 2);
+                    scaledpoint.Y += (scaledpoint.Height - symbolsize.Height) / 2;
                 if (scaledpoint.Height < symbolsize.Height)
                 {
-                    scaledpoint.Y -= (float)((symbolsize.Height - scaledpoint.Height) / 2);
+                    scaledpoint.Y -= (symbolsize.Height - scaledpoint.Height) / 2;
                     scaledpoint.Height = symbolsize.Height;
                 }
                 scaledpoint.X -= 50;

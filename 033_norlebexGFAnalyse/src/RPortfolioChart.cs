@@ -100,10 +100,10 @@ namespace norlebex.GFAnalyse
                 // The label rectangle is centred vertically on the circle and widened by 50 px per
                 // side, but it is not drawn here.
                 if (scaledpoint.Height > symbolsize.Height)
-                    scaledpoint.Y += (float)((scaledpoint.Height - symbolsize.Height) / 2);
+                    scaledpoint.Y += (scaledpoint.Height - symbolsize.Height) / 2;
                 if (scaledpoint.Height < symbolsize.Height)
                 {
-                    scaledpoint.Y -= (float)((symbolsize.Height - scaledpoint.Height) / 2);
+                    scaledpoint.Y -= (symbolsize.Height - scaledpoint.Height) / 2;
                     scaledpoint.Height = symbolsize.Height;
                 }
                 scaledpoint.X -= 50;
