@@ -61,7 +61,7 @@ namespace norlebex.Forms
 				// example, 2 gives x 52 to 64 with the centre at 58, inside the band from 48 to
 				// 68. Values are not clamped.
 				float tempx = m_value * 24;
-				RectangleF zaeler = new RectangleF(4 + tempx, this.Height / 2f - 6, 12, 12);
+				RectangleF zaeler = new RectangleF(4 + tempx, this.Height / 2f - radius, 12, 12);
 				e.Graphics.FillEllipse(Brushes.Blue, zaeler);
 				e.Graphics.DrawEllipse(Pens.White, zaeler);
 			}
