@@ -422,19 +422,19 @@ namespace norlebex.FinanzNav
 
 
 							// Row i/2 + 1 maps column pair 0, 2, 4 … onto plan years 1, 2, 3 …
-							umbuchungsmatrix[(int)(i / 2) + 1, 0] = Convert.ToDouble(big[176, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 12] = Convert.ToDouble(big[172, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 16] = Convert.ToDouble(big[173, d]);
+							umbuchungsmatrix[i / 2 + 1, 0] = Convert.ToDouble(big[176, d]);
+							umbuchungsmatrix[i / 2 + 1, 12] = Convert.ToDouble(big[172, d]);
+							umbuchungsmatrix[i / 2 + 1, 16] = Convert.ToDouble(big[173, d]);
 
-							umbuchungsmatrix[(int)(i / 2) + 1, 1] = Convert.ToDouble(big[197, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 13] = Convert.ToDouble(big[193, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 17] = Convert.ToDouble(big[194, d]);
+							umbuchungsmatrix[i / 2 + 1, 1] = Convert.ToDouble(big[197, d]);
+							umbuchungsmatrix[i / 2 + 1, 13] = Convert.ToDouble(big[193, d]);
+							umbuchungsmatrix[i / 2 + 1, 17] = Convert.ToDouble(big[194, d]);
 
-							umbuchungsmatrix[(int)(i / 2) + 1, 2] = Convert.ToDouble(big[207, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 14] = Convert.ToDouble(big[203, d]);
-							umbuchungsmatrix[(int)(i / 2) + 1, 18] = Convert.ToDouble(big[204, d]);
+							umbuchungsmatrix[i / 2 + 1, 2] = Convert.ToDouble(big[207, d]);
+							umbuchungsmatrix[i / 2 + 1, 14] = Convert.ToDouble(big[203, d]);
+							umbuchungsmatrix[i / 2 + 1, 18] = Convert.ToDouble(big[204, d]);
 
-							umbuchungsmatrix[(int)(i / 2) + 1, 3] = Convert.ToDouble(big[208, d]);
+							umbuchungsmatrix[i / 2 + 1, 3] = Convert.ToDouble(big[208, d]);
 
 
 
@@ -462,19 +462,19 @@ namespace norlebex.FinanzNav
 							{
 								double check = Convert.ToDouble(big[248, d]) - neuwert;
 
-								umbuchungsmatrix[(int)(i / 2) + 1, 4] = check * Convert.ToDouble(big[176, d]) / zufuAnl;
-								umbuchungsmatrix[(int)(i / 2) + 1, 5] = check * Convert.ToDouble(big[197, d]) / zufuAnl;
-								umbuchungsmatrix[(int)(i / 2) + 1, 6] = check * Convert.ToDouble(big[207, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 4] = check * Convert.ToDouble(big[176, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 5] = check * Convert.ToDouble(big[197, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 6] = check * Convert.ToDouble(big[207, d]) / zufuAnl;
 
 								jabs["firmenwertZugang"] = check * Convert.ToDouble(big[185, d]) / zufuAnl;
 							}
 							else
 							{
-								umbuchungsmatrix[(int)(i / 2) + 1, 4] = Convert.ToDouble(big[170, d]);
-								umbuchungsmatrix[(int)(i / 2) + 1, 5] = Convert.ToDouble(big[191, d]);
-								umbuchungsmatrix[(int)(i / 2) + 1, 6] = Convert.ToDouble(big[201, d]);
+								umbuchungsmatrix[i / 2 + 1, 4] = Convert.ToDouble(big[170, d]);
+								umbuchungsmatrix[i / 2 + 1, 5] = Convert.ToDouble(big[191, d]);
+								umbuchungsmatrix[i / 2 + 1, 6] = Convert.ToDouble(big[201, d]);
 
-								umbuchungsmatrix[(int)(i / 2) + 1, 7] = Math.Max(Convert.ToDouble(big[208, d]) - (double)ausgang["geleisteteAnzahlungenSA"], 0.0);
+								umbuchungsmatrix[i / 2 + 1, 7] = Math.Max(Convert.ToDouble(big[208, d]) - (double)ausgang["geleisteteAnzahlungenSA"], 0.0);
 
 								jabs["firmenwertZugang"] = Convert.ToDouble(big[179, d]);
 							}
@@ -484,19 +484,19 @@ namespace norlebex.FinanzNav
 							// balance.
 							if (abganAnl != Convert.ToDouble(big[250, d]))
 							{
-								umbuchungsmatrix[(int)(i / 2) + 1, 8] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[176, d]) / zufuAnl;
-								umbuchungsmatrix[(int)(i / 2) + 1, 9] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[197, d]) / zufuAnl;
-								umbuchungsmatrix[(int)(i / 2) + 1, 10] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[207, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 8] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[176, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 9] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[197, d]) / zufuAnl;
+								umbuchungsmatrix[i / 2 + 1, 10] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[207, d]) / zufuAnl;
 
 								jabs["firmenwertAbgang"] = Convert.ToDouble(big[250, d]) * Convert.ToDouble(big[185, d]) / zufuAnl;
 							}
 							else
 							{
-								umbuchungsmatrix[(int)(i / 2) + 1, 8] = Convert.ToDouble(big[171, d]);
-								umbuchungsmatrix[(int)(i / 2) + 1, 9] = Convert.ToDouble(big[192, d]);
-								umbuchungsmatrix[(int)(i / 2) + 1, 10] = Convert.ToDouble(big[202, d]);
+								umbuchungsmatrix[i / 2 + 1, 8] = Convert.ToDouble(big[171, d]);
+								umbuchungsmatrix[i / 2 + 1, 9] = Convert.ToDouble(big[192, d]);
+								umbuchungsmatrix[i / 2 + 1, 10] = Convert.ToDouble(big[202, d]);
 
-								umbuchungsmatrix[(int)(i / 2) + 1, 11] = Math.Max((double)ausgang["geleisteteAnzahlungenSA"] - Convert.ToDouble(big[208, d]), 0.0);
+								umbuchungsmatrix[i / 2 + 1, 11] = Math.Max((double)ausgang["geleisteteAnzahlungenSA"] - Convert.ToDouble(big[208, d]), 0.0);
 
 								jabs["firmenwertAbgang"] = Convert.ToDouble(big[180, d]);
 							}
@@ -553,7 +553,7 @@ namespace norlebex.FinanzNav
 							//unsortiert
 							jabs["Beschaeftigte"] = Convert.ToDouble(big[164, d]);
 
-							matrixzeilen.Add((int)(i / 2) + 1);
+							matrixzeilen.Add(i / 2 + 1);
 							planabschluesse.Add(jabs);
 						}
 					}

@@ -559,7 +559,7 @@ namespace Evdavik.Elements.Table
 					m_movePos = e.Y;
 
 					Invalidate();
-					OnMoving((int)(m_moveItem), Items[m_moveItem].width);
+					OnMoving(m_moveItem, Items[m_moveItem].width);
 				}
 			}
 			else
