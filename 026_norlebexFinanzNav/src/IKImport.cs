@@ -183,8 +183,8 @@ namespace norlebex.FinanzNav
 								{
 									Jahresabschluss letzter = importiert[importiert.Count - 1];
 
-									ausgangGAIM = (double)letzter["GeleisteteAnzahlungenIM"];
-									ausgangGASA = (double)letzter["geleisteteAnzahlungenSA"];
+									ausgangGAIM = letzter["GeleisteteAnzahlungenIM"];
+									ausgangGASA = letzter["geleisteteAnzahlungenSA"];
 								}
 
 
@@ -359,7 +359,7 @@ namespace norlebex.FinanzNav
 					List<int> matrixzeilen = new List<int>();
 
 					for (int a = 0; a < anzAnlagen; a++)
-						umbuchungsmatrix[0, a] = (double)letztesist[anlbezs[a]];
+						umbuchungsmatrix[0, a] = letztesist[anlbezs[a]];
 
 					for (int i = 0; i <= 22; i += 2)
 					{
@@ -447,8 +447,8 @@ namespace norlebex.FinanzNav
 							// year.
 							Jahresabschluss ausgang = planabschluesse[planabschluesse.Count - 1];
 
-							double neuwert = Convert.ToDouble(big[186, d]) - (double)ausgang["GeleisteteAnzahlungenIM"];
-							neuwert += Convert.ToDouble(big[208, d]) - (double)ausgang["geleisteteAnzahlungenSA"];
+							double neuwert = Convert.ToDouble(big[186, d]) - ausgang["GeleisteteAnzahlungenIM"];
+							neuwert += Convert.ToDouble(big[208, d]) - ausgang["geleisteteAnzahlungenSA"];
 
 							double zufuAnl = Convert.ToDouble(big[176, d]) + Convert.ToDouble(big[185, d]) + Convert.ToDouble(big[197, d]) + Convert.ToDouble(big[207, d]);
 							double gaanzag = Convert.ToDouble(big[170, d]) + Convert.ToDouble(big[191, d]) + Convert.ToDouble(big[201, d]) + Convert.ToDouble(big[179, d]) + neuwert;
@@ -474,7 +474,7 @@ namespace norlebex.FinanzNav
 								umbuchungsmatrix[i / 2 + 1, 5] = Convert.ToDouble(big[191, d]);
 								umbuchungsmatrix[i / 2 + 1, 6] = Convert.ToDouble(big[201, d]);
 
-								umbuchungsmatrix[i / 2 + 1, 7] = Math.Max(Convert.ToDouble(big[208, d]) - (double)ausgang["geleisteteAnzahlungenSA"], 0.0);
+								umbuchungsmatrix[i / 2 + 1, 7] = Math.Max(Convert.ToDouble(big[208, d]) - ausgang["geleisteteAnzahlungenSA"], 0.0);
 
 								jabs["firmenwertZugang"] = Convert.ToDouble(big[179, d]);
 							}
@@ -496,7 +496,7 @@ namespace norlebex.FinanzNav
 								umbuchungsmatrix[i / 2 + 1, 9] = Convert.ToDouble(big[192, d]);
 								umbuchungsmatrix[i / 2 + 1, 10] = Convert.ToDouble(big[202, d]);
 
-								umbuchungsmatrix[i / 2 + 1, 11] = Math.Max((double)ausgang["geleisteteAnzahlungenSA"] - Convert.ToDouble(big[208, d]), 0.0);
+								umbuchungsmatrix[i / 2 + 1, 11] = Math.Max(ausgang["geleisteteAnzahlungenSA"] - Convert.ToDouble(big[208, d]), 0.0);
 
 								jabs["firmenwertAbgang"] = Convert.ToDouble(big[180, d]);
 							}
@@ -593,8 +593,8 @@ namespace norlebex.FinanzNav
 							anlagen[i].bilanzposition = anlbezs[i];
 							anlagen[i].bezeichnung = TemplateAttributes.Label(pt0.SourceTemplate.GetTemplate(anlbezs[i]));
 							anlagen[i].anfang = planabschluesse[1].startdate;
-							anlagen[i].AHKAnfang = (double)planabschluesse[0][anlbezs[i]];
-							anlagen[i].BWAnfang = (double)planabschluesse[0][anlbezs[i]];
+							anlagen[i].AHKAnfang = planabschluesse[0][anlbezs[i]];
+							anlagen[i].BWAnfang = planabschluesse[0][anlbezs[i]];
 
 
 							for (int a = 1; a < planabschluesse.Count; a++)
