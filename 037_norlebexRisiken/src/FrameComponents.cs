@@ -1,5 +1,5 @@
-// Simulation pieces the Einjahres/Incremental frames (037) and other frames assemble and nobody
-// declared: the catalogue fluctuations, the frames' plan fluctuation, normalizer, custom
+// Simulation pieces the Einjahres/Incremental frames (037) and other frames assemble:
+// the catalogue fluctuations, the frames' plan fluctuation, normalizer, custom
 // condition and result components.
 using System.Collections.Generic;
 using System.Linq;

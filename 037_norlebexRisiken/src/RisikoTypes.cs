@@ -86,16 +86,16 @@ namespace teldarel.data
         public VersicherungSoll VersicherungSoll = VersicherungSoll.leer;
         public VersicherungIst VersicherungIst = VersicherungIst.leer;
         public VersicherungSollIstVergleich VersicherungSollIstVergleich = VersicherungSollIstVergleich.NichtBeurteilt;
-        /// <summary>(h-mods, for 025) the rated relevance 1..5 of the risk.</summary>
+        /// <summary>The rated relevance 1..5 of the risk.</summary>
         public int relevanz => risk?.Relevanz ?? 0;
-        /// <summary>(h-mods, for 025) footnote mark behind the relevance, e.g. "(*)" when it differs from the relevance scale; empty if none.</summary>
+        /// <summary>Footnote mark behind the relevance, e.g. "(*)" when it differs from the relevance scale; empty if none.</summary>
         public string hint = string.Empty;
 
         public RisikoLegende() { }
 
         /// <summary>
         /// One copy per insurance measure of the risk (Art = insurance, naming an existing insurance), carrying
-        /// that insurance's Soll, Ist and their comparison (h-imp, for 060); a risk without one gives a single
+        /// that insurance's Soll, Ist and their comparison; a risk without one gives a single
         /// NichtBeurteilt copy when ohneMassnahmen is set, else nothing.
         /// </summary>
         public IEnumerable<RisikoLegende> CloneWithMassnahmen(bool ohneMassnahmen)

@@ -173,7 +173,7 @@ namespace teldarel.data
 
         protected void Changed(string name) => PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
         public Schaden Clone() { var c = (Schaden)MemberwiseClone(); c.PropertyChanged = null; return c; }
-        /// <summary>Scenarios order by their median loss, as Schaeden.SortSchaeden sorts them (h-imp, for 060).</summary>
+        /// <summary>Scenarios order by their median loss, as Schaeden.SortSchaeden sorts them.</summary>
         public int CompareTo(Schaden other) => other == null ? 1 : Quantil(0.5).CompareTo(other.Quantil(0.5));
     }
 
@@ -183,7 +183,7 @@ namespace teldarel.data
         private readonly Evdavik.Distribution.Cabinet m_cabinet;
         public VerteilungsParameter(Evdavik.Distribution.Cabinet cabinet) { m_cabinet = cabinet; }
         public bool IsEmpty() => Evdavik.Distribution.CabinetExtension.IsNullOrEmpty(m_cabinet);
-        /// <summary>Mean of the loss distribution (0 when empty), as Schaden.erwartungswert (h-imp, for 060).</summary>
+        /// <summary>Mean of the loss distribution (0 when empty), as Schaden.erwartungswert.</summary>
         public double Erwartungswert() { if (IsEmpty()) return 0.0; if (m_cabinet.IsFix) return m_cabinet.FixedValue; var d = m_cabinet.CreateDistribution(); return Enumerable.Range(0, 50).Average(i => d.Draw((2 * i + 1) / 100.0)); }
         public string Description(Evdavik.Formatting.INumberConvertible<double> currency) => m_cabinet?.PickedIllustration.Description(currency) ?? "";
     }

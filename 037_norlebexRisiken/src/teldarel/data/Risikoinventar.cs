@@ -184,7 +184,7 @@ namespace teldarel.data
 
         /// <summary>Risks of a category (by sign, ignoring case), in inventory order.</summary>
         /// <summary>
-        /// (h-mods, for 025) Probability that at least one used risk of the category occurs, each with the
+        /// Probability that at least one used risk of the category occurs, each with the
         /// probability pod[relevance - 1] of its relevance 1..5: 1 - product of (1 - pod).
         /// </summary>
         public double GesamtRisiko(float[] pod, string sign) =>

@@ -32,7 +32,7 @@ namespace teldarel.data
         ZukünftigÜberdeckung,
         AktuelleDeckungslücke,
         leer,
-        // names used by 060 RiskExport (h-imp): the same values; not assessed (no insurance measure, or the
+        // names used by 060 RiskExport: the same values; not assessed (no insurance measure, or the
         // value excluded from the export) is the empty comparison (060 Match renders it with the Leer text)
         NichtBeurteilt = leer,
         Leer = leer,
