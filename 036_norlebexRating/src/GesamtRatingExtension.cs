@@ -10,7 +10,7 @@ using Evdavik.Aggr;
 
 using Evdavik.Render;
 using Evdavik.Controls;
-// (namespace declared nowhere) using Evdavik.Basics.Statistic;
+// using Evdavik.Basics.Statistic;
 
 using teldarel.rating;
 

@@ -10,9 +10,9 @@ using Evdavik.Elements.Table;
 
 using Evdavik.Aggr;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.DBHelpers;
+// using Evdavik.DBHelpers;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Render.Figures;
+// using Evdavik.Render.Figures;
 
 namespace norlebex.Rating
 {

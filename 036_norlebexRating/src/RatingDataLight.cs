@@ -5,8 +5,8 @@ using Evdavik.Elements.Table;
 
 using Evdavik.Documents;
 using Evdavik.Controls;
-// (namespace declared nowhere) using Evdavik.Render.Figures;
-// (namespace declared nowhere) using Evdavik.Basics.Statistic;
+// using Evdavik.Render.Figures;
+// using Evdavik.Basics.Statistic;
 
 using teldarel.rating;
 using teldarel.data;

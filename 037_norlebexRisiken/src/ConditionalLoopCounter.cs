@@ -2,7 +2,7 @@ using System;
 
 using Evdavik.Aggr;
 using Evdavik.Threading;
-// (namespace declared nowhere) using norlebex.uprofil.data.Data;
+// using norlebex.uprofil.data.Data;
 using Evdavik.Sim;
 using Evdavik.Properties;
 

@@ -1,6 +1,6 @@
 using Evdavik;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.ExtensionMethods;
+// using Evdavik.ExtensionMethods;
 using Evdavik.Services;
 using System;
 using System.Collections.Generic;

@@ -11,7 +11,7 @@ using Evdavik.Destiny;
 using Evdavik.Aggr.Tools;
 using Evdavik.Services;
 using Evdavik.Compiler;
-// (namespace declared nowhere) using Evdavik.Destiny.Services;
+// using Evdavik.Destiny.Services;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
 

@@ -4,7 +4,7 @@ using teldarel.data;
 using teldarel.MJPlanung;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.CustomFormulas;
+// using Evdavik.Aggr.CustomFormulas;
 using Evdavik.Documents;
 using Evdavik.Framework.Simulation;
 using Evdavik.Fluctuation;

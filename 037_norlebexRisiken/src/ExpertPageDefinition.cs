@@ -1,7 +1,7 @@
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.BasicApp;
-// (namespace declared nowhere) using norlebex.Risiken.Properties;
+// using norlebex.Risiken.Properties;
 
 namespace norlebex.Risiken
 {

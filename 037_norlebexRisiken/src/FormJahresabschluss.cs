@@ -9,7 +9,7 @@ using Evdavik.Properties;
 using Evdavik.Services;
 using System.Threading;
 using Evdavik.TGV;
-// (namespace declared nowhere) using Evdavik.Elements.Basics.Number;
+// using Evdavik.Elements.Basics.Number;
 using Evdavik.Formatting;
 using Evdavik.Aggr;
 using Evdavik.Elements.Table;

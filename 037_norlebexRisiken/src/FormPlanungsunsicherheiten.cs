@@ -1,4 +1,4 @@
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.BaseCtrl;

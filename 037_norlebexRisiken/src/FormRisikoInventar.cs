@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-// (namespace declared nowhere) using norlebex.Risiken.Properties;
+// using norlebex.Risiken.Properties;
 using System.Drawing;
 using Evdavik.Aggr;
 using teldarel.data;

@@ -10,7 +10,7 @@ using System.Linq;
 using System.Windows.Forms;
 
 using teldarel.data;
-// (namespace declared nowhere) using teldarel.odm;
+// using teldarel.odm;
 
 namespace norlebex.Risiken
 {

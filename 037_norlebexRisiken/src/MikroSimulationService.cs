@@ -1,12 +1,12 @@
-// (namespace declared nowhere) using NORLEBEX.AnwenderMenu.MikroSimulation;
-// (namespace declared nowhere) using teldarel.data.Risiken;
-// (namespace declared nowhere) using teldarel.data.Risiken.AbstractDefinition;
+// using NORLEBEX.AnwenderMenu.MikroSimulation;
+// using teldarel.data.Risiken;
+// using teldarel.data.Risiken.AbstractDefinition;
 using Evdavik.Aggr;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
 using Evdavik.DropZone;
 using SimOptions = Evdavik.Aggr.SimOptions;
-// (namespace declared nowhere) using Evdavik.Erfolgsrisiko;
+// using Evdavik.Erfolgsrisiko;
 using Evdavik.Sim;
 using System;
 using System.Collections.Generic;

@@ -3,8 +3,8 @@ using System.Windows.Forms.DataVisualization.Charting;
 using System.Drawing;
 
 using Evdavik.Aggr.Charts;
-// (namespace declared nowhere) using Evdavik.Aggr.ConnectUtils;
-// (namespace declared nowhere) using Evdavik.Aggr.StructureInfos;
+// using Evdavik.Aggr.ConnectUtils;
+// using Evdavik.Aggr.StructureInfos;
 
 using Evdavik.Formatting;
 

@@ -5,7 +5,7 @@ using System.Linq;
 using System.Runtime.ExceptionServices;
 using System.Windows.Forms;
 
-// (namespace declared nowhere) using Jitter;
+// using Jitter;
 
 using teldarel.data;
 
@@ -14,9 +14,9 @@ using Evdavik.Aggr;
 using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
-// (namespace declared nowhere) using Evdavik.Money;
+// using Evdavik.Money;
 using Evdavik.Services;
-// (namespace declared nowhere) using Evdavik.Summary;
+// using Evdavik.Summary;
 
 using norlebex.Risiken.Schwankungen;
 

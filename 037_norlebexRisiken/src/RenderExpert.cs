@@ -3,14 +3,14 @@ using System.Linq;
 using Evdavik.Elements.Table;
 using Evdavik;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Element;
+// using Evdavik.Element;
 using Evdavik.GlobalRes;
 using Evdavik.Aggr;
 using Evdavik.Infrastructure.Attributes;
-// (namespace declared nowhere) using Evdavik.Infrastructure.Interfaces.Global;
+// using Evdavik.Infrastructure.Interfaces.Global;
 using Evdavik.Render;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Infrastructure.Aggr;
+// using Evdavik.Infrastructure.Aggr;
 using Evdavik.Services;
 using teldarel.data;
 

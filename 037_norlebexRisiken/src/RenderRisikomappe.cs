@@ -3,20 +3,20 @@ using Microsoft.VisualBasic.CompilerServices;
 using teldarel.common;
 using teldarel.data;
 using Evdavik;
-// (namespace declared nowhere) using Evdavik.Actions;
+// using Evdavik.Actions;
 using Evdavik.Aggr;
 using Evdavik.Destiny;
 using Evdavik.Documents;
 using Evdavik.Elements.Table;
-// (namespace declared nowhere) using Evdavik.Invariant;
+// using Evdavik.Invariant;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Reporting;
+// using Evdavik.Reporting;
 using Evdavik.Services;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
-// (namespace declared nowhere) using static Evdavik.Logging.CoreLoggingComponents;
+// using static Evdavik.Logging.CoreLoggingComponents;
 
 namespace norlebex.Risiken
 {

@@ -1,17 +1,17 @@
 using norlebex.Risiken.data;
 using teldarel.data;
-// (namespace declared nowhere) using teldarel.Formatting;
+// using teldarel.Formatting;
 using Evdavik;
 using Evdavik.Destiny;
 using Evdavik.Documents;
 using Evdavik.Elements.Chart;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
-// (namespace declared nowhere) using Evdavik.Functional;
-// (namespace declared nowhere) using Evdavik.Invariant;
+// using Evdavik.Functional;
+// using Evdavik.Invariant;
 using Evdavik.Render;
 using Evdavik.Services;
-// (namespace declared nowhere) using Evdavik.Solution;
+// using Evdavik.Solution;
 using System;
 using System.Drawing;
 

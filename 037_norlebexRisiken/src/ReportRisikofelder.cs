@@ -12,8 +12,8 @@ namespace norlebex.Risiken
 	using Evdavik.Nodes;
 	using Evdavik.Render;
 	using Evdavik.Services;
-	// (namespace declared nowhere) using Evdavik.Summary.Data;
-	// (namespace declared nowhere) using Evdavik.TreeNodes;
+	// using Evdavik.Summary.Data;
+	// using Evdavik.TreeNodes;
 	using System.Linq;
 	/// <summary>
 	/// Landscape report with one column per risk category: a division header row, a category header

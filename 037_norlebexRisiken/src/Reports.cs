@@ -3,7 +3,7 @@ using Evdavik.Render;
 using Evdavik.Elements.Table;
 using System.Drawing;
 using teldarel.data;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Documents;
 using Evdavik.Services;

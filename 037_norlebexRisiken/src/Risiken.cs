@@ -2,7 +2,7 @@ using System.CodeDom.Compiler;
 
 using Evdavik.Destiny;
 using teldarel.func;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using Evdavik;
 using Evdavik.Properties;
 using Int = Evdavik.Int<Evdavik.Destiny.Dispenser>;

@@ -6,7 +6,7 @@ using Evdavik.Documents;
 using Evdavik.Aggr;
 using Evdavik.Services;
 using teldarel.data;
-// (namespace declared nowhere) using teldarel.data.Helper;
+// using teldarel.data.Helper;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
 using Schaden = Evdavik.Distribution.Schaden; // the loss distribution, not teldarel.data.Schaden

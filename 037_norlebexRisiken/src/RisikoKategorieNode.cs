@@ -9,8 +9,8 @@ namespace norlebex.Risiken
 	using Evdavik.Infrastructure.Attributes;
 	using Evdavik.Nodes;
 	using Evdavik.Services;
-	// (namespace declared nowhere) using Evdavik.Summary.Data;
-	// (namespace declared nowhere) using Evdavik.TreeNodes;
+	// using Evdavik.Summary.Data;
+	// using Evdavik.TreeNodes;
 	using System;
 
 	public class RisikoKategorieNodeBase : Evdavik.Nodes.PrintableParentNode, DDT.IDropTarget, DDT.IDragDropNode, IRisikoKategorieChild

@@ -6,14 +6,14 @@ using Evdavik.Aggr;
 using Evdavik.BaseCtrl;
 using Evdavik.Distribution;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Elements.List;
-// (namespace declared nowhere) using Evdavik.EmbeddedProps;
+// using Evdavik.Elements.List;
+// using Evdavik.EmbeddedProps;
 using Evdavik.Formatting;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Render;
 using Evdavik.Services;
-// (namespace declared nowhere) using Evdavik.Central.BasicApp;
+// using Evdavik.Central.BasicApp;
 using static Evdavik.Central;
 
 namespace norlebex.Risiken

@@ -1,5 +1,5 @@
 using norlebex.uprofil;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using System;
 using Evdavik.Properties;
 using Evdavik.Destiny;

@@ -1,10 +1,10 @@
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.Options;
+// using Evdavik.Aggr.Options;
 using Evdavik.BasicApp;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Framework.Scheme.Options;
+// using Evdavik.Framework.Scheme.Options;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Services;
 

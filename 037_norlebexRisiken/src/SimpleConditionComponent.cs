@@ -1,7 +1,7 @@
 using System.Linq;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.Log;
+// using Evdavik.Aggr.Log;
 using Evdavik.DropZone;
 using Evdavik.Sim;
 using Evdavik.Sim.Conditions;

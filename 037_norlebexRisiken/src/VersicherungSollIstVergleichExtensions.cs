@@ -1,7 +1,7 @@
 using Evdavik.Infrastructure.Attributes;
-// (namespace declared nowhere) using Evdavik.Infrastructure.Interfaces.Global;
+// using Evdavik.Infrastructure.Interfaces.Global;
 using teldarel.data;
-// (namespace declared nowhere) using Evdavik.Element;
+// using Evdavik.Element;
 using Evdavik.Aggr;
 using Evdavik.GlobalRes;
 

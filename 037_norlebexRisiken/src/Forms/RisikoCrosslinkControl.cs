@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using System.Drawing;
 using Evdavik;
 using Evdavik.Basics;
-// (namespace declared nowhere) using Evdavik.Packages;
+// using Evdavik.Packages;
 using Evdavik.Services;
 
 namespace norlebex.Risiken.Forms

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 using DDT;
 using IDropTarget = DDT.IDropTarget; // not System.Windows.Forms.IDropTarget
-// (namespace declared nowhere) using norlebex.Analysen;
+// using norlebex.Analysen;
 using teldarel.data;
 using Evdavik;
 using static Evdavik.Central;

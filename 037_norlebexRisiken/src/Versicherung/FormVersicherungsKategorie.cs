@@ -1,7 +1,7 @@
 using Evdavik;
 using Evdavik.BaseCtrl;
 using Evdavik.Formatting;
-// (namespace declared nowhere) using Evdavik.Formular;
+// using Evdavik.Formular;
 using Evdavik.Services;
 using teldarel.data;
 using System;

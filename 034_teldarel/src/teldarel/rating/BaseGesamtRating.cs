@@ -1,5 +1,5 @@
 using System.Windows.Forms;
-// using Evdavik.Logging; (namespace declared nowhere)
+// using Evdavik.Logging;
 using Evdavik.Services;
 using Evdavik.Properties;
 using teldarel.data;

@@ -4,7 +4,7 @@ using System.Text;
 using System.Windows.Forms;
 using teldarel.data;
 using teldarel.MJPlanung;
-// using teldarel.Summary; (namespace declared nowhere)
+// using teldarel.Summary;
 using Evdavik.Aggr;
 
 namespace teldarel.rating

@@ -4,12 +4,12 @@ using System.Linq;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Render;
-// using Evdavik.Summary; (namespace declared nowhere)
-// using Evdavik.Structure; (namespace declared nowhere)
+// using Evdavik.Summary;
+// using Evdavik.Structure;
 using Evdavik.Aggr;
 using Evdavik.Services;
 using Evdavik.Elements.Table;
-// using Elements.Chart; (namespace declared nowhere)
+// using Elements.Chart;
 using Evdavik.Documents;
 using teldarel.data;
 using norlebex.gesamtrating;

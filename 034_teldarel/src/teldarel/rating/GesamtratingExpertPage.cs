@@ -7,7 +7,7 @@ using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Aggr;
 using Evdavik.Algebra;
-// using norlebex.uprofil.data; (namespace declared nowhere)
+// using norlebex.uprofil.data;
 using teldarel.data;
 
 

@@ -1,7 +1,7 @@
 using System;
 using System.Drawing;
 using norlebex.gesamtrating;
-// using Evdavik.Agents; (namespace declared nowhere)
+// using Evdavik.Agents;
 using Evdavik.Aggr;
 using Evdavik.BasicApp;
 using Evdavik;

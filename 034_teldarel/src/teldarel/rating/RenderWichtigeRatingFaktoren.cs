@@ -6,18 +6,18 @@ using norlebex.EP;
 using norlebex.gesamtrating;
 
 using teldarel.data;
-// using teldarel.data.EP; (namespace declared nowhere)
+// using teldarel.data.EP;
 using teldarel.data.erfolgspotentiale;
 using teldarel.data.erfolgspotentiale.definition;
 using teldarel.MJPlanung;
 
 using Evdavik.Aggr;
 using Evdavik.Algebra;
-// using Evdavik.Aspects; (namespace declared nowhere)
+// using Evdavik.Aspects;
 using Evdavik.BasicApp;
 using Evdavik;
 using Evdavik.Documents;
-// using Evdavik.Documents.DynamicMarkup; (namespace declared nowhere)
+// using Evdavik.Documents.DynamicMarkup;
 using Evdavik.Render;
 using Evdavik.Formatting;
 using Evdavik.Services;

@@ -4,7 +4,7 @@ using teldarel.MJPlanung;
 using norlebex.uprofil;
 
 using Evdavik.Aggr;
-// using Evdavik.Attributes; (namespace declared nowhere)
+// using Evdavik.Attributes;
 using Evdavik.BasicApp;
 using Evdavik;
 using Evdavik.Documents;

@@ -1,11 +1,11 @@
 using Evdavik.Aggr;
-// using Evdavik.Attributes; (namespace declared nowhere)
+// using Evdavik.Attributes;
 using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Infrastructure.Attributes;
 using norlebex.Risiken;
 using Evdavik.Render;
-// using Evdavik.Render.Page; (namespace declared nowhere)
+// using Evdavik.Render.Page;
 using Evdavik.Services;
 
 using Evdavik.Elements.Table;
