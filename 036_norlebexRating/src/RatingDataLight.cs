@@ -34,12 +34,12 @@ namespace norlebex.Rating
 
 		public override Risiko[] risiken()
 		{		
-			return (m_doc.doc as IReadonlyDoc).Get<Risikoinventar>(RI.Risikoinventar).Risiken;
+			return m_doc.doc.Get<Risikoinventar>(RI.Risikoinventar).Risiken;
 		}
 
 		public override MehrjahresFinanzrating Finanzrating()
 		{
-			return (m_doc.doc as IReadonlyDoc).Get<MehrjahresFinanzrating>(UP.Finanzkennzahlen);
+			return m_doc.doc.Get<MehrjahresFinanzrating>(UP.Finanzkennzahlen);
 		}
 
 
@@ -83,7 +83,7 @@ namespace norlebex.Rating
 		{
 			get 
 			{
-				return (teldarel.rating.RatingTuning)(object)m_doc.doc["TELDAREL.RTuning"]; 
+				return (teldarel.rating.RatingTuning)m_doc.doc["TELDAREL.RTuning"]; 
 			}
 		}
 

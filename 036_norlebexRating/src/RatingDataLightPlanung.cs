@@ -17,7 +17,7 @@ namespace norlebex.Rating
 
 		public override MehrjahresFinanzrating Finanzrating()
 		{
-			return (m_unt.doc as IReadonlyDoc).Get<MehrjahresFinanzrating>(UP.FinanzkennzahlenPlanung);
+			return m_unt.doc.Get<MehrjahresFinanzrating>(UP.FinanzkennzahlenPlanung);
 		}
 	}
 }

@@ -217,7 +217,7 @@ namespace norlebex.Risiken
 					var accIterations = buffer[year].Template
 															.AccessorOf<IPoll>("_Poll_")
 															;
-					var poll = (IPoll)buffer[year].GetItemObject(accIterations);
+					var poll = buffer[year].GetItemObject(accIterations);
 
 					for (int row = 0; row < grid.RowCount; row++) {
 						string name = (string)grid.Rows[row].Cells[0].Value;

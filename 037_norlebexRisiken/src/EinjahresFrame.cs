@@ -131,7 +131,7 @@ namespace norlebex.Risiken
             setup.AddComponent(new SimpleConditionComponent { name = "SimpleConditions" });
             // The custom condition component is added only when the document holds a condition
             // list.
-            if (((IDoc)doc).Member.ContainsKey(Custom.Condition.ID))
+            if (doc.Member.ContainsKey(Custom.Condition.ID))
             {
                 CustomConditionList conditions = doc.Get<CustomConditionList>(Custom.Condition);
                 setup.AddComponent(new CustomConditionComponent(conditions) { name = "CustomCondition" });

@@ -12,7 +12,7 @@ namespace norlebex.Risiken
 		/// </summary>
 		public ExpertExtension()
 		{
-			AddSpecification((MemberSpecification)RI.Expert.DefaultSpecification("ExpertLevel"));
+			AddSpecification(RI.Expert.DefaultSpecification("ExpertLevel"));
 			m_DisplayName = "TELDAREL Expert";
 		}
 

@@ -188,7 +188,7 @@ namespace norlebex.Risiken
                 row = table.AddRow();
                 row.CopyProperties(TableStyles.Header);
                 TableCell risiko3 = new TableCell(t["Mappe.RisikowirkungAuf"], false);
-                risiko3.link = (Risiko)_data;
+                risiko3.link = _data;
                 risiko3.Clicked += new TableCell.ClickedHandler(OnRiskClicked2);
                 row.AddCell(risiko3).colspan = 2;
                 row.keeptogether = true;
@@ -342,11 +342,11 @@ namespace norlebex.Risiken
                 {
                     TableRow frequ_row = table.AddRow();
                     frequ_row.keeptogether = true;
-                    frequ_row.AddCell((string)t["Szenario.Eintrittswahrscheinlichkeit"], false);
+                    frequ_row.AddCell(t["Szenario.Eintrittswahrscheinlichkeit"], false);
                     // Frequency is shown both as the probability 1/haeufigkeit and the raw value;
                     // a haeufigkeit of 4 gives 0.25. Zero yields infinity rather than an
                     // exception.
-                    frequ_row.AddCell(string.Format((string)t["Szenario.Wahrscheinlichkeit"], 1d / sz.haeufigkeit, sz.haeufigkeit), false);
+                    frequ_row.AddCell(string.Format(t["Szenario.Wahrscheinlichkeit"], 1d / sz.haeufigkeit, sz.haeufigkeit), false);
                 }
                 if (hat_beschreibung)
                 {
@@ -357,12 +357,12 @@ namespace norlebex.Risiken
 
                 TableRow wktPos_row = table.AddRow();
                 wktPos_row.keeptogether = true;
-                wktPos_row.AddCell((string)t["Szenario.WktPositiv"], false);
+                wktPos_row.AddCell(t["Szenario.WktPositiv"], false);
                 wktPos_row.AddCell(sz.WktPositive.ToString("0.#%"), false);
 
                 TableRow param_row = table.AddRow();
                 param_row.keeptogether = true;
-                param_row.AddCell((string)t["Szenario.Verteilung"], false);
+                param_row.AddCell(t["Szenario.Verteilung"], false);
                 param_row.AddCell(sz.VerteilungsParameter.Description(_unt.currency), false);
                 // Overrides the true set above, so the caller decides whether the table may break
                 // after the last scenario.

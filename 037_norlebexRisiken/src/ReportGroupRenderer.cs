@@ -104,7 +104,7 @@ namespace norlebex.Risiken
       // The rating class is looked up only when an insolvency likeliness exists for this year and
       // alternative. Otherwise the rating name stays empty.
       if (m_sim.Content.Likeliness["Insolvenz", year, alternative] != null)
-        ratingClass = scale.Classify(((Likeliness)(m_sim.Content.Likeliness["Insolvenz", year, alternative])).Probability);
+        ratingClass = scale.Classify(m_sim.Content.Likeliness["Insolvenz", year, alternative].Probability);
       string ratingname = "";
       if (ratingClass != null) { ratingname = ratingClass.rating; }
       row = table.AddRow();
@@ -116,25 +116,25 @@ namespace norlebex.Risiken
       if (m_sim.Content.Likeliness["Illiquiditaet", year, alternative] == null)
         row.AddCell("");
       else
-        row.AddCell(string.Format("{0:0.0}%", 100 * ((Likeliness)m_sim.Content.Likeliness["Illiquiditaet", year, alternative]).Probability)).align = ContentAlignment.MiddleRight;
+        row.AddCell(string.Format("{0:0.0}%", 100 * m_sim.Content.Likeliness["Illiquiditaet", year, alternative].Probability)).align = ContentAlignment.MiddleRight;
 
       row = table.AddRow();
       row.AddCell(word["Ueberschuldung"]);
       if (m_sim.Content.Likeliness["Ueberschuldung", year, alternative] == null)
         row.AddCell("");
       else
-        row.AddCell(string.Format("{0:0.0}%", 100 * ((Likeliness)m_sim.Content.Likeliness["Ueberschuldung", year, alternative]).Probability)).align = ContentAlignment.MiddleRight;
+        row.AddCell(string.Format("{0:0.0}%", 100 * m_sim.Content.Likeliness["Ueberschuldung", year, alternative].Probability)).align = ContentAlignment.MiddleRight;
 
       row = table.AddRow();
       row.AddCell(word["InsolvenzWkt.Cockpit"]);
       if (m_sim.Content.Likeliness["Insolvenz", year, alternative] == null)
         row.AddCell("");
       else
-        row.AddCell(string.Format("{0:0.0}% (Rating: {1})", 100 * ((Likeliness)m_sim.Content.Likeliness["Insolvenz", year, alternative]).Probability, ratingname)).align = ContentAlignment.MiddleRight;
+        row.AddCell(string.Format("{0:0.0}% (Rating: {1})", 100 * m_sim.Content.Likeliness["Insolvenz", year, alternative].Probability, ratingname)).align = ContentAlignment.MiddleRight;
 
       _ = table.AddRow();
       TableStyles.DefaultTableFrame(table);
-      table.Columns[0].fixedwidth = (int)130;
+      table.Columns[0].fixedwidth = 130;
       table.Columns[1].fixedwidth = 130;
       table.Render(r.g);
       }
@@ -227,11 +227,11 @@ namespace norlebex.Risiken
         {
         // The five classes are chained so that each upper limit is the next class's lower limit.
         // Class 1 starts at 0, and class 5 has no upper limit (passed as 0).
-        RenderLine(table, 1, 0f, (float)rr.limit12, (float)rr.wert, mRelevanzService.RelevanzText(new(1)));
-        RenderLine(table, 2, (float)rr.limit12, (float)rr.limit23, (float)rr.wert, mRelevanzService.RelevanzText(new(2)));
-        RenderLine(table, 3, (float)rr.limit23, (float)rr.limit34, (float)rr.wert, mRelevanzService.RelevanzText(new(3)));
-        RenderLine(table, 4, (float)rr.limit34, (float)rr.limit45, (float)rr.wert, mRelevanzService.RelevanzText(new(4)));
-        RenderLine(table, 5, (float)rr.limit45, 0f, (float)rr.wert, mRelevanzService.RelevanzText(new(5)));
+        RenderLine(table, 1, 0f, rr.limit12, (float)rr.wert, mRelevanzService.RelevanzText(new(1)));
+        RenderLine(table, 2, rr.limit12, rr.limit23, (float)rr.wert, mRelevanzService.RelevanzText(new(2)));
+        RenderLine(table, 3, rr.limit23, rr.limit34, (float)rr.wert, mRelevanzService.RelevanzText(new(3)));
+        RenderLine(table, 4, rr.limit34, rr.limit45, (float)rr.wert, mRelevanzService.RelevanzText(new(4)));
+        RenderLine(table, 5, rr.limit45, 0f, (float)rr.wert, mRelevanzService.RelevanzText(new(5)));
         }
 
       TableStyles.DefaultTableFrame(table);
@@ -338,7 +338,7 @@ namespace norlebex.Risiken
 
       // A missing "_CC_UI_Total" likeliness gives NaN instead of an exception, so the cell is left
       // to the formatter.
-      AddLine(true, percent, "Gefaehrdungswahrscheinlichkeit.Cockpit", (n) => ((Likeliness)m_sim.Content.Likeliness["_CC_UI_Total", Year, Alternative])?.Probability ?? double.NaN);
+      AddLine(true, percent, "Gefaehrdungswahrscheinlichkeit.Cockpit", (n) => m_sim.Content.Likeliness["_CC_UI_Total", Year, Alternative]?.Probability ?? double.NaN);
       // Coefficient of variation is the standard deviation of the pre-tax result over its mean.
       // Example: mabw 50, mw 200 gives 0.25, shown as 25 %. A mean of 0 yields infinity or NaN.
       AddLine(false, percent, "Variationskoeffizient", (n) => evs.mabw / evs.mw);
@@ -346,7 +346,7 @@ namespace norlebex.Risiken
       var scale = FinanzratingFunction.rconstants.Scale(SimOptions.RisikoOptions().scalename);
       teldarel.data.RatingClass ratingClass = null;
       if (m_sim.Content.Likeliness["Insolvenz", Year, Alternative] != null)
-        ratingClass = scale.Classify(((Likeliness)(m_sim.Content.Likeliness["Insolvenz", Year, Alternative])).Probability);
+        ratingClass = scale.Classify(m_sim.Content.Likeliness["Insolvenz", Year, Alternative].Probability);
       string ratingname = "";
       if (ratingClass != null) { ratingname = ratingClass.rating; }
 
@@ -355,24 +355,24 @@ namespace norlebex.Risiken
       if (m_sim.Content.Likeliness["Illiquiditaet", Year, Alternative] == null)
         row.AddCell("");
       else
-        row.AddCell(string.Format("{0:0.0}%", 100 * ((Likeliness)m_sim.Content.Likeliness["Illiquiditaet", Year, Alternative]).Probability)).align = ContentAlignment.MiddleRight;
+        row.AddCell(string.Format("{0:0.0}%", 100 * m_sim.Content.Likeliness["Illiquiditaet", Year, Alternative].Probability)).align = ContentAlignment.MiddleRight;
 
       AddLine(false, m_currency.Content, "LQBedarf", rk.LiquiditaetsBedarf);
       // The preceding AddLine calls alternate true/false so that two figures share one row across
       // four columns. The insolvency label and value below are appended to the row this call
       // opens. Unlike the other likeliness lookups, this one has no null check before the cast.
-      AddLine(true, percent, "Ueberschuldung", (n) => ((Likeliness)m_sim.Content.Likeliness["Ueberschuldung", Year, Alternative]).Probability);
+      AddLine(true, percent, "Ueberschuldung", (n) => m_sim.Content.Likeliness["Ueberschuldung", Year, Alternative].Probability);
 
       row.AddCell(word["InsolvenzWkt.Cockpit"]);
       if (m_sim.Content.Likeliness["Insolvenz", Year, Alternative] == null)
         row.AddCell("");
       else
-        row.AddCell(string.Format("{0:0.0}% (Rating: {1})", 100 * ((Likeliness)m_sim.Content.Likeliness["Insolvenz", Year, Alternative]).Probability, ratingname)).align = ContentAlignment.MiddleRight;
+        row.AddCell(string.Format("{0:0.0}% (Rating: {1})", 100 * m_sim.Content.Likeliness["Insolvenz", Year, Alternative].Probability, ratingname)).align = ContentAlignment.MiddleRight;
 
       table.AddRow().AddCell(word["Note1"]).colspan = 4;
 
       TableStyles.DefaultTableFrame(table);
-      table.Columns[0].fixedwidth = (int)130;
+      table.Columns[0].fixedwidth = 130;
       table.Columns[2].fixedwidth = 130;
       table.Render(r.g);
       }

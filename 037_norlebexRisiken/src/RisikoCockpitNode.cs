@@ -62,7 +62,7 @@ namespace norlebex.Risiken
 			base.OnSetDocument ();
 			// Printable reads this wrapper. Without simulation findings the node cannot be
 			// printed.
-			m_sim = new SafeWrap<Findings>(m_document as IDoc,SimResult.Findings);
+			m_sim = new SafeWrap<Findings>(m_document,SimResult.Findings);
 		}
 		
 		public int Year{get;set;}

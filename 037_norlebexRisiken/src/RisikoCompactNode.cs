@@ -657,7 +657,7 @@ namespace norlebex.Risiken
 			Evdavik.Nodes.FormNode risknode = base.CreateChildNode();
 			if (risknode is IRisikoChild)
 			{
-				Evdavik.Nodes.FormNode formnode = (Evdavik.Nodes.FormNode)risknode;
+				Evdavik.Nodes.FormNode formnode = risknode;
 				TabItems items = new TabItems();
 				System.Collections.Generic.IReadOnlyList<IRisikoChild> childnodes = formnode.FindChild<IRisikoChild>(true);
 				foreach (Object o in childnodes) 

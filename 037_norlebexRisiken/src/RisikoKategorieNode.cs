@@ -333,7 +333,7 @@ namespace norlebex.Risiken
 
 		protected Evdavik.Nodes.FormNode CreateNode(teldarel.data.Risikokategorie rk)
 		{
-			var node = this.CreateChildNode() as Evdavik.Nodes.FormNode;
+			var node = this.CreateChildNode();
 			var kat = node as IRisikoKategorieChild;
 			if (kat != null)
 			{
@@ -507,7 +507,7 @@ namespace norlebex.Risiken
 		/// </summary>
 		protected virtual Evdavik.Nodes.FormNode CreateNode(teldarel.data.Risiko risk)
 		{
-			var node = this.CreateChildNode() as Evdavik.Nodes.FormNode;
+			var node = this.CreateChildNode();
 			var ri = node as IRisikoChild;
 			if (ri != null)
 			{

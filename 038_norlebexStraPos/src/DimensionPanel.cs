@@ -200,9 +200,9 @@ namespace norlebex.StraPos
 			else
 			{
 				title = new LinkLabel();
-				((LinkLabel)(object)title).LinkBehavior = LinkBehavior.NeverUnderline;
-				((LinkLabel)(object)title).LinkClicked += OnTitleSelect;
-				((LinkLabel)(object)title).LinkColor = Color.FromArgb(0, 25, 64);
+				((LinkLabel)title).LinkBehavior = LinkBehavior.NeverUnderline;
+				((LinkLabel)title).LinkClicked += OnTitleSelect;
+				((LinkLabel)title).LinkColor = Color.FromArgb(0, 25, 64);
 			}
 			title.TextAlign = ContentAlignment.MiddleLeft;
 			title.Location = new Point(10, 5);

@@ -76,7 +76,7 @@ namespace norlebex.StraPos
 		protected override void OnSetDocument()
 		{
 			base.OnSetDocument();
-			m_si = new FastWrap<Strategieinventar>((IDoc)m_document, "NORLEBEX.SI");
+			m_si = new FastWrap<Strategieinventar>(m_document, "NORLEBEX.SI");
 			Strategieinventar si = m_si.Content[ConfigFile];
 			// Rebuilt from scratch on every document change so stale group nodes never remain.
 			Nodes.Clear();
@@ -128,7 +128,7 @@ namespace norlebex.StraPos
 		{
 			base.OnSetDocument();
 			// Only the wrapper is kept; the inventory is read from it each time SetData runs.
-			si = new FastWrap<Strategieinventar>((IDoc)m_document, "NORLEBEX.SI");
+			si = new FastWrap<Strategieinventar>(m_document, "NORLEBEX.SI");
 		}
 		
 		public override void SetData(Evdavik.Render.Paragraph ri)

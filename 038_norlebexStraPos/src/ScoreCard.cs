@@ -70,7 +70,7 @@ namespace norlebex.StraPos
 			g.TranslateTransform(-(int)Math.Round(Math.Max(0, size.Width / 2 - tables[0].size.Width / 2)) + 1 + deltaW1, h + 2);
 			tables[1].Draw(g, page, print);
 			int deltaW2 = (int)Math.Round(Math.Max(0, size.Width / 4 - tables[2].size.Width / 2));
-			g.TranslateTransform((int)(-deltaW1 + deltaW + 2 + deltaW2), 0);
+			g.TranslateTransform(-deltaW1 + deltaW + 2 + deltaW2, 0);
 			tables[2].Draw(g, page, print);
 			// Undoes the middle-row offsets and centres the fourth table one row lower.
 			g.TranslateTransform((0 - deltaW2 - deltaW - 2 + size.Width / 2 - tables[3].size.Width / 2), h);

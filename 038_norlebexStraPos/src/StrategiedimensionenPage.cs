@@ -141,7 +141,7 @@ namespace norlebex.StraPos
 							if (dimension.opt)
 							{
 								this.Stossrichtung.Text = dimension._titel;
-								this.sr = (StrategieDimension)(object)dimension;
+								this.sr = (StrategieDimension)dimension;
 							}
 						}
 					}
@@ -152,7 +152,7 @@ namespace norlebex.StraPos
 							if (dimension.opt)
 							{
 								this.Wertschoepfung.Text = dimension._titel;
-								this.wk = (StrategieDimension)(object)dimension;
+								this.wk = (StrategieDimension)dimension;
 							}
 						}
 					}

@@ -201,7 +201,7 @@ namespace norlebex.Risiken.Korrelation
                     e.Value = null;
                     break;
                 case CellStyle.Number:
-                    e.Value = ((INumberFormat<double>)Matrix.Format).Format(Matrix[e.RowIndex, e.ColumnIndex - 1], false);
+                    e.Value = Matrix.Format.Format(Matrix[e.RowIndex, e.ColumnIndex - 1], false);
                     break;
                 default: // includes Invalid
                     e.Value = null;

@@ -320,7 +320,7 @@ namespace norlebex.Risiken.MoveableTree
         foreach (MoveableGrid.IRectangular node in TreeNodes.List)
           if (node.Visible)
           {
-            node.Draw(g, grid.GridToPixel(new Point((int)node.X, (int)node.Y)), grid);
+            node.Draw(g, grid.GridToPixel(new Point(node.X, node.Y)), grid);
           }
     }
 
@@ -336,7 +336,7 @@ namespace norlebex.Risiken.MoveableTree
         // page gives min(0.5, 1.25) = 0.5.
         if (size.Width > r.pagewidth || size.Height > r.defaultpageheight)
         {
-          _scale = (float)Math.Min((float)r.pagewidth / (float)size.Width, (float)r.defaultpageheight / (float)size.Height);
+          _scale = Math.Min(r.pagewidth / (float)size.Width, r.defaultpageheight / (float)size.Height);
         }
         else
         {

@@ -101,7 +101,7 @@ namespace norlebex.Risiken.Versicherung {
       var tr = _CentralServices.Translator(Central.Instance);
       var vbm = new VersicherungsBuendelManager();
       StringBuilder dupnames = new StringBuilder();
-      var eb = vbm.NichtLeereNichtDoppelteBuendel((IReadonlyDoc)doc, 6, dupnames);
+      var eb = vbm.NichtLeereNichtDoppelteBuendel(doc, 6, dupnames);
       int mixCount = eb.MixCount;
 
       var print = versicherungen;
