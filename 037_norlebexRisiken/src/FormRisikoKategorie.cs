@@ -24,8 +24,7 @@ namespace norlebex.Risiken
 		{
 			get
 			{
-				Risikokategorie result = this.m_kategorie;
-				return result;
+				return this.m_kategorie;
 			}
 			set
 			{
@@ -130,8 +129,7 @@ namespace norlebex.Risiken
 		{
 			get
 			{
-				string text = this.neu.Text;
-				return text;
+				return this.neu.Text;
 			}
 			set
 			{

@@ -776,8 +776,7 @@ namespace norlebex.Risiken
 
 		public override Paragraph CreateRenderInfo(bool printing)
 		{
-			Paragraph info = new Paragraph(new RenderRisikoBericht(), this);
-			return info;
+			return new Paragraph(new RenderRisikoBericht(), this);
 		}
 		#endregion
 	}
@@ -918,8 +917,7 @@ namespace norlebex.Risiken
 		{
 			get
 			{
-				Jahresabschluss[] ret = Document.IstJahresabschluesse().ItemArray.Concat(Document.PlanJahresabschluesse().ItemArray).ToArray();
-				return ret;
+				return Document.IstJahresabschluesse().ItemArray.Concat(Document.PlanJahresabschluesse().ItemArray).ToArray();
 			}
 		}
 	}

@@ -452,14 +452,12 @@ namespace norlebex.Risiken.Forms
 		protected RiskFolder DropFolder(DropData drop)
 		{
 			moveablefeld freedable = drop.element as moveablefeld;
-			RiskFolder folder = freedable.feld;
-			return folder;
+			return freedable.feld;
 		}
 		protected teldarel.data.Risiko DropRisk(DropData drop)
 		{
 			moveablerisk moveable = drop.element as moveablerisk;
-			teldarel.data.Risiko r = moveable.risk;
-			return r;
+			return moveable.risk;
 		}
 		void IDropTarget.ParentInsertChildBefore(DropData drop)
 		{
