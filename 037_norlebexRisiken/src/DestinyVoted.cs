@@ -24,21 +24,21 @@ namespace norlebex.Risiken
             // reset to normal sampling.
             for (int r = 0; r < m_rn.Length; ++r)
             {
-                Dispenser tmp = m_rn[r];
+                Dispenser dispenser = m_rn[r];
 
-                var sampler = param.CurrentPoll.RandomSample[tmp.Index] as IDoubleSampler;
+                var sampler = param.CurrentPoll.RandomSample[dispenser.Index] as IDoubleSampler;
                 // Sources that do not produce doubles cannot take a fixed number and are left
                 // untouched.
                 if (sampler == null)
                     continue;
-                if (!m_values.votes.Contains(tmp.Name))
+                if (!m_values.votes.Contains(dispenser.Name))
                 {
                     sampler.Reset();
                     continue;
                 }
 
                 // The vote must hold a value for every period simulated, indexed by param.Period.
-                sampler.number = m_values.votes[tmp.Name].values[param.Period];
+                sampler.number = m_values.votes[dispenser.Name].values[param.Period];
             }
 
         }

@@ -162,8 +162,8 @@ namespace norlebex.Risiken
         private void InsertAbove(int line)
         {
             GetData(this.ri);
-            bool flag = false;
-            this.ri.InsertBefore(new Risiko(), this.ri.Risiken[line], ref flag);
+            bool sourceDeleted = false;
+            this.ri.InsertBefore(new Risiko(), this.ri.Risiken[line], ref sourceDeleted);
             SetData(this.ri, this.cur);
         }
 
@@ -179,8 +179,8 @@ namespace norlebex.Risiken
             }
             else
             {
-                bool flag = false;
-                this.ri.InsertBefore(new Risiko(), this.ri.Risiken[line + 1], ref flag);
+                bool sourceDeleted = false;
+                this.ri.InsertBefore(new Risiko(), this.ri.Risiken[line + 1], ref sourceDeleted);
             }
             SetData(this.ri, this.cur);
         }

@@ -52,19 +52,19 @@ namespace norlebex.StraPos
 			}
 			// The width is cut into 14 units: each of the six steps is 2 units wide, with one unit
 			// of margin at each end. At width 140 that gives ticks at 10, 30 and so on up to 130.
-			float num = (float)(base.width / 14.0);
-			float num2 = num + (float)pos.X;
-			int num3 = 1;
+			float unit = (float)(base.width / 14.0);
+			float tickX = unit + (float)pos.X;
+			int step = 1;
 			do
 			{
-				g.DrawLine(Pens.LightGray, num2, (float)pos.Y + (float)size.Height / 2f, num2 + 2f * num, (float)pos.Y + (float)size.Height / 2f);
-				g.DrawLine(Pens.LightGray, num2, (float)pos.Y + (float)size.Height / 2f - 3f, num2, (float)pos.Y + (float)size.Height / 2f + 3f);
-				num2 += 2f * num;
-				num3++;
+				g.DrawLine(Pens.LightGray, tickX, (float)pos.Y + (float)size.Height / 2f, tickX + 2f * unit, (float)pos.Y + (float)size.Height / 2f);
+				g.DrawLine(Pens.LightGray, tickX, (float)pos.Y + (float)size.Height / 2f - 3f, tickX, (float)pos.Y + (float)size.Height / 2f + 3f);
+				tickX += 2f * unit;
+				step++;
 			}
-			while (num3 <= 6);
+			while (step <= 6);
 			// Closing tick at the right end of the sixth step.
-			g.DrawLine(Pens.LightGray, num2, (float)pos.Y + (float)size.Height / 2f - 3f, num2, (float)pos.Y + (float)size.Height / 2f + 3f);
+			g.DrawLine(Pens.LightGray, tickX, (float)pos.Y + (float)size.Height / 2f - 3f, tickX, (float)pos.Y + (float)size.Height / 2f + 3f);
 			// A negative point on either side means no position, so only the scale is drawn.
 			if (frompoint >= 0 & topoint >= 0)
 			{
@@ -82,7 +82,7 @@ namespace norlebex.StraPos
 						{
 							// The arrow runs between step centres at 2*point + 1 units, so step 0 is
 							// centred at one unit.
-							g.DrawLine(pen, (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f);
+							g.DrawLine(pen, (float)pos.X + unit * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f, (float)pos.X + unit * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f);
 						}
 					}
 					else
@@ -91,7 +91,7 @@ namespace norlebex.StraPos
 						// arrow.
 						using (Pen markPen = new Pen(Color.Black, (weight + 1) * 2))
 						{
-							g.DrawLine(markPen, (float)pos.X + num * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f - 3f, (float)pos.X + num * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f + 3f);
+							g.DrawLine(markPen, (float)pos.X + unit * (float)(2 * frompoint + 1), (float)pos.Y + (float)size.Height / 2f - 3f, (float)pos.X + unit * (float)(2 * topoint + 1), (float)pos.Y + (float)size.Height / 2f + 3f);
 						}
 					}
 				}

@@ -31,7 +31,7 @@ namespace norlebex.StraPos
 		/// </summary>
 		public ColoredTabControl(string[] items, int cursel)
 		{
-			int num = 0;
+			int height = 0;
 			InitializeComponent();
 			this.items = items;
 			this.cursel = cursel;
@@ -39,15 +39,15 @@ namespace norlebex.StraPos
 			using (Font font = new Font("Arial", 10f, FontStyle.Bold))
 			{
 				Graphics graphics = CreateGraphics();
-				int num2 = 0;
+				int totalWidth = 0;
 				for (int i = 0; i < items.Length; i++)
 				{
 					widths[i] = graphics.MeasureString(items[i], font).Width + 20f;
-					num2 = (int)Math.Round((double)num2 + (double)widths[i]);
-					num = (int)Math.Round((double)graphics.MeasureString(items[i], font).Height + 4.0);
+					totalWidth = (int)Math.Round((double)totalWidth + (double)widths[i]);
+					height = (int)Math.Round((double)graphics.MeasureString(items[i], font).Height + 4.0);
 				}
 				graphics.Dispose();
-				Size = new Size(num2, num);
+				Size = new Size(totalWidth, height);
 			}
 		}
 
@@ -110,12 +110,12 @@ namespace norlebex.StraPos
 		/// </summary>
 		protected override void OnMouseDown(MouseEventArgs e)
 		{
-			float num = 0f;
-			int num2 = widths.Length;
-			for (int i = 0; i < num2; i++)
+			float right = 0f;
+			int count = widths.Length;
+			for (int i = 0; i < count; i++)
 			{
-				num = (int)Math.Round((double)num + (double)widths[i]);
-				if ((double)num <= (double)e.X)
+				right = (int)Math.Round((double)right + (double)widths[i]);
+				if ((double)right <= (double)e.X)
 				{
 					continue;
 				}
@@ -133,31 +133,31 @@ namespace norlebex.StraPos
 				Alignment = StringAlignment.Center
 			};
 			e.Graphics.SmoothingMode = SmoothingMode.AntiAlias;
-			int num = 0;
-			int num2 = items.Length;
+			int left = 0;
+			int count = items.Length;
 			using (format)
 			using (Brush brush = new SolidBrush(Color.FromArgb(0, 25, 64)))
 			using (Font font = new Font("Arial", 10f, FontStyle.Regular))
-			using (Font font2 = new Font("Arial", 10f, FontStyle.Bold))
+			using (Font boldFont = new Font("Arial", 10f, FontStyle.Bold))
 			{
-				for (int i = 0; i < num2; i++)
+				for (int i = 0; i < count; i++)
 				{
-					RectangleF rectangleF = new RectangleF(num, 0f, widths[i], 20f);
-					Font font3;
+					RectangleF rectangleF = new RectangleF(left, 0f, widths[i], 20f);
+					Font tabFont;
 					if (i != cursel)
 					{
-						font3 = font;
+						tabFont = font;
 					}
 					else
 					{
-						font3 = font2;
+						tabFont = boldFont;
 						// The selected tab is drawn one pixel lower and in bold.
 						rectangleF.Y += 1f;
 					}
 					DrawTab(e.Graphics, rectangleF, i == cursel);
 					rectangleF.Offset(0f, 3f);
-					e.Graphics.DrawString(items[i], font3, brush, rectangleF, format);
-					num = (int)Math.Round((double)num + (double)widths[i]);
+					e.Graphics.DrawString(items[i], tabFont, brush, rectangleF, format);
+					left = (int)Math.Round((double)left + (double)widths[i]);
 				}
 			}
 		}

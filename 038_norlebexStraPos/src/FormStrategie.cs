@@ -109,11 +109,11 @@ namespace norlebex.StraPos
 		public void InitPanel()
 		{
 			Strategien katalog = m_katalog;
-			StrategieGroupInventar[] array = inv.groups(katalog);
-			Panel1.InitPanel(array[0], katalog.katalog[0], linktitle: true, adddimension: false);
-			Panel2.InitPanel(array[1], katalog.katalog[1], linktitle: true, adddimension: false);
-			Panel3.InitPanel(array[2], katalog.katalog[2], linktitle: true, adddimension: false);
-			Panel4.InitPanel(array[3], katalog.katalog[3], linktitle: true, adddimension: false);
+			StrategieGroupInventar[] groups = inv.groups(katalog);
+			Panel1.InitPanel(groups[0], katalog.katalog[0], linktitle: true, adddimension: false);
+			Panel2.InitPanel(groups[1], katalog.katalog[1], linktitle: true, adddimension: false);
+			Panel3.InitPanel(groups[2], katalog.katalog[2], linktitle: true, adddimension: false);
+			Panel4.InitPanel(groups[3], katalog.katalog[3], linktitle: true, adddimension: false);
 			Panel1.Height = Math.Max(Panel1.Height, Panel2.Height);
 			Panel2.Height = Panel1.Height;
 			Panel3.Top = Panel1.Bottom + 8;

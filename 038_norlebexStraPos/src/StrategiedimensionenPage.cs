@@ -173,7 +173,7 @@ namespace norlebex.StraPos
 			// Empty text adds nothing, so clearing the box only removes the old dimension.
 			if (this.sr == null && !string.IsNullOrEmpty(this.Stossrichtung.Text))
 			{
-				bool flag = false;
+				bool found = false;
 				for (int i = 0; i < this.Stossrichtung.Items.Count; i++)
 				{
 					// Exact, case-sensitive match on the item's display text. The loop does not
@@ -185,11 +185,11 @@ namespace norlebex.StraPos
 						katalogDimension = (KatalogDimension)this.Stossrichtung.Items[i];
 						this.sr = new StrategieDimension(katalogDimension);
 						strategieGroupInventar.Add(this.sr);
-						flag = true;
+						found = true;
 					}
 				}
 				// Text matching no catalogue item becomes a free dimension under the key "Sx".
-				if (!flag)
+				if (!found)
 				{
 					this.sr = new StrategieDimension("Sx", this.Stossrichtung.Text);
 					this.si.FindGroup("S").Add(this.sr);
@@ -202,7 +202,7 @@ namespace norlebex.StraPos
 			}
 			if (this.wk == null && !string.IsNullOrEmpty(this.Wertschoepfung.Text))
 			{
-				bool flag2 = false;
+				bool found = false;
 				for (int i = 0; i < this.Wertschoepfung.Items.Count; i++)
 				{
 					if (this.Wertschoepfung.Items[i].ToString() == this.Wertschoepfung.Text)
@@ -211,10 +211,10 @@ namespace norlebex.StraPos
 						katalogDimension = (KatalogDimension)this.Wertschoepfung.Items[i];
 						this.wk = new StrategieDimension(katalogDimension);
 						strategieGroupInventar2.Add(this.wk);
-						flag2 = true;
+						found = true;
 					}
 				}
-				if (!flag2)
+				if (!found)
 				{
 					// The free value chain dimension uses the key "Wx".
 					this.wk = new StrategieDimension("Wx", this.Wertschoepfung.Text);

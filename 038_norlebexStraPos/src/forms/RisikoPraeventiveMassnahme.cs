@@ -529,17 +529,17 @@ namespace norlebex.StraPos.forms
 		}
 		private void ButtonDelete_Click(object sender, EventArgs e)
 		{
-			int num = ListBoxMassnahmen.SelectedIndex;
-			if (num >= 0)
+			int index = ListBoxMassnahmen.SelectedIndex;
+			if (index >= 0)
 			{
-				massnahmen.RemoveAt(num);
-				ListBoxMassnahmen.Items.RemoveAt(num);
+				massnahmen.RemoveAt(index);
+				ListBoxMassnahmen.Items.RemoveAt(index);
 				// The removed entry was the last one, so the selection moves up by one; if nothing
 				// is left, a blank measure is added so the list is never empty.
-				if (num > checked(massnahmen.count - 1))
+				if (index > checked(massnahmen.count - 1))
 				{
-					num--;
-					if (num < 0)
+					index--;
+					if (index < 0)
 					{
 						massnahmen.Add(new Massnahme());
 						ListBoxMassnahmen.Items.Add(massnahmen[checked(massnahmen.count - 1)].bezeichnung);
@@ -552,13 +552,13 @@ namespace norlebex.StraPos.forms
 						// measure after RemoveAt; keeping it would save the form into whichever
 						// measure moved into that slot.
 						lastsel = -1;
-						ListBoxMassnahmen.SelectedIndex = num;
+						ListBoxMassnahmen.SelectedIndex = index;
 					}
 				}
 				else
 				{
 					lastsel = -1;
-					ListBoxMassnahmen.SelectedIndex = num;
+					ListBoxMassnahmen.SelectedIndex = index;
 				}
 			}
 		}
@@ -697,8 +697,8 @@ namespace norlebex.StraPos.forms
 			{
 				massnahmen.Add(new Massnahme());
 			}
-			int num = checked(massnahmen.count - 1);
-			for (int i = 0; i <= num; i = checked(i + 1))
+			int last = checked(massnahmen.count - 1);
+			for (int i = 0; i <= last; i = checked(i + 1))
 			{
 				ListBoxMassnahmen.Items.Add(massnahmen[i].bezeichnung);
 			}
