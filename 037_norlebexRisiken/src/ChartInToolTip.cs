@@ -63,7 +63,7 @@ namespace norlebex.Risiken
 				e.Graphics.FillRectangle(myBorderBrush, e.Bounds);
 
 				// draw the background
-				e.Graphics.FillRectangle(myBackColorBrush, Rectangle.Inflate(e.Bounds, -1, -1));
+				e.Graphics.FillRectangle(myBackColorBrush, Rectangle.Inflate(e.Bounds, -BORDER_THICKNESS, -BORDER_THICKNESS));
 
 				// draw the image
 				e.Graphics.DrawImage(image, Rectangle.Inflate(e.Bounds, -(PADDING + BORDER_THICKNESS), -(PADDING + BORDER_THICKNESS)));

@@ -51,7 +51,7 @@ namespace norlebex.Risiken.Forms
             Massnahme.Art = Art;
             // Art 3 is the insurance kind. The same test appears in the Art setter, and both must
             // agree.
-            VersicherungsBox.Visible = Art == 3;
+            VersicherungsBox.Visible = Art == teldarel.data.Massnahme.ArtVersicherung;
         }
 
 
@@ -116,7 +116,7 @@ namespace norlebex.Risiken.Forms
             set
             {
                 m_Art.check = value;
-                VersicherungsBox.Visible = (value == 3);
+                VersicherungsBox.Visible = (value == teldarel.data.Massnahme.ArtVersicherung);
             }
         }
 
