@@ -1,4 +1,4 @@
-// Pieces the holding files use and nobody declared: the abort effect per alternative
+// Pieces the holding files use: the abort effect per alternative
 // (HoldingAbortComponent) and the ordering helper of RFComponent.
 using System;
 using System.Collections.Generic;

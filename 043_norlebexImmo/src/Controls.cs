@@ -1,4 +1,4 @@
-// Editors of the model editor's property pane and the options page that nobody declared (h-043): each edits one
+// Editors of the model editor's property pane and the options page: each edits one
 // list of a graph node (costs, risks, construction shares, known contracts, opportunities) in a grid.
 using System;
 using System.ComponentModel;

@@ -1,4 +1,4 @@
-// The part's own data model that the sources use but nobody declared (h-043): the document member "NORLEBEX.IMMO",
+// The part's own data model that the sources use: the document member "NORLEBEX.IMMO",
 // rent rolls, kinds of use, sale references/prices/payments, construction shares and the first-name list of the namer.
 using System;
 using System.Collections.Generic;

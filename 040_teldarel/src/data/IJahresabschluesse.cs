@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-// Moved from 084 Gaps/UWModel.cs (h-085) so that Jahresabschluesse implements it (085 BoxMultiplikator takes the document's actual/plan years).
+// Jahresabschluesse implements it (085 BoxMultiplikator takes the document's actual/plan years).
 namespace teldarel.data
 {
     /// <summary>Read-only sequence of financial statements (actual or plan years).</summary>

@@ -1,4 +1,4 @@
-// Simulation pieces the property frame uses that nobody declared (h-043).
+// Simulation pieces the property frame uses.
 using System.Collections.Generic;
 using System.Linq;
 using Evdavik.DropZone;
