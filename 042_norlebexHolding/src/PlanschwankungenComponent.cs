@@ -1,6 +1,6 @@
 using norlebex.Jitter;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.Plananpassungen;
+// using Evdavik.Aggr.Plananpassungen;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
 using Evdavik.Properties;

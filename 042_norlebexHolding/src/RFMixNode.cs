@@ -1,14 +1,14 @@
 using norlebex.Jitter;
 using norlebex.Risikofaktor;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Annotations;
+// using Evdavik.Annotations;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Dynamics.Mix;
+// using Evdavik.Dynamics.Mix;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Matrix;
 using Evdavik.Nodes;
 using Evdavik.Properties;
-// (namespace declared nowhere) using Evdavik.Scenarios.Mix;
+// using Evdavik.Scenarios.Mix;
 using Evdavik.Services;
 using Evdavik.Sim;
 using Evdavik.TimeSeries;

@@ -1,9 +1,9 @@
 using norlebex.Risikofaktor;
-// (namespace declared nowhere) using Evdavik.Algebra.Extensions;
+// using Evdavik.Algebra.Extensions;
 using Evdavik.Conversion;
 using Evdavik.Destiny;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Drops;
+// using Evdavik.Drops;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
 using Evdavik.Properties;

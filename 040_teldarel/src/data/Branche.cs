@@ -4,9 +4,9 @@ using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-// using Elements; (namespace declared nowhere)
+// using Elements;
 using Evdavik;
-// using Evdavik.FC; (namespace declared nowhere)
+// using Evdavik.FC;
 
 namespace teldarel.data
 {

@@ -7,7 +7,7 @@ using Evdavik.BasicApp;
 using Evdavik.Infrastructure.Attributes;
 using teldarel.data;
 using norlebex.Jitter;
-// using Evdavik.Aggr.Plananpassungen; (namespace declared nowhere)
+// using Evdavik.Aggr.Plananpassungen;
 
 namespace teldarel.uprofil.data
 {
