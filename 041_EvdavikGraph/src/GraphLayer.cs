@@ -67,8 +67,7 @@ namespace Evdavik.Graph
     {
       get
       {
-        object[] objs = m_selection.ToArray();
-        return objs;
+        return m_selection.ToArray();
       }
     }
     public GraphObject[] SelectedObjects

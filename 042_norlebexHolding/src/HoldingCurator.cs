@@ -59,8 +59,7 @@ namespace norlebex.Holding
 
         public override CompilerOptions SimulationCompilerOptions()
         {
-            CompilerOptions o = base.SimulationCompilerOptions();
-            return o;
+            return base.SimulationCompilerOptions();
         }
 
         public override bool Compile

@@ -39,8 +39,7 @@ namespace norlebex.EP {
             foreach (RenderInfo r in new RenderInfo[] { ri, spider, ss, plausi, notizen })
                 r.Landscape = true;
             // The order of these render infos must match the indices that SetData casts to.
-            Paragraph p = new Paragraph(new RenderInfo[] { ri, spider, ss, plausi, notizen}, this);
-            return p;
+            return new Paragraph(new RenderInfo[] { ri, spider, ss, plausi, notizen}, this);
         }
         /// <summary>
         /// This report offers no selectable tables.

@@ -82,8 +82,7 @@ namespace teldarel.data
             {
                 return null;
             }
-            var g = groessen.FirstOrDefault(b => b.index == index);
-            return g;
+            return groessen.FirstOrDefault(b => b.index == index);
         }
     }
 }

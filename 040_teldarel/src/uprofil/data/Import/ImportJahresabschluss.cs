@@ -151,13 +151,11 @@ namespace teldarel.uprofil.data.Import
 
 			if (o is double)
             {
-				double d = (double)o;
-				return d;
+				return (double)o;
             }
 			else if (o != null && dConverter.CanConvertFrom(o.GetType()))
             {
-				double d = (double) dConverter.ConvertFrom(o);
-				return d;
+				return (double) dConverter.ConvertFrom(o);
             }
 			return null;
 		}

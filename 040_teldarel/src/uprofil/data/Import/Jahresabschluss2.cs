@@ -122,8 +122,7 @@ namespace teldarel.uprofil.data.Import
 
             if (o is double)
             {
-                double d = (double)o;
-                return d;
+                return (double)o;
             }
             else if (o == null || String.Empty.Equals(o))
             {
@@ -131,8 +130,7 @@ namespace teldarel.uprofil.data.Import
             }
             else if (o!= null && dConverter.CanConvertFrom(o.GetType()))
             {
-                double d = (double) dConverter.ConvertFrom(o);
-                return d;
+                return (double) dConverter.ConvertFrom(o);
             }
             return null;
 		}
@@ -232,13 +230,11 @@ namespace teldarel.uprofil.data.Import
 
             if (o is double)
             {
-                double d = (double)o;
-                return d;
+                return (double)o;
             }
             else if (o != null && dConverter.CanConvertFrom(o.GetType()))
             {
-                double d = (double) dConverter.ConvertFrom(o);
-                return d;
+                return (double) dConverter.ConvertFrom(o);
             }
             return null;
 		}
