@@ -21,7 +21,7 @@ namespace teldarel.MJPlanung
             m_kennzahlenindex = index;
             // The accessor array is sized from the unfiltered constants list; Initialize fills one
             // accessor per entry of that same list.
-            m_index = new IPropertyAccessor<double>[fkrkz_dummy.Length];
+            m_index = new IPropertyAccessor<double>[fkrkzRaw.Length];
         }
         int m_kennzahlenindex = 1;
 
@@ -190,7 +190,7 @@ namespace teldarel.MJPlanung
         { 
             get
             {
-                // fkr uses the filtered constants, while fkrkz_dummy uses the raw list; both throw
+                // fkr uses the filtered constants, while fkrkzRaw uses the raw list; both throw
                 // when the constants are missing.
                 var kz = rconstants?.fkr(m_kennzahlenindex).kennzahlen;
                 if (kz == null) throw new InvalidProgramException("RatingConstants fehlen für Finanzrating");
@@ -198,7 +198,7 @@ namespace teldarel.MJPlanung
             }
         }
 
-        private teldarel.data.RatingKennzahl[] fkrkz_dummy
+        private teldarel.data.RatingKennzahl[] fkrkzRaw
         {
             get
             {
