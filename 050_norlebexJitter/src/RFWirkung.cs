@@ -1,9 +1,9 @@
 using Evdavik.Aggr;
-// using Evdavik.Classes;  (namespace declared nowhere)
+// using Evdavik.Classes;
 using Evdavik.Fluctuation;
 using Evdavik.Properties;
 using Evdavik.Sim;
-// using Evdavik.Writer;  (namespace declared nowhere)
+// using Evdavik.Writer;
 using teldarel.data;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -7,12 +7,12 @@ using Evdavik.Basics;
 using Evdavik.Documents;
 using Evdavik.Formatting;
 using Evdavik.BaseCtrl;
-// (type declared nowhere, unused) using SKT = Evdavik.Translated;
-// (namespace declared nowhere) using Evdavik.FoundationCtrl;
-// (namespace declared nowhere) using Evdavik.NAFoundationCtrl;
+// (unused) using SKT = Evdavik.Translated;
+// using Evdavik.FoundationCtrl;
+// using Evdavik.NAFoundationCtrl;
 
 using norlebex.Divers;
-// (namespace declared nowhere; the keys are KS.*) using KS;
+// (the keys are KS.*) using KS;
 namespace norlebex.KreditSpiegel
 {
 	#region implementation

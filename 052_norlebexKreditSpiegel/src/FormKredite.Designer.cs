@@ -5,13 +5,13 @@ using System.Diagnostics;
 using System.Windows.Forms;
 using Evdavik;
 using Evdavik.BaseCtrl;
-// (namespace declared nowhere) using Evdavik.Base;
+// using Evdavik.Base;
 using norlebex.Divers;
 using norlebex.uprofil;
 
 using Evdavik.Render;
 using Evdavik.Documents;
-// (namespace declared nowhere) using norlebex.Common;
+// using norlebex.Common;
 using teldarel.data;
 using Evdavik.Services;
 

@@ -5,7 +5,7 @@ using Divers;
     using Evdavik;
 	using Evdavik.Basics;
 using Evdavik.Services;
-	// (namespace declared nowhere) using Risk;
+	// using Risk;
 	using System;
 	using System.Drawing;
 	using System.Windows.Forms;

@@ -1,6 +1,6 @@
 using norlebex.Divers;
 using norlebex.KreditSpiegel.Properties;
-// (namespace declared nowhere) using apm.boctrl;
+// using apm.boctrl;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using Evdavik;
 using Evdavik.Basics;
 using Evdavik.Formatting;
-// (namespace declared nowhere) using Evdavik.SimBody;
+// using Evdavik.SimBody;
 
 namespace norlebex.KreditSpiegel {
 	/// <summary>

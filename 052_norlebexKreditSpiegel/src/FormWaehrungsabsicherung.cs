@@ -9,7 +9,7 @@ using Evdavik.Render;
 using Evdavik.Basics;
 using Evdavik.Services;
 using norlebex.uprofil;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using norlebex.Risikofaktor;
 using teldarel.data;
 using Evdavik.Documents;

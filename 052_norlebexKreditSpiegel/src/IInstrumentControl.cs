@@ -1,5 +1,5 @@
 using Evdavik;
-// (namespace declared nowhere) using Evdavik.Instruments;
+// using Evdavik.Instruments;
 using System.Windows.Forms;
 
 namespace norlebex.KreditSpiegel

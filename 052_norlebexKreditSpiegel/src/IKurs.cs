@@ -1,8 +1,8 @@
 using System.Windows.Forms;
 using Evdavik;
-// (namespace declared nowhere) using Evdavik.Instruments;
+// using Evdavik.Instruments;
 using norlebex.uprofil;
-// (type declared nowhere, unused) using TD = Evdavik.HashTableOfDouble;
+// (unused) using TD = Evdavik.HashTableOfDouble;
 
 
 namespace norlebex.KreditSpiegel

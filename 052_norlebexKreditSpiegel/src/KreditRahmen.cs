@@ -3,10 +3,10 @@ using Evdavik;
 using Evdavik.Documents;
 using Evdavik.Basics;
 using Evdavik.Destiny;
-// (namespace declared nowhere) using Evdavik.FoundationCtrl;
+// using Evdavik.FoundationCtrl;
 using Evdavik.Properties;
 
-// (namespace declared nowhere; the keys are KS.*) using KS;
+// (the keys are KS.*) using KS;
 
 namespace norlebex.KreditSpiegel {
 	public class KreditMaxLimitComputation : IComputedMember<double> {

@@ -1,11 +1,11 @@
 using Evdavik;
 using Evdavik.Algebra;
-// (namespace declared nowhere) using Evdavik.Base;
+// using Evdavik.Base;
 using Evdavik.Documents;
 using Evdavik.Infrastructure;
-// (namespace declared nowhere) using rtm.Controls;
-// (namespace declared nowhere) using rtm.Extension;
-// (namespace declared nowhere) using rtm.Summary;
+// using rtm.Controls;
+// using rtm.Extension;
+// using rtm.Summary;
 
 namespace norlebex.KreditSpiegel
 {

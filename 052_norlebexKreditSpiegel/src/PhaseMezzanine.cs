@@ -4,9 +4,9 @@ namespace norlebex.KreditSpiegel
 	using System.Windows.Forms;
 
 	using Evdavik.Documents;
-	// (namespace declared nowhere) using Evdavik.SimFoundation;
+	// using Evdavik.SimFoundation;
 	using Evdavik.Sim;
-	// (namespace declared nowhere) using Evdavik.Summary;
+	// using Evdavik.Summary;
 	using Evdavik.Aggr;
 
 	using teldarel.data;

@@ -11,8 +11,8 @@ using Evdavik.Documents;
 using Evdavik.Nodes;
 using Evdavik.Services;
 using norlebex.Risikofaktor;
-// (namespace declared nowhere) using Evdavik.Summary;
-// (namespace declared nowhere) using Evdavik.SimData;
+// using Evdavik.Summary;
+// using Evdavik.SimData;
 using Evdavik.Infrastructure;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Sim;
@@ -21,7 +21,7 @@ using Evdavik.Properties;
 using RF = norlebex.Risikofaktor.RF;
 using JA = teldarel.data.JA;
 using teldarel.data;
-// (namespace declared nowhere) using norlebex.shdi;
+// using norlebex.shdi;
 
 namespace norlebex.KreditSpiegel
 {

@@ -4,7 +4,7 @@ using Evdavik.Infrastructure;
 using Evdavik.Commands;
 using NavBase;
 using norlebex.Risiken;
-// (namespace declared nowhere) using norlebex.Risiken.Reporting;
+// using norlebex.Risiken.Reporting;
 using teldarel.data;
 using Evdavik;
 using Evdavik.Distribution;

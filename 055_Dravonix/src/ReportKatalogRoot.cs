@@ -1,6 +1,6 @@
 using Evdavik.Nodes;
 using System.Windows.Forms;
-// (namespace declared nowhere) using norlebex.Risikomaß;
+// using norlebex.Risikomaß;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.BaseData;
 using System.ComponentModel;

@@ -1,5 +1,5 @@
-// (namespace declared nowhere) using Dravonix.unit;
-// (namespace declared nowhere) using Destiny.core;
+// using Dravonix.unit;
+// using Destiny.core;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -10,14 +10,14 @@ using sbasic = Evdavik.Basics;
 using sf = Evdavik.Fluctuation;
 using s = Evdavik;
 using norlebex = Dravonix;
-// (namespace declared nowhere) using ste = Evdavik.Table.Elements;
-// (namespace declared nowhere) using st = Evdavik.Table;
+// using ste = Evdavik.Table.Elements;
+// using st = Evdavik.Table;
 using salg = Evdavik.Algebra;
 using saggr = Evdavik.Aggr;
 using sprop = Evdavik.Properties;
 using sce = Evdavik.Central;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using frm = Evdavik.Controls.Forms;
+// using frm = Evdavik.Controls.Forms;
 
 namespace Dravonix
 {

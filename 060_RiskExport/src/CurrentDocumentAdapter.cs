@@ -1,8 +1,8 @@
-// (namespace declared nowhere) using norlebex.Aggr;
+// using norlebex.Aggr;
 using Evdavik.BasicApp;
 using Evdavik.Distribution;
 using Evdavik.Documents;
-// (namespace declared nowhere) using EvdavikAdaptions;
+// using EvdavikAdaptions;
 
 namespace RiskExport
 {

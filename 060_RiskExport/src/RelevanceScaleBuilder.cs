@@ -5,7 +5,7 @@ using norlebex.Risiken;
 using norlebex.Risiken.data;
 using Evdavik;
 using Evdavik.Services;
-// (namespace declared nowhere) using norlebex.Aggr;
+// using norlebex.Aggr;
 using Evdavik.Formatting;
 using static Evdavik.Formatting.NumberFormatExtension;
 

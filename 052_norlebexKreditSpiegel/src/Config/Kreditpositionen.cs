@@ -1,7 +1,7 @@
 using norlebex.uprofil;
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using Evdavik;
-// (namespace declared nowhere) using Evdavik.Instruments;
+// using Evdavik.Instruments;
 using Evdavik.Properties;
 using System;
 

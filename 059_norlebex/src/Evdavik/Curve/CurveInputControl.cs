@@ -2,9 +2,9 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-// using Evdavik.Symbols;  (namespace declared nowhere)
-// using Evdavik.Binding;  (namespace declared nowhere)
-// using Evdavik.Binding.Basics;  (namespace declared nowhere)
+// using Evdavik.Symbols;
+// using Evdavik.Binding;
+// using Evdavik.Binding.Basics;
 
 namespace Evdavik.Curve
 {

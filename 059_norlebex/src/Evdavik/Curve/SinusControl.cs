@@ -3,8 +3,8 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.ComponentModel;
 using System.Windows.Forms;
-// using Evdavik.Binding;  (namespace declared nowhere)
-// using Evdavik.Binding.Basics;  (namespace declared nowhere)
+// using Evdavik.Binding;
+// using Evdavik.Binding.Basics;
 
 namespace Evdavik.Curve
 {

@@ -2,7 +2,7 @@ using Evdavik;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Aggr;
 using Evdavik.Documents;
-// using Evdavik.TreeView;  (namespace declared nowhere)
+// using Evdavik.TreeView;
 using Evdavik.Nodes;
 using Evdavik.Render;
 using Evdavik.Properties;

@@ -3,16 +3,16 @@ using norlebex.uprofil;
 using norlebex.uprofil.Forms;
 using Evdavik;
 using Evdavik.Aggr;
-// using Evdavik.CommandControl;  (namespace declared nowhere)
+// using Evdavik.CommandControl;
 using Evdavik.Destiny;
-// using Evdavik.Formula;  (namespace declared nowhere)
+// using Evdavik.Formula;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Documents;
 using Evdavik.Matrix;
-// using Evdavik.Runtime;  (namespace declared nowhere)
+// using Evdavik.Runtime;
 using Evdavik.Sim;
 using Evdavik.TimeSeries;
-// using Evdavik.Compiler.Syntactical;  (namespace declared nowhere)
+// using Evdavik.Compiler.Syntactical;
 using System;
 using System.Reflection;
 using System.CodeDom;

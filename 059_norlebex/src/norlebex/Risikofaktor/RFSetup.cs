@@ -1,12 +1,12 @@
-// using Jitter.Dynamics.Setup;  (namespace declared nowhere)
+// using Jitter.Dynamics.Setup;
 using static teldarel.data.JAConfig;
 using Evdavik;
 using Evdavik.Infrastructure.Attributes;
-// using Evdavik.Navigators.Documents;  (namespace declared nowhere)
+// using Evdavik.Navigators.Documents;
 using Evdavik.Services;
 using Evdavik.TimeSeries;
 using Evdavik.TimeSeries.Data;
-// using Evdavik.TimeSeries.ForecastPackage;  (namespace declared nowhere)
+// using Evdavik.TimeSeries.ForecastPackage;
 using System;
 using System.Linq;
 using System.Xml.Serialization;

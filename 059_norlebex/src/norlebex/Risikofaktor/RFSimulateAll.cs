@@ -1,15 +1,15 @@
 using Evdavik.Distribution;
-// using Evdavik.Financial;  (namespace declared nowhere)
+// using Evdavik.Financial;
 using Evdavik.Fluctuation;
-// using Evdavik.Money;  (namespace declared nowhere)
+// using Evdavik.Money;
 using Evdavik.Sim;
-// using Evdavik.SimFoundation;  (namespace declared nowhere)
+// using Evdavik.SimFoundation;
 using Evdavik.TimeSeries;
 using Evdavik.TimeSeries.Data;
-// using Evdavik.TimeSeries.Root;  (namespace declared nowhere)
-// using Evdavik.Total;  (namespace declared nowhere)
+// using Evdavik.TimeSeries.Root;
+// using Evdavik.Total;
 using System;
-// using Evdavik.TimeSeries.Engine;  (namespace declared nowhere)
+// using Evdavik.TimeSeries.Engine;
 using Evdavik;
 using Evdavik.Basics;
 

@@ -2,7 +2,7 @@ using Evdavik;
 using Evdavik.Distribution;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
-// using Evdavik.PrimaryExperience;  (namespace declared nowhere)
+// using Evdavik.PrimaryExperience;
 using Evdavik.TimeSeries;
 using Evdavik.TimeSeries.Data;
 using System;

@@ -12,15 +12,15 @@ using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
 using Evdavik.Infrastructure.Attributes;
-// using Evdavik.Log;  (namespace declared nowhere)
+// using Evdavik.Log;
 using Evdavik.Nodes;
-// using Evdavik.Page;  (namespace declared nowhere)
+// using Evdavik.Page;
 using Evdavik.Properties;
 using Evdavik.Services;
 using Evdavik.Sim;
-// using Evdavik.Summary;  (namespace declared nowhere)
-// using Evdavik.Web.Agents;  (namespace declared nowhere)
-// using Evdavik.XmlServices;  (namespace declared nowhere)
+// using Evdavik.Summary;
+// using Evdavik.Web.Agents;
+// using Evdavik.XmlServices;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -28,10 +28,10 @@ using System.Diagnostics;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Linq;
-// using TSMaths;  (namespace declared nowhere)
-// using TSMaths.Internet;  (namespace declared nowhere)
-// using TSMaths.LinAlg;  (namespace declared nowhere)
-// using TSMaths.Optim;  (namespace declared nowhere)
+// using TSMaths;
+// using TSMaths.Internet;
+// using TSMaths.LinAlg;
+// using TSMaths.Optim;
 using Evdavik.TimeSeries.Data;
 using System.Media;
 using Evdavik.Infrastructure;

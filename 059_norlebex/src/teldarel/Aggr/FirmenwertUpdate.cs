@@ -5,7 +5,7 @@ using Evdavik;
 using Evdavik.Sim;
 using Evdavik.Destiny;
 using Evdavik.Properties;
-// using Evdavik.Forschung;  (namespace declared nowhere)
+// using Evdavik.Forschung;
 using Evdavik.TimeSeries;
 using Evdavik.Framework;
 

@@ -9,11 +9,11 @@ using Evdavik.Aggr.TreeHelper;
 using Evdavik.BaseCtrl;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
-// using Evdavik.Localisation;  (namespace declared nowhere)
+// using Evdavik.Localisation;
 using Evdavik.Properties;
-// using Evdavik.SimBody;  (namespace declared nowhere)
-// using Evdavik.SimFoundation;  (namespace declared nowhere)
-// using Evdavik.SimFoundation.Filter;  (namespace declared nowhere)
+// using Evdavik.SimBody;
+// using Evdavik.SimFoundation;
+// using Evdavik.SimFoundation.Filter;
 using Telerik.WinControls.UI;
 using norlebex.Jitter;
 

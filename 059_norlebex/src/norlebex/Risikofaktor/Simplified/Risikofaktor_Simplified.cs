@@ -5,15 +5,15 @@ using Evdavik.BaseCtrl;
 using Evdavik.Destiny;
 using Evdavik.Services;
 using Evdavik.TimeSeries;
-// using Evdavik.TimeSeries.Functions;  (namespace declared nowhere)
-// using Evdavik.XmlServices;  (namespace declared nowhere)
+// using Evdavik.TimeSeries.Functions;
+// using Evdavik.XmlServices;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Drawing;
 using System.Linq;
 using System.Xml.Linq;
-// using TSMaths;  (namespace declared nowhere)
+// using TSMaths;
 
 namespace norlebex.Risikofaktor.Simplified
 {

@@ -3,25 +3,25 @@ using Evdavik.BaseCtrl;
 using teldarel.data;
 using Evdavik.Collections;
 using Evdavik.Infrastructure;
-// using Evdavik.XmlServices;  (namespace declared nowhere)
+// using Evdavik.XmlServices;
 using Evdavik.TimeSeries.Data;
 using Evdavik.TimeSeries;
 // using Evdavik.Central;  (a type, not a namespace)
-// using Evdavik.Audit;  (namespace declared nowhere)
+// using Evdavik.Audit;
 using Evdavik.Basics;
-// using Evdavik.TimeSeries.Functions;  (namespace declared nowhere)
-// using Evdavik.Log;  (namespace declared nowhere)
-// using Evdavik.Translations;  (namespace declared nowhere)
-// using Evdavik.Grid;  (namespace declared nowhere)
-// using Evdavik.Components;  (namespace declared nowhere)
+// using Evdavik.TimeSeries.Functions;
+// using Evdavik.Log;
+// using Evdavik.Translations;
+// using Evdavik.Grid;
+// using Evdavik.Components;
 using Evdavik.Controls;
-// using Evdavik.esss;  (namespace declared nowhere)
+// using Evdavik.esss;
 using Evdavik.Infrastructure.Attributes;
-// using TSMaths.Optim;  (namespace declared nowhere)
+// using TSMaths.Optim;
 using Evdavik.DropZone;
-// using Evdavik.Rechenschieber;  (namespace declared nowhere)
-// using Evdavik.Infrastructure.Attributes.Data;  (namespace declared nowhere)
-// using TSMaths.RootFinder;  (namespace declared nowhere)
+// using Evdavik.Rechenschieber;
+// using Evdavik.Infrastructure.Attributes.Data;
+// using TSMaths.RootFinder;
 using Evdavik.Destiny;
 using Evdavik.Aggr;
 using Evdavik.Sim;
@@ -29,10 +29,10 @@ using Evdavik.Documents;
 using Evdavik.Properties;
 using Evdavik.Nodes;
 using Evdavik.Services;
-// using Evdavik.Web.Agents;  (namespace declared nowhere)
-// using Evdavik.Page;  (namespace declared nowhere)
-// using Evdavik.esss.Filter;  (namespace declared nowhere)
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Web.Agents;
+// using Evdavik.Page;
+// using Evdavik.esss.Filter;
+// using Evdavik.Summary;
 using Evdavik;
 using norlebex.Risikofaktor.forms;
 using norlebex.uprofil.Forms;
