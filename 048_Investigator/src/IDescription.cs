@@ -19,7 +19,7 @@ namespace Investigator
         htmlouter = 5,
         htmlinner = 3,
         value = 16,
-        // further flags the mills of 084/086 ask for (h-084)
+        // further flags the mills of 084/086 ask for
         plain = ascii, InnerFunction = inner, OuterFunction = outer, ValueType = value,
         Symbolic = 32, symbolic = Symbolic, Short = 64, Full = 128, Error = 256, math = 512, latex = 1024, Latex = latex,
         ExternExpression = 2048, result = 4096, regressor = 8192, DefinitionEquation = 16384, NoFormula = 32768,
