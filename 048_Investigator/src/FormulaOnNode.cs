@@ -47,7 +47,7 @@ namespace Investigator
             // m2 keeps the original transform so it can be restored at the end. The flip is
             // applied to m.
             using (var m = gr.Transform) { 
-                using (var m2 = (Matrix) m.Clone()) { 
+                using (var m2 = m.Clone()) { 
 
 
                 var ycenter = (float) node.Attr.GeometryNode.Center.Y;

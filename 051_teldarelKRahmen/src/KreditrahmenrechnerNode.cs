@@ -63,7 +63,7 @@ namespace teldarel.KRahmen
             if (data.planungen.Length > 0)
             {
                 form.formatstring = data.currency;
-                form.planung = (Jahresabschluss?)data.planungen[0];
+                form.planung = data.planungen[0];
                 // Unlike the formula functions, these values are not clamped, so the form can show
                 // negative limits.
                 form.MaxKreditrahmen2.Text = form.formatstring.Format(kr.Content!.Verschuldung(form.planung));

@@ -26,7 +26,7 @@ namespace norlebex.KreditSpiegel
           var list = new List<BaseKredit>();
           // The range's top-left cell becomes the root so CellName can report positions in sheet
           // coordinates; row and column indices below are relative to that cell.
-          var data = new ObjectImport((object[,])seltable.ImportedTable(), ObjectImport.FromCellName(seltable.Range.Text.Split(':')[0]));
+          var data = new ObjectImport(seltable.ImportedTable(), ObjectImport.FromCellName(seltable.Range.Text.Split(':')[0]));
           // Columns 0 to 38 are read below, so any narrower selection is rejected before a single
           // row is parsed.
           if (data.m_data.GetLength(1) < 39)

@@ -531,7 +531,7 @@ namespace norlebex.KreditSpiegel {
                 form = new FormKreditABS(doc);
             } else {
                 form = new FormKredit(kredit.PhaseControls(kredit, doc), mitinstrumenten, istsanierungskredit);
-                ((FormKredit)form).it = instrumenteMenu;
+                form.it = instrumenteMenu;
             }
         }
 

@@ -27,12 +27,12 @@ namespace Dravonix
 			{
                 Program.MainWindow.Cursor = Cursors.WaitCursor;
                 //import
-                DravonixImportExcel imp = new DravonixImportExcel((Object[,])frm.ImportedTable(), frm.Range.Text);
+                DravonixImportExcel imp = new DravonixImportExcel(frm.ImportedTable(), frm.Range.Text);
                 imp.Run();
 
                 // The register is cleared only after every row has been converted, so an exception
                 // in the loop leaves the old risks in place.
-                Risikoinventar r = (Risikoinventar) Program.CurrentDocument.Get<Risikoinventar>(RI.Risikoinventar);
+                Risikoinventar r = Program.CurrentDocument.Get<Risikoinventar>(RI.Risikoinventar);
                 var rrr = new System.Collections.Generic.List<Risiko>();
                 foreach (var x in imp.source)
                     rrr.Add(ToRisiko(x));
