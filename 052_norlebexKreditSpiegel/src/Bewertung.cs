@@ -288,14 +288,14 @@ namespace norlebex.KreditSpiegel
       ACParam acpar = doc.ACParam();
       // With no abort condition set, every default probability is zero and the result is all
       // survival.
-      string abc = acpar.IsAbortEmpty ? string.Empty : acpar.AbortCondition;
+      string abortCondition = acpar.IsAbortEmpty ? string.Empty : acpar.AbortCondition;
       for (int y = 0; y < maxj; ++y)
       {
         if (acpar.IsAbortEmpty)
           ausfall[y] = 0;
         else
         {
-          Evdavik.Sim.Likeliness l = sim.Likeliness[abc, y, alternative];
+          Evdavik.Sim.Likeliness l = sim.Likeliness[abortCondition, y, alternative];
           ausfall[y] = l == null ? 0 : double.IsNaN(((Evdavik.DropZone.Likeliness)l).Probability) ? 0 : ((Evdavik.DropZone.Likeliness)l).Probability;
         }
       }
