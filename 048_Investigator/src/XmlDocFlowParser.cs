@@ -331,8 +331,7 @@ namespace Investigator
                         // directly; otherwise the children are rendered as a line.
                         if (e.ChildNodes.Count == 0 && !String.IsNullOrEmpty(e.InnerText))
                         {
-                            FlowTextElement then = new FlowTextElement(e.InnerText.Trim(new[] { '\r', '\n' }), cf, false);
-                            return then;
+                            return new FlowTextElement(e.InnerText.Trim(new[] { '\r', '\n' }), cf, false);
                         }
                         #endregion
                         return CreateLine(e.ChildNodes.Cast<XmlNode>(), cf);

@@ -131,8 +131,7 @@ namespace norlebex.KreditSpiegel
 		public static BaseInstrument CreateInstrumentKreditzins(BaseKredit kredit)
 		{
 			// The new rate change starts preset to 0.01.
-			var result = new InstrumentKreditzins(){Zins = new norlebex.Risikofaktor.ZinsDefinition(0.01)};
-			return result;
+			return new InstrumentKreditzins(){Zins = new norlebex.Risikofaktor.ZinsDefinition(0.01)};
 		}
 
 		public static BaseInstrument CreateKreditloeschung(BaseKredit kredit)
@@ -216,8 +215,7 @@ namespace norlebex.KreditSpiegel
 
 		public static BaseInstrument CreateSwap(BaseKredit kredit)
 		{
-			var result = new Swap();
-			return result;
+			return new Swap();
 		}
 
 		public static BaseInstrument CreateSwaption(BaseKredit kredit)
@@ -251,8 +249,7 @@ namespace norlebex.KreditSpiegel
 
 		public static BaseInstrument CreateZinsCollar(BaseKredit kredit)
 		{
-			var result = new ZinsCollar();
-			return result;
+			return new ZinsCollar();
 		}
 
 		public static BaseInstrument CreateZinsFloor(BaseKredit kredit)

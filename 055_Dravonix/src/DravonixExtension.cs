@@ -134,8 +134,7 @@ namespace Dravonix
         {
             // Declares RWReputation as its input so that it is evaluated first.
             // ReputationsIndexPlan is not declared as a dependency.
-            var dependencies = new Evdavik.Algebra.Dependency[] { new Evdavik.Algebra.Dependency("RWReputation") };
-            return dependencies;
+            return new Evdavik.Algebra.Dependency[] { new Evdavik.Algebra.Dependency("RWReputation") };
         }
 
         public IComplexPropertySource CreateProperty(Object custom)

@@ -45,8 +45,7 @@ namespace RiskExport.WordGenerator
         /// </summary>
         public static Paragraph GenerateLineBreak()
         {
-            var paragraph = new Paragraph();
-            return paragraph;
+            return new Paragraph();
         }
 
         public static Paragraph GeneratePageBreak()

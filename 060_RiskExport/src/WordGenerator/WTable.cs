@@ -50,8 +50,7 @@ namespace RiskExport.WordGenerator
         public static TableGrid GenerateTableGrid(params int[] columnWidths)
         {
             // One grid column per width, in dxa; cells refer to these columns through their spans.
-            var grid = new TableGrid(columnWidths.Select(w => new GridColumn { Width = w.ToString(CultureInfo.InvariantCulture), }));
-            return grid;
+            return new TableGrid(columnWidths.Select(w => new GridColumn { Width = w.ToString(CultureInfo.InvariantCulture), }));
         }
 
         public static TableRow GenerateTableRow(params TableCell[] cells)
@@ -63,8 +62,7 @@ namespace RiskExport.WordGenerator
 
         public static TableRowProperties GenerateTableRowProperties()
         {
-            var props = new TableRowProperties();
-            return props;
+            return new TableRowProperties();
         }
 
         public static TableCell GenerateTableCell(TableCellProperties properties, params Paragraph[] paragraphs)
@@ -202,8 +200,7 @@ namespace RiskExport.WordGenerator
 
         public static RunProperties GenerateRunPropertiesHeadline()
         {
-            var runProperties = new RunProperties();
-            return runProperties;
+            return new RunProperties();
         }
 
         /// <summary>

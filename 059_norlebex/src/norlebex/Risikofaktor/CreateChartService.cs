@@ -49,8 +49,7 @@ namespace norlebex.Risikofaktor
             stream.Seek(0, SeekOrigin.Begin);
             // The stream is not disposed because GDI+ keeps reading from it for the image's
             // lifetime.
-            var img = Image.FromStream(stream);
-            return img;
+            return Image.FromStream(stream);
         }
 
         public Image GetImage(Evdavik.TimeSeries.Risikofaktor faktor)
