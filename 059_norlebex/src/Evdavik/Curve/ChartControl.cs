@@ -97,11 +97,11 @@ namespace Evdavik.Curve
 			e.Graphics.DrawLine(Pens.Black, chart.Left, chart.Top, chart.Left, chart.Bottom);
 			e.Graphics.DrawLine(Pens.Black, chart.Left, CenterY, chart.Right, CenterY);
 
-			for (int i = 1; i <= 30; i++)
+			for (int i = 1; i <= Curve.periods; i++)
 			{
 				// The position is computed in int arithmetic, so x is truncated. With width 305
 				// and i=7, 2135/30 gives 71, not 71.17.
-				float x = chart.Left + i * chart.Width / 30;
+				float x = chart.Left + i * chart.Width / Curve.periods;
 				// A long tick marks every 10th period and a short tick every 2nd.
 				if (i % 10 == 0)
 					e.Graphics.DrawLine(Pens.Black, x, CenterY - 5, x, CenterY + 5);

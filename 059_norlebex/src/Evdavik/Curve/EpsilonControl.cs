@@ -25,7 +25,7 @@ namespace Evdavik.Curve
 		public EpsilonControl()
 		{
 			InitializeComponent();
-			m_quantile = new Curve.QuantilSequenz(30)
+			m_quantile = new Curve.QuantilSequenz(Curve.periods)
 								{
 									Sigma = 10,
 									SigmaGrowth = 0.2f
@@ -82,12 +82,12 @@ namespace Evdavik.Curve
 				e.Graphics.DrawLine(Pens.Black, new Point(chart.Left - 2, y), new Point(chart.Left + 2, y));
 			}
 			//quantile
-			PointF[] quantil = new PointF[30 * 2];
+			PointF[] quantil = new PointF[Curve.periods * 2];
 
 			// The upper band fills indices 0..29 left to right and the mirrored lower band fills
 			// 59..30 right to left, so the polygon outlines the band without crossing itself.
 			int rigth = quantil.Length - 1;
-			for (int i = 0; i < 30; i++)
+			for (int i = 0; i < Curve.periods; i++)
 			{
 				GPoint d = new GPoint(i * periodwidth, (float)Quantil(i));
 				quantil[i] = GCoordinatesToControlLocation(d);
