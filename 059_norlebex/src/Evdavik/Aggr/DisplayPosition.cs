@@ -26,7 +26,7 @@ namespace Evdavik.Aggr
 		IEnumerable<IDisplayPosition> IDisplayPosition.Children => m_children;
 
 		public void AddChildren(params IDisplayPosition[] children) => m_children.AddRange(children);
-		// (h-mods, for 012's position pickers) pruning of the tree and tags
+		// pruning of the tree and tags
 		public void RemoveChildren(params IDisplayPosition[] children) { foreach (var c in children) m_children.Remove(c); }
 		/// <summary>Tags the node; PositionTags.IgnoreAttribute marks a group node without its own result.</summary>
 		public void SetAttribute(string tag) { if (tag == PositionTags.IgnoreAttribute) Ignore = true; }
