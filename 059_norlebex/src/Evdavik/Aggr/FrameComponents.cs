@@ -1,5 +1,5 @@
-// Components the valuation/holding/restructuring frames (084, 042, 077, 026) add and nobody
-// declared: custom probabilities and trigger, fixed-asset roll-forward, the AC parameters and the
+// Components the valuation/holding/restructuring frames (084, 042, 077, 026) add:
+// custom probabilities and trigger, fixed-asset roll-forward, the AC parameters and the
 // abort condition, the risk-factor conditions and the forecast check.
 using System.Collections.Generic;
 using System.Linq;
