@@ -3,8 +3,8 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Xml;
 using System.Xml.Serialization;
-// using Evdavik.Base;  (namespace declared nowhere)
-// using Evdavik.Bedrock.Info;  (namespace declared nowhere)
+// using Evdavik.Base;
+// using Evdavik.Bedrock.Info;
 
 namespace Evdavik.Distribution
 {

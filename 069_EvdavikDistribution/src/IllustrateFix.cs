@@ -1,7 +1,7 @@
 using System;
 using System.Xml;
 using System.Xml.Serialization;
-// using Evdavik.Base;  (namespace declared nowhere)
+// using Evdavik.Base;
 
 namespace Evdavik.Distribution
 {

@@ -2,7 +2,7 @@ using System;
 using System.Windows.Forms;
 using System.Xml;
 using System.Xml.Serialization;
-// using Evdavik.Base;  (namespace declared nowhere)
+// using Evdavik.Base;
 
 namespace Evdavik.Distribution
 {

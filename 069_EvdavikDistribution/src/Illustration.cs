@@ -3,10 +3,10 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.Xml;
 using System.Xml.Serialization;
-// using teldarel.classes;  (namespace declared nowhere)
+// using teldarel.classes;
 using teldarel.common;
-// using teldarel.dependency;  (namespace declared nowhere)
-// using Evdavik.Controls;  (namespace declared nowhere)
+// using teldarel.dependency;
+// using Evdavik.Controls;
 
 namespace Evdavik.Distribution
 {

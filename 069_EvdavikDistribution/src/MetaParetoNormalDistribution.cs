@@ -1,14 +1,14 @@
 using System;
 using System.Xml.Serialization;
-// using Evdavik.Base;  (namespace declared nowhere)
-// using Evdavik.Bedrock;  (namespace declared nowhere)
-// using Evdavik.Bedrock.Control.Dialog;  (namespace declared nowhere)
-// using Evdavik.Bedrock.Control.ToolStrip;  (namespace declared nowhere)
-// using Evdavik.Bedrock.Info;  (namespace declared nowhere)
-// using Evdavik.Bedrock.Module;  (namespace declared nowhere)
-// using Evdavik.Controls;  (namespace declared nowhere)
+// using Evdavik.Base;
+// using Evdavik.Bedrock;
+// using Evdavik.Bedrock.Control.Dialog;
+// using Evdavik.Bedrock.Control.ToolStrip;
+// using Evdavik.Bedrock.Info;
+// using Evdavik.Bedrock.Module;
+// using Evdavik.Controls;
 using Evdavik.Destiny;
-// using Evdavik.Destiny.Illustration;  (namespace declared nowhere)
+// using Evdavik.Destiny.Illustration;
 
 namespace Evdavik.Distribution
 {

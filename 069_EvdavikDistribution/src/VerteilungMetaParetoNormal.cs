@@ -1,6 +1,6 @@
 using System.Xml;
 using System.Xml.Serialization;
-// using Evdavik.Base;  (namespace declared nowhere)
+// using Evdavik.Base;
 
 namespace Evdavik.Distribution
 {

@@ -1,4 +1,4 @@
-// Evdavik.SException: used (declared nowhere) by 005 BasicApp (VB) and 079; written from its callers (h-vb005).
+// Evdavik.SException: used by 005 BasicApp (VB) and 079.
 // (Evdavik.Message is in 005_EvdavikBasicApp/src/Message.vb: here it would hide System.Windows.Forms.Message.)
 using System;
 
