@@ -1,6 +1,6 @@
 // C# copies of the members the C# BasicApp/NavBase code uses from classes of the VB part
 // 005_EvdavikBasicApp (RecentFileList, GenericFileType, ToolbarOptions, HelpManager, NavBase.forms.Heading),
-// plus TreeBuilder (declared nowhere). 005 comes in later and must replace them.
+// plus TreeBuilder.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -42,7 +42,7 @@ namespace Evdavik.BasicApp
             {
                 return m_currentnode;
             }
-            // Setter as in the VB copy (005 DetailPanel1.vb): hosts the node's control, Deactivate/Activate around it.
+            // Setter: hosts the node's control, Deactivate/Activate around it.
             set
             {
                 m_currentnode?.Deactivate();

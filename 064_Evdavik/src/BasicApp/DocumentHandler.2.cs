@@ -1,5 +1,4 @@
-// The rest of DocumentHandler: the members the C# half calls, ported from the VB copy in
-// 005_EvdavikBasicApp (DocumentHandler.vb), which 005 must replace when it comes in.
+// The rest of DocumentHandler: the members the C# half calls.
 using System;
 using System.IO;
 using System.Windows.Forms;

@@ -1,4 +1,3 @@
-// GenerateFilePath as in the VB copy (005 DocumentStartupHandler.vb).
 using System;
 using System.IO;
 

@@ -18,7 +18,6 @@ namespace Evdavik.BasicApp
             this.program = program;
         }
 
-        // CmdExcelExport and CmdWordExport as in the VB copy (005 Export.vb).
         /// <summary>Exports the selected table, or else all tables of the current node, to Excel.</summary>
         public void CmdExcelExport()
         {

@@ -214,7 +214,6 @@ namespace Evdavik.BasicApp
 			m_currentfile = OpenFileStream();
 		}
 
-		// CanSave and Open as in the VB copy (005 FileTypes.vb).
 		public bool CanSave()
 		{
 			if (m_OpenedReadonly)

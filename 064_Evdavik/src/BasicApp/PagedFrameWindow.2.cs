@@ -1,4 +1,4 @@
-// TranslateMenu of the main window, as in the fuller copy of this class in 010_Evdavik (PagedFrameC/PagedFrameWindow.cs, out of the build).
+// TranslateMenu of the main window.
 namespace Evdavik.BasicApp
 {
 	public partial class PagedFrameWindow

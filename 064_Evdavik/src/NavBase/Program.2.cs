@@ -1,6 +1,4 @@
-// The rest of Program: the members the C# half binds or calls, ported from the VB copy in
-// 005_EvdavikBasicApp (NavBase/Program.vb: OnCommandException, CmdEditCopy, OnStackModified,
-// DoBuildTree), adapted to the NavigationGovernor events. 005 must replace them when it comes in.
+// The rest of Program: the members the C# half binds or calls, adapted to the NavigationGovernor events.
 using System;
 using System.Windows.Forms;
 using Evdavik;
