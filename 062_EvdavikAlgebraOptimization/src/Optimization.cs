@@ -259,8 +259,7 @@ namespace Evdavik.Algebra.Optimization
 				{ 
 				// Change notification is compiled in only when the observer asks for it; 0 leaves
 				// the flags unchanged.
-				var templ = curator.CompileTemplate(ce,  CompilerFlags.Checkin | CompilerFlags.LockOperator| (observer.Notify? CompilerFlags.FactoryNotifyChanges:0));
-				return templ;
+				return curator.CompileTemplate(ce,  CompilerFlags.Checkin | CompilerFlags.LockOperator| (observer.Notify? CompilerFlags.FactoryNotifyChanges:0));
 				}
 			return null;
 			}

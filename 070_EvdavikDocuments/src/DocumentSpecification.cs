@@ -334,8 +334,7 @@ namespace Evdavik.Documents
         {
             // Each member gets its own new computer instance, so computers do not share state
             // between documents.
-            var m = new CachedComputedMember<T>(this, doc, new TComputation());
-            return m;
+            return new CachedComputedMember<T>(this, doc, new TComputation());
         }
     }
 

@@ -44,8 +44,7 @@ namespace Evdavik.Documents
 
         protected override IDocumentMember DoCreateMember(IDocumentMemberSpecification specification)
         {
-            var item = new SQLDocDataItem(this, specification);
-            return item;
+            return new SQLDocDataItem(this, specification);
         }
 
         /// <summary>

@@ -283,19 +283,16 @@ namespace Evdavik.Compiler
         }
         public string EnsureLocked(string modifiedposition)
         {
-            var unlock = UnlockDependencies(modifiedposition, "|= 1");
-            return unlock;
+            return UnlockDependencies(modifiedposition, "|= 1");
         }
         public string SetModified(string modifiedposition)
         {
-            var unlock = UnlockDependencies(modifiedposition, "= 1");
-            return unlock;
+            return UnlockDependencies(modifiedposition, "= 1");
         }
 
         public string Unlock(string modifiedposition)
         {
-            var unlock = UnlockDependencies(modifiedposition, "= 0");
-            return unlock;
+            return UnlockDependencies(modifiedposition, "= 0");
         }
 
 

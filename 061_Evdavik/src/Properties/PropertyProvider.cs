@@ -440,8 +440,7 @@ namespace Evdavik.Properties
             {
                 // A provider without a template, or with SaveReadOnly set, saves all members;
                 // otherwise read-only members are left out.
-                var x =  this.XmlElements(this.m_template == null || this.m_template.SaveReadOnly? ProviderTemplate.SavingOptions.all : ProviderTemplate.SavingOptions.nowriteables);
-                return x;
+                return this.XmlElements(this.m_template == null || this.m_template.SaveReadOnly? ProviderTemplate.SavingOptions.all : ProviderTemplate.SavingOptions.nowriteables);
             }
             set
             {

@@ -31,8 +31,7 @@ namespace Evdavik.Styles
 		#region methods
 		protected virtual StyleType GetStyleType(Style s)
 		{
-			StyleType t = GetStyleTypes().FirstOrDefault(st => String.Equals(st.name, s.key, StringComparison.OrdinalIgnoreCase));
-			return t;
+			return GetStyleTypes().FirstOrDefault(st => String.Equals(st.name, s.key, StringComparison.OrdinalIgnoreCase));
 		}
 		#endregion
 		#region internal
