@@ -72,7 +72,7 @@ namespace Evdavik.Distribution
                         return null;
                     }
                 }
-                return (XmlElement[])DynClass.DynXmlSave(this);
+                return DynClass.DynXmlSave(this);
             }
 
             set

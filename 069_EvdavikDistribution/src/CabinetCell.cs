@@ -31,7 +31,7 @@ namespace Evdavik.Distribution
 		protected override object GetFormattedValue (object value, int rowIndex, ref DataGridViewCellStyle cellStyle, TypeConverter valueTypeConverter, TypeConverter formattedValueTypeConverter, DataGridViewDataErrorContexts context)
 		{
 			if (NFC != null) {
-				Evdavik.Formatting.INumberConvertible<double> nf = NFC ["currency"] as Evdavik.Formatting.INumberConvertible<double>;
+				Evdavik.Formatting.INumberConvertible<double> nf = NFC ["currency"];
 				if (nf!=null) {
 					// An empty string, the new-row default, is shown as a formatted zero.
 					if (string.Equals (value as string, string.Empty)) {

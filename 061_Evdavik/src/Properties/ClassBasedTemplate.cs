@@ -222,7 +222,7 @@ namespace Evdavik.Properties
             {
                IPropertyAccessor a = CreateAccessor(fi.Name);
                if (a != null)
-                  pvt = PropertyAccessorTemplate.Create(fi.Name, a as IPropertyAccessor, fi.FieldType, true, strElementName);
+                  pvt = PropertyAccessorTemplate.Create(fi.Name, a, fi.FieldType, true, strElementName);
             }
             if (pvt == null)
                pvt = bReadonly == false ? new PropertyFieldTemplate(fi, strElementName) : new PropertyReadonlyFieldTemplate(fi, strElementName);
@@ -250,7 +250,7 @@ namespace Evdavik.Properties
             {
                IPropertyAccessor a = CreateAccessor(pi.Name);
                if (a != null)
-                  pvt = PropertyAccessorTemplate.Create(pi.Name, a as IPropertyAccessor, pi.PropertyType, pi.CanWrite, strElementName);
+                  pvt = PropertyAccessorTemplate.Create(pi.Name, a, pi.PropertyType, pi.CanWrite, strElementName);
             }
             if (pvt == null)
             {
@@ -294,7 +294,7 @@ namespace Evdavik.Properties
             {
                IPropertyAccessor a = CreateAccessor(mi.Name, mi);
                if (a != null)
-                  pvt = PropertyAccessorTemplate.Create(mi.Name, a as IPropertyAccessor, tRet, false, null);
+                  pvt = PropertyAccessorTemplate.Create(mi.Name, a, tRet, false, null);
             }
             if (pvt == null)
                pvt = new PropertyMethodTemplate(mi);

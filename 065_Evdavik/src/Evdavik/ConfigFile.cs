@@ -10,12 +10,12 @@ namespace Evdavik
 		{
 			// A missing or empty setting gives null rather than a path.
 			string name = System.Configuration.ConfigurationSettings.AppSettings.Get(key.Name);
-			if (String.IsNullOrEmpty((string)name))
+			if (String.IsNullOrEmpty(name))
 				return null;
 
 			string exepath =
 				Path.GetDirectoryName(Central.Instance.AppEnvironment().ExecutablePath);
-			return Path.Combine(exepath, (string) name);
+			return Path.Combine(exepath, name);
 		}
 	}
 }
