@@ -1,10 +1,3 @@
-// Types 077 names that nobody declares (h-sani).
-namespace norlebex.Sanierung
-{
-    /// <summary>Per-thread final count of a condition; SaniConditionCountCombo reserves a table of them (m_threads) but counts in its own Action.</summary>
-    public class ConditionCountFinalAction { }
-}
-
 namespace norlebex.Sanierung.Kredite
 {
     /// <summary>Public fields and properties of an object as "name=value" text (debug rows of the credit valuation report).</summary>
