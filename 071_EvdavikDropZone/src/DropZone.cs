@@ -1,4 +1,4 @@
-// using Evdavik.DropZone.TargetExtension;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.DropZone.TargetExtension;  (nothing used from it)
 
 using System;
 using System.Linq;

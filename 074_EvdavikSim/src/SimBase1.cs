@@ -10,17 +10,17 @@ using System.Threading;
 using Evdavik.Properties;
 using Evdavik.DropZone;
 using Evdavik.Algebra.Collections;
-// using Evdavik.Algebra.Exceptional;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Algebra.Exceptional;  (nothing used from it)
 using Evdavik.Compiler;
 using Evdavik.Destiny;
-// using Evdavik.FileTable;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.FileTable;  (nothing used from it)
 using Evdavik.Framework;
-// using Evdavik.Numeric;  (namespace declared nowhere, nothing used from it)
-// using Evdavik.Object;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Numeric;  (nothing used from it)
+// using Evdavik.Object;  (nothing used from it)
 using Evdavik.Sim.Debugging;
-// using Evdavik.Summary;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Summary;  (nothing used from it)
 using Evdavik.Threading;
-// using Evdavik.Tools.StatisticTables;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Tools.StatisticTables;  (nothing used from it)
 
 
 namespace Evdavik.Sim

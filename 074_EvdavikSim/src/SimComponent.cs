@@ -5,7 +5,7 @@ using Evdavik.Properties;
 using Evdavik.Algebra.Collections;
 using Evdavik.DropZone;
 using System.Linq;
-// using Evdavik.Summary;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Summary;  (nothing used from it)
 
 namespace Evdavik.Sim
 {

@@ -2,14 +2,14 @@ using System;
 using Evdavik;
 using Evdavik.Properties;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Sim.Dump;
-// (namespace declared nowhere) using Evdavik.Sim.Solver;
-// (namespace declared nowhere) using SimFoundation;
+// using Evdavik.Sim.Dump;
+// using Evdavik.Sim.Solver;
+// using SimFoundation;
 using teldarel.data;
-// (namespace declared nowhere) using Evdavik.Analyze.Vertical.Mapping;
+// using Evdavik.Analyze.Vertical.Mapping;
 using norlebex.Sanierung.Kredite;
-// (namespace declared nowhere) using teldarel.unterbewertung;
-// (namespace declared nowhere) using Evdavik.Risiken;
+// using teldarel.unterbewertung;
+// using Evdavik.Risiken;
 
 namespace norlebex.Sanierung
 {

@@ -3,14 +3,14 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using norlebex.KreditSpiegel;
-// (namespace declared nowhere) using norlebex.KreditSpiegel.Renders;
-// (namespace declared nowhere) using norlebex.Sanierung.Massnahmen;
+// using norlebex.KreditSpiegel.Renders;
+// using norlebex.Sanierung.Massnahmen;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr._Browsable;
+// using Evdavik.Aggr._Browsable;
 using Evdavik.BaseData;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using Evdavik.Element;
+// using Evdavik.Element;
 using Evdavik.Infrastructure;
 using Evdavik.Infrastructure.Attributes;
 using Evdavik.Nodes;
@@ -18,7 +18,7 @@ using Evdavik.Sim;
 using teldarel.common;
 using teldarel.data;
 using teldarel.MJPlanung;
-// (namespace declared nowhere) using norlebex.Sanierung.Util;
+// using norlebex.Sanierung.Util;
 
 
 namespace norlebex.Sanierung.Kredite

@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-// (namespace declared nowhere) using Render;
+// using Render;
 using Evdavik.BaseCtrl;
 
 namespace norlebex.Sanierung.Kredite

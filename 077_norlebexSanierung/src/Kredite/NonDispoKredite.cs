@@ -11,7 +11,7 @@ using norlebex.KreditSpiegel;
 using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.Controls;
-// (namespace declared nowhere) using norlebex.Sanierung.Data;
+// using norlebex.Sanierung.Data;
 
 
 namespace norlebex.Sanierung.Kredite

@@ -1,14 +1,14 @@
-// (namespace declared nowhere) using norlebex.Destiny.Evdavik.Expressions;
+// using norlebex.Destiny.Evdavik.Expressions;
 using norlebex.Risikofaktor;
 using norlebex.UWert;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using Evdavik.FluctSpaces.Aggr;
+// using Evdavik.FluctSpaces.Aggr;
 using Evdavik.Matrix;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Sim.Data;
+// using Evdavik.Sim.Data;
 using static Evdavik.Sim.Effect;
 using System;
 

@@ -1,5 +1,5 @@
 using Evdavik;
-// (namespace declared nowhere) using Evdavik.Drawing;
+// using Evdavik.Drawing;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
 using Evdavik.Documents;
@@ -9,19 +9,19 @@ using Evdavik.Framework.Simulation;
 using System.Collections.Generic;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
-// (namespace declared nowhere) using Evdavik.Erhebung;
+// using Evdavik.Erhebung;
 using norlebex.Risiken;
 using norlebex.UWert;
 using Evdavik.Properties;
-// (namespace declared nowhere) using Evdavik.MProperties;
+// using Evdavik.MProperties;
 using Evdavik.Controls;
 using Evdavik.Infrastructure.Attributes;
 using System;
 using norlebex.Risikofaktor;
 using teldarel.data;
 using System.Linq;
-// (namespace declared nowhere) using Evdavik.Sim.Dump;
-// (namespace declared nowhere) using Evdavik.Sim.CompositeValues;
+// using Evdavik.Sim.Dump;
+// using Evdavik.Sim.CompositeValues;
 using norlebex.KreditSpiegel;
 namespace norlebex.Sanierung.Kredite
 {

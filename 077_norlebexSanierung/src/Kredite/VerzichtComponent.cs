@@ -1,22 +1,22 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-// (namespace declared nowhere) using BaseData;
+// using BaseData;
 using teldarel.data;
 using norlebex.Divers;
 using norlebex.KreditSpiegel;
 using static norlebex.KreditSpiegel.Kreditphasen;
 using norlebex.Risikofaktor;
 using norlebex.Sanierung;
-// (namespace declared nowhere) using norlebex.uprofil.data;
-// (namespace declared nowhere) using norlebex.uprofil.data.Aichi;
-// (namespace declared nowhere) using norlebex.Risiken.XSDSimAdapter;
+// using norlebex.uprofil.data;
+// using norlebex.uprofil.data.Aichi;
+// using norlebex.Risiken.XSDSimAdapter;
 using Evdavik.Aggr;
 using Evdavik.BaseData;
 using Evdavik.Documents;
 using Evdavik.Properties;
 using Evdavik.Sim;
-// (namespace declared nowhere) using norlebex.uprofil.data.Timetable;
+// using norlebex.uprofil.data.Timetable;
 using norlebex.Risiken;
 
 namespace norlebex.Sanierung.Kredite {

@@ -4,7 +4,7 @@ namespace norlebex.Sanierung.Kredite
     using Evdavik.Documents;
     using Evdavik.Infrastructure.Attributes;
     using Evdavik.Nodes;
-    // (namespace declared nowhere) using Evdavik.Properties.DocManager;
+    // using Evdavik.Properties.DocManager;
     using System.Windows.Forms;
 
     [Node("RFZinsstruktur", "Zinsstrukturkurve")]

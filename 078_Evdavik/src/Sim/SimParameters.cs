@@ -1,4 +1,4 @@
-// using Evdavik.Storage;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Storage;  (nothing used from it)
 using System;
 namespace Evdavik.Sim
 {

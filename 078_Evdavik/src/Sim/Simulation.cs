@@ -2,9 +2,9 @@ using System.Collections.Generic;
 using static Evdavik.Central;
 using Evdavik.Compiler;
 using Evdavik.Properties;
-// using Evdavik.Value.Distributions;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Value.Distributions;  (nothing used from it)
 using Evdavik.Destiny;
-// using Evdavik.Algebra.EqSystem;  (namespace declared nowhere, nothing used from it)
+// using Evdavik.Algebra.EqSystem;  (nothing used from it)
 
 namespace Evdavik.Sim
 {

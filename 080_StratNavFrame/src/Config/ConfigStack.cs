@@ -4,7 +4,7 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Xml.Serialization;
-// using Evdavik.Extensions; (declared nowhere; Prepend comes from System.Linq on net48)
+// using Evdavik.Extensions; (Prepend comes from System.Linq on net48)
 
 namespace StratNav.Frame.Config
 {

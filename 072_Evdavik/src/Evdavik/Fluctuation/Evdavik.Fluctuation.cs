@@ -1,10 +1,10 @@
- // using dc=Evdavik.Destiny.Context;  (namespace declared nowhere, alias unused)
+ // using dc=Evdavik.Destiny.Context;  (alias unused)
  using System;
  using Evdavik.Properties;
  using norlebex.Jitter;
  using Evdavik.Sim;
  using System.Linq;
- // using static Evdavik.Properties.extensions.PositionExtensions;  (class declared nowhere, nothing used from it)
+ // using static Evdavik.Properties.extensions.PositionExtensions;  (nothing used from it)
 using System.Collections.Generic;
 using System.Diagnostics;
 
