@@ -225,7 +225,7 @@ Partial Public Class AnpassungLine
         Risiko.Width = pfl(7).InnerWidth
 
         ' All rows end at the last column's right edge, so aligned rows share one width.
-        Me.Width = CType(pfl.LastColumn.AbsoluteRight + 1, Integer)
+        Me.Width = pfl.LastColumn.AbsoluteRight + 1
     End Sub
 
 #End Region

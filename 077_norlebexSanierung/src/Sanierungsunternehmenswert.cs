@@ -65,7 +65,7 @@ namespace norlebex.Sanierung
 				// On default the sum ends with the previous year's floored equity plus net bank
 				// debt instead of further cash flows.
 				if (jahre[i].Ausfall)
-                    return sum + (Math.Max((double)(jahre[i-1].eigenkapital + jahre[i-1].nettobankverbindlichkeiten), 0)) / jahre[i-1].diskont;
+                    return sum + (Math.Max(jahre[i-1].eigenkapital + jahre[i-1].nettobankverbindlichkeiten, 0)) / jahre[i-1].diskont;
 				sum += jahre[i].freecashflow / jahre[i].diskont;
 			}
 			return sum + TerminalValue(jahre[jahre.Length - 2], jahre[jahre.Length - 1], ausfallrest);

@@ -53,14 +53,14 @@ namespace norlebex.Sanierung.Kredite
 				double[,] arr = new double[setup.MaxPeriods, 2];
 				for (int p = 0; p < setup.MaxPeriods; ++p)
 				{
-					arr[p, 1] = (double)kombikredit.RestschuldRecoveryEUR(doc, p, true)
-						/ (double)kombikredit.RestschuldEUR(doc, p);
+					arr[p, 1] = kombikredit.RestschuldRecoveryEUR(doc, p, true)
+						/ kombikredit.RestschuldEUR(doc, p);
 				}
 				kombikredit = doc.Get<Kreditinventar>(KS.Kredite);
 				for (int p = 0; p < setup.MaxPeriods; ++p)
 				{
-					arr[p, 0] = (double)kombikredit.RestschuldRecoveryEUR(doc, p, false)
-						/ (double)kombikredit.RestschuldEUR(doc, p);
+					arr[p, 0] = kombikredit.RestschuldRecoveryEUR(doc, p, false)
+						/ kombikredit.RestschuldEUR(doc, p);
 				}
 			}
 
