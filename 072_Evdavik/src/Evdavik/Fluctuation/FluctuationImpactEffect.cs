@@ -240,8 +240,7 @@ namespace Evdavik.Fluctuation
   {
    if (m_impacts.FirstOrDefault(x => x.Target.ID == fluctuation)!=null)
    {
-    var z = template.SafeAccessorOf<double>(m_set.AccessorName(fluctuation));
-    return z;
+    return template.SafeAccessorOf<double>(m_set.AccessorName(fluctuation));
    }
    else
     throw new InvalidOperationException();
@@ -255,8 +254,7 @@ namespace Evdavik.Fluctuation
   {
    if (m_impacts.FirstOrDefault(x => x.Target.ID == fluctuation) != null)
    {
-    var z = template.SafeAccessorOf<double>(m_set.AccessorName(fluctuation)) as IReadOnlyAccessor<double>??throw new InvalidCastException();
-    return z;
+    return template.SafeAccessorOf<double>(m_set.AccessorName(fluctuation)) as IReadOnlyAccessor<double>??throw new InvalidCastException();
    }
    else
     return OneAccessor.Instance;
