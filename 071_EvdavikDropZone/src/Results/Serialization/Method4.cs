@@ -35,7 +35,7 @@ namespace Evdavik.DropZone.Results.Serialization
             // zero.
             if (start == end)
                 end = start + 1;
-            float step = (end - start) / 10000;
+            float step = (end - start) / RangeConvert.Granularity;
             rc = new RangeConvert(start, step);
         }
 
