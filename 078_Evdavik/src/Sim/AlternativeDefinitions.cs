@@ -36,26 +36,24 @@ namespace Evdavik.Sim
 
 		public override string GetLabel(bool styleIsPresent, AlternativeDefinitions defs, AlternativeDefinition current)
 		{
-			// Despite the names, "shortest" ends as the largest periodicity and "longest" as the
-			// smallest, because of the comparisons below.
-			MonthlyTimeSpan shortest = new MonthlyTimeSpan(0);
-			MonthlyTimeSpan longest = new MonthlyTimeSpan(Int32.MaxValue);
+			MonthlyTimeSpan largest = new MonthlyTimeSpan(0);
+			MonthlyTimeSpan smallest = new MonthlyTimeSpan(Int32.MaxValue);
 			foreach (var d in defs.Definitions)
 			{
-				if (d.Periodicity > shortest)
+				if (d.Periodicity > largest)
 				{
-					shortest = d.Periodicity;
+					largest = d.Periodicity;
 				}
-				if (d.Periodicity < longest)
+				if (d.Periodicity < smallest)
 				{
-					longest = d.Periodicity;
+					smallest = d.Periodicity;
 				}
 
 			}
 
 			// When every alternative has the same periodicity the aggregation says nothing
 			// distinguishing, so no label is produced.
-			if (longest.Equals(shortest))
+			if (smallest.Equals(largest))
 			{
 				return string.Empty;
 			}
@@ -67,7 +65,7 @@ namespace Evdavik.Sim
 			else
 			{
 				// Without the style, the smallest periodicity found is used as the label.
-				thistimespan = longest;
+				thistimespan = smallest;
 			}
 			var months = thistimespan.Months;
 			switch (months)
