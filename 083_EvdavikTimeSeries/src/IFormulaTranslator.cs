@@ -1,10 +1,10 @@
 using System.Collections.Generic;
 using System.Globalization;
-// using DiffFormula = Evdavik.Algebra.Diff.Formel;  (declared nowhere, unused)
+// using DiffFormula = Evdavik.Algebra.Diff.Formel;  (unused)
 using Evdavik.Algebra;
 using static Evdavik.Central;
 using Evdavik.Services;
-// using Evdavik.Windows.LocalizedForms;  (namespace declared nowhere)
+// using Evdavik.Windows.LocalizedForms;
 using Evdavik;
 
 namespace Evdavik.TimeSeries

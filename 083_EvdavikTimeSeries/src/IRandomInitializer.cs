@@ -1,5 +1,5 @@
 using Evdavik.Destiny;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 using System;
 
 namespace Evdavik.TimeSeries

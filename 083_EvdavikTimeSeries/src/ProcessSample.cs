@@ -1,7 +1,7 @@
 using System;
 
 using Evdavik.Destiny;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 
 namespace Evdavik.TimeSeries
 {

@@ -6,7 +6,7 @@ using Evdavik.Compiler;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
 using static Evdavik.Destiny.Destiny;
-// using Evdavik.Equation;  (namespace declared nowhere)
+// using Evdavik.Equation;
 using Evdavik.TimeSeries.Data;
 using Evdavik.Basics;
 using Evdavik.Services;

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using System;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 using Evdavik.FlowLayoutDoc;
 
 namespace Evdavik.TimeSeries

@@ -7,7 +7,7 @@ using Evdavik.Services;
 namespace Evdavik.TimeSeries
 {
 	using Destiny;
-    // using Coder;  (namespace declared nowhere)
+    // using Coder;
 
     /// <summary>
     /// Base for the limit steps, which map Z to X.

@@ -7,7 +7,7 @@ using Evdavik.Services;
 namespace Evdavik.TimeSeries
 {
 	using Destiny;
-    // using Coder;  (namespace declared nowhere)
+    // using Coder;
 
     /// <summary>
     /// Direct step R to Z; it adds no formula of its own.

@@ -6,7 +6,7 @@ using Evdavik.Algebra;
 using static Evdavik.Central;
 using Evdavik.Destiny;
 using Evdavik.Distribution;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 
 namespace Evdavik.TimeSeries
 {

@@ -5,7 +5,7 @@ using System.Linq;
 
 namespace Evdavik.TimeSeries
 {
-	// using Coder;  (namespace declared nowhere)
+	// using Coder;
 
 	/// <summary>
 	/// Ordered list of process steps; the order decides formula merging and parameter display.

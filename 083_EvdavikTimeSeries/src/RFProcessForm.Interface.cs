@@ -1,5 +1,5 @@
 using Evdavik.Documents;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 using System.Windows.Forms;
 
 namespace Evdavik.TimeSeries

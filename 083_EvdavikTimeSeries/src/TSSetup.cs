@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using Evdavik.FlowLayoutDoc;
 using Evdavik.Destiny;
-// using Evdavik.Equation;  (namespace declared nowhere)
-// using Evdavik.Basics.Code;  (namespace declared nowhere)
+// using Evdavik.Equation;
+// using Evdavik.Basics.Code;
 using static Evdavik.Destiny.Destiny;
 using Evdavik.Sim;
 using Evdavik.Compiler;

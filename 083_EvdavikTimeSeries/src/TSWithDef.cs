@@ -3,7 +3,7 @@ using System;
 using Evdavik.Basics;
 using static Evdavik.Central;
 using Evdavik.Destiny;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 
 namespace Evdavik.TimeSeries
 {

@@ -1,8 +1,8 @@
 using Evdavik;
-// (namespace declared nowhere) using Managers.UWert;
-// (namespace declared nowhere) using Managers.UWert.Oberflaechen;
+// using Managers.UWert;
+// using Managers.UWert.Oberflaechen;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Fluctuation.Default;
+// using Evdavik.Fluctuation.Default;
 using Evdavik.Services;
 
 namespace norlebex.UWert

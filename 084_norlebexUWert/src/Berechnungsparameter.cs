@@ -1,7 +1,7 @@
 using System.Windows.Forms;
-// (namespace declared nowhere) using Managers.UWert;
+// using Managers.UWert;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.ConfigurableObjects;
+// using Evdavik.ConfigurableObjects;
 
 namespace norlebex.UWert
 {

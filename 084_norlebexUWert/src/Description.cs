@@ -5,7 +5,7 @@ using Evdavik.Sim;
 using Evdavik.Destiny;
 using Evdavik.DropZone;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using norlebex.Risiko;
+// using norlebex.Risiko;
 using Investigator;
 
 namespace norlebex.UWert

@@ -1,7 +1,7 @@
 using System;
 using Investigator;
 using Evdavik.TimeSeries;
-// (namespace declared nowhere) using norlebex.Bewertung;
+// using norlebex.Bewertung;
 
 namespace norlebex.UWert
 {

@@ -1,10 +1,10 @@
 using System.Diagnostics.CodeAnalysis;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.App;
-// (namespace declared nowhere) using Evdavik.Base;
-// (namespace declared nowhere) using Evdavik.Kernel.Documents;
-// (namespace declared nowhere) using Evdavik.SimBody;
+// using Evdavik.App;
+// using Evdavik.Base;
+// using Evdavik.Kernel.Documents;
+// using Evdavik.SimBody;
 
 namespace norlebex.UWert
 {

@@ -3,7 +3,7 @@ using norlebex.Massnahmen;
 using Massnahme = norlebex.Massnahmen.Massnahme;
 using teldarel.data;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.BuendelManager;
+// using Evdavik.Aggr.BuendelManager;
 using Evdavik.Documents;
 using System.Collections.Generic;
 using System.Linq;

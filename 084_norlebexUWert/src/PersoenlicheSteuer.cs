@@ -1,6 +1,6 @@
 using System.ComponentModel;
-// (namespace declared nowhere) using Evdavik.Framework.UniversalDB;
-// (namespace declared nowhere) using Evdavik.Framework.UniversalDB.Rechnungswesen;
+// using Evdavik.Framework.UniversalDB;
+// using Evdavik.Framework.UniversalDB.Rechnungswesen;
 
 namespace norlebex.UWert
 {

@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Xml.Serialization;
-// (namespace declared nowhere) using Evdavik.Framework.UniversalDB;
-// (namespace declared nowhere) using Evdavik.Framework.UniversalDB.Rechnungswesen;
+// using Evdavik.Framework.UniversalDB;
+// using Evdavik.Framework.UniversalDB.Rechnungswesen;
 
 namespace norlebex.UWert
 {

@@ -1,7 +1,7 @@
 using System;
 using Evdavik.Aggr;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using Evdavik.DropZone.DropVector;
+// using Evdavik.DropZone.DropVector;
 using Evdavik.Sim;
 using Evdavik.Properties;
 using SimOptions = Evdavik.DropZone.SimOptions;

@@ -1,4 +1,4 @@
-// (namespace declared nowhere) using norlebex.uprofil.data;
+// using norlebex.uprofil.data;
 using Evdavik.Documents;
 using Evdavik.Sim;
 

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Sim.AdHoc;
+// using Evdavik.Sim.AdHoc;
 using Evdavik.Destiny;
 using Evdavik.Fluctuation;
 using Evdavik.DropZone;

@@ -11,8 +11,8 @@ using Evdavik.Services;
 using Evdavik.Sim;
 
 using norlebex.Massnahmen;
-// (namespace declared nowhere) using norlebex.UProfil;
-// (namespace declared nowhere) using norlebex.UProfil.Dynamic;
+// using norlebex.UProfil;
+// using norlebex.UProfil.Dynamic;
 
 using teldarel.data;
 using teldarel.MJPlanung;

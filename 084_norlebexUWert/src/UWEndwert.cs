@@ -3,20 +3,20 @@ using System.Collections.Generic;
 using System.Linq;
 using norlebex.KreditSpiegel;
 using norlebex.Massnahmen;
-// (namespace declared nowhere) using teldarel.Risikofaktor;
+// using teldarel.Risikofaktor;
 using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.Dokument;
+// using Evdavik.Aggr.Dokument;
 using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
 using Evdavik.Formatting;
-// (namespace declared nowhere) using Evdavik.Formatting.Style;
+// using Evdavik.Formatting.Style;
 // (Key is a type, not a namespace) using Evdavik.Key;
 using Evdavik.Properties;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Validation;
+// using Validation;
 
 namespace norlebex.UWert
 {

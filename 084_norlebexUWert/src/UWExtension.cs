@@ -8,7 +8,7 @@ using Evdavik.GlobalRes;
 using Evdavik.Formatting;
 using teldarel.data;
 using norlebex.Massnahmen;
-// (namespace declared nowhere) using Evdavik.ParSim;
+// using Evdavik.ParSim;
 using Evdavik.Documents;
 using Evdavik.Collections;
 using Evdavik.Properties;

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Collections.Generic;
-// (namespace declared nowhere) using teldarel.stat;
+// using teldarel.stat;
 using Evdavik;
 using Evdavik.Services;
 using Evdavik.Properties;

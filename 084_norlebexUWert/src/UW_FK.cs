@@ -1,18 +1,18 @@
 using System;
 using System.Xml.Serialization;
 using Investigator;
-// (namespace declared nowhere) using Evdavik.Activity;
+// using Evdavik.Activity;
 using Evdavik.Aggr;
 using Evdavik.Basics;
 using Evdavik.DropZone;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Security;
+// using Evdavik.Security;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.SimBody;
-// (namespace declared nowhere) using Evdavik.SimFoundation;
-// (namespace declared nowhere) using Evdavik.Xml;
-// (namespace declared nowhere) using norlebex.Basics;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using Evdavik.SimBody;
+// using Evdavik.SimFoundation;
+// using Evdavik.Xml;
+// using norlebex.Basics;
+// using norlebex.UProfil.Data;
 using teldarel.data;
 using norlebex.gesamtrating;
 

@@ -4,9 +4,9 @@ using Evdavik.Documents;
 
 using Evdavik.Aggr;
 using Evdavik.Algebra;
-// (namespace declared nowhere) using Evdavik.SimBody;
-// (namespace declared nowhere) using Evdavik.SimFoundation;
-// (namespace declared nowhere) using Evdavik.Summary;
+// using Evdavik.SimBody;
+// using Evdavik.SimFoundation;
+// using Evdavik.Summary;
 
 namespace norlebex.UWert
 {

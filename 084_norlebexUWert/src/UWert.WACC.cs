@@ -6,7 +6,7 @@ using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Services;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.SimFoundation;
+// using Evdavik.SimFoundation;
 using Evdavik.Properties;
 using norlebex.Risiken;
 using teldarel.data;

@@ -1,8 +1,8 @@
 using Investigator;
 using Evdavik.Documents;
-// (namespace declared nowhere) using Evdavik.Xml;
+// using Evdavik.Xml;
 using norlebex.Risikofaktor;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using norlebex.UProfil.Data;
 using teldarel.data;
 using System.Xml.Serialization;
 

@@ -1,5 +1,5 @@
 using Evdavik.Documents;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using norlebex.UProfil.Data;
 using Evdavik.Aggr;
 using teldarel.data;
 

@@ -7,17 +7,17 @@ using norlebex.gesamtrating.UniversalImpact;
 using norlebex.IZ;
 using norlebex.KreditSpiegel;
 using norlebex.Risiken;
-// (namespace declared nowhere) using norlebex.uprofil.data;
-// (namespace declared nowhere) using norlebex.Year;
+// using norlebex.uprofil.data;
+// using norlebex.Year;
 using teldarel.data;
 using teldarel.MJPlanung;
-// (namespace declared nowhere) using teldarel.Risikofaktor;
+// using teldarel.Risikofaktor;
 using norlebex.Risikofaktor;
 using Evdavik;
 using Evdavik.Aggr;
-// (namespace declared nowhere) using Evdavik.Aggr.CustomFormulas;
-// (namespace declared nowhere) using Evdavik.Aggr.Dokument;
-// (namespace declared nowhere) using Evdavik.Aggr.Validation;
+// using Evdavik.Aggr.CustomFormulas;
+// using Evdavik.Aggr.Dokument;
+// using Evdavik.Aggr.Validation;
 using Evdavik.Documents;
 using Evdavik.DropZone;
 using Evdavik.Fluctuation;
@@ -27,8 +27,8 @@ using Evdavik.Infrastructure.Attributes;
 using Evdavik.Properties;
 using Evdavik.Sim;
 using static Evdavik.Sim.Effect;
-// (namespace declared nowhere) using Evdavik.Template;
-// (namespace declared nowhere) using Validation;
+// using Evdavik.Template;
+// using Validation;
 
 namespace norlebex.UWert
 {

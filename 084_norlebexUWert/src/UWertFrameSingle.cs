@@ -7,7 +7,7 @@ using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using Evdavik.Fluctuation;
-// (namespace declared nowhere) using Evdavik.Fluctuation.Calibration;
+// using Evdavik.Fluctuation.Calibration;
 using Evdavik.Properties;
 using Evdavik.Services;
 using Evdavik.Sim;

@@ -6,7 +6,7 @@ using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Properties;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Summary;
+// using Evdavik.Summary;
 
 namespace norlebex.UWert
 {

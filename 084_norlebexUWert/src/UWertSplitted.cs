@@ -4,7 +4,7 @@ using teldarel.data;
 using Evdavik;
 using Evdavik.Aggr;
 using Evdavik.Fluctuation;
-// (namespace declared nowhere) using Evdavik.Fluctuation.Calibration;
+// using Evdavik.Fluctuation.Calibration;
 using Evdavik.Properties;
 using Evdavik.Sim;
 

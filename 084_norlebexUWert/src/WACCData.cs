@@ -3,7 +3,7 @@ using System.Xml.Serialization;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using norlebex.Risiken;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using norlebex.UProfil.Data;
 using teldarel.data;
 
 namespace norlebex.UWert

@@ -1,7 +1,7 @@
 using norlebex.UWert;
 using System.Windows.Forms;
-// (namespace declared nowhere) using norlebex.UWert.Werkzeuge;
-// (namespace declared nowhere) using norlebex.UWert.Presentation.Werkzeuge;
+// using norlebex.UWert.Werkzeuge;
+// using norlebex.UWert.Presentation.Werkzeuge;
 using Evdavik.Basics;
 namespace norlebex.UWert.Reports
 {

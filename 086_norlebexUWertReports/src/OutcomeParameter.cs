@@ -6,9 +6,9 @@ using Evdavik.DropZone;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Rendering;
+// using Evdavik.Rendering;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Sim.Filter;
+// using Evdavik.Sim.Filter;
 using System.Windows.Forms.DataVisualization.Charting;
 using Evdavik.Documents;
 

@@ -1,6 +1,6 @@
 using Evdavik.Algebra;
-// (namespace declared nowhere) using Evdavik.Summary;
-// (namespace declared nowhere) using Evdavik.Time;
+// using Evdavik.Summary;
+// using Evdavik.Time;
 using System;
 using System.Collections.Generic;
 using System.Linq;

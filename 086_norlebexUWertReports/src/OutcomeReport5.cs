@@ -2,15 +2,15 @@ using System;
 
 using teldarel.data;
 using Evdavik.Sim;
-// (namespace declared nowhere) using Evdavik.Reports;
-// (namespace declared nowhere) using teldarel.Fgwp;
+// using Evdavik.Reports;
+// using teldarel.Fgwp;
 using Evdavik.Formatting;
 using Evdavik.Aggr;
 using Evdavik.Basics;
 using Evdavik.DropZone;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik.Rendering;
-// (namespace declared nowhere) using Evdavik.Sim.Filter;
+// using Evdavik.Rendering;
+// using Evdavik.Sim.Filter;
 
 using System.Linq;
 

@@ -2,15 +2,15 @@ using Evdavik.TimeSeries; // XmlDocFlowParser
 using System;
 using System.Collections.Generic;
 using System.Linq;
-// (namespace declared nowhere) using Evdavik.Communication;
+// using Evdavik.Communication;
 using Evdavik.Aggr;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik_Communication;
+// using Evdavik_Communication;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using Evdavik.Scripting;
+// using Evdavik.Scripting;
 using Evdavik.Infrastructure.Attributes;
 
 namespace norlebex.UWert.Reports

@@ -1,14 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using norlebex.UProfil.Data;
 using Investigator;
-// (namespace declared nowhere) using FlowLayoutDoc;
-// (namespace declared nowhere) using Elements.Table;
+// using FlowLayoutDoc;
+// using Elements.Table;
 using Evdavik.Aggr;
 using Evdavik.Documents;
 using System.Globalization;
-// (namespace declared nowhere) using norlebex.UWert.Render;
+// using norlebex.UWert.Render;
 using Evdavik;
 using Evdavik.Services;
 using System.ComponentModel;

@@ -1,5 +1,5 @@
 using System.Windows.Forms;
-// (namespace declared nowhere) using norlebex.UProfil.Data;
+// using norlebex.UProfil.Data;
 using Investigator;
 using Evdavik.Documents;
 using Evdavik.Nodes;

@@ -1,14 +1,14 @@
 using System.Collections.Generic;
 using System.Linq;
-// (namespace declared nowhere) using Evdavik.Communication;
+// using Evdavik.Communication;
 using Evdavik.Aggr;
 using Evdavik.Render;
-// (namespace declared nowhere) using Evdavik_Communication;
+// using Evdavik_Communication;
 using Evdavik.Elements.Table;
 using Evdavik.Formatting;
 using Evdavik.Documents;
 using Evdavik.DropZone;
-// (namespace declared nowhere) using Evdavik.Scripting;
+// using Evdavik.Scripting;
 using Evdavik.Infrastructure.Attributes;
 
 using SimOptions = Evdavik.Aggr.SimOptions;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Investigator;
-// (namespace declared nowhere) using Managers.UWert.Oberflaechen;
+// using Managers.UWert.Oberflaechen;
 using Evdavik.TimeSeries;
 
 namespace norlebex.UWert.Description

@@ -1,7 +1,7 @@
 using System;
 using Investigator;
 using norlebex.UWert.Description;
-// (namespace declared nowhere) using Managers.UWert.Oberflaechen;
+// using Managers.UWert.Oberflaechen;
 using Evdavik.TimeSeries;
 
 namespace norlebex.UWert.Description

@@ -2,7 +2,7 @@ using static Evdavik.Central;
 using Evdavik.Destiny;
 using Evdavik.Framework;
 using Evdavik.Services;
-// using Evdavik.Summary;  (namespace declared nowhere)
+// using Evdavik.Summary;
 using Evdavik.TimeSeries;
 using System;
 using System.Linq;

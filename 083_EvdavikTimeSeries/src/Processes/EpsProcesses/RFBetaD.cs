@@ -1,7 +1,7 @@
 namespace Evdavik.TimeSeries.Processes.EpsProcesses
 {
     using Evdavik.Destiny;
-    // using Evdavik.Destiny.Transformation;  (namespace declared nowhere)
+    // using Evdavik.Destiny.Transformation;
     using Evdavik.Services;
     using Evdavik.Sim;
     using System.Collections.Generic;

@@ -2,7 +2,7 @@ namespace Evdavik.TimeSeries.Processes.EpsProcesses
 {
     using Evdavik.Sim;
     using Evdavik.Destiny;
-    // using Evdavik.Destiny.Transformation;  (namespace declared nowhere)
+    // using Evdavik.Destiny.Transformation;
     using Evdavik.Framework;
     using Evdavik.Services;
 
