@@ -1,4 +1,4 @@
-// Simulation components of the UWert frame that were declared nowhere and need nothing beyond the
+// Simulation components of the UWert frame that need nothing beyond the
 // valuation parameters: growth of the years after the plan, the terminal price and the results the
 // valuation methods read.
 using System;

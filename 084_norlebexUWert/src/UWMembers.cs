@@ -1,4 +1,4 @@
-// Document members of the UWert extension that were declared nowhere: the alternative names,
+// Document members of the UWert extension: the alternative names,
 // the result labels of the valuation's own results and the measures' period modifications.
 using System.Collections.Generic;
 using System.Linq;

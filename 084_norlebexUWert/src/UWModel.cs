@@ -1,4 +1,4 @@
-// Valuation model types the 084 files use and nobody declared: parameters, growth parameters,
+// Valuation model types the 084 files use: parameters, growth parameters,
 // the per-alternative view of the simulation findings, the phase lengths, the payment base.
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-' Parameter boxes the UWert forms place (FormUwParameterDCF, FormUWMultiplikator, FormEKK) and nobody declared.
+' Parameter boxes the UWert forms place (FormUwParameterDCF, FormUWMultiplikator, FormEKK).
 ' Built in code like the designer-made boxes: each SetData shows the values, each edit writes them back.
 Imports Evdavik.BaseCtrl
 Imports norlebex.UWert
