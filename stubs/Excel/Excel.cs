@@ -48,7 +48,7 @@ namespace Microsoft.Office.Interop.Excel
 			m_books.Add(wb);
 			return wb;
 		}
-		/// <summary>An existing .xlsx file, read through ClosedXML (h-ui, for 018's import).</summary>
+		/// <summary>An existing .xlsx file, read through ClosedXML.</summary>
 		public Workbook Open(object Filename)
 		{
 			string path = Path.GetFullPath(Convert.ToString(Filename));
@@ -253,7 +253,7 @@ namespace Microsoft.Office.Interop.Excel
 		public int Row => r1;
 		public int Column => c1;
 		public Range Cells => this;
-		// Rows and Columns are the same cells, counted by rows or by columns (h-ui, for 018's import).
+		// Rows and Columns are the same cells, counted by rows or by columns.
 		int m_count;
 		public Range Rows => new RangeClass(ws, r1, c1, r2, c2) { m_count = 1 };
 		public Range Columns => new RangeClass(ws, r1, c1, r2, c2) { m_count = 2 };

@@ -246,7 +246,7 @@ namespace Telerik.WinControls.UI
         public RadElement LabelElement { get; }
     }
 
-    /// <summary>(h-mods, 012) The range whose value changed.</summary>
+    /// <summary>The range whose value changed.</summary>
     public class RangeChangedEventArgs : EventArgs
     {
         public RangeChangedEventArgs(TrackBarRange range) { ChangedRange = range; }
