@@ -1,4 +1,4 @@
-// Stand-in for the StratNav program (079_StratNav Program.Main, not built yet) as the target of
+// Stand-in for the StratNav program (079_StratNav Program.Main) as the target of
 // the remote control: a PagedFrameWindow with a navigator and a node tree (root "Risiken" with
 // the children named as arguments), registered with 056's RemoteListener.Setup, which opens the
 // IPC channel named by the -r<port> switch. "open <file>" adds a node named after the file.
