@@ -84,7 +84,7 @@ Public Class FormUWParameterSani
 
     Public Sub OnCultureChanged() Implements Evdavik.ICultureChanged.OnCultureChanged
 
-        Dim translator As Evdavik.ILocalizeString = CType(Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance), Evdavik.ILocalizeString)
+        Dim translator As Evdavik.ILocalizeString = Evdavik.Services._CentralServices.Translator(Evdavik.Central.Instance)
         Simulation.Text = translator.Item("VC.Unternehmensbewertung")
         Label9.Text = translator.Item("VC.Jahre")
         Label3.Text = translator.Item("VC.FürWACCBerechnung")

@@ -146,8 +146,8 @@ Public Class BoxNBV
         m_uw = Nothing
         NBV.NumberFormat = cur
         Pension.NumberFormat = cur
-        NBV.SetDoubleValue(If(uw.nbvoverride, CDbl(ist("nettobankverbindlichkeiten"))))
-        Pension.SetDoubleValue(If(uw.pensionsrueckstellungenoverride, CDbl(ist("pensionsrueckstellungen"))))
+        NBV.SetDoubleValue(If(uw.nbvoverride, ist("nettobankverbindlichkeiten")))
+        Pension.SetDoubleValue(If(uw.pensionsrueckstellungenoverride, ist("pensionsrueckstellungen")))
         m_uw = uw
     End Sub
 
