@@ -265,8 +265,7 @@ namespace Evdavik.TimeSeries
                     }
 
 
-                    var r = CreateLine(e.ChildNodes.Cast<XmlNode>(), cf);
-                    return r;
+                    return CreateLine(e.ChildNodes.Cast<XmlNode>(), cf);
 
                 case "symbol":
                     return new FlowTextElement(SymbolText(e.InnerText), cf, false);

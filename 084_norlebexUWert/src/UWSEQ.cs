@@ -100,8 +100,7 @@ namespace norlebex.UWert
         {
             var fkk = u.FKK();
             var arrPlanungen = Planungen.ToArray();
-            IDiskont S = DiskontFKK.CreateDiskont(fkk, arrPlanungen);
-            return S;
+            return DiskontFKK.CreateDiskont(fkk, arrPlanungen);
         }
         public override double Zahlung(int year)
         {
