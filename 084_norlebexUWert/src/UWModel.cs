@@ -11,8 +11,6 @@ using Evdavik.Properties;
 using Evdavik.Sim;
 using teldarel.data;
 
-// teldarel.data.IJahresabschluesse: in the business project (040 data/IJahresabschluesse.cs), implemented by Jahresabschluesse
-
 namespace Evdavik.Aggr
 {
     /// <summary>Phase lengths of the valuation: plan years (phase 0), growth phase (1), stationary phase (2, one year).</summary>
@@ -35,8 +33,6 @@ namespace Evdavik.Aggr
         public string SpannePhase1() => Spanne(phase0, phase1);
         public string SpannePhase2() => Spanne(BeginPhase2, phase2);
     }
-
-    // WachstumsParameter: the business project holds it (037 PlanungsunsicherheitenModel.cs)
 }
 
 namespace norlebex.UWert
