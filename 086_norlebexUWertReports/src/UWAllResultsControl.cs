@@ -90,24 +90,24 @@ namespace norlebex.UWert.Reports
                         foreach (var risikobezugItem in columns)
                         {
                             doc.UWParameter.risikobezug = risikobezugItem;
-                            foreach (RisikomassTyp item in Enum.GetValues(typeof(RisikomassTyp)))
+                            foreach (RisikomassTyp risikomassItem in Enum.GetValues(typeof(RisikomassTyp)))
                             {
                                 // RisikomassTyp.F is never part of a combination.
-                                if (item == RisikomassTyp.F)
+                                if (risikomassItem == RisikomassTyp.F)
                                     continue;
-                                doc.UWParameter.Risikomass = item;
-                                foreach (var item4 in Enum.GetValues(typeof(PDAnpassen)))
+                                doc.UWParameter.Risikomass = risikomassItem;
+                                foreach (var pdAnpassenItem in Enum.GetValues(typeof(PDAnpassen)))
                                 {
-                                    doc.UWParameter.PDAnpassen = (PDAnpassen)item4;
-                                    foreach (WACCTyp item2 in Enum.GetValues(typeof(WACCTyp)))
+                                    doc.UWParameter.PDAnpassen = (PDAnpassen)pdAnpassenItem;
+                                    foreach (WACCTyp waccTypItem in Enum.GetValues(typeof(WACCTyp)))
                                     {
-                                        doc.UWParameter.WACCTyp = item2;
-                                        foreach (bool item3 in GenerateResults.boolvalues)
+                                        doc.UWParameter.WACCTyp = waccTypItem;
+                                        foreach (bool pensionskostenItem in GenerateResults.boolvalues)
                                         {
-                                            doc.UWParameter.usepensionskosten = item3;
-                                            foreach (var item5 in GenerateResults.boolvalues)
+                                            doc.UWParameter.usepensionskosten = pensionskostenItem;
+                                            foreach (var blockweiseItem in GenerateResults.boolvalues)
                                             {
-                                                doc.UWParameter.blockweise = item5;
+                                                doc.UWParameter.blockweise = blockweiseItem;
                                                 // A failure here is swallowed, so one combination
                                                 // cannot stop the rest.
                                                 try
@@ -119,11 +119,11 @@ namespace norlebex.UWert.Reports
                                                     // still leaves its group in saved. button1_Click
                                                     // skips that group if WaccTyp was never set.
                                                     saved.groups.Add(ocg);
-                                                    ocg.attributes["risikomass"] = item.ToString();
-                                                    ocg.attributes["PDAnpassen"] = item4.ToString();
-                                                    ocg.attributes["WaccTyp"] = item2.ToString();
-                                                    ocg.attributes["blockwise"] = item5.ToString();
-                                                    ocg.attributes["usepensionskosten"] = item3.ToString();
+                                                    ocg.attributes["risikomass"] = risikomassItem.ToString();
+                                                    ocg.attributes["PDAnpassen"] = pdAnpassenItem.ToString();
+                                                    ocg.attributes["WaccTyp"] = waccTypItem.ToString();
+                                                    ocg.attributes["blockwise"] = blockweiseItem.ToString();
+                                                    ocg.attributes["usepensionskosten"] = pensionskostenItem.ToString();
                                                     ocg.attributes["ergebnisbezug"] = ergebnisbezugItem;
                                                     ocg.attributes["risikobezug"] = risikobezugItem;
                                                     GenerateResults.FillGroup(ocg, defs);
