@@ -8,6 +8,6 @@ namespace System.Runtime.CompilerServices
 		/// </summary>
 		public readonly int Version;
 
-		public RefSafetyRulesAttribute(int h)
-			=> this.Version = h;
+		public RefSafetyRulesAttribute(int version)
+			=> this.Version = version;
 	}}
