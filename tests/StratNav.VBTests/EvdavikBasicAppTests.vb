@@ -58,7 +58,7 @@ Public Class EvdavikBasicAppTests
         Dim dh As New DocumentHandler("Neu", "rsk", streamer, current, New Window, "Test")
         dh.AddFileType(New CompressedFileType("GZip", ".rskz", False))
         dh.AddFileType(New EncryptedFileType("Verschlüsselt", ".rske", False))
-        Dim dir = Path.Combine(Path.GetTempPath(), "h-vb005")
+        Dim dir = Path.Combine(Path.GetTempPath(), "EvdavikBasicAppFileTypes")
         Directory.CreateDirectory(dir)
         Dim files = {".rsk", ".rskz", ".rske"}.Select(Function(e) Path.Combine(dir, "doc" & e)).ToArray()
 
@@ -87,7 +87,7 @@ Public Class EvdavikBasicAppTests
         Dim streamer As New Streamer
         Dim current As New CurrentDocument
         Dim dh As New DocumentHandler("Neu", "rsk", streamer, current, New Window, "Test")
-        Dim dir = Path.Combine(Path.GetTempPath(), "h-vb005-copy")
+        Dim dir = Path.Combine(Path.GetTempPath(), "EvdavikBasicAppTemplate")
         If Directory.Exists(dir) Then Directory.Delete(dir, True)
         Directory.CreateDirectory(dir)
         Dim template = Path.Combine(dir, "plan.rsk")
