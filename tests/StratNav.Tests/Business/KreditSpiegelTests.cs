@@ -225,7 +225,7 @@ namespace StratNav.Tests
             Central.Instance.Set(Sole.ErrorHandler, (IErrorHandler)console);
             Central.Instance.Set(Sole.Translator, (ILocalizeString)new Texts());
 
-            var file = Path.Combine(Path.GetTempPath(), "h-misc8-kredite.xlsx");
+            var file = Path.Combine(Path.GetTempPath(), "kreditspiegel-kredite.xlsx");
             using (var wb = new XLWorkbook())
             {
                 var ws = wb.AddWorksheet("Kredite");

@@ -52,7 +52,7 @@ namespace StratNav.Tests
 		[Fact]
 		public void AnnualStatementsAreImportedFromExcel()
 		{
-			var file = Path.Combine(Path.GetTempPath(), "h-b40-ja.xlsx");
+			var file = Path.Combine(Path.GetTempPath(), "teldarel-ja.xlsx");
 			using (var wb = new ClosedXML.Excel.XLWorkbook())
 			{
 				var ws = wb.AddWorksheet("JA");

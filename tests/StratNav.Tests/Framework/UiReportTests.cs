@@ -69,7 +69,7 @@ namespace StratNav.Tests
         [Fact]
         public void ExcelRangeIsImportedIntoTable()
         {
-            var file = Path.Combine(Path.GetTempPath(), "h-ui-import.xlsx");
+            var file = Path.Combine(Path.GetTempPath(), "uireport-import.xlsx");
             using (var wb = new ClosedXML.Excel.XLWorkbook())
             {
                 var ws = wb.AddWorksheet("Daten");
