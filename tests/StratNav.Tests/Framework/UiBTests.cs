@@ -150,6 +150,24 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void DeletedNodeReturnsToItsPlaceOnUndo()
+		{
+			var species = new GraphSpecies("Box");
+			var layer = new GraphLayer();
+			var nodes = new[] { new NodeObj(species), new NodeObj(species), new NodeObj(species) };
+			foreach (var node in nodes)
+				layer.NodeList.Add(node);
+			var stack = new CommandStack();
+			Assert.True(stack.AddCommand("Delete", new ObjectDeleteCommand<NodeObj>(layer.NodeList, nodes[1])));
+			Assert.Equal(new[] { nodes[0], nodes[2] }, layer.NodeList);
+			Assert.True(stack.Undo());
+			Assert.Equal(nodes, layer.NodeList);
+			Assert.True(stack.Redo());
+			Assert.True(stack.Undo());
+			Assert.Equal(nodes, layer.NodeList);
+		}
+
+		[Fact]
 		public void StyleEditorChangesLineColorAndTheShapeDrawsWithIt()
 		{
 			var styles = new VisualStyles { LineWidth = 3, LineStyle = System.Drawing.Drawing2D.DashStyle.Solid, LineColor = Color.Black, FillColor = Color.White };

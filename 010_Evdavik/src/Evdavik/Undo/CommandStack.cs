@@ -35,6 +35,10 @@ namespace Evdavik.Undo
         /// Removes item; the result reports whether anything was removed.
         /// </summary>
         bool Remove(T item);
+        /// <summary>
+        /// Position of item in the list; -1 when it is not there.
+        /// </summary>
+        int IndexOf(T item);
     }
     public interface IUndoStack
     {

@@ -264,7 +264,10 @@ namespace Evdavik.Undo
 		{
 			// Execute and redo remove the object. Undo puts it back at the stored index.
 			if (mode == commandmode.execute || mode == commandmode.redo)
+			{
+				m_index = m_list.IndexOf(m_pObject);
 				return m_list.Remove(m_pObject);
+			}
 
 			// reinsert at stored index
 			return m_list.InsertAt(m_index, m_pObject);
