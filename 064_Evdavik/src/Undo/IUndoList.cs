@@ -28,5 +28,12 @@ namespace Evdavik.Undo
     /// <param name="item">Item to remove.</param>
     /// <returns>True if the item was removed.</returns>
     bool Remove(T item);
+
+    /// <summary>
+    /// Position of an item.
+    /// </summary>
+    /// <param name="item">Item to look for.</param>
+    /// <returns>Index of the item, or -1 if it is not in the list.</returns>
+    int IndexOf(T item);
   }
 }

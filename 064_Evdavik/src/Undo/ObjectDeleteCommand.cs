@@ -12,7 +12,7 @@ namespace Evdavik.Undo
         protected int m_index;              // the object index (for undos)
 
         /// <summary>
-        /// The list must support Remove and InsertAt; the deleted object is held here so undo can
+        /// The list must support IndexOf, Remove and InsertAt; the deleted object is held here so undo can
         /// put the same instance back.
         /// </summary>
         public ObjectDeleteCommand(IUndoList<T> target, T deleteobject)
@@ -26,10 +26,10 @@ namespace Evdavik.Undo
         {
             if (mode == commandmode.execute || mode == commandmode.redo)
             {
+                m_index = m_list.IndexOf(m_pObject);
                 return m_list.Remove(m_pObject);
             }
-            // Undo reinserts at m_index, which the constructor sets to -1 and nothing shown
-            // changes, so the list decides what -1 means.
+            // Undo reinserts at m_index, the position the object had before it was removed.
             return m_list.InsertAt(m_index, m_pObject);
         }   
 
