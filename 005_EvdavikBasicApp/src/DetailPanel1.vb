@@ -85,7 +85,7 @@ Public Class DetailPanel1
     ''' gives a URL or a type carries HelpAttribute. An attribute naming the control that carries it
     ''' wins; one with an empty name is the fallback.
     ''' </summary>
-    Private Sub DetailPanel_HelpRequested(sender As Object, hlpevent As HelpEventArgs)
+    Private Sub DetailPanel_HelpRequested(sender As Object, hlpevent As HelpEventArgs) Handles MyBase.HelpRequested
         Dim current As Windows.Forms.Control
         Dim found As Windows.Forms.Control
         Dim helpurl As String

@@ -119,4 +119,38 @@ Public Class EvdavikBasicAppTests
         Call New HelpManager().OnTreeViewHelpRequested(New Windows.Forms.TreeView, hlpevent)
         Assert.False(hlpevent.Handled)
     End Sub
+
+    Class NoHelpFileProgram
+        Inherits NavBase.Program
+        Public Overrides ReadOnly Property helpfile As String
+            Get
+                Return ""
+            End Get
+        End Property
+    End Class
+
+    Class Panel
+        Inherits DetailPanel1
+        Public Sub New()
+            MyBase.New(Nothing, New NoHelpFileProgram)
+        End Sub
+        Public Sub PressF1(hlpevent As Windows.Forms.HelpEventArgs)
+            OnHelpRequested(hlpevent)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub F1OnAFocusedControlInTheDetailPanelIsHandledThere()
+        Using form As New Windows.Forms.Form
+            Dim panel As New Panel
+            Dim box As New Windows.Forms.TextBox
+            panel.Controls.Add(box)
+            form.Controls.Add(panel)
+            form.Show()
+            box.Focus()
+            Dim hlpevent As New Windows.Forms.HelpEventArgs(Drawing.Point.Empty)
+            panel.PressF1(hlpevent)
+            Assert.True(hlpevent.Handled)
+        End Using
+    End Sub
 End Class

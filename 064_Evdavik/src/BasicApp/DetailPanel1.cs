@@ -30,6 +30,8 @@ namespace Evdavik.BasicApp
 
             // store
             this.m_program = program;
+
+            HelpRequested += DetailPanel_HelpRequested;
         }
 
         #endregion Initialisierung/Aufräumen
