@@ -133,6 +133,8 @@ Public Class FormAnlageGeneric
       UnlockUpdate()
       UpdatePanels()
 
+      ' Held again so OnColumnChanged does not rebuild the table while its rows are enumerated.
+      LockUpdate()
       For Each row As DataRow In dt2.Rows
         Dim dt As Date = CType(row("anfang"), Date)
         Dim pp As PerPeriod = m_anlage.Item(dt)
@@ -141,6 +143,7 @@ Public Class FormAnlageGeneric
         row("AbschreibungManuell") = pp.abschreibung
         row("InvestitionManuell") = pp.investition
       Next
+      UnlockUpdate()
       If FormInstrumente1.Visible Then FormInstrumente1.SetAnlage(m_anlage, Me.fi, Me.m_intervalle)
     End Set
   End Property

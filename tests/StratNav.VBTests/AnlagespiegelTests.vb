@@ -39,4 +39,19 @@ Public Class AnlagespiegelTests
 		Assert.Equal(1210, jahr2.AHKEnde, 6)
 	End Sub
 
+	<Fact>
+	Public Sub FormularZeigtDieAnlageNachDerZuweisung()
+		Dim ai As New AnlageIntervalle(Nothing, 3)
+		Dim a = NeueAnlage(Anlage.Abschreibungstyp.Manuell, ai)
+		a(ai.Bilanzintervalle(1).anfang).investition = 50
+		Evdavik.Central.Instance.Set(Of Evdavik.ILocalizeString)(Evdavik.Sole.Translator, New Evdavik.GlobalRes.DesignTimeStrings())
+		Dim f As New FormAnlageGeneric(False) With {.AnlageIntervalle = ai}
+		' assigned without the outer lock ToForm holds, so the setter writes its rows into a filled table
+		f.anlage = a
+		Dim dv = CType(CType(f.Controls.Find("DataGrid2", True)(0), System.Windows.Forms.DataGrid).DataSource, System.Data.DataView)
+		Assert.Equal(3, dv.Count)
+		Assert.Equal(50.0, CDbl(dv(1)("InvestitionManuell")))
+		Assert.Equal(50.0, f.anlage(ai.Bilanzintervalle(1).anfang).investition)
+	End Sub
+
 End Class
