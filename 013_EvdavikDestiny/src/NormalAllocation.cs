@@ -74,7 +74,7 @@ namespace Evdavik.Destiny
         /// Rescales a standard-normal slot value, e.g. my = 2, sigma = 3 maps 0.5 to 3.5.
         /// </summary>
         private void ModifyInputNormal(IDispensation rp) => rp[Index] = m_my + m_sigma * rp[Index];
-        private void ModifyOutputUniform(IDispensation rp) => rp[Index] = norm.dnorm(rp[Index], m_my, m_sigma);
+        private void ModifyOutputUniform(IDispensation rp) => rp[Index] = norm.pnorm(rp[Index]);
 
 		private double m_my;
 		private double m_sigma;

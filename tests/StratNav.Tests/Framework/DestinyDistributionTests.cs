@@ -58,6 +58,32 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void NormalAllocationTurnsAStandardNormalSlotIntoItsLevel()
+		{
+			var a = new NormalAllocation(new NormalDistribution { Mu = 2, Sigma = 3 }, 2, 3) { Index = new Evdavik.Int<Dispenser>(0) };
+			var skill = a.GetAllocationSkill(AllocationType.Modifying | AllocationType.InputNormal | AllocationType.OutputUniform, null);
+			var slot = new OneSlot { Value = 0 };
+			skill.allocation(slot);
+			Assert.Equal(0.5, slot.Value, 9);
+			slot.Value = 1;
+			skill.allocation(slot);
+			Assert.Equal(0.841344746, slot.Value, 6);
+		}
+
+		private sealed class OneSlot : IDispensation
+		{
+			public double Value;
+			public int Period => 0;
+			public int Thread => 0;
+			public int PosPeriods => 1;
+			public int NegPeriods => 0;
+			public double this[Evdavik.Int<Dispenser> index] { get => Value; set => Value = value; }
+			public double this[int period, Evdavik.Int<Dispenser> index] { get => Value; set => Value = value; }
+			public IPoll Poll(int period) => null;
+			public IPoll CurrentPoll => null;
+		}
+
+		[Fact]
 		public void DiscreteStepFindsASectionStartingAtTheEndOfABucket()
 		{
 			var steps = new SchadensverteilungDiskret(new[] {
