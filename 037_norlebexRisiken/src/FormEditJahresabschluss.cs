@@ -140,11 +140,11 @@ namespace norlebex.Risiken
 
                     // UpdateData may still be rebuilding the "J" columns. Wait briefly, request
                     // the fill again and go back to waiting so the pass retries once the columns
-                    // exist. A rebuild while this thread looks them up (a column gone, the list
-                    // changed under its enumeration) leaves the pass: UpdateData requests a new one.
+                    // exist. The columns are looked up on the grid's own thread; a column gone
+                    // there leaves the pass: UpdateData requests a new one.
                     try
                     {
-                        if (!treeGridView1.Columns.Contains("J" + i))
+                        if (!(bool)treeGridView1.Invoke(new System.Func<bool>(() => treeGridView1.Columns.Contains("J" + i))))
                         {
                             Thread.Sleep(100);
                             m_startfill.Set();
@@ -209,6 +209,12 @@ namespace norlebex.Risiken
 
         protected void FillColumn(PropertyProvider jahr, string column)
         {
+            // The column is looked up on the grid's own thread, so its index is the current one.
+            if (treeGridView1.InvokeRequired)
+            {
+                treeGridView1.Invoke(new System.Action(() => FillColumn(jahr, column)));
+                return;
+            }
             FillColumn(jahr, treeGridView1.Columns[column].Index);
         }
 
