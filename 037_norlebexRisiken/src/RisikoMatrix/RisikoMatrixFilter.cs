@@ -55,7 +55,7 @@ namespace norlebex.Risiken.RisikoMatrix
                 return false;
             }
 
-            if (viewModel.Relevanzen.AllOrSingleOrDefault(x => x.IsAll && x.IsSelected, x => x.Label == legende.risk.bewertung) == null)
+            if (viewModel.Relevanzen.AllOrSingleOrDefault(x => x.IsAll && x.IsSelected, x => x.Label == legende.risk.Relevanz.ToString()) == null)
             {
                 return false;
             }

@@ -6,7 +6,7 @@ using teldarel.data;
 
 namespace norlebex.Risiken.RisikoMatrix
 {
-    /// <summary>One relevance value (the risk's assessment text) in the filter list.</summary>
+    /// <summary>One relevance value (the risk's relevance class) in the filter list.</summary>
     public class RisikoRelevanzViewModel
     {
         public RisikoRelevanzViewModel(string label, bool isAll) { Label = label; IsAll = isAll; }
@@ -55,7 +55,7 @@ namespace norlebex.Risiken.RisikoMatrix
             SelectedKategorien = Kategorien;
             m_felder = CreateFelder(risks);
             SelectedFelder = m_felder;
-            Relevanzen = Multi(risks.Select(r => r.risk.bewertung), (s, all) => new RisikoRelevanzViewModel(s, all), x => x.IsAll, x => x.IsSelected, (x, b) => x.IsSelected = b);
+            Relevanzen = Multi(risks.Select(r => r.risk.Relevanz.ToString()), (s, all) => new RisikoRelevanzViewModel(s, all), x => x.IsAll, x => x.IsSelected, (x, b) => x.IsSelected = b);
             Beauftragte = Multi(risks.Select(r => r.risk.owner), (s, all) => new RisikoMitarbeiterViewModel(s, all), x => x.IsAll, x => x.IsSelected, (x, b) => x.IsSelected = b);
             Überwachung = Multi(risks.Select(r => r.risk.bewertung), (s, all) => new RisikoMitarbeiterViewModel(s, all), x => x.IsAll, x => x.IsSelected, (x, b) => x.IsSelected = b);
             m_risks = risks;

@@ -229,6 +229,24 @@ namespace StratNav.Tests
         }
 
         [Fact]
+        public void RiskMatrixFilterMatchesTheRelevance()
+        {
+            var kat = new Risikokategorie { bezeichnung = "Markt" };
+            var a = new RisikoLegende { nr = 1, risk = new Risiko { titel = "A", Relevanz = new relevanz(4), bewertung = "Schulz" }, kategorie = kat };
+            var b = new RisikoLegende { nr = 2, risk = new Risiko { titel = "B", Relevanz = new relevanz(2), bewertung = "Schulz" }, kategorie = kat };
+            var vm = new norlebex.Risiken.RisikoMatrix.RisikoMatrixFilterViewModel(new[] { a, b }, new Risikokategorien());
+            Assert.Equal(new[] { "(alle)", "2", "4" }, vm.Relevanzen.Values.Select(x => x.Label));
+            Assert.Equal(new[] { "(alle)", "Schulz" }, vm.Überwachung.Values.Select(x => x.Label));
+
+            // The user ticks relevance 4 only: the risk of relevance 2 drops out.
+            vm.Relevanzen.Deselect(vm.Relevanzen.Values[0]);
+            vm.Relevanzen.Select(vm.Relevanzen.Values.Single(x => x.Label == "4"));
+            var filter = typeof(norlebex.Risiken.RisikoMatrix.RisikoMatrixFilterViewModel).Assembly.GetType("norlebex.Risiken.RisikoMatrix.RisikoMatrixFilter").GetMethod("Filter");
+            Assert.True((bool)filter.Invoke(null, new object[] { a, vm }));
+            Assert.False((bool)filter.Invoke(null, new object[] { b, vm }));
+        }
+
+        [Fact]
         public void ScenariosOfARiskBecomeSimulationRisks()
         {
             var r = NeuesRisiko("Brand", "BETRIEB", 5, 0.1, 1000000);
