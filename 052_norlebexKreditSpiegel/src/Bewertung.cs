@@ -32,7 +32,7 @@ namespace norlebex.KreditSpiegel
 			this.bw = bw;
 		}
 
-    // i didn't know what compnorm is in excel, so i take my own function
+    // standard normal density; the equity requirement below takes the distribution function
 
     public static double dnorm(double x) { return 0.3989422804014327 * Math.Exp(-(0.5) * x * x); }
 
@@ -73,7 +73,7 @@ namespace norlebex.KreditSpiegel
 
       double laufzeitAnpassung = b(ausfall);
 
-      double EKA = ((dnorm((1 / Math.Sqrt(1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(ausfall, 0, 1) +
+      double EKA = ((Evdavik.Destiny.norm.pnorm((1 / Math.Sqrt(1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(ausfall, 0, 1) +
         Math.Sqrt(rEK / (1 - rEK)) * Evdavik.Destiny.NormalZufall.NormInv(0.999, 0, 1))) - ausfall)
                      * (1 + (mT - 2.5) * laufzeitAnpassung) / (1 - 1.5 * laufzeitAnpassung);
 

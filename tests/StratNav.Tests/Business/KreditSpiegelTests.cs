@@ -140,6 +140,18 @@ namespace StratNav.Tests
         }
 
         [Fact]
+        public void EquityRequirementFollowsTheBaselCurve()
+        {
+            // a bond of 100,000 with 45 % loss given default, 2.5 years (913 days) left, default probability 1 %
+            var k = Kredit(100000, new PhaseAnleihe { TotalLength = new DaySpan(5, 0, 0), Zinssatz = new ZinsDefinition(0.05) },
+                                   new PhaseSchluss { Schlusstilgung = 100000, Final = true });
+            k.RecoveryRate.Rate = 0.55;
+            Func<double, double> eka = umsatz => Bewertung.EKAnforderung(k.Kreditphasen, new DateTime(2022, 7, 3), 0.01, null, false, umsatz, false);
+
+            Assert.Equal(0.07385, eka(60000000), 5);   // risk weight 92.32 %
+        }
+
+        [Fact]
         public void ImportReadsACreditRowOfTheExcelTable()
         {
             var data = new object[,]
