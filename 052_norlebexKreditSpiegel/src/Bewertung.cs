@@ -62,9 +62,9 @@ namespace norlebex.KreditSpiegel
       // Turnover up to 5 million takes 0.04 off the correlation; the deduction then shrinks
       // linearly to zero at 50 million, so 27.5 million takes off 0.02.
       if (umsatz <= 5000000.0)
-        rEK *= 0.04;
+        rEK -= 0.04;
       else if (umsatz <= 50000000.0)
-        rEK *= 0.04 * (1 - (umsatz - 5000000.0) / 45000000.0);
+        rEK -= 0.04 * (1 - (umsatz - 5000000.0) / 45000000.0);
 
       if (DateTime.Compare(kr.ende, at) > 0)
         mT = new norlebex.Divers.Interval(at, kr.ende, true).LengthInYears;

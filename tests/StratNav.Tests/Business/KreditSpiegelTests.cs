@@ -149,6 +149,9 @@ namespace StratNav.Tests
             Func<double, double> eka = umsatz => Bewertung.EKAnforderung(k.Kreditphasen, new DateTime(2022, 7, 3), 0.01, null, false, umsatz, false);
 
             Assert.Equal(0.07385, eka(60000000), 5);   // risk weight 92.32 %
+            // up to 5 million turnover the correlation is 0.04 lower, at 27.5 million 0.02
+            Assert.Equal(0.05791, eka(5000000), 5);
+            Assert.Equal(0.06576, eka(27500000), 5);
         }
 
         [Fact]
