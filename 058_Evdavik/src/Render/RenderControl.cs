@@ -109,8 +109,8 @@ public class RenderControl : UserControl, IHTMLFormatable
     protected override void OnPaint(PaintEventArgs pe)
     {
         base.OnPaint(pe);
-        // Only the graphic is drawn scaled. The scale is undone in finally, so the selection is
-        // drawn at device scale, and it is drawn even when the graphic fails.
+        // The graphic and the selection are drawn scaled. The selection is drawn in finally, before
+        // the scale is undone, so it is drawn even when the graphic fails.
         pe.Graphics.ScaleTransform(zoom, zoom);
         try
         {
@@ -123,8 +123,8 @@ public class RenderControl : UserControl, IHTMLFormatable
         }
         finally
         {
-            pe.Graphics.ScaleTransform(1f / zoom, 1f / zoom);
             PaintSelection(pe.Graphics);
+            pe.Graphics.ScaleTransform(1f / zoom, 1f / zoom);
         }
     }
 

@@ -66,6 +66,35 @@ namespace StratNav.Tests
             Assert.Equal(new[] { 1 }, report.ParagraphPages);
         }
 
+        class Box : RenderInfo
+        {
+            public override SizeF size => new SizeF(50, 30);
+            public override void Draw(Graphics g, int page, bool print) { }
+            public override void render(RenderLayoutArgs r) { }
+        }
+
+        class PaintedControl : RenderControl
+        {
+            public PaintedControl(RenderInfo ri) : base(ri) { }
+            public void PaintOn(Graphics g) => OnPaint(new System.Windows.Forms.PaintEventArgs(g, new Rectangle(0, 0, 100, 60)));
+        }
+
+        [Fact]
+        public void SelectionOutlineIsZoomedWithItsItem()
+        {
+            var c = new PaintedControl(new Box { Selected = true }) { zoom = 2f };
+            using (var bmp = new Bitmap(100, 60))
+            {
+                using (var g = Graphics.FromImage(bmp)) c.PaintOn(g);
+                // The item is 50x30, so at zoom 2 its outline's right edge lies near x = 98.
+                bool right = false;
+                for (int x = 90; x < 100; x++)
+                    for (int y = 0; y < 60; y++)
+                        right |= bmp.GetPixel(x, y).A != 0;
+                Assert.True(right);
+            }
+        }
+
         [Fact]
         public void ExcelRangeIsImportedIntoTable()
         {
