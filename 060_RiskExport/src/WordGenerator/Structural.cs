@@ -105,15 +105,15 @@ namespace RiskExport.WordGenerator
                 paragraphMarkRunProperties1.Append(italic, italicComplex);
             }
 
+            // Size elements are appended after bold and italic and before underline, keeping the
+            // child order the schema expects for run properties.
+            paragraphMarkRunProperties1.Append(fontSize, fontSizeCS);
+
             if (format.HasFlag(Format.Underline))
             {
                 Underline underline = new Underline();
                 paragraphMarkRunProperties1.Append(underline);
             }
-
-            // Size elements are appended after bold, italic and underline, keeping the child order
-            // the schema expects for run properties.
-            paragraphMarkRunProperties1.Append(fontSize, fontSizeCS);
 
             var paragraphProperties = new ParagraphProperties()
             {

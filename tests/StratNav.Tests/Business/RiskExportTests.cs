@@ -80,6 +80,13 @@ namespace StratNav.Tests
         }
 
         [Fact]
+        public void UnderlineFollowsTheSizeInParagraphMarkProperties()
+        {
+            var p = RiskExport.WordGenerator.Structural.CreateParagraphProperties("Arial", 20, RiskExport.WordGenerator.Structural.Format.Bold | RiskExport.WordGenerator.Structural.Format.Underline);
+            Assert.Equal(new[] { "rFonts", "b", "bCs", "sz", "szCs", "u" }, p.ParagraphMarkRunProperties.ChildElements.Select(e => e.LocalName));
+        }
+
+        [Fact]
         public void TheSollIstComparisonIsShadedWithHexColours()
         {
             var risiko = NeuesRisiko("Brand im Lager", "BETRIEB", 0.1, 1000000);
