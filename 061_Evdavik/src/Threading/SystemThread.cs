@@ -41,6 +41,9 @@ namespace Evdavik.Threading
             // The finished handle is reset before the start signal, so the master's WaitAll cannot
             // see a stale finished state.
             m_episodeFinished.Reset();
+            // After an abort the worker may have left Run already; its handle must stay set.
+            if (Termination.IsAbortRequested)
+                m_episodeFinished.Set();
             m_episodeStarted.Set();
         }
 

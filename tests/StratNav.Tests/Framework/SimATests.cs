@@ -352,6 +352,21 @@ namespace StratNav.Tests
 			Assert.Equal(5, cache.IncludeTimeAdjusted(7).Length);
 		}
 
+		/// <summary>A worker thread that left on a user abort before the master handed it the next episode still
+		/// counts as finished, so the master's wait for that episode ends.</summary>
+		[Fact]
+		public void WorkerGoneOnAbortStaysFinishedForTheNextEpisode()
+		{
+			var termination = new Evdavik.Threading.TerminationManager();
+			var worker = new Evdavik.Threading.SystemThread(0, termination);
+			var thread = new System.Threading.Thread(worker.Run) { IsBackground = true };
+			thread.Start();
+			termination.RequestUserAbort();
+			Assert.True(thread.Join(10000));
+			worker.StartEpisode(new Evdavik.Threading.JobPool());
+			Assert.True(worker.EpisodeFinished.WaitOne(0));
+		}
+
 		#endregion
 }
 }
