@@ -170,12 +170,12 @@ namespace Evdavik.DropZone
 			// weight.
 			if(pd==0d)
 			{
-				this.cluster=new [] { new histogramcluster(1,(float)constantvalue,(float)constantvalue) };
+				this.cluster=new [] { new histogramcluster(1,(float)abortedvalue,(float)abortedvalue) };
 				return;
 			}
 			if(pd==1d)
 			{
-				this.cluster=new [] { new histogramcluster(1,(float)abortedvalue,(float)abortedvalue) };
+				this.cluster=new [] { new histogramcluster(1,(float)constantvalue,(float)constantvalue) };
 				return;
 			}
 			// Clusters are kept in ascending value order, with pd weighting constantvalue and 1-pd

@@ -152,6 +152,14 @@ namespace StratNav.Tests
 			Assert.Equal(saved.Histogram.cluster.Select(c => c.absolute), read.Select(c => c.absolute));
 		}
 
+		/// <summary>The constant has weight pd, the aborted value 1-pd, also at pd 0 and 1.</summary>
+		[Fact]
+		public void TwoValueHistogramAtPdZeroAndOneHoldsTheValueOfWeightOne()
+		{
+			Assert.Equal(2f, new histogram(5, 0, 2).cluster.Single().lowerlimit);
+			Assert.Equal(5f, new histogram(5, 1, 2).cluster.Single().lowerlimit);
+		}
+
 		[Fact]
 		public void BetaDrawsComeFromTwoGammaDraws()
 		{
