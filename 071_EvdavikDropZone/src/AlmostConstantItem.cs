@@ -110,11 +110,11 @@ namespace Evdavik.DropZone
                     // contains it.
                     if (m_constant < summary.Histogram.cluster[0].lowerlimit)
                     { 
-                        summary.Histogram.cluster = new[] { new histogramcluster(m_constant, (float)m_constant, fa)}.Union(summary.Histogram.cluster).ToArray();
+                        summary.Histogram.cluster = new[] { new histogramcluster(fa, (float)m_constant, (float)m_constant)}.Union(summary.Histogram.cluster).ToArray();
                     }
                     else if(m_constant > summary.Histogram.cluster.Last().upperlimit)
                     { 
-                        summary.Histogram.cluster = summary.Histogram.cluster.Union(new[] { new histogramcluster(m_constant, (float)m_constant, fa) }).ToArray();
+                        summary.Histogram.cluster = summary.Histogram.cluster.Union(new[] { new histogramcluster(fa, (float)m_constant, (float)m_constant) }).ToArray();
                     }
                     else
                     {

@@ -104,12 +104,12 @@ namespace Evdavik.DropZone.Shared
                     // zero-width cluster with its share, placed before or after the existing
                     // clusters.
                     if (m_constant < su.Histogram.cluster[0].lowerlimit)
-                    { // achtung: lowerlimit und upperlimit verfehlen den Wert
-                        su.Histogram.cluster = new histogramcluster[] { new histogramcluster(m_constant, (float)m_constant, constfactor) }.Union(su.Histogram.cluster).ToArray();
+                    {
+                        su.Histogram.cluster = new histogramcluster[] { new histogramcluster(constfactor, (float)m_constant, (float)m_constant) }.Union(su.Histogram.cluster).ToArray();
                     }
                     else if (m_constant > su.Histogram.cluster.Last().upperlimit)
                     {
-                        su.Histogram.cluster = su.Histogram.cluster.Union(new histogramcluster[] { new histogramcluster(m_constant, (float)m_constant, constfactor) }).ToArray();
+                        su.Histogram.cluster = su.Histogram.cluster.Union(new histogramcluster[] { new histogramcluster(constfactor, (float)m_constant, (float)m_constant) }).ToArray();
                     }
                     else
                     {

@@ -160,6 +160,18 @@ namespace StratNav.Tests
 			Assert.Equal(5f, new histogram(5, 1, 2).cluster.Single().lowerlimit);
 		}
 
+		/// <summary>A result that is 0 in 90 of 100 runs: the constant's own cluster holds 0.9 at 0.</summary>
+		[Fact]
+		public void AlmostConstantHistogramGivesTheConstantItsShare()
+		{
+			var item = new AlmostConstantItem(new ResultName("X", 0, 0), ResultType.StdAbw | ResultType.Histogram, new NiveauCache(new[] { 0.95 }), 0, 90, Enumerable.Range(1, 10).Select(i => (double)i));
+			var findings = new Findings();
+			item.ProduceResult(new ResultParam(0, findings, 100, new Problems()));
+			var first = findings.Result["X"].Histogram.cluster.First();
+			Assert.Equal((0f, 0f), (first.lowerlimit, first.upperlimit));
+			Assert.Equal(0.9, first.frequence, 4);
+		}
+
 		[Fact]
 		public void BetaDrawsComeFromTwoGammaDraws()
 		{
