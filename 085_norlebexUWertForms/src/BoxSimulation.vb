@@ -51,7 +51,9 @@ Public Class BoxSimulation
             If aeltesterJahresAbschluss IsNot Nothing Then
                 ' The allowed range runs from 1 January of the year before the oldest statement to
                 ' 31 December of its own year. For example, a startdate in March 2015 allows
-                ' 2014-01-01 to 2015-12-31.
+                ' 2014-01-01 to 2015-12-31. MaxDate is opened first, as a later statement's MinDate
+                ' may lie beyond the previous MaxDate.
+                Me.DateTimePicker1.MaxDate = DateTimePicker.MaximumDateTime
                 Me.DateTimePicker1.MinDate = New Date(aeltesterJahresAbschluss.startdate.Year - 1, 1, 1)
                 Me.DateTimePicker1.MaxDate = New Date(aeltesterJahresAbschluss.startdate.Year, 12, 31)
             End If

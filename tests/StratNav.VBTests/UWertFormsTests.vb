@@ -88,4 +88,20 @@ Public Class UWertFormsTests
 		Box(Of CheckBox)(ekk, "CheckBox1").Checked = True ' "Zeitverlauf anpassen": the plan year's equity ratio 0.5 in place of ZEQ 0.3
 		Assert.Equal(uwp.EKKZ(doc, New EKKParamPerYear(0.5)), Box(Of Evdavik.BaseCtrl.DoubleBox)(ekk, "EKK").DoubleValue, 4)
 	End Sub
+
+	<Fact>
+	Public Sub BoxSimulationTakesTheDateRangeOfALaterDocument()
+		Dim first = Dokument()
+		Evdavik.Central.Instance.Set(Of Framework.Simulation.INiveausRequested)(Framework.Simulation.Sole.NiveausRequested, New Evdavik.Sim.NiveauContent())
+		Dim sim As New BoxSimulation()
+		first.Get(VC.UWPARAMETER).stichtag = New DateTime(2025, 12, 31) : first.Get(VC.UWPARAMETER).Niveau = 0.99 ' a level not offered (0.95): none selected, no rating scale read
+		sim.SetData(first.Get(VC.UWPARAMETER), first.Get(JA.PLANJAHRESABSCHLUESSE)(0))
+		' the next document is three years later: its range (2028-2029) begins after the first one's (2025-2026) ends
+		Dim later = Dokument()
+		later.Get(JA.ISTJAHRESABSCHLUESSE)(0).enddate = New DateTime(2028, 12, 31) : later.Get(JA.PLANJAHRESABSCHLUESSE)(0).enddate = New DateTime(2029, 12, 31)
+		later.Get(VC.UWPARAMETER).stichtag = New DateTime(2028, 12, 31) : later.Get(VC.UWPARAMETER).Niveau = 0.99
+		sim.SetData(later.Get(VC.UWPARAMETER), later.Get(JA.PLANJAHRESABSCHLUESSE)(0))
+		Dim picker = Box(Of DateTimePicker)(sim, "DateTimePicker1")
+		Assert.Equal({New DateTime(2028, 1, 1), New DateTime(2029, 12, 31), New DateTime(2028, 12, 31)}, {picker.MinDate, picker.MaxDate, picker.Value})
+	End Sub
 End Class
