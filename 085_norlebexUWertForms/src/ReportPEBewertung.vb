@@ -48,12 +48,13 @@ Public Class ReportPEBewertung
 
 			'-- Kopfbewertung --'
 			Dim stat As UWMultiplikatorStatisch
+			Dim simu As New UWEndwert(m_doc,0)
 			With table.AddRow()
 				.AddCell(Central.Instance.Translator()("VC.Bewertung")).bold=true
 				stat = New UWMultiplikatorStatisch(m_doc,0)
 				Dim kbwert = stat.Unternehmenswert
 				.AddCell(kbwert.ToString("N2"))
-				.AddCell()
+				.AddCell(RIstochMultSimErg.Text(simu.Unternehmenswert()))
 			End With
 
 			'-- Finanzierung des Kaufpreises --'
@@ -69,8 +70,6 @@ Public Class ReportPEBewertung
                     .AddCell(pef.ToString("N2"))
                 End If
 			End With
-
-			Dim simu As New UWEndwert(m_doc,0)
 
 			'-- Ausfallwahrscheinlichkeit (Rating) --'
 			With table.AddRow()

@@ -53,6 +53,20 @@ namespace StratNav.Tests
 			Assert.Contains("PE-Bewertung Statisch (heute) Simulation (Zukunft) Bewertung 1.000,00 Finanzierung des Kaufpreises 2.800,00 Ausfallwahrscheinlichkeit (Rating) 3,7 %", text);
 		}
 
+		/// <summary>After a run the static valuation's simulation column shows the company value the run gives in t=0 (UWEndwert), beside the static value.</summary>
+		[Fact]
+		public void StochasticMultiplier_ShowsTheSimulatedValuation() => F.Run(GetType(), nameof(PEBewertungSimuliert_));
+		static void PEBewertungSimuliert_()
+		{
+			ValuedDocument();
+			P.Ui(() => { var e = new norlebex.UWert.UWDocument(Doc).UWParameter.Endwert; e.FaktorMin = e.FaktorPlan = e.FaktorMax = 5; });
+			Assert.Null(SimulateCommand(200).Error);
+			var value = P.Ui(() => new norlebex.UWert.UWEndwert(new norlebex.UWert.UWDocument(Doc), 0).Unternehmenswert());
+			Assert.True(value > 0, value.ToString());
+			var text = ReportViewerPages.Page(@"Unternehmenswert\Bewertungsmodell stochastischer Multiplikator");
+			Assert.Matches(@"Simulation \(Zukunft\) Bewertung [-0-9.,]+ " + System.Text.RegularExpressions.Regex.Escape(value.ToString("N2")) + " Finanzierung des Kaufpreises", text);
+		}
+
 		/// <summary>The strategy cockpit lists the dimensions that need steering with their measures' costs against the actual year's sales;
 		/// "Überwachungsstatus" the dimensions whose reading is overdue, "Maßnahmenüberwachung" every measure with its status.</summary>
 		[Fact]
