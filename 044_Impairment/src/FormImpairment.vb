@@ -112,6 +112,8 @@ Public Class FormImpairment
            ' Reading Data runs Validate and passes each input box's field to it, so the figures
            ' below use the values on screen. If validation fails, the fields are returned as last
            ' set.
+           ' Without a currency (as BilEigenkapital allows) the figures are shown without a unit.
+           Dim currency As teldarel.common.currency = If(Me.currency, teldarel.common.currency.unitless)
            Dim impairmentData As Impairment = Data
            uw.Text = currency.format(UWert)
            bwa1.Text = currency.format(impairmentData.bilanzwertansatz)

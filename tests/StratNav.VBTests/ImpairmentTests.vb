@@ -51,6 +51,16 @@ Public Class ImpairmentTests
     End Sub
 
     <Fact>
+    Public Sub WithoutACurrencyTheFiguresAreShownWithoutAUnit()
+        Dim f As New FormImpairment() With {.Jahr = "2024"}
+        f.Data = New Impairment.Impairment()
+        f.BilEigenkapital = 1000
+        f.UWertVSTR = 1200
+        Box(f, "bwa").Text = "2000"
+        Assert.Equal(teldarel.common.currency.unitless.Format(2000.0), Box(f, "bwa1").Text)
+    End Sub
+
+    <Fact>
     Public Sub AWrongValueIsRejected()
         Dim f = TypedForm()
         Dim ba = DirectCast(Box(f, "ba"), Evdavik.BaseCtrl.PercentBox)
