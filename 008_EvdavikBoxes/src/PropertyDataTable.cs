@@ -525,24 +525,25 @@ namespace Evdavik.Boxes
 	public static class EnumControl
     {
         private static object innerID = "Evdavik.Boxes.EnumControl";
-        private static Dictionary<string, string> m_labels;
-        private static DataTable dt;
+        private static Dictionary<string, DataTable> m_tables = new Dictionary<string, DataTable>();
 
         /// <summary>
-        /// The table and labels are static and filled only on the first call, so every combo box
-        /// shares one DataTable and later format strings are ignored. A format like
+        /// Each format string gets one static table, filled on its first call; every combo box gets
+        /// its own view of it, so it keeps its own selection. A format like
         /// "de:1=Eins,2=Zwei;en:1=One,2=Two" gives one entry per language; an entry without a colon
         /// is stored under "default". A repeated language key throws from Dictionary.Add.
         /// </summary>
         public static ComboBox CreateControl(string format)
         {
-            if(dt == null)
+            DataTable dt;
+            if(!m_tables.TryGetValue(format, out dt))
             {
                 dt = new DataTable();
+                m_tables.Add(format, dt);
                 dt.Columns.Add("Index", typeof(int));
                 dt.Columns.Add("Label", typeof(string));
 
-                m_labels = new Dictionary<string, string>(StringComparer.InvariantCultureIgnoreCase);
+                var m_labels = new Dictionary<string, string>(StringComparer.InvariantCultureIgnoreCase);
                 string[] items = format.Split(new char[] {';' });
                 foreach (var item in items)
                 {
@@ -557,21 +558,21 @@ namespace Evdavik.Boxes
                     }
                 }
 
-                EnumControl.ChangeLanguage();
+                EnumControl.ChangeLanguage(dt, m_labels);
 
                 // Language changes are followed only when there is more than one label set, since
                 // a single set never changes.
                 if(m_labels.Count>1)
                     Central.Instance.Subscribe(innerID, Sole.Resources.ID, (ICentralServiceProvider provider, IDType<Central> id) =>
                     {
-                        EnumControl.ChangeLanguage();
+                        EnumControl.ChangeLanguage(dt, m_labels);
                     });
             }
 
             return new ComboBox
             {
                 DropDownStyle = ComboBoxStyle.DropDownList,
-                DataSource = dt,
+                DataSource = new DataView(dt),
                 ValueMember = "Index",
                 DisplayMember = "Label"
             };
@@ -582,7 +583,7 @@ namespace Evdavik.Boxes
         /// rows are only relabelled, never removed, so the row order stays the order of first
         /// appearance.
         /// </summary>
-        private static void ChangeLanguage()
+        private static void ChangeLanguage(DataTable dt, Dictionary<string, string> m_labels)
         {
             string activelabel;
 

@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
+using System.Linq;
 using System.Threading;
 using Evdavik;
 using Evdavik.BaseCtrl;
@@ -17,7 +18,7 @@ using Xunit;
 
 namespace StratNav.Tests
 {
-	/// <summary>Jobs of the base controls, table export, graph editor and style editor (parts 067, 016, 017, 041, 081).</summary>
+	/// <summary>Jobs of the base controls, input panels, table export, graph editor and style editor (parts 067, 008, 016, 017, 041, 081).</summary>
 	public class UiBTests
 	{
 		class NoDoc : IReadonlyDoc
@@ -311,6 +312,33 @@ namespace StratNav.Tests
 			Assert.Equal(50, box.DoubleValue);
 			box.Text = "";
 			Assert.False(box.GetDoubleValue(out double _));
+		}
+
+		[Fact]
+		public void EnumInputsListTheirOwnItemsAndKeepTheirOwnSelection()
+		{
+			if (Central.Instance.Get<IResourceCulture>(Sole.Resources) == null)
+				Central.Instance.Set(Sole.Resources, (IResourceCulture)new Evdavik.GlobalRes.Resources { Culture = CultureInfo.InvariantCulture });
+			var t = new Evdavik.Properties.PropertyTemplate<Evdavik.Properties.PropertyProvider>("UiBTests");
+			foreach (var m in new[] { new[] { "Art", "1=Kauf,2=Miete" }, new[] { "Farbe", "1=Rot,2=Gruen,3=Blau" }, new[] { "Farbe2", "1=Rot,2=Gruen,3=Blau" } })
+			{
+				var pvt = new Evdavik.Properties.PropertyDataTemplate<double>(m[0]);
+				pvt.SetAttribute(Evdavik.Aggr.Tools.TemplateAttributes.FormatAttribute, "enum");
+				pvt.SetAttribute(Evdavik.Aggr.Tools.TemplateAttributes.EnumAttribute, m[1]);
+				t.AddValue(pvt);
+			}
+			t.Initialize();
+			var lines = new[] { "Art", "Farbe", "Farbe2" }.Select(n => new Evdavik.Boxes.InputLine { membername = n }).ToArray();
+			using (var form = new System.Windows.Forms.Form())
+			{
+				var panel = new Evdavik.Boxes.PropertyPanel(lines, t, new Evdavik.Boxes.PropertyBindingManager(t));
+				form.Controls.Add(panel);
+				form.Show();
+				var combos = panel.Controls.OfType<System.Windows.Forms.ComboBox>().ToArray();
+				Assert.Equal(new[] { 2, 3, 3 }, combos.Select(c => c.Items.Count));
+				combos[1].SelectedIndex = 2;
+				Assert.Equal(0, combos[2].SelectedIndex);
+			}
 		}
 	}
 }
