@@ -297,9 +297,9 @@ namespace Evdavik.Destiny
     public SchadensverteilungEintrittPoisson(IDistribution s, double lkl)
     {
       m_schaden = s;
-      // Unlike SchadensverteilungPoisson, lkl must be strictly greater than 1.
-      if (lkl <= 1)
-        throw new ArgumentException("Poisson-Eintrittswahrscheinlichkeit <=1");
+      // Unlike SchadensverteilungPoisson, lkl may lie below 1; it must be greater than 0.
+      if (lkl <= 0)
+        throw new ArgumentException("Poisson-Eintrittswahrscheinlichkeit <=0");
       m_zufall = new PoissonRandom(lkl);
     }
     public override bool MultipleSchaeden

@@ -24,6 +24,13 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void PoissonOccurrenceBelowOneDrawsItsShareOfTheLoss()
+		{
+			var occurrence = new SchadensverteilungEintrittPoisson(new SchadensverteilungDiskretGleichverteiltDouble(new[] { 5.0, 5.0 }), 0.3);
+			Assert.InRange(Enumerable.Range(0, 20000).Average(_ => occurrence.Draw()), 1.4, 1.6);
+		}
+
+		[Fact]
 		public void SymmetricPertIsBeta33()
 		{
 			var pert = new PERTDistribution(0, 0.5, 1, 4, new XorShift128Generator(3));
