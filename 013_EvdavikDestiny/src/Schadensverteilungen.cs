@@ -202,7 +202,7 @@ namespace Evdavik.Destiny
     {
       // PoissonRandom carries its own state, so it is locked against concurrent callers.
       lock (m_zufall)
-        return m_zufall.NextDouble();
+        return m_zufall.Next();
     }
     public override double Draw(double niveau)
     {

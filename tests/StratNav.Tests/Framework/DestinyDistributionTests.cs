@@ -24,6 +24,13 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void PoissonLossDrawsAroundItsExpectation()
+		{
+			var poisson = new SchadensverteilungPoisson(3);
+			Assert.InRange(Enumerable.Range(0, 20000).Average(_ => poisson.Draw()), 2.9, 3.1);
+		}
+
+		[Fact]
 		public void PoissonOccurrenceBelowOneDrawsItsShareOfTheLoss()
 		{
 			var occurrence = new SchadensverteilungEintrittPoisson(new SchadensverteilungDiskretGleichverteiltDouble(new[] { 5.0, 5.0 }), 0.3);
