@@ -166,8 +166,8 @@ namespace Evdavik.Destiny
         // StartDichte must have been called first, because base.Dichte reads the statistics
         // object.
         return ( 1 / ( base.Dichte(x) * faktor ) )
-            * Math.Pow( x, Alpha - 1 )
-            * Math.Pow( (1 - x), Beta - 1 );
+            * Math.Pow( x - minimum, Alpha - 1 )
+            * Math.Pow( (maximum - x), Beta - 1 );
     }
     #endregion
 
