@@ -224,6 +224,7 @@ namespace Evdavik.DropZone
 		public void ReadXml(XmlNode xh, int total)
 		{
 			skipzeros=XmlReadHelper.ToBool(xh.SelectSingleNode("skipzeros"));
+			Scale.ClusterWidth=XmlReadHelper.ToDouble(xh.SelectSingleNode("DefaultClusterWidth"));
 			int mtd=XmlReadHelper.ToInt(xh.Attributes["m"]);
 			// The m attribute picks the reader. An m value not listed here leaves cluster as it
 			// was.

@@ -152,6 +152,18 @@ namespace StratNav.Tests
 			Assert.Equal(saved.Histogram.cluster.Select(c => c.absolute), read.Select(c => c.absolute));
 		}
 
+		/// <summary>A histogram saved with a result and read back keeps its cluster width.</summary>
+		[Fact]
+		public void SavedHistogramKeepsItsClusterWidth()
+		{
+			var values = Enumerable.Range(0, 400).Select(i => i / 100.0).ToArray();
+			var saved = new Result(new ResultName("X", 0, 0)) { regularsamples = values.Length, Histogram = new histogram(values, false) };
+			var doc = new System.Xml.XmlDocument();
+			saved.WriteXml((System.Xml.XmlElement)doc.AppendChild(doc.CreateElement("result")));
+			Assert.NotEqual(0, saved.Histogram.Scale.ClusterWidth);
+			Assert.Equal(saved.Histogram.Scale.ClusterWidth, new Result(doc.DocumentElement).Histogram.Scale.ClusterWidth, 9);
+		}
+
 		/// <summary>The constant has weight pd, the aborted value 1-pd, also at pd 0 and 1.</summary>
 		[Fact]
 		public void TwoValueHistogramAtPdZeroAndOneHoldsTheValueOfWeightOne()
