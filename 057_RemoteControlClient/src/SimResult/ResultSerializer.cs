@@ -25,6 +25,7 @@ namespace RemoteControlClient.SimResult
             v.Histogram = histogram;
 
             histogram.skipzeros = XmlReadHelper.ToBool(xh.SelectSingleNode("skipzeros"));
+            histogram.Scale.ClusterWidth = XmlReadHelper.ToDouble(xh.SelectSingleNode("DefaultClusterWidth"));
 
             // Clusters from all four encodings are appended in this order into one array.
             List<histogramcluster> clusters = new List<histogramcluster>();
