@@ -112,7 +112,13 @@ namespace Evdavik.Diagnostic
 		{
 			this.cpucount = System.Environment.ProcessorCount;
 			_SYSTEM_INFO SI = new _SYSTEM_INFO();
-			GetSystemInfo(ref SI);
+			try { GetSystemInfo(ref SI); }
+			catch (Exception e) when (e is DllNotFoundException || e is EntryPointNotFoundException)
+			{
+				// kernel32 exists only on Windows; elsewhere (Mono) only the runtime's processor count
+				// set above stands in.
+				return;
+			}
 			switch ((PROCESSOR_ARCHITECTURE)SI.wProcessorArchitecture)
 			{
 				case PROCESSOR_ARCHITECTURE.INTEL:

@@ -25,8 +25,7 @@ namespace Evdavik.Diagnostic
 		}
 
 		/// <summary>
-		/// cpu is constructed but not loaded here, so its fields stay 0 unless cpu.LoadCurrent is
-		/// called separately.
+		/// Constructs and loads every section.
 		/// </summary>
 		public void LoadCurrent()
 		{
@@ -36,6 +35,7 @@ namespace Evdavik.Diagnostic
 			this.region = new Rinfo();
 			this.os = new OSInfo();
 			this.number=System.Globalization.NumberFormatInfo.CurrentInfo;
+			this.cpu.LoadCurrent();
 			this.system.LoadCurrent();
 			this.region.LoadCurrent();
 			this.memory.LoadCurrent();

@@ -40,6 +40,14 @@ namespace StratNav.Tests
 			finally { Remoting.Callback = null; }
 		}
 
+		[Fact]
+		public void ErrorReportCarriesTheProcessorCount()
+		{
+			var err = Remoting.CreateMessage();
+			Assert.True(err.system.cpu.cpucount > 0);
+			Assert.DoesNotContain("cpucount = 0", err.system.ToString());
+		}
+
 		class AppSettings : System.Configuration.ApplicationSettingsBase { }
 
 		[Fact]
