@@ -32,6 +32,25 @@ namespace StratNav.Tests
 						Assert.True(p.RectangleToScreen(p.ClientRectangle).Contains(b.RectangleToScreen(b.ClientRectangle)), b.Name + " outside " + p.Name);
 			});
 		}
+
+		/// <summary>A plan whose reference year matches no statement falls back to its previous year, labelled by date ("{0:d}"):
+		/// the plan keeps that year's jahrgang, the list selects it.</summary>
+		[Fact]
+		public void PlanGuv_UnknownReferenceYear_SelectsThePreviousYear() => F.Run(GetType(), nameof(UnknownYear_));
+		static void UnknownYear_()
+		{
+			P.Rec.Reply = ConsoleResult.No;
+			Assert.Empty(P.Command("FileNew"));
+			var plan = P.Ui(() => (teldarel.data.Planjahr)NavBase.Program.CurrentDocument.PlanJahresabschluesse()[0]);
+			P.Ui(() => { plan.refjahr = "1999"; plan.Vorjahr.bezeichnungformat = "{0:d}"; });
+			P.Select("Plan-GuV");
+			P.Ui(() =>
+			{
+				var reference = ProgramHost.All(P.Window).OfType<PlanReferenceControl>().Single(c => c.Visible);
+				Assert.Equal(plan.Vorjahr.jahrgang, plan.refjahr);
+				Assert.Same(plan.Vorjahr, ((PlanReferenceControl.ComboBoxItem)reference.ListeJahresabschluesse.SelectedItem)?.j);
+			});
+		}
 	}
 
 	/// <summary>"Umsatz festlegen" on the Plan-GuV: actual revenue 1000, material 400; a plan revenue of 2000 keeps the material quote (800).</summary>

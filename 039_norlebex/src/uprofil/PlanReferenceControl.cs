@@ -170,7 +170,7 @@ namespace norlebex.uprofil
         /// <summary>
         /// Fills the list with every statement except the one being planned (compared by reference)
         /// and returns the base year. If refjahr matches no listed jahrgang and source is not
-        /// empty, it falls back to destination.Vorjahr and writes that year's bezeichnung back into
+        /// empty, it falls back to destination.Vorjahr and writes that year's jahrgang back into
         /// refjahr. With an empty source it returns null and leaves refjahr unchanged.
         /// </summary>
         public teldarel.data.Jahresabschluss SetReference(teldarel.data.Jahresabschluss[] source, ref string refjahr, teldarel.data.Jahresabschluss destination)
@@ -191,7 +191,7 @@ namespace norlebex.uprofil
             if (result == null && source.Length != 0)
             {
                 result = destination.Vorjahr;
-                refjahr = result.bezeichnung;
+                refjahr = result.jahrgang;
             }
             // On a DropDownList, setting Text selects the item whose displayed jahrgang matches.
             // That raises SelectedIndexChanged and so Uebernehmen.
