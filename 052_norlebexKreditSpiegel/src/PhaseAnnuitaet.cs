@@ -58,8 +58,8 @@ namespace norlebex.KreditSpiegel
 			DaySpan L1, L2;
 			if (PrepareSplit(ph, at, out L1, out L2))
 				{
-				PhaseAnnuitaet tmp = new PhaseAnnuitaet();
-				PhaseAnnuitaet tmp2 = new PhaseAnnuitaet();
+				PhaseAnnuitaet tmp = (PhaseAnnuitaet)Activator.CreateInstance(GetType());
+				PhaseAnnuitaet tmp2 = (PhaseAnnuitaet)Activator.CreateInstance(GetType());
 				
 
 				// The first part keeps the full original period count so its payment stays the

@@ -10,6 +10,11 @@ namespace norlebex.KreditSpiegel
 	/// </summary>
 	public class PhaseAnnuitaetEnde : PhaseAnnuitaet
 		{
+		public override KreditPhase Clone()
+			{
+			return new PhaseAnnuitaetEnde() { TotalLength = TotalLength, PeriodLength = PeriodLength, ProjectionPeriods = ProjectionPeriods, Zinssatz = Zinssatz.Clone() };
+			}
+
 		public double Rest(BaseKredit kr)
 			{
 			if (kr == null) return 0;

@@ -106,6 +106,25 @@ namespace StratNav.Tests
             }
         }
 
+        [Fact]
+        public void ChangedBalloonAnnuityKeepsItsBalloon()
+        {
+            // 100,000 over 5 years, 40,000 of it left to the final repayment
+            var k = Kredit(100000, new PhaseAnnuitaetEnde { TotalLength = new DaySpan(5, 0, 0), Zinssatz = new ZinsDefinition(0.05) },
+                                   new PhaseSchluss { Schlusstilgung = 40000, Final = true });
+            var ph = k.Kreditphasen;
+
+            // the same rate over the whole phase (clone): nothing changes
+            var zins = new InstrumentKreditzins { AnfangWirkung = Start, Span = new DaySpan(5, 0, 0), Zins = new ZinsDefinition(0.05) }.ModifyKredit(ph, null);
+            foreach (int y in Enumerable.Range(2020, 5))
+                Assert.Equal(ph.Tilgung(Jahr(y), null), zins.Tilgung(Jahr(y), null), 4);
+            // no repayment in 2021 (split): the later repayments move on by a year
+            var aussetzung = new Tilgungsaussetzung { AnfangWirkung = new DateTime(2021, 1, 1), Span = new DaySpan(1, 0, 0) }.ModifyKredit(ph, null);
+            Assert.Equal(ph.Tilgung(Jahr(2020), null), aussetzung.Tilgung(Jahr(2020), null), 4);
+            foreach (int y in Enumerable.Range(2021, 4))
+                Assert.Equal(ph.Tilgung(Jahr(y), null), aussetzung.Tilgung(Jahr(y + 1), null), 4);
+        }
+
         static TDispo Linie(string name, double limit, double zins, double uezins)
         {
             var d = new Dispo(name, new ZinsDefinition(zins), limit, new ZinsDefinition(uezins), "EUR", name, false, 0, new Recovery()).ToTDispo(0, null);
