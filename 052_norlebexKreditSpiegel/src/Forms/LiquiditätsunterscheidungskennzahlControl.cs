@@ -194,13 +194,14 @@ namespace norlebex.KreditSpiegel.Forms
             Percent = cultAttr == Evdavik.Formatting.numberstyle.percent;
             if (Percent)
             {
-                // Percent ratios are stored as fractions and shown scaled by 100. Min and Max are
-                // used because BestCase may lie above or below WorstCase: BestCase 0.2 and
-                // WorstCase 0.05 give a range of 5 to 20.
-                RatingObergrenze.MinValue = Math.Min(dk.BestCase * 100.0, dk.WorstCase * 100.0);
-                RatingObergrenze.MaxValue = Math.Max(dk.BestCase * 100.0, dk.WorstCase * 100.0);
-                RatingUntergrenze.MinValue = Math.Min(dk.BestCase * 100.0, dk.WorstCase * 100.0);
-                RatingUntergrenze.MaxValue = Math.Max(dk.BestCase * 100.0, dk.WorstCase * 100.0);
+                // Percent ratios are stored as fractions; the percent format shows them scaled by
+                // 100 and parses them back, so the range stays in fractions. Min and Max are used
+                // because BestCase may lie above or below WorstCase: BestCase 0.2 and WorstCase
+                // 0.05 give a range of 0.05 to 0.2 (5 % to 20 %).
+                RatingObergrenze.MinValue = Math.Min(dk.BestCase, dk.WorstCase);
+                RatingObergrenze.MaxValue = Math.Max(dk.BestCase, dk.WorstCase);
+                RatingUntergrenze.MinValue = Math.Min(dk.BestCase, dk.WorstCase);
+                RatingUntergrenze.MaxValue = Math.Max(dk.BestCase, dk.WorstCase);
 
                 RatingObergrenze.SetDoubleValue(m_dp.RatingObergrenze);
                 RatingUntergrenze.SetDoubleValue(m_dp.RatingUntergrenze);

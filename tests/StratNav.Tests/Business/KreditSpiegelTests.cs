@@ -125,6 +125,63 @@ namespace StratNav.Tests
                 Assert.Equal(ph.Tilgung(Jahr(y), null), aussetzung.Tilgung(Jahr(y + 1), null), 4);
         }
 
+        /// <summary>The catalogue "NORLEBEX.Dispo" with one key figure.</summary>
+        class DispoKatalog : Evdavik.Framework.Katalog.IKatalog
+        {
+            public DispoKennzahlen Dispo;
+            public T Get<T>(string name) where T : class => name == "NORLEBEX.Dispo" ? Dispo as T : null;
+            public T Get<T>(Key<Cat, T> key) where T : class => Get<T>(key.Name);
+            public bool ContainsElement(string key) => key == "NORLEBEX.Dispo";
+            public void AddRange(IEnumerable<Evdavik.Framework.Katalog.IKatalogElement> elements) { }
+            public void Add(Evdavik.Framework.Katalog.IKatalogElement element) { }
+            public void Clear() { }
+            public Evdavik.Framework.Katalog.IKatalogElement this[IDType<Cat> key] => null;
+            public IEnumerable<Evdavik.Framework.Katalog.IKatalogElement> Elements => new Evdavik.Framework.Katalog.IKatalogElement[0];
+        }
+
+        [Fact]
+        public void PercentKeyFigureTakesItsLimitsAsEntered()
+        {
+            RuntimeHelpersRun();
+            if (Central.Instance.Get(Sole.Translator) == null) Central.Instance.Set(Sole.Translator, (ILocalizeString)new Texts());
+            var format = new System.Xml.XmlDocument().CreateAttribute("format");
+            format.Value = "percent";
+            var cfg = new teldarel.MJPlanung.JAConfigN
+            {
+                DatenList = new[] { new teldarel.data.JAConfig.DataSection { name = "Ist", data = new[] { new teldarel.data.JAConfig.JAData { name = "eigenkapitalquote", attributes = new[] { format } } } } },
+            };
+            teldarel.data.GlobalTemplates.Templates = Evdavik.Aggr.TemplateLoader.Build(cfg);
+            var ja = new teldarel.data.Jahresabschluesse(teldarel.data.GlobalTemplates.Templates.isttemplate).CreateJahresabschluss();
+            ja["eigenkapitalquote"] = 0.1;
+            // an equity ratio from 5 % to 20 %, limits 15 % and 8 %
+            var kz = new DispoKennzahl { member = "eigenkapitalquote", BestCase = 0.2, WorstCase = 0.05, ObergrenzeDefault = 0.15, UntergrenzeDefault = 0.08 };
+            var katalog = Central.Instance.Get(Sole.Catalog);
+            Central.Instance.Set(Sole.Catalog, (IReadOnlyCatalog)new DispoKatalog { Dispo = new DispoKennzahlen { Kennzahlen = new[] { kz } } });
+            var culture = Thread.CurrentThread.CurrentCulture;
+            var uiculture = Thread.CurrentThread.CurrentUICulture;
+            Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo("de-DE"); // "15,0 %"
+            try
+            {
+                using (var c = new norlebex.KreditSpiegel.Forms.LiquiditätsunterscheidungskennzahlControl())
+                {
+                    c.SetDP(new DispoParameter(), ja);
+                    var oben = (Evdavik.BaseCtrl.DoubleBox)c.Controls.Find("RatingObergrenze", true)[0];
+                    var unten = (Evdavik.BaseCtrl.DoubleBox)c.Controls.Find("RatingUntergrenze", true)[0];
+                    Assert.True(oben.TryParseValue(oben.Text, out double o));
+                    Assert.True(unten.TryParseValue(unten.Text, out double u));
+                    Assert.Equal(0.15, o, 6);
+                    Assert.Equal(0.08, u, 6);
+                    Assert.False(oben.TryParseValue(oben.NumberFormat.Format(0.25), out _)); // 25 % lies outside the range
+                }
+            }
+            finally
+            {
+                Central.Instance.Set(Sole.Catalog, katalog);
+                Thread.CurrentThread.CurrentCulture = culture;
+                Thread.CurrentThread.CurrentUICulture = uiculture;
+            }
+        }
+
         static TDispo Linie(string name, double limit, double zins, double uezins)
         {
             var d = new Dispo(name, new ZinsDefinition(zins), limit, new ZinsDefinition(uezins), "EUR", name, false, 0, new Recovery()).ToTDispo(0, null);
