@@ -195,6 +195,23 @@ namespace StratNav.Tests
 			Assert.Equal(80, Zinsaufwand(rf, 2).mw, 6);
 		}
 
+		class EmptyDoc : Evdavik.Documents.IReadonlyDoc
+		{
+			public Evdavik.Collections.IReadonlyBunchOfThings<Evdavik.Documents.DocMbr, Evdavik.Documents.IDocumentMember> Member { get; } = new Evdavik.Algebra.Collections.BunchOfThings<Evdavik.Documents.DocMbr, Evdavik.Documents.IDocumentMember>();
+			public T Get<T>(Key<Evdavik.Documents.DocMbr, T> member) => default(T);
+			public T Get<T>(string name) => default(T);
+			public T Get<T>(IDType<Evdavik.Documents.DocMbr> member) => default(T);
+		}
+
+		[Fact]
+		public void PlanInputLineOfAFactorTakesItsMinimumAndMaximum()
+		{
+			TSSetup.SysDefinitions = new Evdavik.TimeSeries.Data.RFSysDefinitions(new ITSDef[] { new RFDef { ID = "Zins", label = "Zins", MinValue = 0.01, MaxValue = 0.2 } });
+			var line = new RFDefinitions(new EmptyDoc()).RFInputLines().Single();
+			Assert.Equal(0.01, line.MinValue);
+			Assert.Equal(0.2, line.MaxValue);
+		}
+
 		[Fact]
 		public void StoredYearlyListShorterThanTheYearsIsFilledUpToTheLastYear()
 		{

@@ -117,11 +117,11 @@ namespace norlebex.Risikofaktor
 				};
 
 			// Every line starts from the 0.01 to 10 defaults, but both bounds are then replaced by
-			// the definition's MaxValue in invariant format, or null when it has none.
+			// the definition's MinValue and MaxValue in invariant format, or null when it has none.
 			foreach (var rf in rfdef.All)
 			{
 				var newline = NewLine("Plan_" + rf.ID);
-				newline._MinValue = rf.MaxValue?.ToString(System.Globalization.NumberFormatInfo.InvariantInfo);
+				newline._MinValue = rf.MinValue?.ToString(System.Globalization.NumberFormatInfo.InvariantInfo);
 				newline._MaxValue = rf.MaxValue?.ToString(System.Globalization.NumberFormatInfo.InvariantInfo);
 				lines.Add(newline);
 			}
