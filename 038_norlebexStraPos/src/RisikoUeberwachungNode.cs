@@ -19,10 +19,11 @@ namespace norlebex.StraPos
 
 	{
 		/// <summary>
-		/// Static and shared across nodes; the transfer bindings below are set up only for the
-		/// dimension of the node that created it.
+		/// Static and shared across nodes, as are its transfer bindings; ToForm points them at the
+		/// dimension of the node that shows the form.
 		/// </summary>
 		private static RisikoUeberwachung sharedform;
+		private static Evdavik.Transferer sharedtransfer;
 		private readonly StrategieDimension str;
 		private readonly Strategieinventar si;
 		private readonly string[] tabitems;
@@ -51,7 +52,7 @@ namespace norlebex.StraPos
 			{
 				// Created once; tabitems and cursel of later nodes are not applied.
 				sharedform = new RisikoUeberwachung(tabitems, cursel);
-				m_transfer = new Evdavik.Transferer(form);
+				m_transfer = sharedtransfer = new Evdavik.Transferer(form);
 				m_transfer.add(new TransferRadio<int>(form.Zyklus2, form.zyklus, str, "zyklus"));
 				m_transfer.add(new TransferItem(form.bewertung, str, "bewertung"));
 				m_transfer.add(new TransferItem(form.StrategischeKennzahl, str, "strategischekennzahl"));
@@ -96,6 +97,8 @@ namespace norlebex.StraPos
 
 		public override void ToForm()
 		{
+			m_transfer = sharedtransfer;
+			m_transfer.SetContainer(str);
 			base.ToForm();
 			if (str.messwerte == null)
 			{

@@ -86,5 +86,25 @@ namespace StratNav.Tests
 			}
 			Assert.Equal("A1,A2,B1,B2", string.Join(",", a.list.Concat(b.list).Select(m => m.bezeichnung)));
 		}
+
+		[Fact]
+		public void MonitoringPageShowsAndSavesTheKpiOfEachDimensionShownOnIt()
+		{
+			var dims = si.groups(katalog).SelectMany(g => g.dimensionen).Take(2).ToArray();
+			dims[1].strategischekennzahl = "B";
+			var doc = new Evdavik.Documents.XMLBasedDocument(new Evdavik.Documents.DocTemplate());
+			var kpi = new System.Collections.Generic.List<string>();
+			// the shared page: each node shows its dimension, the user names the KPI, leaving the node saves it
+			foreach (var node in dims.Select(d => new RisikoUeberwachungNode(doc, d, si, new[] { "Überwachung" }, 0, 0)))
+			{
+				var box = ((norlebex.StraPos.forms.RisikoUeberwachung)node.control()).StrategischeKennzahl;
+				node.ToForm();
+				kpi.Add(box.Text);
+				box.Text += "2";
+				node.FromForm();
+			}
+			Assert.Equal(new[] { "", "B" }, kpi);
+			Assert.Equal(new[] { "2", "B2" }, dims.Select(d => d.strategischekennzahl));
+		}
 	}
 }
