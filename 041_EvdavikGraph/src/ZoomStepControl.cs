@@ -72,6 +72,7 @@ namespace Evdavik.Graph
 			m_data.Columns.Add(
 				new System.Data.DataColumn("Zoom", typeof(float)));
 			ZoomListView.DataSource = m_data;
+			m_data.DefaultView.ListChanged += new ListChangedEventHandler(DefaultView_ListChanged);
 
 			ResourceCulture.Handle(this);
 		}
@@ -109,6 +110,14 @@ namespace Evdavik.Graph
 			item.MinZoom = 0;
 			item.Style   = style.ClassName;
 			m_species.AddZoomStyle(item);
+		}
+
+		private void DefaultView_ListChanged(object sender, ListChangedEventArgs e)
+		{
+			// A new row the user cancels never reaches the table; the step UserAddedRow made for it
+			// goes with it. A deleted row's step is already gone in UserDeletingRow.
+			if (e.ListChangedType == ListChangedType.ItemDeleted && m_data.Rows.Count < m_species.ZoomStyleCount)
+				m_species.RemoveZoomStyle(m_data.Rows.Count, 1);
 		}
 
 		private void ZoomListView_UserDeletedRow(object sender, System.Windows.Forms.DataGridViewRowEventArgs e)
