@@ -307,6 +307,22 @@ namespace norlebex.Immo.Simulation
                     work.IncomeReal += work.forwardedexpenses * inkassoerfolg * work.RiskRentFactor();
             }
 
+            /// <summary>
+            /// The contract's own rent for months not booked yet: the cold rent, with warm also the
+            /// flat charges, of the first paid price step from the current one on that starts before end.
+            /// </summary>
+            internal double RentAhead(int end, bool warm)
+            {
+                for (int k = nRent, s = sRent; rent != null && k < rent.prices.Length && s < end; s += rent.prices[k++].Duration)
+                {
+                    var p = rent.prices[k] as ContractPricePauschal;
+                    var amount = rent.prices[k].Kaltmiete + (warm && p != null ? p.Pauschalkosten : 0d);
+                    if (amount > 0d)
+                        return amount * inkassoerfolg;
+                }
+                return 0d;
+            }
+
             internal void AddExpenses(int month)
             {
                 // Giro nach den Zahlungen mit periodischen oder einmaligen Ausgaben: Einmalige nur an bestimmten Monaten
@@ -495,7 +511,7 @@ namespace norlebex.Immo.Simulation
         /// </summary>
         void ModifyIncomeBasedExpenses(int frommonth, int tomonth)
         {
-            var end = ende;
+            var end = Math.Min(ende, tomonth);
             for (int i = frommonth; i < tomonth; i++)
             {
                 if (costs.bColdRentBased)
@@ -503,10 +519,13 @@ namespace norlebex.Immo.Simulation
                     {
                         double coldrent = 0d;
                         // Looks ahead for the first month with non-zero rent, so a rent-free start
-                        // is charged on the first rent that is paid; if none is found before ende
-                        // the cost becomes 0.
+                        // is charged on the first rent that is paid; the months from tomonth on are
+                        // not booked yet, so for them the contract's own rent is taken; if none is
+                        // found before ende the cost becomes 0.
                         for (int meshoch = i; meshoch < end && coldrent == 0d; meshoch++)   // finde die erste nicht leere Miete auf nicht leerstehende Monate
                             coldrent += months[meshoch].IncomeCold;
+                        if (coldrent == 0d && end < ende)
+                            coldrent = m_iterator.RentAhead(ende, false) + m_iterator2.RentAhead(ende, false);
                         months[i].expenses[cost.def.index] *= coldrent;
                     }
                 if (costs.bWarmRentBased)
@@ -515,6 +534,8 @@ namespace norlebex.Immo.Simulation
                         double warmrent = 0d;
                         for (int meshoch = i; meshoch < end && warmrent == 0d; meshoch++)   // finde die erste nicht leere Miete auf nicht leerstehende Monate
                             warmrent += months[meshoch].IncomeTotal;
+                        if (warmrent == 0d && end < ende)
+                            warmrent = m_iterator.RentAhead(ende, true) + m_iterator2.RentAhead(ende, true);
                         months[i].expenses[cost.def.index] *= warmrent;
                     }
             }

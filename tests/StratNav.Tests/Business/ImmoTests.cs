@@ -269,6 +269,26 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void ARentFreeStartIntoTheNextYearChargesTheColdRentCostAlikeInEveryRun()
+		{
+			var start = new DateTime(2026, 1, 1);
+			var doc = FrameDocument(start);
+			Central.Instance.Settings().Get<Evdavik.Sim.QuantilManager>(Evdavik.Sim.QuantilManager.DefaultSettingsName).AddDefinition(new Evdavik.Sim.QuantilDefinition("BewirtschaftungskostenOut", true, false, false, false, false, false));
+			var model = Model(doc, start);
+			// the first 18 months rent-free, a cost of 5 % of the cold rent a month
+			model.prototypes[0].Rent.phases.Insert(0, new RentPrice { Duration = 18, Kaltmiete = new Evdavik.Distribution.Cabinet { FixedValue = 0 } });
+			model.costdefinitions.Add(new CostDef { cid = "Verwaltung", scale = ReferenceScale.BaseRent, recurrence = Recurrence.monthly });
+			model.prototypes[0].Costs.Add(new Cost { cid = "Verwaltung", price = new Evdavik.Distribution.Cabinet { FixedValue = 0.05 } });
+			var settings = new Evdavik.Framework.Simulation.SimSettings(20, 1, Evdavik.DropZone.SimOptions.none, new Evdavik.DropZone.RequestedNiveaus(new[] { 0.95 }));
+			var run = new Evdavik.Aggr.RunSimulation(new norlebex.Immo.Simulation.ImmoFrame(), doc, settings);
+			run.Run();
+			if (run.Error != null) throw new Exception("run failed", run.Error);
+			// in every run each month of both years is charged on the rent of 1,000 (100 m² at 10 EUR) paid from month 18
+			Assert.Equal(2 * 12 * 0.05 * 1000, run.Ergebnisse.Result["BewirtschaftungskostenOut", 0, 0].mw, 6);
+			Assert.Equal(2 * 12 * 0.05 * 1000, run.Ergebnisse.Result["BewirtschaftungskostenOut", 1, 0].mw, 6);
+		}
+
+		[Fact]
 		public void EditorInsertsTheNodesOfThePropertyModelIntoTheDocument()
 		{
 			var doc = Document();
