@@ -550,9 +550,17 @@ namespace norlebex.Immo.Simulation
             if (phasen.Count == 0) // dann sind wir zu weit in der Zukunft
                 return;
             // Clears the months before booking, so rebooking the same range does not add up
-            // twice.
+            // twice; the shares this contract forwarded into them from its months before
+            // frommonth stay, and the months after tomonth that this range's shares reach (a
+            // yearly share reaches 12 months) are cleared of a former run's shares first.
             for (int i = frommonth; i < tomonth; i++)
+            {
+                var forwarded = frommonth > begin ? months[i].forwardedexpenses : 0d;
                 months[i].Reset();
+                months[i].forwardedexpenses = forwarded;
+            }
+            for (int i = tomonth; i < tomonth + 12; i++)
+                months[i].forwardedexpenses = 0d;
             for (int i = frommonth; i < tomonth; i++)
             {
                 if (costs != null)

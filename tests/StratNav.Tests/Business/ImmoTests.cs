@@ -156,6 +156,22 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void AYearlyForwardedCostOfAContractBegunMidYearIsChargedOnForTwelveMonths()
+		{
+			var start = new DateTime(2026, 1, 1);
+			var model = Model(Document(), start);
+			// six months empty, then the contract; 1,200 a year of operating costs, passed on in full
+			model.prototypes[0].leerstand[0].LeerstandsDauer.FixedValue = 6;
+			model.costdefinitions.Add(new CostDef { cid = "UBK", scale = ReferenceScale.UnitYear, recurrence = Recurrence.yearly, Forwardable = 1 });
+			model.prototypes[0].Costs.Add(new Cost { cid = "UBK", price = new Evdavik.Distribution.Cabinet { FixedValue = 1200 } });
+			var sim = new norlebex.Immo.Simulation.Simulator(model, null, start);
+			sim.Step();
+			sim.Step();
+			// 100 a month from month 6 on: the second year's months 12 to 17 carry the share of the payment in month 6
+			Assert.All(sim.Units, u => Assert.Equal(1200, Enumerable.Range(12, 12).Sum(m => u.months[m].IncomeReal), 6));
+		}
+
+		[Fact]
 		public void ALineMustNotBranch()
 		{
 			var start = new DateTime(2026, 1, 1);
