@@ -301,6 +301,10 @@ namespace norlebex.Immo.Simulation
                         r.Inflate(inkassoerfolg);
                     }
                 }
+                // A price adaption or a new price step sets the full rent again, so the collection
+                // rate is applied again in every month of the bankruptcy.
+                if (c.option == cphase.bankrott)
+                    r.Inflate(inkassoerfolg);
                 work = contract.months[month];
                 r.CreatePayment(work, rec);
                 if (r.RealKosten)

@@ -172,6 +172,21 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void ABankruptTenantPaysNoColdRentPastTheYearlyRentAdaption()
+		{
+			var start = new DateTime(2026, 1, 1);
+			var model = Model(Document(), start);
+			// the tenant defaults after the first month for 30 months (nothing collected); the rent is adapted yearly
+			model.prototypes[0].PoD = 1;
+			model.prototypes[0].Ausfalldauer.FixedValue = 30;
+			model.prototypes[0].Rent.phases[0].Adaption = RentAdaption.Year;
+			var sim = new norlebex.Immo.Simulation.Simulator(model, null, start);
+			for (int year = 0; year < 3; year++)
+				sim.Step();
+			Assert.All(sim.Units, u => Assert.Equal(0, Enumerable.Range(1, 30).Sum(m => u.months[m].IncomeCold), 6));
+		}
+
+		[Fact]
 		public void ALineMustNotBranch()
 		{
 			var start = new DateTime(2026, 1, 1);
