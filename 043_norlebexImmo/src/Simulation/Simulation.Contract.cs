@@ -511,7 +511,7 @@ namespace norlebex.Immo.Simulation
 
         /// <summary>
         /// Turns rent-based cost entries from factors into amounts, so it must run after income is
-        /// booked for these months.
+        /// booked for these months; costs of one class share one entry, which is turned once.
         /// </summary>
         void ModifyIncomeBasedExpenses(int frommonth, int tomonth)
         {
@@ -519,7 +519,7 @@ namespace norlebex.Immo.Simulation
             for (int i = frommonth; i < tomonth; i++)
             {
                 if (costs.bColdRentBased)
-                    foreach (var cost in costs.ColdRentBased)
+                    foreach (var def in costs.ColdRentBased.Select(x => x.def).Distinct())
                     {
                         double coldrent = 0d;
                         // Looks ahead for the first month with non-zero rent, so a rent-free start
@@ -530,17 +530,17 @@ namespace norlebex.Immo.Simulation
                             coldrent += months[meshoch].IncomeCold;
                         if (coldrent == 0d && end < ende)
                             coldrent = m_iterator.RentAhead(ende, false) + m_iterator2.RentAhead(ende, false);
-                        months[i].expenses[cost.def.index] *= coldrent;
+                        months[i].expenses[def.index] *= coldrent;
                     }
                 if (costs.bWarmRentBased)
-                    foreach (var cost in costs.WarmRentBased)
+                    foreach (var def in costs.WarmRentBased.Select(x => x.def).Distinct())
                     {
                         double warmrent = 0d;
                         for (int meshoch = i; meshoch < end && warmrent == 0d; meshoch++)   // finde die erste nicht leere Miete auf nicht leerstehende Monate
                             warmrent += months[meshoch].IncomeTotal;
                         if (warmrent == 0d && end < ende)
                             warmrent = m_iterator.RentAhead(ende, true) + m_iterator2.RentAhead(ende, true);
-                        months[i].expenses[cost.def.index] *= warmrent;
+                        months[i].expenses[def.index] *= warmrent;
                     }
             }
         }

@@ -187,6 +187,21 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
+		public void TwoColdRentCostsOfOneClassAddUp()
+		{
+			var start = new DateTime(2026, 1, 1);
+			var model = Model(Document(), start);
+			// 3 % and 2 % of the cold rent a month, both of the class "Verwaltung"
+			model.costdefinitions.Add(new CostDef { cid = "Verwaltung", scale = ReferenceScale.BaseRent, recurrence = Recurrence.monthly });
+			model.prototypes[0].Costs.Add(new Cost { cid = "Verwaltung", price = new Evdavik.Distribution.Cabinet { FixedValue = 0.03 } });
+			model.prototypes[0].Costs.Add(new Cost { cid = "Verwaltung", price = new Evdavik.Distribution.Cabinet { FixedValue = 0.02 } });
+			var sim = new norlebex.Immo.Simulation.Simulator(model, null, start);
+			sim.Step();
+			// 5 % of 1,000 a month
+			Assert.All(sim.Units, u => Assert.Equal(12 * 50, Enumerable.Range(0, 12).Sum(m => u.months[m].expenses.Sum()), 6));
+		}
+
+		[Fact]
 		public void ALineMustNotBranch()
 		{
 			var start = new DateTime(2026, 1, 1);
