@@ -71,8 +71,9 @@ namespace Evdavik
 		}
 
 		/// <summary>
-		/// Returns null when creation fails or yields null, because any exception inside the try is
-		/// swallowed; nothing is stored in either case.
+		/// Returns null when the key has no creator and T has no parameterless constructor (not
+		/// registered) or when creation yields null; nothing is stored in either case. A failing
+		/// creator or constructor throws to the caller.
 		/// </summary>
 		private T Create<T>(IDType<Central> key) where T : class
 		{
@@ -108,7 +109,7 @@ namespace Evdavik
 						Set(key, myResult);
 					return myResult;
 				}
-				catch (Exception )
+				catch (MissingMethodException) when (m_serviceInformation[key] == null)
 				{
 				}
 				finally

@@ -24,22 +24,30 @@ namespace StratNav.Tests
 		}
 
 		[Fact]
-		public void Get_CircularCreatorYieldsNullAndMayBeRetried()
+		public void Get_CircularCreatorThrowsAndMayBeRetried()
 		{
 			var key = new CentralKey<Service>("CentralTests.Circular");
-			Exception inner = null;
 			Central.Instance.SetInformation(new StandaloneServiceInformation<Service>(key, () =>
 			{
-				try { Central.Instance.Get(key); }
-				catch (InvalidOperationException ex) { inner = ex; throw; }
+				Central.Instance.Get(key);
 				return new Service();
 			}));
 
-			Assert.Null(Central.Instance.Get(key));
-			Assert.Contains("Circular dependency", inner.Message);
+			var ex = Assert.Throws<InvalidOperationException>(() => Central.Instance.Get(key));
+			Assert.Contains("Circular dependency", ex.Message);
 
 			Central.Instance.SetInformation(new StandaloneServiceInformation<Service>(key, () => new Service()));
 			Assert.NotNull(Central.Instance.Get(key));
+		}
+
+		[Fact]
+		public void Get_FailingCreatorThrowsButUnregisteredServiceIsNull()
+		{
+			var key = new CentralKey<Service>("CentralTests.Failing");
+			Central.Instance.SetInformation(new StandaloneServiceInformation<Service>(key, () => throw new InvalidOperationException("no service")));
+
+			Assert.Equal("no service", Assert.Throws<InvalidOperationException>(() => Central.Instance.Get(key)).Message);
+			Assert.Null(Central.Instance.Get(new CentralKey<IDisposable>("CentralTests.Unregistered")));
 		}
 
 		[Fact]
