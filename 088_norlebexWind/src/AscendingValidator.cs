@@ -49,6 +49,7 @@ namespace norlebex.Wind
 
     void dgv_CellValidated(object sender, DataGridViewCellEventArgs e)
     {
+      validateRow(e.RowIndex);
     }
   }
 }

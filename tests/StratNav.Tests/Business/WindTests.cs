@@ -106,6 +106,20 @@ namespace StratNav.Tests
 			Assert.Equal(Scope.cluster, back.kostenstruktur.positionen[1].scope);
 		}
 
+		class Grid : System.Windows.Forms.DataGridView { public void RaiseCellValidated(int column, int row) => OnCellValidated(new System.Windows.Forms.DataGridViewCellEventArgs(column, row)); }
+
+		[Fact]
+		public void AscendingValidatorMarksARowEditedOutOfOrder()
+		{
+			var grid = new Grid();
+			grid.Columns.Add("min", "Minimum");
+			grid.Columns.Add("max", "Maximum");
+			new AscendingValidator<double>(grid, grid.Columns[0], grid.Columns[1]);
+			grid.Rows.Add(5.0, 3.0);
+			grid.RaiseCellValidated(1, 0);
+			Assert.Equal("Werte müssen aufsteigend sein", grid.Rows[0].Cells[0].ErrorText);
+		}
+
 		[Fact]
 		public void InvestitionStartsWithOneSubProject()
 		{
