@@ -314,6 +314,30 @@ namespace StratNav.Tests
 			Assert.False(box.GetDoubleValue(out double _));
 		}
 
+		class Collation : Evdavik.Styles.StyleClass
+		{
+			[Evdavik.Styles.StyleAttribute, DefaultValue(false)] public bool Collate { get; set; }
+		}
+		class Radio : System.Windows.Forms.RadioButton
+		{
+			public void Press(Point p) => OnMouseClick(new System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, p.X, p.Y, 0));
+		}
+
+		[Fact]
+		public void StyledRadioButtonChosenByClickIsStoredInItsStyle()
+		{
+			var styles = new Collation();
+			var key = new Evdavik.Styles.Style { key = "Collate" };
+			var rc = new RadioCollection<bool>();
+			var yes = new Radio { Width = 100 };
+			rc.add(new Radio { Width = 100 }, false);
+			rc.add(yes, true);
+			new Evdavik.Styles.RadioCollectionStyler<bool>(rc).SetStyle(new Evdavik.Styles.StyleData(styles, key));
+			yes.Press(new Point(5, 5));
+			Assert.True(yes.Checked);
+			Assert.Equal(true, styles[key]);
+		}
+
 		[Fact]
 		public void EnumInputsListTheirOwnItemsAndKeepTheirOwnSelection()
 		{

@@ -52,9 +52,10 @@ namespace Evdavik.Styles
 			}
 			else
 			{
-				// With AutoCheck off, exclusive checking is done here. The value itself is not
+				// With AutoCheck off, exclusive checking is done here, and the checked value is
 				// written back to m_data.
 				foreach (RadioButton rb in m_owner.Buttons) rb.Checked = rb.Equals(sender);
+				m_data.Value = m_owner.check;
 				if (m_data.stylevalue.inherited) m_data.stylevalue.inherited = false;
 				UpdateFont();
 			}
