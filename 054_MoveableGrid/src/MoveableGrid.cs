@@ -40,14 +40,12 @@ namespace MoveableGrid
                     // The result is the largest column and row index among visible boxes, not a
                     // pixel size or a count. An empty list, or one with no visible box, gives 0,0.
                     int height = 0, width = 0;
-                    // Every item is cast to NodeBox here, so the list must hold only NodeBox
-                    // instances or this getter throws InvalidCastException.
-                    foreach (NodeBox r in List)
+                    foreach (IRectangular r in List)
                     {
                         if (r.Visible)
                         {
-                            width = Math.Max(width, r.Location.X);
-                            height = Math.Max(height, r.Location.Y);
+                            width = Math.Max(width, r.X);
+                            height = Math.Max(height, r.Y);
                         }
                     }
                     return new Size(width, height);

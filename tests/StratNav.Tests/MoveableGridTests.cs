@@ -117,11 +117,13 @@ namespace StratNav.Tests
         }
 
         [Fact]
-        public void SizeOfListWithNonNodeBoxThrows()
+        public void AddingABoxThatIsNoNodeBoxSizesTheScrollArea()
         {
-            var list = new MoveableGrid.MoveableGrid.RectangleList();
-            list.List.Add(new Plain());
-            Assert.Throws<InvalidCastException>(() => list.Size);
+            using (var grid = new Grid())
+            {
+                grid.Add(new Plain { X = 3, Y = 2, Visible = true });
+                Assert.Equal(new Size(3, 2), grid.Rectangles.Size);
+            }
         }
     }
 }

@@ -370,14 +370,12 @@ namespace MoveableGrid
                 {
                     int h = 0;
                     int w = 0;
-                    // Every item must be a NodeBox, or the foreach cast throws
-                    // InvalidCastException.
-                    foreach (NodeBox rect in this.List)
+                    foreach (IRectangular rect in this.List)
                     {
                         if (!rect.Visible) continue;
                         
-                        w = Math.Max(w, rect.Location.X);
-                        h = Math.Max(h, rect.Location.Y);
+                        w = Math.Max(w, rect.X);
+                        h = Math.Max(h, rect.Y);
                     }
 
 
