@@ -174,15 +174,15 @@ namespace Evdavik.Destiny
 		}
 
 		/// <summary>
-		/// Assumes fixed 8-byte cells in a row-major layout; for example loop 2, RowLength 10,
-		/// index 3 gives offset + 184. The period argument is not used.
+		/// Assumes fixed 8-byte cells in a row-major layout; for example loop 2, period 1,
+		/// MaxPeriods 5, RowLength 10, index 3 gives offset + 904.
 		/// </summary>
 		public void Save(int loop, int period, int randomindex, double value)
 		{
 			lock(m_syncRoot3)
 			{
 				long pos = m_stream.Position;
-				m_stream.Seek(m_dataOffset + (loop * this.RowLength + randomindex) * 8, SeekOrigin.Begin);
+				m_stream.Seek(m_dataOffset + (((long) loop * this.MaxPeriods + period) * this.RowLength + randomindex) * 8, SeekOrigin.Begin);
 				m_writer.Write(value);
 				m_stream.Seek(pos, SeekOrigin.Begin);
 			}

@@ -76,7 +76,7 @@ namespace Evdavik.Destiny
             // when several threads load values.
             lock (m_stream)
             {
-                m_stream.Seek(m_dataOffset + (((loop * RowLength) + randomindex) * 8), SeekOrigin.Begin);
+                m_stream.Seek(m_dataOffset + (((((long) loop * MaxPeriods + period) * RowLength) + randomindex) * 8), SeekOrigin.Begin);
                 return m_reader.ReadDouble();
             }
         }

@@ -98,7 +98,7 @@ namespace Evdavik.Destiny {
             {
 			lock (m_syncRoot3) {
 			    long pos = m_stream.Position;
-			    m_stream.Seek(this.m_dataOffset + ((loop * RowLength + randomindex) * 8), SeekOrigin.Begin);
+			    m_stream.Seek(this.m_dataOffset + ((((long) loop * MaxPeriods + period) * RowLength + randomindex) * 8), SeekOrigin.Begin);
                 m_writer.Write(value);
 			    m_stream.Seek(pos, SeekOrigin.Begin);
 			    }

@@ -198,6 +198,23 @@ namespace StratNav.Tests
 			}
 		}
 
+		/// <summary>Values saved for two periods of the same loop and dispenser both stay in the file.</summary>
+		[Fact]
+		public void SavedValuesOfTwoPeriodsKeepTheirOwnCells()
+		{
+			var composer = new DestinyComposer();
+			composer.RegisterD(UniformDistribution.Create(0, 1), Destiny.Drawing.PerPeriod, "X");
+			var file = System.IO.Path.GetTempFileName();
+			var saving = new DestinyLifeSaving(file, composer);
+			saving.Start(1, 2);
+			saving.Save(0, 0, 0, 1.5);
+			saving.Save(0, 1, 0, 2.5);
+			saving.Stop();
+			var bytes = System.IO.File.ReadAllBytes(file);
+			System.IO.File.Delete(file);
+			Assert.Equal(new[] { 1.5, 2.5 }, new[] { BitConverter.ToDouble(bytes, bytes.Length - 16), BitConverter.ToDouble(bytes, bytes.Length - 8) });
+		}
+
 		#region a small model simulated by the simulator of the frames
 
 		/// <summary>Loss of a period: fire and storm drawn from the destiny, written to "Schaden".</summary>
