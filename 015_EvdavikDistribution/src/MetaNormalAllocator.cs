@@ -41,8 +41,8 @@ public class MetaNormalAllocator : IAllocator
         // flags are set.
         if (type.HasFlag(AllocationType.External)) throw new NotSupportedException();
         if (type.HasFlag(AllocationType.Sample)) return new AllocationSkill(AllocationType.Sample, DrawSample);
-        // Reports itself as a Sample skill even though it modifies an existing sample.
-        if (type.HasFlag(AllocationType.SampleFromOldSample)) return new AllocationSkill(AllocationType.Sample, ModifySample);
+        // Modifies an existing sample, so it reports itself as a SampleFromOldSample skill.
+        if (type.HasFlag(AllocationType.SampleFromOldSample)) return new AllocationSkill(AllocationType.SampleFromOldSample, ModifySample);
         throw new InvalidOperationException();
     }
     public AllocationType AllocationType => AllocationType.Sample | AllocationType.SampleFromOldSample | AllocationType.ModificationAllowed | AllocationType.ThreadSafe;

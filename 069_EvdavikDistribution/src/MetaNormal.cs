@@ -105,7 +105,7 @@ namespace Evdavik.Distribution
             if (type.HasFlag(AllocationType.Drawing))
                 return new AllocationSkill(AllocationType.Drawing, DrawSample);
             if (type.HasFlag(AllocationType.Modifying))
-                return new AllocationSkill(AllocationType.Drawing, ModifySample);
+                return new AllocationSkill(AllocationType.Modifying, ModifySample);
             throw new InvalidOperationException();
         }
         public AllocationType AllocationType => AllocationType.Drawing | AllocationType.Modifying;

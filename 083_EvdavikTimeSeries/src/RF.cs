@@ -172,7 +172,7 @@ namespace Evdavik.TimeSeries
             // asks for a normal draw.
             if (type.HasFlag(AllocationType.UniformDistribution)) throw new NotSupportedException();
             else if (type.HasFlag(AllocationType.NormalDistribution)) return new AllocationSkill(AllocationType.NormalDistribution, DrawSample);
-            else if (type.HasFlag(AllocationType.ModifyInputNormalDistribution)) return new AllocationSkill(AllocationType.NormalDistribution, ModifySample);
+            else if (type.HasFlag(AllocationType.ModifyInputNormalDistribution)) return new AllocationSkill(AllocationType.ModifyInputNormalDistribution, ModifySample);
             throw new InvalidOperationException();
         }
         public AllocationType AllocationType => 
