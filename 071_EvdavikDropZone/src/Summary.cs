@@ -296,7 +296,7 @@ namespace Evdavik.DropZone
 		private unsafe void XXX(double* data, int anz, out int CountNan, bool MitSchiefe)
 		{
 			mw = Mean(data, anz, out CountNan);
-			mabw = StDev(data, anz, mw);
+			mabw = StDev(data, anz, mw, CountNan);
 			Figures[ResultFigureType.lowersemivariance] = ReverseNiveau ? LowerHalfVariance(data, anz, mw) : UpperHalfVariance(data, anz, mw);
 
 			if (MitSchiefe)

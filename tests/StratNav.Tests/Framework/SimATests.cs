@@ -184,6 +184,15 @@ namespace StratNav.Tests
 			Assert.Equal(0.9, first.frequence, 4);
 		}
 
+		/// <summary>A non-finite sample is left out of the deviation as it is out of the mean.</summary>
+		[Fact]
+		public void NonFiniteSampleIsLeftOutOfTheDeviation()
+		{
+			var r = new Result(new ResultName("X", 0, 0));
+			r.InitializeAll(new BufVector(new[] { 1.0, double.NaN, 3.0 }), new NiveauCache(new[] { 0.95 }), false);
+			Assert.Equal((2.0, 1.0), (r.mw, r.mabw));
+		}
+
 		[Fact]
 		public void BetaDrawsComeFromTwoGammaDraws()
 		{
