@@ -234,7 +234,6 @@ namespace Evdavik.Sim
       cp.writer.WriteLine("int mask = 1 << index;");
       if (m_cr.Length <= 32) cp.writer.WriteLine("var vector = m_conditions;");
       else cp.writer.WriteLine("int[] vector = m_cvectors[index / 32];");
-      cp.writer.WriteLine("int count = 0;");
       cp.writer.WriteLine("for(int i=0;i<vector.Length;i++)");
       cp.writer.WriteLine("yield return (vector[i] & mask)!=0;");
       cp.EndBlock(417);

@@ -82,6 +82,19 @@ namespace StratNav.Tests
 			Assert.Equal(8.5, pp["C"], 9);
 		}
 
+		/// <summary>The result blob generated for a class is compiled with it.</summary>
+		[Fact]
+		public void ResultBlobIsCompiled()
+		{
+			var t = Template(new PropertyDataTemplate<double>("A"));
+			var env = new CodeEnvironment("StratNav.Tests.Blob");
+			var gc = new GeneratedClass("BlobItem", typeof(PropertyProvider)) { template = t };
+			gc.AddSection(new MemberCodeSection());
+			gc.AddSection(new Evdavik.Sim.ResultBlobSection(new Evdavik.Sim.ResultTechnique[0], new Evdavik.Sim.ConditionTechnique[0]));
+			env.classes.Add(gc);
+			Assert.Equal("BlobItem", PrepareCompiledTemplate.SingleTemplate(env, new CompilerOptions()).CreateProvider(true).GetType().Name);
+		}
+
 		class Curator : CodeCurator
 		{
 			public Curator()
