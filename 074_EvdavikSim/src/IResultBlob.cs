@@ -4,7 +4,7 @@ namespace Evdavik.Sim
 {
   public interface IResultBlob
   {
-    byte[] GetStage();
+    int[] GetStage();
 
     int StageCount(int ID);
 

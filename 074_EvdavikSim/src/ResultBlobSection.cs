@@ -211,8 +211,8 @@ namespace Evdavik.Sim
 
       cp.EndBlock(403);
       
-      cp.BeginBlock(404, "public byte[] GetStage()");
-      cp.writer.WriteLine("return m_stage;");
+      cp.BeginBlock(404, "public int[] GetStage()");
+      cp.writer.WriteLine("return System.Array.ConvertAll(m_stage, x => (int)x);");
       cp.EndBlock(404);
 
       cp.BeginBlock(405, "public double[] GetVector(int index)");

@@ -82,10 +82,11 @@ namespace StratNav.Tests
 			Assert.Equal(8.5, pp["C"], 9);
 		}
 
-		/// <summary>The result blob generated for a class is compiled with it.</summary>
+		/// <summary>The result blob generated for a class is compiled with it, also with more than 255 stages (not one byte each).</summary>
 		[Fact]
 		public void ResultBlobIsCompiled()
 		{
+			for (int i = Evdavik.IDType<Evdavik.Sim.Stage>.IDCount; i <= 255; i++) { Evdavik.IDType<Evdavik.Sim.Stage> s = "PropsTestsStage" + i; }
 			var t = Template(new PropertyDataTemplate<double>("A"));
 			var env = new CodeEnvironment("StratNav.Tests.Blob");
 			var gc = new GeneratedClass("BlobItem", typeof(PropertyProvider)) { template = t };
