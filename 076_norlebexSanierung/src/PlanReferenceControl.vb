@@ -53,11 +53,11 @@ Partial Public Class PlanReferenceControl
             End If
         Next
 
-        ' If no other statement matches, fall back to the last entry in source and write its
-        ' bezeichnung back through the ByRef refjahr. An empty source returns Nothing and
-        ' leaves refjahr unchanged.
-        If referenz Is Nothing AndAlso source.Length <> 0 Then
-            referenz = source(source.Length - 1)
+        ' If no other statement matches, fall back to the last entry in source other than
+        ' destination and write its bezeichnung back through the ByRef refjahr. A source without
+        ' such an entry returns Nothing and leaves refjahr unchanged.
+        If referenz Is Nothing AndAlso source.Any(Function(j) j IsNot destination) Then
+            referenz = source.Last(Function(j) j IsNot destination)
             refjahr = referenz.bezeichnung
         End If
 

@@ -37,4 +37,17 @@ Public Class SanierungTests
 		Assert.Null(doc.Get(Sani.Data).SaniAnpassungen)
 	End Sub
 
+	''' <summary>An unknown reference year on the plan that is the last statement falls back to the year before it, not to the plan itself.</summary>
+	<Fact>
+	Public Sub UnbekanntesRefjahrFaelltAufDasVorjahrZurueck()
+		Dim ist As New teldarel.data.Jahresabschluss() With {.enddate = New Date(2020, 12, 31)}
+		Dim plan As New teldarel.data.Jahresabschluss() With {.enddate = New Date(2021, 12, 31)}
+		Dim refjahr As String = "1999"
+		Evdavik.Central.Instance.Set(Of Evdavik.ILocalizeString)(Evdavik.Sole.Translator, New Evdavik.GlobalRes.DesignTimeStrings())
+		Using c As New PlanReferenceControl()
+			Assert.Same(ist, c.SetReference({ist, plan}, refjahr, plan))
+		End Using
+		Assert.Equal("2020", refjahr)
+	End Sub
+
 End Class
