@@ -455,9 +455,11 @@ namespace Evdavik.Inventory
                 // threads do not share simulation state.
                 if (!m_clones.ContainsKey(param.thread))
                 {
-                    // The event context is filled with this inventory and its trajectories before
-                    // events are rebuilt and periods are created, since both read it.
+                    // The event context is filled with this inventory, its trajectories and a group
+                    // sum provider for this thread alone before events are rebuilt and periods are
+                    // created, since both read it.
                     m_ec.Inventar = m_inv;
+                    m_ec.InventorySum = m_template.CreateProvider(true);
                     List<Trajectory> list = new List<Trajectory>();
                     for (int i = 0; i < m_inv.List.Count; i++)
                     {

@@ -268,6 +268,43 @@ namespace StratNav.Tests
 			Assert.Equal(15, spots.Current()["Marktwert"]);
 		}
 
+		/// <summary>Reads the group total after both simulation threads have written theirs.</summary>
+		class SumReader : ArticleEvent
+		{
+			public PropertyProvider sum;
+			public System.Threading.Barrier both;
+			public double seen;
+			public override System.Collections.Generic.IEnumerable<string> NeedsGroupSum() => new[] { "Marktwert" };
+			public override void Action(EventArguments args) { both.SignalAndWait(10000); seen = sum["Marktwert"]; }
+		}
+
+		class Fund : Article
+		{
+			public System.Collections.Generic.List<SumReader> readers = new System.Collections.Generic.List<SumReader>();
+			public override void RebuildEvents(Trajectory p, EventContext ec)
+			{
+				// the first thread's copy buys 10, the second's 20
+				p.Events.Add(new Buy { amount = 10 * (readers.Count + 1), Time = new DateTime(2020, 3, 1) });
+				readers.Add(new SumReader { sum = ec.InventorySum, both = readers.FirstOrDefault()?.both ?? new System.Threading.Barrier(2), Time = new DateTime(2020, 6, 1) });
+				p.Events.Add(readers.Last());
+			}
+		}
+
+		[Fact]
+		public void EachSimulationThreadSumsItsOwnInventory()
+		{
+			var fund = new Fund();
+			var inv = new Inventar { Name = "A" };
+			inv.List.Add(fund);
+			var ec = new EventContext { plan = new[] { new Plan { enddate = new DateTime(2020, 12, 31) } }, InventorySum = Template.CreateProvider(true) };
+			var effect = new InvEffect(inv, ec, Template, new ArticleDefinition { Classification = new ArticleGroup { Name = "A" } });
+			var actions = new[] { 0, 1 }.Select(t => effect.CreateStagedAction(new Evdavik.Sim.ActionCreateParam { thread = t, stage = Evdavik.Sim.StageID.regular })).ToArray();
+			// period 0; no position is mapped, so the parameter is not read further
+			var param = (Evdavik.Sim.ActionParameter)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(Evdavik.Sim.ActionParameter));
+			System.Threading.Tasks.Task.WaitAll(actions.Select(a => System.Threading.Tasks.Task.Factory.StartNew(() => a.Action(param), System.Threading.Tasks.TaskCreationOptions.LongRunning)).ToArray());
+			Assert.Equal(new[] { 10.0, 20.0 }, fund.readers.Select(r => r.seen));
+		}
+
 		[Fact]
 		public void PeriodCreatorCutsEventsIntoPlanYears()
 		{
