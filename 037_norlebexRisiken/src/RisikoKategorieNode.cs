@@ -287,9 +287,19 @@ namespace norlebex.Risiken
 
 		/// <summary>
 		/// After a bulk change, all category nodes are thrown away and rebuilt from the catalog.
+		/// The nodes thrown away leave the inventory's insert and delete events first.
 		/// </summary>
 		private void M_inventar_RiskBulkOperation()
 		{
+			foreach (System.Windows.Forms.TreeNode n in this.Nodes)
+			{
+				var kat = n as RisikoKategorieNodeBase;
+				if (kat != null)
+				{
+					m_inventar.RiskInsert -= kat.InsertRisk;
+					m_inventar.RiskDelete -= kat.DeleteRisk;
+				}
+			}
 			this.Nodes.Clear();
 			this.Rebuild();
 		}

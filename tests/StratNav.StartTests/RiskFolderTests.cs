@@ -65,6 +65,19 @@ namespace StratNav.Tests
 			Assert.NotNull(P.Ui(() => Doc.Risikoinventar().RiskByID(ids[2])));
 		}
 
+		/// <summary>A category node of "Risikokatalog mit Kategorien" thrown away on a bulk change (a risk moved on the
+		/// inventory page) takes no risk inserted after it.</summary>
+		[Fact]
+		public void RiskCatalogue_CategoryThrownAwayTakesNoNewRisk() => F.Run(typeof(StratNavCommandTests), nameof(CategoryThrownAway_));
+		static void CategoryThrownAway_()
+		{
+			NewDocumentWithRisks();
+			var old = P.Ui(() => P.Window.TreeView1.Nodes.Cast<TreeNode>().SelectMany(Nodes).OfType<norlebex.Risiken.RisikoKategorieNodeBase>().First());
+			var risk = new teldarel.data.Risiko { titel = "Neu", cat = P.Ui(() => old.RisikoKategorie.sign) };
+			P.Ui(() => { var ri = Doc.Risikoinventar(); ri.Swap(0, 1); ri.add(ref risk); });
+			Assert.DoesNotContain(risk, P.Ui(() => old.Nodes.OfType<norlebex.Risiken.IRisikoChild>().Select(c => c.Risiko).ToArray()));
+		}
+
 		[Fact]
 		public void StrategyChildPage_LeftBeforeTheStrategyPageWasShown() => F.Run(typeof(StratNavCommandTests), nameof(StrategyChild_));
 		static void StrategyChild_()
