@@ -435,6 +435,8 @@ namespace StratNav
 			// catalog.
 			while (abort == false && !ok)
 			{
+				IConsole cc = null;
+				CollectPromptConsole newconsole = null;
 				try
 				{
 					var spec = new Frame.Katalog.KatalogSpecification();
@@ -471,11 +473,11 @@ namespace StratNav
 
 					if (appsetup != null)
 					{
-						var cc = Central.Instance.Console();
+						cc = Central.Instance.Console();
 						// Console prompts raised during setup are collected here. The original
 						// console is restored and receives them via PushToInner after
 						// LoadAppSetup.
-						var newconsole = new CollectPromptConsole(cc);
+						newconsole = new CollectPromptConsole(cc);
 						Central.Instance.Set<IConsole>(Sole.Console, newconsole);
 						// The configuration's culture (e.g. "de-DE") is the one the program formats with (amounts, numbers,
 						// dates); the options keep its language ("de"), by which the templates' labels are chosen.
@@ -527,6 +529,13 @@ namespace StratNav
 				}
 				catch (Exception ex)
 				{
+					// A pass that failed while collecting gives the original console back, with the prompts collected so far.
+					if (newconsole != null && Central.Instance.Console() == newconsole)
+					{
+						Central.Instance.Set<IConsole>(Sole.Console, cc);
+						newconsole.PushToInner();
+					}
+
 					Central.Instance.ErrorHandler().ReportError(new FormatException(Central.Instance.Translator()["ProblemConfig"], ex));
 					Central.Instance.Catalog().Clear();
 

@@ -63,4 +63,47 @@ namespace StratNav.Tests
 			});
 		}
 	}
+
+	/// <summary>The program started once more with the shipped configuration (a copy, run from a folder of its own), for a setup pass that fails.</summary>
+	public class ProgramFixtureRetry : ProgramFixture
+	{
+		public ProgramFixtureRetry() : base(Copy()) { }
+		static string Copy()
+		{
+			var dat = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "StratNavRetry.dat");
+			System.IO.File.Copy(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(typeof(ProgramFixture).Assembly.Location), "..", "Debug", "StratNav.dat"), dat, true);
+			return dat;
+		}
+	}
+
+	[CollectionDefinition("ProgramRetry")]
+	public class ProgramCollectionRetry : ICollectionFixture<ProgramFixtureRetry> { }
+
+	[Collection("ProgramRetry")]
+	public class StratNavRetryTests
+	{
+		readonly ProgramFixtureRetry F;
+		public StratNavRetryTests(ProgramFixtureRetry f) { F = f; }
+		static ProgramHost P => ProgramHost.Current;
+
+		[Fact]
+		public void SetupFailingWhilePromptsAreCollected_GivesTheConsoleBack() => F.Run(GetType(), nameof(GivesTheConsoleBack));
+		static void GivesTheConsoleBack()
+		{
+			var bad = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "StratNavRetry.xml"); // over the shipped configuration: an unknown culture
+			System.IO.File.WriteAllText(bad, "<?xml version=\"1.0\"?><AppSetup><culture>xx-Nowhere</culture></AppSetup>");
+			P.Ui(() =>
+			{
+				P.Program.ConfigLoader.ConfigOverride = null;
+				var stack = Evdavik.Services._CentralServices.Settings(Evdavik.Central.Instance).Get(RIKOProgram.ConfigStackSettings);
+				stack.UserFiles.Clear();
+				stack.UserFiles.Add(new StratNav.Frame.Config.ConfigItem(P.Dat));
+				stack.UserFiles.Add(new StratNav.Frame.Config.ConfigItem(bad));
+				P.Answer(f => { f.DialogResult = DialogResult.Cancel; return true; }); // no other configuration chosen
+				P.Program.InitKatalog();
+				Assert.True(P.Program.abort);
+				Assert.Same(P.Rec, Evdavik.Central.Instance.Get(Evdavik.Sole.Console));
+			});
+		}
+	}
 }
