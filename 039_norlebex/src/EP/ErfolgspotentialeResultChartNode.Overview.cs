@@ -28,7 +28,7 @@ namespace norlebex.EP
         }
         protected override void OnSetDocument()
         {
-            var content = Central.Instance.Catalogs.Get<norlebex.EP.ErfolgspotentialeChecklist>("eperpscktxt");
+            var content = Central.Instance.Catalog().Get<norlebex.EP.ErfolgspotentialeChecklist>("eperpscktxt");
             if (content != null) roottextcontrol.FormatedText = content.ErfolgspotentialeText();
             
        
